@@ -1,0 +1,34 @@
+Partial Public Class VERIFICACATALOGO_SBO
+    ' Declarations
+    ''''Para la conexion SQL
+
+    ''' <summary>
+    ''' Returns 1 only if removal throws, otherwise 0.
+    ''' </summary>
+    Function Elimina_Indices_ZHON1() As Integer
+        Dim contador As Integer = 0
+        Dim dicnn As SAPbobsCOM.Company = VERIFICACATALOGO_SBO.dicnn
+        Dim llaves As SAPbobsCOM.UserKeysMD = dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserKeys)
+        ' When key 0 is absent, nothing is removed.
+        If llaves.GetByKey("@ZHON1", 0) Then
+            Try
+                llaves.TableName = "ZHON1"
+                llaves.KeyName = "ZHON1_K0"
+                llaves.Remove()
+            Catch excepcion As Exception
+                App.MessageBox(excepcion.ToString)
+                contador += 1
+                llaves = Nothing
+                GC.Collect()
+                Return contador
+            End Try
+            contador = 0
+        End If
+        ' Frees the DI API metadata object before later metadata objects are created.
+        System.Runtime.InteropServices.Marshal.ReleaseComObject(llaves)
+        llaves = Nothing
+        dicnn = Nothing
+        GC.Collect()
+        Return contador
+    End Function
+End Class
