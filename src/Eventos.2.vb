@@ -3,7 +3,7 @@ Imports SAPbobsCOM
 Imports SAPbouiCOM
 
 Partial Public Class Eventos
-    Private Sub App_FormDataEvent(ByRef BusinessObjectInfo As SAPbouiCOM.BusinessObjectInfo, ByRef BubbleEvent As Boolean)
+    Private Sub App_FormDataEvent(ByRef BusinessObjectInfo As SAPbouiCOM.BusinessObjectInfo, ByRef BubbleEvent As Boolean) Handles App.FormDataEvent
         ' The host honors BubbleEvent only in the before phase. Clearing it after the action would
         ' not stop the host's handling.
         If BusinessObjectInfo.BeforeAction Then
@@ -24,7 +24,7 @@ Partial Public Class Eventos
     ''' Cancels the host's standard report handling for the same forms. Forms not listed pass
     ''' through unchanged.
     ''' </summary>
-    Private Sub App_ReportDataEvent(ByRef eventInfo As SAPbouiCOM.ReportDataInfo, ByRef BubbleEvent As Boolean)
+    Private Sub App_ReportDataEvent(ByRef eventInfo As SAPbouiCOM.ReportDataInfo, ByRef BubbleEvent As Boolean) Handles App.ReportDataEvent
         If eventInfo.BeforeAction Then
             Select Case eventInfo.FormUID
                 Case "frmsrch", "frmConfig", "frmtaxmnt", "frmbodmnt", "frmfolmnt", "frmclamnt", "frmnulmnt", "frmdsfmnt", "frmIPCmnt", _

@@ -9,7 +9,7 @@ Partial Public Class Eventos
     ''' Runs twice per right-click: the before phase adjusts the Data menu per form, and the after
     ''' phase takes out "EliminaLine" on every form.
     ''' </summary>
-    Private Sub App_RightClickEvent(ByRef eventInfo As SAPbouiCOM.ContextMenuInfo, ByRef BubbleEvent As Boolean)
+    Private Sub App_RightClickEvent(ByRef eventInfo As SAPbouiCOM.ContextMenuInfo, ByRef BubbleEvent As Boolean) Handles App.RightClickEvent
 
         If eventInfo.BeforeAction = True Then
             Select Case eventInfo.FormUID

@@ -1,6 +1,5 @@
 Imports System.Data
 Imports System.Data.SqlClient
-Imports SAPbouiCOM
 Imports System.Security.Cryptography
 Imports Microsoft.VisualBasic.DateAndTime
 Imports Microsoft.VisualBasic

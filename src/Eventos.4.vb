@@ -10,7 +10,7 @@ Partial Public Class Eventos
     ''' does nothing, and BubbleEvent stays as the client passed it. BubbleEvent is passed ByRef so
     ''' a handler can set it to False and cancel the client's default handling.
     ''' </summary>
-    Private Sub App_ItemEvent(ByVal FormUID As String, ByRef pVal As SAPbouiCOM.ItemEvent, ByRef BubbleEvent As Boolean)
+    Private Sub App_ItemEvent(ByVal FormUID As String, ByRef pVal As SAPbouiCOM.ItemEvent, ByRef BubbleEvent As Boolean) Handles App.ItemEvent
 
         Dim active_form As SAPbouiCOM.Form
 

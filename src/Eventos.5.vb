@@ -4,7 +4,7 @@ Partial Public Class Eventos
     ''' Every screen opens only on the after-action pass (BeforeAction False). The before-action
     ''' pass only blocks the listed entries, then falls through to the final Else.
     ''' </summary>
-    Private Sub SBO_Application_MenuEvent(ByRef pVal As SAPbouiCOM.MenuEvent, ByRef BubbleEvent As Boolean)
+    Private Sub SBO_Application_MenuEvent(ByRef pVal As SAPbouiCOM.MenuEvent, ByRef BubbleEvent As Boolean) Handles App.MenuEvent
 
 
         Dim sServer As String

@@ -1,4 +1,3 @@
-Imports SAPbouiCOM
 Partial Public Class Eventos
 
     ''' <summary>

@@ -5,7 +5,7 @@ Partial Public Class Eventos
 #Region "ClickDerecho"
 
     'Manejador de evento click derecho. genera menu con opciones de agregar y eliminar linea en matrices
-    Private Sub SBO_Application_RightClickEvent(ByRef eventInfo As SAPbouiCOM.ContextMenuInfo, ByRef BubbleEvent As Boolean)
+    Private Sub SBO_Application_RightClickEvent(ByRef eventInfo As SAPbouiCOM.ContextMenuInfo, ByRef BubbleEvent As Boolean) Handles App.RightClickEvent
 
         Try
 

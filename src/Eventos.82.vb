@@ -1,4 +1,3 @@
-Imports SAPbouiCOM
 Imports System.Data
 Imports System
 Imports System.Threading

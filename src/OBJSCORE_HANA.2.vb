@@ -1,4 +1,3 @@
-Imports SAPbouiCOM
 Imports SAPbobsCOM
 Imports System.Globalization
 Imports System.Data

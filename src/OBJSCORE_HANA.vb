@@ -84,7 +84,7 @@ Partial Public Class OBJSCORE_HANA
 
             oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             oRss.DoQuery(strSQL)
-            LiberarObjetos(oRecordSet)
+            LiberarObjetos(oRss)
             Return 1
         Catch ex As Exception
             MessageBox.Show(ex.Message + " InsertConfig")

@@ -1,5 +1,4 @@
 Imports SAPbobsCOM
-Imports SAPbouiCOM
 Imports System.Data.Odbc
 
 ''' <summary>

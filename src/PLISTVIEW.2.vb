@@ -4,13 +4,6 @@ Partial Public Class PlistView
     Inherits ListView
 
     'valores de impresion
-    ''' <summary>
-    ''' Margin presets, in hundredths of an inch as page margins take them; the metric pair applies
-    ''' in metric regions.
-    ''' </summary>
-    Dim TopBotMetrico As Integer
-    Dim TopBotPulgada As Integer
-    Dim LeftRightPulgada As Integer
 
 
 

@@ -3,7 +3,7 @@ Imports SAPbobsCOM
 Partial Public Class PlistView
     Inherits ListView
 
-    Dim WithEvents PF, PB As Printing.PrintDocument
+    Dim WithEvents PF As Printing.PrintDocument
 
     'se agregaron del otro proyecto
 

@@ -1,6 +1,5 @@
 Imports SAPbobsCOM
 Imports System.Data.SqlClient
-Imports System.String
 ''' <summary>
 ''' Builds the add-on's SQL objects and seeds its lookup tables through the B1 DI API recordset.
 ''' Most statements go to SP_PROCEDIMIENTO_SQL as one quoted string; progress is written to

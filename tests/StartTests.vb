@@ -1,0 +1,28 @@
+Imports SAP_Libros_50
+
+''' <summary>The add-on starts as the client starts it, and its menu reaches the jobs.</summary>
+Public Class StartTests
+
+    <Fact>
+    Public Sub WithoutLicenceFileTheBasicMenuIsLoaded()
+        Dim menus = AddOn.Current.Type("menus")
+        Assert.Contains("MyMenu01 ""Informes Chile"" >", menus)
+        Assert.Contains("FrmConfig ""Configuración Modulo""", menus)
+        Assert.Contains("frmlibCOM ""Libro de Compras""", menus)
+        Assert.DoesNotContain("frmlibBA8", menus)
+        Assert.DoesNotContain("frmauxCXC", menus)
+    End Sub
+
+    <Fact>
+    Public Sub TheLicenceCheckRefusesAMissingLicenceFile()
+        Assert.False(New Eventos().VerificaLicenciaOK())
+    End Sub
+
+    <Fact>
+    Public Sub AMenuClickOpensItsJob()
+        Dim output = AddOn.Current.Type("menu FrmConfig", "")
+        Assert.Contains("DI> Select * from dbo.[@ZCLA1]", output)
+        Assert.Contains("[message] No Existen Indicadores en B1 para Clasificación de Documentos.", output)
+    End Sub
+
+End Class
