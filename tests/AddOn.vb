@@ -2,6 +2,9 @@ Imports System.IO
 Imports System.Text
 Imports System.Threading
 
+' One add-on, one client: the tests type into it one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' The add-on started as the client starts it (Eventos.Main with the stand-ins connected), with the
 ''' person at the client typing its commands: each line goes through the client stand-in's command
