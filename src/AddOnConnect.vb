@@ -15,7 +15,7 @@ Public Class AddOnConnect
     ''' </summary>
     Public Sub New(ByVal nTipoConexion As Integer)
         Dim sArgs() As String = Environment.GetCommandLineArgs()
-        Dim sConexion As String = IIf(sArgs.Length > 1, sArgs(sArgs.Length - 1), ConexionDesarrollo)
+        Dim sConexion As String = IIf(sArgs.Length > 1, sArgs(1), ConexionDesarrollo)
         Try
             Dim oGuiApi As New SAPbouiCOM.SboGuiApi
             oGuiApi.Connect(sConexion)
