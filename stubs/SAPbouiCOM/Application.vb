@@ -139,6 +139,7 @@ Namespace SAPbouiCOM
         Private mInput As TextReader = Console.In
         Private mUi As System.Windows.Forms.Control
         Private mStarted As Boolean
+        Private mContextMenu As ContextMenuInfo
 
         Friend Shared ReadOnly Property Current As Application
             Get
@@ -271,13 +272,21 @@ Namespace SAPbouiCOM
             RaiseEvent MenuEvent(after, bubble)
         End Sub
 
+        ''' <summary>The before-action event; the context menu then stays open until the next command.</summary>
         Friend Sub RaiseRightClick(ByVal form As Form, ByVal itemUID As String, ByVal colUID As String, ByVal row As Integer)
             Dim bubble As Boolean = True
             Dim info As New ContextMenuInfo(form.UniqueID, itemUID, colUID, row, True)
             RaiseEvent RightClickEvent(info, bubble)
             If Not bubble Then Return
-            Dim after As New ContextMenuInfo(form.UniqueID, itemUID, colUID, row, False)
-            bubble = True
+            mContextMenu = New ContextMenuInfo(form.UniqueID, itemUID, colUID, row, False)
+        End Sub
+
+        ''' <summary>The open context menu closes: the after-action event of its right click.</summary>
+        Friend Sub CloseContextMenu()
+            Dim after = mContextMenu
+            mContextMenu = Nothing
+            If after Is Nothing Then Return
+            Dim bubble As Boolean = True
             RaiseEvent RightClickEvent(after, bubble)
         End Sub
 

@@ -32,12 +32,18 @@ Namespace SAPbouiCOM
             Dim w = Words(line)
             If w.Count = 0 OrElse w(0).StartsWith("#") Then Return True
             Dim verb = w(0).ToLowerInvariant()
+            ' A context menu left open by a right click closes first, or after the entry chosen from it.
+            If verb <> "menu" Then app.CloseContextMenu()
             Select Case verb
                 Case "quit", "exit"
                     Return False
                 Case "menu"
                     Need(w, 2, "menu UID")
-                    app.Menus.Item(w(1)).Activate()
+                    Try
+                        app.Menus.Item(w(1)).Activate()
+                    Finally
+                        app.CloseContextMenu()
+                    End Try
                 Case "menus"
                     Console.Out.Write(app.Menus.Describe(""))
                 Case "forms"
@@ -91,8 +97,11 @@ Namespace SAPbouiCOM
                 Case "rightclick"
                     Need(w, 3, "rightclick FORM ITEM [COLUMN ROW]")
                     Dim f = app.Forms.Item(w(1))
-                    f.Items.Item(w(2))
-                    app.RaiseRightClick(f, w(2), If(w.Count > 3, w(3), ""), If(w.Count > 4, CInt(w(4)), -1))
+                    ' A right click on a row's number cell (the matrix's first column) selects that row.
+                    Dim m = TryCast(f.Items.Item(w(2)).Specific, Matrix)
+                    Dim row = If(w.Count > 4, CInt(w(4)), -1)
+                    If m IsNot Nothing AndAlso row >= 1 AndAlso row <= m.RowCount AndAlso m.Columns.Item(0).UniqueID = w(3) Then m.SelectRow(row, True, False)
+                    app.RaiseRightClick(f, w(2), If(w.Count > 3, w(3), ""), row)
                 Case Else
                     Throw New ArgumentException("unknown command: " & verb)
             End Select
@@ -103,9 +112,10 @@ Namespace SAPbouiCOM
             If w.Count < n Then Throw New ArgumentException("usage: " & usage)
         End Sub
 
-        ''' <summary>Typing into a field: the value changes, then the validate and lost-focus events.</summary>
+        ''' <summary>Typing into a field: a key press, the value changes, then the validate and lost-focus events.</summary>
         Private Sub Enter(ByVal app As Application, ByVal f As Form, ByVal item As String, ByVal col As String, ByVal row As Integer, ByVal change As Action)
             app.RaiseItem(f, BoEventTypes.et_GOT_FOCUS, item, col, row)
+            If Not app.RaiseItem(f, BoEventTypes.et_KEY_DOWN, item, col, row) Then Return
             change()
             If app.RaiseItem(f, BoEventTypes.et_VALIDATE, item, col, row, itemChanged:=True) Then
                 app.RaiseItem(f, BoEventTypes.et_LOST_FOCUS, item, col, row, itemChanged:=True)
