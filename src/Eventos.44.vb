@@ -124,7 +124,7 @@ Partial Public Class Eventos
 
         ElseIf Actualizo = True And pVal.EventType = SAPbouiCOM.BoEventTypes.et_ITEM_PRESSED And pVal.ItemUID = "cmdOK" And pVal.Before_Action = False Then
             Actualizo = False
-            frm.Close()
+            App.Forms.Item("frmdsfmnt").Close()
 
         End If
 

@@ -77,7 +77,7 @@ Partial Public Class Eventos
         Dim i As Integer
         For i = 0 To cmbCPref.ValidValues.Count - 1
             If cmbCPref.ValidValues.Item(i).Value = codteorica Then
-                cmbCPref.Select(i, SAPbouiCOM.BoSearchKey.psk_ByDescription)
+                cmbCPref.Select(i, SAPbouiCOM.BoSearchKey.psk_Index)
                 Exit For
             End If
         Next
@@ -86,7 +86,7 @@ Partial Public Class Eventos
         For i = 0 To cmbindic.ValidValues.Count - 1
             ' Only the combo value is trimmed. The stored indicator is compared as it is.
             If Trim(cmbindic.ValidValues.Item(i).Value) = ind Then
-                cmbindic.Select(i, SAPbouiCOM.BoSearchKey.psk_ByDescription)
+                cmbindic.Select(i, SAPbouiCOM.BoSearchKey.psk_Index)
                 Exit For
             End If
         Next
@@ -94,7 +94,7 @@ Partial Public Class Eventos
         'sucursal
         For i = 0 To cmbBran.ValidValues.Count - 1
             If Trim(cmbBran.ValidValues.Item(i).Value) = branch Then
-                cmbBran.Select(i, SAPbouiCOM.BoSearchKey.psk_ByDescription)
+                cmbBran.Select(i, SAPbouiCOM.BoSearchKey.psk_Index)
                 Exit For
             End If
         Next

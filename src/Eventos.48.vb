@@ -143,7 +143,7 @@ Partial Public Class Eventos
         Dim oOForm As SAPbouiCOM.Form = App.Forms.Item("frmclamnt")
         Dim oMatrix As SAPbouiCOM.Matrix
         oMatrix = oOForm.Items.Item("mtx").Specific
-        Dim oDBDSDetailH As SAPbouiCOM.DBDataSource = oOForm.DataSources.DBDataSources.Add("@ZCLA1")
+        Dim oDBDSDetailH As SAPbouiCOM.DBDataSource = oOForm.DataSources.DBDataSources.Item("@ZCLA1")
 
         Dim oColm1 As SAPbouiCOM.Column
         Dim oColm2 As SAPbouiCOM.Column

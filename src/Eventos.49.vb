@@ -222,7 +222,7 @@ Partial Public Class Eventos
         frmwhs = App.Forms.Item("frmbodmnt")
         mtx = frmwhs.Items.Item("mtx").Specific
 
-        Dim Dbs_Bodegas As SAPbouiCOM.DBDataSource = frmwhs.DataSources.DBDataSources.Add("@ZWHS1")
+        Dim Dbs_Bodegas As SAPbouiCOM.DBDataSource = frmwhs.DataSources.DBDataSources.Item("@ZWHS1")
 
         col_Ser = mtx.Columns.Item("col1")
         col_Name = mtx.Columns.Item("col2")

@@ -414,12 +414,11 @@ Partial Public Class Eventos
             CreaFormSBO_frmmnt3327()
         ElseIf pVal.MenuUID = "frmmnt3328" And pVal.BeforeAction = False Then 'Mantencion de Cuentas Contables del Codigo de Linea 3328 
             CreaFormSBO_frmmnt3328()
-        ElseIf pVal.MenuUID = "DelLineLL" And pVal.BeforeAction = False Then 'Eliminar Fila Cuenta Contable
+        ElseIf (pVal.MenuUID = "DelLineLL" Or pVal.MenuUID = "DelLineLL2") And pVal.BeforeAction = False Then 'Eliminar Fila Cuenta Contable
             Dim j As Integer = 0
             Try
-                ' Bound only to frmmnt3327. The 3328 maintenance form is not reached by this
-                ' entry.
-                Dim oForm As SAPbouiCOM.Form = App.Forms.Item("frmmnt3327")
+                ' DelLineLL is the entry of frmmnt3327, DelLineLL2 the one of frmmnt3328.
+                Dim oForm As SAPbouiCOM.Form = App.Forms.Item(If(pVal.MenuUID = "DelLineLL2", "frmmnt3328", "frmmnt3327"))
                 Dim oMatrix As SAPbouiCOM.Matrix = oForm.Items.Item("mtx").Specific
 
                 ' Same one-row rule as DelLine: the first selected row is removed and the loop
@@ -437,11 +436,11 @@ Partial Public Class Eventos
                 App.MessageBox(ex.ToString)
             End Try
 
-        ElseIf pVal.MenuUID = "AddLineLL" And pVal.BeforeAction = False Then 'agregar Fila Cuenta Contable
+        ElseIf (pVal.MenuUID = "AddLineLL" Or pVal.MenuUID = "AddLineLL2") And pVal.BeforeAction = False Then 'agregar Fila Cuenta Contable
             Dim j As Integer = 0
             Try
-                ' Bound only to frmmnt3327.
-                Dim oForm As SAPbouiCOM.Form = App.Forms.Item("frmmnt3327")
+                ' AddLineLL is the entry of frmmnt3327, AddLineLL2 the one of frmmnt3328.
+                Dim oForm As SAPbouiCOM.Form = App.Forms.Item(If(pVal.MenuUID = "AddLineLL2", "frmmnt3328", "frmmnt3327"))
                 Dim oMatrix As SAPbouiCOM.Matrix = oForm.Items.Item("mtx").Specific
 
                 ' An empty matrix, or one with no selected row, gets no new row. The loop runs

@@ -196,7 +196,7 @@ Partial Public Class Eventos
 
         '-- Agregar los datos a la matrix
         Dim oDB As SAPbouiCOM.DBDataSource
-        oDB = oForm.DataSources.DBDataSources.Add("@ZTAX1")
+        oDB = oForm.DataSources.DBDataSources.Item("@ZTAX1")
 
         oColumn = oMatrix.Columns.Item("col1")
         oColumn1 = oMatrix.Columns.Item("col2")

@@ -275,7 +275,7 @@ Partial Public Class Eventos
                     oComboBox.ValidValues.Add(i, arregloS(i))
                 Next
                 If arregloS.Length > 0 Then
-                    oComboBox.Select(1, SAPbouiCOM.BoSearchKey.psk_ByDescription)
+                    oComboBox.Select(1, SAPbouiCOM.BoSearchKey.psk_Index)
                 Else
                     App.MessageBox("No Existen Campos para buscar", 1, "Ok", "", "")
                     Busqueda = ""
