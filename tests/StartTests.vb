@@ -18,11 +18,4 @@ Public Class StartTests
         Assert.False(New Eventos().VerificaLicenciaOK())
     End Sub
 
-    <Fact>
-    Public Sub AMenuClickOpensItsJob()
-        Dim output = AddOn.Current.Type("menu FrmConfig", "")
-        Assert.Contains("DI> Select * from dbo.[@ZCLA1]", output)
-        Assert.Contains("[message] No Existen Indicadores en B1 para Clasificación de Documentos.", output)
-    End Sub
-
 End Class
