@@ -55,7 +55,7 @@ Partial Public Class VERIFICACATALOGO_SBO
 
         End If
         ' The metadata object is released before another one is requested from the company.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(userField)
+        Consultas.LiberarObjetos(userField)
 
         userField = dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If userField.GetByKey("@ZCLA1", 1) = False Then
@@ -92,7 +92,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
 
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(userField)
+        Consultas.LiberarObjetos(userField)
 
         userField = Nothing
         GC.Collect()

@@ -46,7 +46,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                     MessageBox.Show(ErrMsg)
                     cont += 1
                     ' On failure the object is dropped and a collection forced so the COM
-                    ' reference goes away before returning. The ReleaseComObject call after End If
+                    ' reference goes away before returning. The LiberarObjetos call after End If
                     ' is only reached on success or when the field already exists.
                     userTableMD = Nothing
                     GC.Collect()
@@ -68,7 +68,7 @@ Partial Public Class VERIFICACATALOGO_SBO
         End If
         ' Release before requesting the next metadata object. This runs whether the field was
         ' added or already existed.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(userTableMD)
+        Consultas.LiberarObjetos(userTableMD)
         userTableMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         ' Field ID 1. Each later block repeats the same pattern with the next ID.
         If Not userTableMD.GetByKey("@ZCON1", 1) Then
@@ -99,7 +99,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Exit Function
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(userTableMD)
+        Consultas.LiberarObjetos(userTableMD)
         userTableMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If Not userTableMD.GetByKey("@ZCON1", 2) Then
             userTableMD.TableName = "ZCON1"
@@ -133,7 +133,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Exit Function
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(userTableMD)
+        Consultas.LiberarObjetos(userTableMD)
         userTableMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If Not userTableMD.GetByKey("@ZCON1", 3) Then
             userTableMD.TableName = "ZCON1"
@@ -165,7 +165,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Exit Function
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(userTableMD)
+        Consultas.LiberarObjetos(userTableMD)
         userTableMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If Not userTableMD.GetByKey("@ZCON1", 4) Then
             userTableMD.TableName = "ZCON1"
@@ -195,7 +195,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Exit Function
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(userTableMD)
+        Consultas.LiberarObjetos(userTableMD)
         userTableMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If Not userTableMD.GetByKey("@ZCON1", 5) Then
             userTableMD.TableName = "ZCON1"
@@ -226,7 +226,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Exit Function
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(userTableMD)
+        Consultas.LiberarObjetos(userTableMD)
         userTableMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If Not userTableMD.GetByKey("@ZCON1", 6) Then
             userTableMD.TableName = "ZCON1"
@@ -256,7 +256,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Exit Function
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(userTableMD)
+        Consultas.LiberarObjetos(userTableMD)
         userTableMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If Not userTableMD.GetByKey("@ZCON1", 7) Then
             userTableMD.TableName = "ZCON1"
@@ -286,7 +286,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Exit Function
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(userTableMD)
+        Consultas.LiberarObjetos(userTableMD)
         userTableMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If Not userTableMD.GetByKey("@ZCON1", 8) Then
             userTableMD.TableName = "ZCON1"
@@ -316,7 +316,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Exit Function
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(userTableMD)
+        Consultas.LiberarObjetos(userTableMD)
         userTableMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If Not userTableMD.GetByKey("@ZCON1", 9) Then
             userTableMD.TableName = "ZCON1"
@@ -346,7 +346,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Exit Function
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(userTableMD)
+        Consultas.LiberarObjetos(userTableMD)
         userTableMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If Not userTableMD.GetByKey("@ZCON1", 10) Then
             userTableMD.TableName = "ZCON1"
@@ -378,7 +378,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Exit Function
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(userTableMD)
+        Consultas.LiberarObjetos(userTableMD)
         userTableMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If Not userTableMD.GetByKey("@ZCON1", 11) Then
             userTableMD.TableName = "ZCON1"
@@ -408,7 +408,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Exit Function
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(userTableMD)
+        Consultas.LiberarObjetos(userTableMD)
         userTableMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If Not userTableMD.GetByKey("@ZCON1", 12) Then
             userTableMD.TableName = "ZCON1"
@@ -440,7 +440,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Exit Function
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(userTableMD)
+        Consultas.LiberarObjetos(userTableMD)
         userTableMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If Not userTableMD.GetByKey("@ZCON1", 13) Then
             userTableMD.TableName = "ZCON1"
@@ -471,7 +471,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Exit Function
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(userTableMD)
+        Consultas.LiberarObjetos(userTableMD)
         userTableMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If Not userTableMD.GetByKey("@ZCON1", 14) Then
             userTableMD.TableName = "ZCON1"
@@ -503,7 +503,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Exit Function
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(userTableMD)
+        Consultas.LiberarObjetos(userTableMD)
         userTableMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If Not userTableMD.GetByKey("@ZCON1", 15) Then
             userTableMD.TableName = "ZCON1"
@@ -535,7 +535,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Exit Function
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(userTableMD)
+        Consultas.LiberarObjetos(userTableMD)
         userTableMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         ' Last field, ID 16. A new field would follow with ID 17 in a new block placed after this
         ' one.
@@ -570,7 +570,7 @@ Partial Public Class VERIFICACATALOGO_SBO
         ' The local references are cleared and a collection forced so the COM wrapper of the last
         ' metadata object is finalized before returning. The function value is still unassigned
         ' here, so the result is 0.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(userTableMD)
+        Consultas.LiberarObjetos(userTableMD)
         userTableMD = Nothing
         oCompany = Nothing
         GC.Collect()

@@ -48,7 +48,7 @@ Partial Public Class VERIFICACATALOGO_SBO
 
         ' The previous metadata object is released before a fresh one is fetched, so only one is
         ' held at a time.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldsMD.GetByKey("@ZFOL1", 1) = False Then
             oUserFieldsMD.TableName = "ZFOL1"
@@ -78,7 +78,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldsMD.GetByKey("@ZFOL1", 2) = False Then
             oUserFieldsMD.TableName = "ZFOL1"
@@ -135,7 +135,7 @@ Partial Public Class VERIFICACATALOGO_SBO
 
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldsMD.GetByKey("@ZFOL1", 3) = False Then
             oUserFieldsMD.TableName = "ZFOL1"
@@ -164,7 +164,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldsMD.GetByKey("@ZFOL1", 4) = False Then
             oUserFieldsMD.TableName = "ZFOL1"
@@ -193,7 +193,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldsMD.GetByKey("@ZFOL1", 5) = False Then
             oUserFieldsMD.TableName = "ZFOL1"
@@ -224,7 +224,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldsMD.GetByKey("@ZFOL1", 6) = False Then
             oUserFieldsMD.TableName = "ZFOL1"
@@ -255,7 +255,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldsMD.GetByKey("@ZFOL1", 7) = False Then
             oUserFieldsMD.TableName = "ZFOL1"
@@ -284,7 +284,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
         ' Releases the object from the last block whether or not position 7 had to be added.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         oUserFieldsMD = Nothing
         oCompany = Nothing

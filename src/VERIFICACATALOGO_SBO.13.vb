@@ -76,7 +76,7 @@ Partial Public Class VERIFICACATALOGO_SBO
         ' Each metadata object is released as soon as its block ends and before the next one is
         ' fetched, so at most one UserFieldsMD object is held at any moment. This happens on both
         ' paths, whether the field already existed or was just added.
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
 
         ' New object for index 1, fetched only after the previous one was released above.
@@ -111,7 +111,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return cont
             End Try
         End If
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
 
         oUserField = DirectCast(dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields), SAPbobsCOM.UserFieldsMD)
@@ -144,7 +144,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return cont
             End Try
         End If
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
 
         oUserField = DirectCast(dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields), SAPbobsCOM.UserFieldsMD)
@@ -183,7 +183,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return cont
             End Try
         End If
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
 
         oUserField = DirectCast(dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields), SAPbobsCOM.UserFieldsMD)
@@ -216,7 +216,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return cont
             End Try
         End If
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
         oUserField = DirectCast(dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields), SAPbobsCOM.UserFieldsMD)
 
@@ -248,7 +248,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return cont
             End Try
         End If
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
         oUserField = DirectCast(dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields), SAPbobsCOM.UserFieldsMD)
 
@@ -280,7 +280,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return cont
             End Try
         End If
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
         oUserField = DirectCast(dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields), SAPbobsCOM.UserFieldsMD)
 
@@ -311,7 +311,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return cont
             End Try
         End If
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
         oUserField = DirectCast(dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields), SAPbobsCOM.UserFieldsMD)
 
@@ -342,7 +342,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return cont
             End Try
         End If
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
         oUserField = DirectCast(dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields), SAPbobsCOM.UserFieldsMD)
 
@@ -373,7 +373,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return cont
             End Try
         End If
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
         oUserField = DirectCast(dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields), SAPbobsCOM.UserFieldsMD)
 
@@ -404,7 +404,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return cont
             End Try
         End If
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
         oUserField = DirectCast(dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields), SAPbobsCOM.UserFieldsMD)
 
@@ -435,7 +435,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return cont
             End Try
         End If
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
         oUserField = DirectCast(dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields), SAPbobsCOM.UserFieldsMD)
 
@@ -466,7 +466,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return cont
             End Try
         End If
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
         oUserField = DirectCast(dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields), SAPbobsCOM.UserFieldsMD)
         ' Index 13, June gross, from 2m + 1 with m = 6.
@@ -497,7 +497,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return cont
             End Try
         End If
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
         oUserField = DirectCast(dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields), SAPbobsCOM.UserFieldsMD)
 
@@ -528,7 +528,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return cont
             End Try
         End If
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
         oUserField = DirectCast(dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields), SAPbobsCOM.UserFieldsMD)
 
@@ -559,7 +559,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return cont
             End Try
         End If
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
         oUserField = DirectCast(dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields), SAPbobsCOM.UserFieldsMD)
 
@@ -590,7 +590,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return cont
             End Try
         End If
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
         oUserField = DirectCast(dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields), SAPbobsCOM.UserFieldsMD)
 
@@ -621,7 +621,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return cont
             End Try
         End If
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
         oUserField = DirectCast(dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields), SAPbobsCOM.UserFieldsMD)
 
@@ -652,7 +652,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return cont
             End Try
         End If
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
         oUserField = DirectCast(dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields), SAPbobsCOM.UserFieldsMD)
 
@@ -683,7 +683,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return cont
             End Try
         End If
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
         oUserField = DirectCast(dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields), SAPbobsCOM.UserFieldsMD)
 
@@ -714,7 +714,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return cont
             End Try
         End If
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
         oUserField = DirectCast(dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields), SAPbobsCOM.UserFieldsMD)
 
@@ -745,7 +745,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return cont
             End Try
         End If
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
         oUserField = DirectCast(dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields), SAPbobsCOM.UserFieldsMD)
 
@@ -776,7 +776,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return cont
             End Try
         End If
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
         oUserField = DirectCast(dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields), SAPbobsCOM.UserFieldsMD)
 
@@ -807,7 +807,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return cont
             End Try
         End If
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
         oUserField = DirectCast(dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields), SAPbobsCOM.UserFieldsMD)
 
@@ -838,7 +838,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return cont
             End Try
         End If
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
 
         oUserField = DirectCast(dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields), SAPbobsCOM.UserFieldsMD)
@@ -871,7 +871,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return cont
             End Try
         End If
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
 
         oUserField = DirectCast(dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields), SAPbobsCOM.UserFieldsMD)
@@ -905,7 +905,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return cont
             End Try
         End If
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
         oUserField = DirectCast(dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields), SAPbobsCOM.UserFieldsMD)
 
@@ -938,7 +938,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return cont
             End Try
         End If
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
 
         oUserField = DirectCast(dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields), SAPbobsCOM.UserFieldsMD)
@@ -971,7 +971,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return cont
             End Try
         End If
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
         oUserField = DirectCast(dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields), SAPbobsCOM.UserFieldsMD)
 
@@ -1003,7 +1003,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return cont
             End Try
         End If
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
 
         oUserField = DirectCast(dicnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields), SAPbobsCOM.UserFieldsMD)
@@ -1040,7 +1040,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
         ' Released on the success path like every other block, before the final cleanup below.
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
 
         'Fin Tipificacion Reporte F1926
 

@@ -59,7 +59,7 @@ Partial Public Class VERIFICACATALOGO_SBO
         End If
         ' Each metadata object is released before the next one is obtained. Holding more than one
         ' at a time can make later metadata calls fail.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFieldsMD)
 
@@ -94,7 +94,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFieldsMD)
         If oUserFieldsMD.GetByKey("@ZFAC1", 2) = 0 Then
@@ -127,7 +127,7 @@ Partial Public Class VERIFICACATALOGO_SBO
 
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFieldsMD)
         If oUserFieldsMD.GetByKey("@ZFAC1", 3) = 0 Then
             oUserFieldsMD.TableName = "ZFAC1"
@@ -161,7 +161,7 @@ Partial Public Class VERIFICACATALOGO_SBO
 
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         ' Falling off the end returns the default 0, which means success.
         oUserFieldsMD = Nothing
         oCompany = Nothing
@@ -219,7 +219,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
         ' Released before the next metadata object is obtained, as in Crear_Campos_ZFAC1.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFieldsMD)
 
@@ -253,7 +253,7 @@ Partial Public Class VERIFICACATALOGO_SBO
 
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFieldsMD)
         If oUserFieldsMD.GetByKey("@ZOIDCSII", 2) = 0 Then
@@ -286,7 +286,7 @@ Partial Public Class VERIFICACATALOGO_SBO
 
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFieldsMD)
         If oUserFieldsMD.GetByKey("@ZOIDCSII", 3) = 0 Then
@@ -319,7 +319,7 @@ Partial Public Class VERIFICACATALOGO_SBO
 
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         ' Falling off the end returns the default 0, which means success.
         oUserFieldsMD = Nothing
         oCompany = Nothing

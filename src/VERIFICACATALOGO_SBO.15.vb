@@ -63,7 +63,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             Err_Ret = 0
         End If
         'Release so that you don|t create twice the same index
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUDT)
+        Consultas.LiberarObjetos(oUDT)
         '------- CONSTRUCCTION INDEX ZFAC1
         oUDT = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserKeys)
         If oUDT.GetByKey("@ZFAC1", 0) = False Then
@@ -99,7 +99,7 @@ Partial Public Class VERIFICACATALOGO_SBO
         Else
             Err_Ret = 0
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUDT)
+        Consultas.LiberarObjetos(oUDT)
         '------- CONSTRUCCTION INDEX ZCON1
         oUDT = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserKeys)
         If oUDT.GetByKey("@ZCON1", 0) = False Then
@@ -130,7 +130,7 @@ Partial Public Class VERIFICACATALOGO_SBO
         Else
             Err_Ret = 0
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUDT)
+        Consultas.LiberarObjetos(oUDT)
         '------- CONSTRUCCTION INDEX ZHON1
         oUDT = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserKeys)
         If oUDT.GetByKey("@ZHON1", 0) = False Then
@@ -166,7 +166,7 @@ Partial Public Class VERIFICACATALOGO_SBO
         Else
             Err_Ret = 0
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUDT)
+        Consultas.LiberarObjetos(oUDT)
         '------- CONSTRUCCTION INDEX ZFOL1
         oUDT = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserKeys)
         If oUDT.GetByKey("@ZFOL1", 0) = False Then
@@ -202,7 +202,7 @@ Partial Public Class VERIFICACATALOGO_SBO
         Else
             Err_Ret = 0
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUDT)
+        Consultas.LiberarObjetos(oUDT)
         '------- CONSTRUCCTION INDEX ZIPC1
         oUDT = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserKeys)
         If oUDT.GetByKey("@ZIPC1", 0) = False Then
@@ -232,7 +232,7 @@ Partial Public Class VERIFICACATALOGO_SBO
         Else
             Err_Ret = 0
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUDT)
+        Consultas.LiberarObjetos(oUDT)
         '------- CONSTRUCCTION INDEX ZLIB1
         oUDT = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserKeys)
         If oUDT.GetByKey("@ZLIB1", 0) = False Then
@@ -307,7 +307,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 ' Only a zero result from Remove leads to the rebuild; any other result skips it
                 ' and falls through to the reset below without a message.
                 If Err_Ret = 0 Then
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(oUDT)
+                    Consultas.LiberarObjetos(oUDT)
                     oUDT = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserKeys)
                     ' If the key can still be found after Remove, nothing is added and the branch
                     ' ends quietly.
@@ -361,7 +361,7 @@ Partial Public Class VERIFICACATALOGO_SBO
         End If
         ' Releases whichever UserKeysMD object is current, the first one or the one created for
         ' the rebuild.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUDT)
+        Consultas.LiberarObjetos(oUDT)
 
         '------- CONSTRUCCTION INDEX ZNUL1
         oUDT = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserKeys)
@@ -400,7 +400,7 @@ Partial Public Class VERIFICACATALOGO_SBO
         Else
             Err_Ret = 0
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUDT)
+        Consultas.LiberarObjetos(oUDT)
 
         '------- CONSTRUCCTION INDEX ZSCH1
         oUDT = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserKeys)
@@ -430,9 +430,9 @@ Partial Public Class VERIFICACATALOGO_SBO
         Else
             Err_Ret = 0
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUDT)
+        Consultas.LiberarObjetos(oUDT)
 
-        ' Drops the remaining references and forces a collection after the last ReleaseComObject.
+        ' Drops the remaining references and forces a collection after the last LiberarObjetos.
         oUDT = Nothing
         oCompany = Nothing
         GC.Collect()
@@ -477,7 +477,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
             Err_Ret = 0
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUDT)
+        Consultas.LiberarObjetos(oUDT)
         oUDT = Nothing
         oCompany = Nothing
         GC.Collect()

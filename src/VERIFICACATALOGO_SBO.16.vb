@@ -62,7 +62,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
         ' Each metadata object is released before the next one is obtained.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         ' The factors are percentages, written and read with up to six decimals.
         For pos = 1 To nombres.Length
@@ -96,7 +96,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                     Return k
                 End Try
             End If
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+            Consultas.LiberarObjetos(oUserFieldsMD)
         Next
 
         oUserFieldsMD = Nothing

@@ -60,7 +60,7 @@ Partial Public Class VERIFICACATALOGO_SBO
 
         ' The DI API allows only one live metadata object at a time, so the previous one is
         ' released before a new one is fetched.
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
         oUserField = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If OBJSCORE.Verifica_Existe_Campo("OUSR", "LlPassword") = -1 Then
             If Not oUserField.GetByKey("OUSR", OBJSCORE.Rescata_ultima_Secuencia("OUSR") + 1) Then
@@ -96,7 +96,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End If
         End If
 
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
         oUserField = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If OBJSCORE.Verifica_Existe_Campo("OUSR", "LlAdm") = -1 Then
             If Not oUserField.GetByKey("OUSR", OBJSCORE.Rescata_ultima_Secuencia("OUSR") + 1) Then
@@ -144,7 +144,7 @@ Partial Public Class VERIFICACATALOGO_SBO
         End If
 
 
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
         oUserField = Nothing
         oCompany = Nothing
         GC.Collect()
@@ -165,7 +165,7 @@ Partial Public Class VERIFICACATALOGO_SBO
         If OBJSCORE.Verifica_Existe_Campo("OJDT", "Libro") = -1 Then
             ' The object fetched above is released and replaced before use, keeping a single
             ' metadata object alive.
-            Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+            Consultas.LiberarObjetos(oUserField)
             oUserField = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
             If Not oUserField.GetByKey("OJDT", OBJSCORE.Rescata_ultima_Secuencia("OJDT") + 1) Then
                 '###########################################################################
@@ -211,7 +211,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End If
         End If
 
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+        Consultas.LiberarObjetos(oUserField)
         oUserField = Nothing
         oCompany = Nothing
         GC.Collect()

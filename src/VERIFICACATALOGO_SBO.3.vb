@@ -51,7 +51,7 @@ Partial Public Class VERIFICACATALOGO_SBO
         ' The recordset is released explicitly rather than left to the garbage collector. Waiting
         ' for pending finalizers and then collecting clears any COM wrappers that are already
         ' unreachable before the metadata work begins.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(rset)
+        Consultas.LiberarObjetos(rset)
         GC.WaitForPendingFinalizers()
         GC.Collect()
 
@@ -107,7 +107,7 @@ Partial Public Class VERIFICACATALOGO_SBO
 
         ' This releases the metadata object from the block above, whether or not it added a field,
         ' so the next GetByKey runs with no other metadata object alive.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldsMD.GetByKey("@ZLIB1", 1) = False Then
             oUserFieldsMD.TableName = "ZLIB1"
@@ -138,7 +138,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldsMD.GetByKey("@ZLIB1", 2) = False Then
             oUserFieldsMD.TableName = "ZLIB1"
@@ -168,7 +168,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldsMD.GetByKey("@ZLIB1", 3) = False Then
             oUserFieldsMD.TableName = "ZLIB1"
@@ -197,7 +197,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldsMD.GetByKey("@ZLIB1", 4) = False Then
             oUserFieldsMD.TableName = "ZLIB1"
@@ -228,7 +228,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldsMD.GetByKey("@ZLIB1", 5) = False Then
             oUserFieldsMD.TableName = "ZLIB1"
@@ -259,7 +259,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldsMD.GetByKey("@ZLIB1", 6) = False Then
             oUserFieldsMD.TableName = "ZLIB1"
@@ -291,7 +291,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldsMD.GetByKey("@ZLIB1", 7) = False Then
             oUserFieldsMD.TableName = "ZLIB1"
@@ -321,7 +321,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldsMD.GetByKey("@ZLIB1", 8) = False Then
             oUserFieldsMD.TableName = "ZLIB1"
@@ -351,7 +351,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldsMD.GetByKey("@ZLIB1", 9) = False Then
             oUserFieldsMD.TableName = "ZLIB1"
@@ -384,7 +384,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldsMD.GetByKey("@ZLIB1", 10) = False Then
             oUserFieldsMD.TableName = "ZLIB1"
@@ -414,7 +414,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldsMD.GetByKey("@ZLIB1", 11) = False Then
             oUserFieldsMD.TableName = "ZLIB1"
@@ -444,7 +444,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         ' FieldID 12 is the one field that is also corrected when it already exists. Both branches
         ' set the same properties, so a new field and an updated field end up alike at size 50.
@@ -516,7 +516,7 @@ Partial Public Class VERIFICACATALOGO_SBO
 
         ' This releases the object used for ItemCode whether it went through Add, Update, or
         ' neither.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldsMD.GetByKey("@ZLIB1", 13) = False Then
             oUserFieldsMD.TableName = "ZLIB1"
@@ -546,7 +546,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldsMD.GetByKey("@ZLIB1", 14) = False Then
             oUserFieldsMD.TableName = "ZLIB1"
@@ -576,7 +576,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldsMD.GetByKey("@ZLIB1", 15) = False Then
             oUserFieldsMD.TableName = "ZLIB1"
@@ -607,7 +607,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldsMD.GetByKey("@ZLIB1", 16) = False Then
             oUserFieldsMD.TableName = "ZLIB1"
@@ -637,7 +637,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldsMD.GetByKey("@ZLIB1", 17) = False Then
             oUserFieldsMD.TableName = "ZLIB1"
@@ -668,7 +668,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldsMD.GetByKey("@ZLIB1", 18) = False Then
             oUserFieldsMD.TableName = "ZLIB1"
@@ -698,7 +698,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldsMD.GetByKey("@ZLIB1", 19) = False Then
             oUserFieldsMD.TableName = "ZLIB1"
@@ -728,7 +728,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldsMD.GetByKey("@ZLIB1", 20) = False Then
             oUserFieldsMD.TableName = "ZLIB1"
@@ -757,7 +757,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldsMD.GetByKey("@ZLIB1", 21) = False Then
             oUserFieldsMD.TableName = "ZLIB1"
@@ -787,7 +787,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldsMD.GetByKey("@ZLIB1", 22) = False Then
             oUserFieldsMD.TableName = "ZLIB1"
@@ -817,7 +817,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldsMD.GetByKey("@ZLIB1", 23) = False Then
             oUserFieldsMD.TableName = "ZLIB1"
@@ -882,7 +882,7 @@ Partial Public Class VERIFICACATALOGO_SBO
 
         ' This releases the last metadata object. After it, the method holds no COM reference of
         ' its own apart from the cleared oCompany variable.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = Nothing
         oCompany = Nothing
         GC.Collect()

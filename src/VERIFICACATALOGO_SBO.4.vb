@@ -48,7 +48,7 @@ Partial Public Class VERIFICACATALOGO_SBO
         End If
         ' The metadata object is released before the next one is requested. The DI API refuses a
         ' new metadata object while an earlier one is still referenced.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldMD)
+        Consultas.LiberarObjetos(oUserFieldMD)
         'CAMPO 1
         oUserFieldMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldMD.GetByKey("@ZBPL1", 1) = False Then
@@ -78,7 +78,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Exit Function
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldMD)
+        Consultas.LiberarObjetos(oUserFieldMD)
         'CAMPO 2
         oUserFieldMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldMD.GetByKey("@ZBPL1", 2) = False Then
@@ -108,7 +108,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Exit Function
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldMD)
+        Consultas.LiberarObjetos(oUserFieldMD)
         ' Reaching this point means nothing failed. The return value is never assigned on this
         ' path, so the caller gets 0.
         oUserFieldMD = Nothing
@@ -151,7 +151,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Exit Function
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldMD)
+        Consultas.LiberarObjetos(oUserFieldMD)
         oUserFieldMD = Nothing
         oCompany = Nothing
         GC.Collect()
@@ -198,7 +198,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Exit Function
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldMD)
+        Consultas.LiberarObjetos(oUserFieldMD)
         'CAMPO 1
         oUserFieldMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldMD.GetByKey("@ZNUL1", 1) = False Then
@@ -230,7 +230,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Exit Function
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldMD)
+        Consultas.LiberarObjetos(oUserFieldMD)
         'CAMPO 2
         oUserFieldMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldMD.GetByKey("@ZNUL1", 2) = False Then
@@ -261,7 +261,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Exit Function
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldMD)
+        Consultas.LiberarObjetos(oUserFieldMD)
         'CAMPO 3
         oUserFieldMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldMD.GetByKey("@ZNUL1", 3) = False Then
@@ -294,7 +294,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Exit Function
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldMD)
+        Consultas.LiberarObjetos(oUserFieldMD)
         'CAMPO 4
         oUserFieldMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldMD.GetByKey("@ZNUL1", 4) = False Then
@@ -325,7 +325,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Exit Function
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldMD)
+        Consultas.LiberarObjetos(oUserFieldMD)
         'CAMPO 5
         oUserFieldMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldMD.GetByKey("@ZNUL1", 5) = False Then
@@ -357,7 +357,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Exit Function
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldMD)
+        Consultas.LiberarObjetos(oUserFieldMD)
         'CAMPO 6
         oUserFieldMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldMD.GetByKey("@ZNUL1", 6) = False Then
@@ -416,7 +416,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 End Try
             End If
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldMD)
+        Consultas.LiberarObjetos(oUserFieldMD)
         'CAMPO 7
         oUserFieldMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldMD.GetByKey("@ZNUL1", 7) = False Then
@@ -447,7 +447,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Exit Function
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldMD)
+        Consultas.LiberarObjetos(oUserFieldMD)
         'CAMPO 8
         oUserFieldMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldMD.GetByKey("@ZNUL1", 8) = False Then
@@ -480,7 +480,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Exit Function
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldMD)
+        Consultas.LiberarObjetos(oUserFieldMD)
         'CAMPO 9
         oUserFieldMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldMD.GetByKey("@ZNUL1", 9) = False Then
@@ -513,7 +513,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Exit Function
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldMD)
+        Consultas.LiberarObjetos(oUserFieldMD)
         oUserFieldMD = Nothing
         oCompany = Nothing
         GC.Collect()

@@ -59,7 +59,7 @@ Partial Public Class VERIFICACATALOGO_SBO
         End If
         ' The DI API expects each metadata object to be released before another one is created. A
         ' fresh object is therefore obtained for every field instead of reusing this one.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
 
         If oUserFieldsMD.GetByKey("@ZSCH1", 1) = False Then
@@ -91,7 +91,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return Cant_Erro
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
 
         If oUserFieldsMD.GetByKey("@ZSCH1", 2) = False Then
@@ -123,7 +123,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return Cant_Erro
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
 
         If oUserFieldsMD.GetByKey("@ZSCH1", 3) = False Then
@@ -157,7 +157,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return Cant_Erro
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
 
         ' The WHERE text stored here is free text. Whatever reads it supplies the rest of the
@@ -191,7 +191,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return Cant_Erro
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
 
         If oUserFieldsMD.GetByKey("@ZSCH1", 5) = False Then
@@ -223,7 +223,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return Cant_Erro
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
 
         If oUserFieldsMD.GetByKey("@ZSCH1", 6) = False Then
@@ -255,7 +255,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return Cant_Erro
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
 
         If oUserFieldsMD.GetByKey("@ZSCH1", 7) = False Then
@@ -287,7 +287,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return Cant_Erro
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
 
         If oUserFieldsMD.GetByKey("@ZSCH1", 8) = False Then
@@ -319,7 +319,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Return Cant_Erro
             End Try
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = Nothing
         oCompany = Nothing
         ' Forces a collection so that wrappers dropped without an explicit release can give up

@@ -64,7 +64,7 @@ Partial Public Class VERIFICACATALOGO_SBO
         ' The metadata object is released before the next GetBusinessObject, because the DI API
         ' expects only one such object alive at a time. Dropping this line makes the next field's
         ' Add fail.
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = Nothing
 
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -103,7 +103,7 @@ Partial Public Class VERIFICACATALOGO_SBO
 
         End If
 
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = Nothing
 
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -143,7 +143,7 @@ Partial Public Class VERIFICACATALOGO_SBO
 
         End If
 
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = Nothing
 
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -184,7 +184,7 @@ Partial Public Class VERIFICACATALOGO_SBO
 
         End If
 
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = Nothing
 
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -223,7 +223,7 @@ Partial Public Class VERIFICACATALOGO_SBO
 
         End If
 
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = Nothing
 
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -262,7 +262,7 @@ Partial Public Class VERIFICACATALOGO_SBO
 
         End If
 
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = Nothing
 
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -301,7 +301,7 @@ Partial Public Class VERIFICACATALOGO_SBO
 
         End If
 
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = Nothing
 
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -342,7 +342,7 @@ Partial Public Class VERIFICACATALOGO_SBO
 
         End If
 
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = Nothing
 
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -381,7 +381,7 @@ Partial Public Class VERIFICACATALOGO_SBO
 
         End If
 
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = Nothing
 
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -420,7 +420,7 @@ Partial Public Class VERIFICACATALOGO_SBO
 
         End If
 
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = Nothing
         ' The shared connection stays open. Only the local reference and any leftover wrappers are
         ' let go here.
@@ -486,7 +486,7 @@ Partial Public Class VERIFICACATALOGO_SBO
 
         End If
 
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = Nothing
 
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -525,7 +525,7 @@ Partial Public Class VERIFICACATALOGO_SBO
 
         End If
 
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = Nothing
 
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -567,7 +567,7 @@ Partial Public Class VERIFICACATALOGO_SBO
 
         End If
 
-        Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = Nothing
         ' The function falls through to return 0 after this, because every failure path returned
         ' before reaching it.

@@ -18,7 +18,7 @@ Partial Public Class VERIFICACATALOGO_SBO
         ' The field is created only when the check returns -1; any other result leaves the table
         ' untouched.
         If OBJSCORE.Verifica_Existe_Campo("OCRD", "Tipo") = -1 Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(loUserFieldsMD)
+            Consultas.LiberarObjetos(loUserFieldsMD)
             ' A fresh metadata object is fetched for each field because the DI API refuses a new
             ' metadata operation while another UserFieldsMD object is still referenced.
             loUserFieldsMD = loCmpSrv.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -88,7 +88,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                         Next
                         ' The business object is released once after the loop, not per partner,
                         ' because the same object is reloaded by GetByKey on each pass.
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(BuisnessPartner)
+                        Consultas.LiberarObjetos(BuisnessPartner)
                         BuisnessPartner = Nothing
                         oCompany = Nothing
                     End If
@@ -97,7 +97,7 @@ Partial Public Class VERIFICACATALOGO_SBO
         End If
         ' The last metadata object is released on the success path so that the next Crear_Campos
         ' call can fetch its own.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(loUserFieldsMD)
+        Consultas.LiberarObjetos(loUserFieldsMD)
         loUserFieldsMD = Nothing
         loCmpSrv = Nothing
         GC.Collect() 'Release the handle to the User Fields
@@ -113,7 +113,7 @@ Partial Public Class VERIFICACATALOGO_SBO
         loUserFieldsMD = loCmpSrv.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         ' A failed add of Bol_Ini exits the function, so Bol_Fin is not attempted in that call.
         If OBJSCORE.Verifica_Existe_Campo("ORDR", "Bol_Ini") = -1 Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(loUserFieldsMD)
+            Consultas.LiberarObjetos(loUserFieldsMD)
             loUserFieldsMD = loCmpSrv.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
             If loUserFieldsMD.GetByKey("ORDR", OBJSCORE.Rescata_ultima_Secuencia("ORDR") + 1) = False Then
                 loUserFieldsMD.TableName = "ORDR"
@@ -150,7 +150,7 @@ Partial Public Class VERIFICACATALOGO_SBO
         End If
         ' This is checked on its own, so a later run still adds Bol_Fin when only Bol_Ini exists.
         If OBJSCORE.Verifica_Existe_Campo("ORDR", "Bol_Fin") = -1 Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(loUserFieldsMD)
+            Consultas.LiberarObjetos(loUserFieldsMD)
             loUserFieldsMD = loCmpSrv.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
             ' The sequence is read again here because adding Bol_Ini above moved the last ORDR
             ' field ID.
@@ -182,7 +182,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 End Try
             End If
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(loUserFieldsMD)
+        Consultas.LiberarObjetos(loUserFieldsMD)
         loUserFieldsMD = Nothing
         loCmpSrv = Nothing
         GC.Collect() 'Release the handle to the User Fields
@@ -199,7 +199,7 @@ Partial Public Class VERIFICACATALOGO_SBO
         Crear_Campos_OITM = 0
         loUserFieldsMD = loCmpSrv.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If OBJSCORE.Verifica_Existe_Campo("OITM", "Currency") = -1 Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(loUserFieldsMD)
+            Consultas.LiberarObjetos(loUserFieldsMD)
             loUserFieldsMD = loCmpSrv.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
             If loUserFieldsMD.GetByKey("OITM", OBJSCORE.Rescata_ultima_Secuencia("OITM") + 1) = False Then
 
@@ -236,7 +236,7 @@ Partial Public Class VERIFICACATALOGO_SBO
         End If
 
         If OBJSCORE.Verifica_Existe_Campo("OITM", "Origin") = -1 Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(loUserFieldsMD)
+            Consultas.LiberarObjetos(loUserFieldsMD)
             loUserFieldsMD = loCmpSrv.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
             ' The sequence is read again because adding Currency above moved the last OITM field
             ' ID.
@@ -283,7 +283,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End If
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(loUserFieldsMD)
+        Consultas.LiberarObjetos(loUserFieldsMD)
         loUserFieldsMD = Nothing
         loCmpSrv = Nothing
         GC.Collect() 'Release the handle to the User Fields
@@ -298,7 +298,7 @@ Partial Public Class VERIFICACATALOGO_SBO
         Crear_Campos_OWHS = 0
         loUserFieldsMD = loCmpSrv.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If OBJSCORE.Verifica_Existe_Campo("OWHS", "InRev_fg") = -1 Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(loUserFieldsMD)
+            Consultas.LiberarObjetos(loUserFieldsMD)
             loUserFieldsMD = loCmpSrv.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
             If loUserFieldsMD.GetByKey("OWHS", OBJSCORE.Rescata_ultima_Secuencia("OWHS") + 1) = False Then
                 loUserFieldsMD.TableName = "OWHS"
@@ -337,7 +337,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End If
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(loUserFieldsMD)
+        Consultas.LiberarObjetos(loUserFieldsMD)
         loUserFieldsMD = Nothing
         loCmpSrv = Nothing
         GC.Collect() 'Release the handle to the User Fields
@@ -353,7 +353,7 @@ Partial Public Class VERIFICACATALOGO_SBO
         Crear_Campos_OPCH = 0
         loUserFieldsMD = loCmpSrv.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If OBJSCORE.Verifica_Existe_Campo("OPCH", "NUMFACT") = -1 Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(loUserFieldsMD)
+            Consultas.LiberarObjetos(loUserFieldsMD)
             loUserFieldsMD = loCmpSrv.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
             If loUserFieldsMD.GetByKey("OPCH", OBJSCORE.Rescata_ultima_Secuencia("OPCH") + 1) = False Then
                 loUserFieldsMD.TableName = "OPCH"
@@ -386,7 +386,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End If
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(loUserFieldsMD)
+        Consultas.LiberarObjetos(loUserFieldsMD)
         loUserFieldsMD = Nothing
         loCmpSrv = Nothing
         GC.Collect() 'Release the handle to the User Fields

@@ -18,7 +18,7 @@ Partial Public Class VERIFICACATALOGO_SBO
 
             ' Swaps in a freshly created metadata object before the lookup and the field
             ' definition below.
-            Marshal.ReleaseComObject(oUsrFields)
+            Consultas.LiberarObjetos(oUsrFields)
             oUsrFields = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
             ' GetByKey returning False means no field holds the slot after the last sequence, so
             ' the object is still blank and can be filled as a new field.
@@ -61,7 +61,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End If
         End If
 
-        Marshal.ReleaseComObject(oUsrFields)
+        Consultas.LiberarObjetos(oUsrFields)
         oUsrFields = Nothing
 
         oCompany = Nothing

@@ -55,7 +55,7 @@ Partial Public Class VERIFICACATALOGO_SBO
         ' The recordset is released and collected before the first metadata object is requested.
         ' Metadata changes through the DI API can fail while other objects from the same company
         ' are still referenced.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oRecordSet)
+        Consultas.LiberarObjetos(oRecordSet)
         GC.WaitForPendingFinalizers()
         GC.Collect()
 
@@ -109,7 +109,7 @@ Partial Public Class VERIFICACATALOGO_SBO
 
         ' Each metadata object is released before the next one is requested, for the same reason
         ' as the recordset above.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 1
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -150,7 +150,7 @@ Partial Public Class VERIFICACATALOGO_SBO
         End If
 
         System.GC.Collect()
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
 
@@ -229,7 +229,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End If
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 3
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -267,7 +267,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 4
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -305,7 +305,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 5
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -343,7 +343,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 6
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -381,7 +381,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 7
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -421,7 +421,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 8
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -459,7 +459,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 9
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -497,7 +497,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 10
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -535,7 +535,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 11
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -573,7 +573,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 12
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -611,7 +611,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 13
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -648,7 +648,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 14
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -686,7 +686,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 15
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -724,7 +724,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 16
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -761,7 +761,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 17
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -799,7 +799,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 18
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -837,7 +837,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 19
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -875,7 +875,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 20
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -912,7 +912,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 21
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -950,7 +950,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 22
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -988,7 +988,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 23
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -1026,7 +1026,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 24
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -1064,7 +1064,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 25
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -1103,7 +1103,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 26
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -1142,7 +1142,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 27
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -1181,7 +1181,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 28
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -1220,7 +1220,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 29
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -1259,7 +1259,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 30
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -1298,7 +1298,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 31
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -1337,7 +1337,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 32
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -1375,7 +1375,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 33
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -1413,7 +1413,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         'campo 34
         oUserFieldsMD = sCmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -1451,7 +1451,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             End Try
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+        Consultas.LiberarObjetos(oUserFieldsMD)
 
         oUserFieldsMD = Nothing
 

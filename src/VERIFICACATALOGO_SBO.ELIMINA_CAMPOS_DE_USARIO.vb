@@ -25,7 +25,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             contador = 0
         End If
         ' Frees the DI API metadata object before later metadata objects are created.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(llaves)
+        Consultas.LiberarObjetos(llaves)
         llaves = Nothing
         dicnn = Nothing
         GC.Collect()

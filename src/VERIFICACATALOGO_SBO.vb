@@ -416,7 +416,7 @@ Partial Public Class VERIFICACATALOGO_SBO
 
         '       1Release the memory(COM OBJECT) which was allocated for usertablesMD
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(usrTablesMD)
+        Consultas.LiberarObjetos(usrTablesMD)
 
         '       2Set the usertablesMD object to nothing
 
