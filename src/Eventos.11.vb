@@ -211,7 +211,7 @@ Partial Public Class Eventos
 
                     ' The branch is set before the load so that Carga_ZLIB runs for the chosen
                     ' branch.
-                    SetSucursal(cmbbrach.Selected.Value.ToString())
+                    SetSucursal(cmbbrach.Value)
 
                     Dim ireturn As Integer
                     Dim cmdok As SAPbouiCOM.Button
@@ -374,7 +374,10 @@ Partial Public Class Eventos
         sw.Close()
 
         ' Wait is False, so the method returns while Notepad stays open.
-        Shell("Notepad.exe " & StrPathBit & "Bit_LIB_" & sHora & ".txt", AppWinStyle.MaximizedFocus, False, -1)
+        Try
+            Shell("Notepad.exe " & StrPathBit & "Bit_LIB_" & sHora & ".txt", AppWinStyle.MaximizedFocus, False, -1)
+        Catch ex As Exception ' without Notepad the log is still on disk
+        End Try
         GC.Collect()
 
     End Function

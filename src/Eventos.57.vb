@@ -158,10 +158,11 @@ Partial Public Class Eventos
     End Function
 
     ''' <summary>
-    ''' Branch and BranchNombre are shared, so this changes them for every instance.
+    ''' Branch and BranchNombre are shared, so this changes them for every instance. A branch
+    ''' combo with nothing chosen (no branch listed) gives "", taken as -1, all branches.
     ''' </summary>
     Private Sub SetSucursal(ByVal sSucursal As String)
-        Branch = sSucursal
+        Branch = IIf(sSucursal = "", "-1", sSucursal)
         BranchNombre = OBJSCORE.GetNombreSucursal(Branch)
     End Sub
 

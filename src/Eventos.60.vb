@@ -139,7 +139,7 @@ Partial Public Class Eventos
 
             ' The branch is applied from the combo on every OK click, even when the date is empty
             ' and nothing runs.
-            SetSucursal(oItems2.Selected.Value.ToString)
+            SetSucursal(oItems2.Value)
 
             Dim oItems As SAPbouiCOM.EditText
             oItems = frm.Items.Item("txtdesde").Specific
@@ -359,7 +359,10 @@ Partial Public Class Eventos
             ' The file is written and closed before Notepad opens it, so the full text is on disk.
             StreamW2.WriteLine(ElTextBox.Text)
             StreamW2.Close()
-            Shell("Notepad.exe " & StrPathBit & "Bit_cp" & Hora & ".txt", AppWinStyle.MaximizedFocus, False)
+            Try
+                Shell("Notepad.exe " & StrPathBit & "Bit_cp" & Hora & ".txt", AppWinStyle.MaximizedFocus, False)
+            Catch ex As Exception ' without Notepad the log is still on disk
+            End Try
             ElTextBox.SelectionStart = ElTextBox.Text.Length
             ElTextBox.ScrollToCaret()
 

@@ -72,7 +72,7 @@ Partial Public Class Eventos
         If pVal.EventType = BoEventTypes.et_CLICK And pVal.ItemUID = "cmdOK" And pVal.Before_Action = False Then
             frm = App.Forms.Item("frmcormp")
             Dim oCmb_branch As SAPbouiCOM.ComboBox = frm.Items.Item("cmbranch").Specific
-            SetSucursal(oCmb_branch.Selected.Value.ToString)
+            SetSucursal(oCmb_branch.Value)
 
             Dim Retorno As Integer = Inicia_correccion_mp("COR", FormUID, pVal, BubbleEvent)
             Actualizo = True
@@ -188,7 +188,10 @@ Partial Public Class Eventos
             sw.Close()
 
             'Se abre con el Bloc de Notas de Windows.
-            Shell("Notepad.exe " & StrPathBit & "Bit_mp" & st_milisecond & ".txt", AppWinStyle.MaximizedFocus)
+            Try
+                Shell("Notepad.exe " & StrPathBit & "Bit_mp" & st_milisecond & ".txt", AppWinStyle.MaximizedFocus)
+            Catch ex As Exception ' without Notepad the log is still on disk
+            End Try
 
             xmsg.SelectionStart = xmsg.Text.Length
             xmsg.ScrollToCaret()

@@ -148,9 +148,8 @@ Partial Public Class Eventos
         dt_cero = New DataTable
 
         dt_cero = OBJSCORE.Getfactor_ext(año)
-        If dt_cero.Rows.Count = 0 Then
-            chequea = True
-        Else
+        ' A missing local currency factor above must still fail the check.
+        If dt_cero.Rows.Count <> 0 Then
             chequea = False
             For k = 0 To dt_cero.Rows.Count - 1
                 Application.DoEvents()

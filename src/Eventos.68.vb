@@ -129,7 +129,7 @@ Partial Public Class Eventos
             txtorigen_eti.ValidValues.Add("I", "I: Importado")
             txtorigen_eti.ValidValues.Add("L", "L: Mano de Obra")
             txtorigen_eti.ValidValues.Add("P", "P: Producido")
-            txtorigen_eti.Select("N", SAPbouiCOM.BoSearchKey.psk_Index)
+            txtorigen_eti.Select("N", SAPbouiCOM.BoSearchKey.psk_ByValue)
 
             Dim cstato As String
             ' The field is locked only when its text is exactly "P", compared case-sensitively.
@@ -292,7 +292,7 @@ Partial Public Class Eventos
             ' The txttotcsto variable is reused here for a different item. From this line it
             ' points at "txttotcstc", and the earlier binding of "txttotcsto" stays in place.
             txttotcsto = Forma.Items.Item("txttotcstc").Specific
-            txttotcsto.DataBind.SetBound(True, "", "txttotcstc")
+            txttotcsto.DataBind.SetBound(True, "", "txtTotcstc")
 
             ' From here the items belong to pane 2, the foreign purchase tab. They use the same
             ' grid as pane 1: labels near Left 11 to 14 and 257, fields at 96 and 365.

@@ -291,6 +291,8 @@ Partial Public Class Eventos
                         Exit Sub
                     End If
                     If Actualizo = False Then
+                        ' An item or warehouse not found is reported above and nothing is saved.
+                        If sw_error = True Then Exit Sub
 
                         ' A record whose txtestado is "P" is not written and is counted as zero.
                         If DBSrc.Item("txtestado").Value <> "P" Then

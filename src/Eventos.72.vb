@@ -208,7 +208,7 @@ Partial Public Class Eventos
         vadisctb = Replace(varemisi, SepDecimal, SepDecimalB1)
         varemisi = Val(odbds.Item("txtcstunco").ValueEx)
         vacstunco = Replace(varemisi, SepDecimal, SepDecimalB1)
-        varemisi = Val(odbds.Item("txttotcstc").ValueEx)
+        varemisi = Val(odbds.Item("txtTotcstc").ValueEx)
         vatotcstc = Replace(varemisi, SepDecimal, SepDecimalB1)
         varemisi = Val(odbds.Item("txtqtyrem").ValueEx)
         vaqtyrem = Replace(varemisi, SepDecimal, SepDecimalB1)

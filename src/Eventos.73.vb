@@ -218,9 +218,11 @@ Partial Public Class Eventos
             Catch ex As Exception
                 bProcessADOActive = False
             End Try
-            ' With no products in stock, the run ends here. All remaining phases and the log
-            ' output are skipped.
+            ' With no products in stock, the run ends here. All remaining phases are skipped;
+            ' the log gets what was gathered so far.
             If Dt_Aux.Rows.Count = 0 Then
+                stPd.WriteLine(x.Text)
+                stPd.Close()
                 Return 0
             Else
                 For cont2 = 0 To Dt_Aux.Rows.Count - 1
@@ -599,7 +601,10 @@ Partial Public Class Eventos
                 ' to disk. Shell returns without waiting for Notepad.
                 stPd.WriteLine(x.Text)
                 stPd.Close()
-                Shell("Notepad.exe " & StrPathBit & "Bit_pt" & lstr_hour_ini & ".txt", vbMaximizedFocus)
+                Try
+                    Shell("Notepad.exe " & StrPathBit & "Bit_pt" & lstr_hour_ini & ".txt", vbMaximizedFocus)
+                Catch ex As Exception ' without Notepad the log is still on disk
+                End Try
                 x.SelectionStart = x.Text.Length
                 x.ScrollToCaret()
                 System.Windows.Forms.Application.DoEvents()

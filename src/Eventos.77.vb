@@ -261,7 +261,10 @@ Partial Public Class Eventos
             If Not ProcesaCorrecto Then
                 ArchiveBitacora.WriteLine(txt_msj.Text)
                 ArchiveBitacora.Close()
-                Shell("Notepad.exe " & StrPathBit & "Bit_ac" & sFile & ".txt", AppWinStyle.MaximizedFocus, False)
+                Try
+                    Shell("Notepad.exe " & StrPathBit & "Bit_ac" & sFile & ".txt", AppWinStyle.MaximizedFocus, False)
+                Catch ex As Exception ' without Notepad the log is still on disk
+                End Try
                 txt_msj.SelectionStart = txt_msj.Text.Length
                 txt_msj.ScrollToCaret()
                 Windows.Forms.Application.DoEvents()
@@ -447,7 +450,10 @@ Partial Public Class Eventos
                     Windows.Forms.Application.DoEvents()
                     ArchiveBitacora.WriteLine(txt_msj.Text)
                     ArchiveBitacora.Close()
-                    Shell("Notepad.exe " & StrPathBit & "Bit_ac" & sFile & ".txt", AppWinStyle.MaximizedFocus, False)
+                    Try
+                        Shell("Notepad.exe " & StrPathBit & "Bit_ac" & sFile & ".txt", AppWinStyle.MaximizedFocus, False)
+                    Catch ex As Exception ' without Notepad the log is still on disk
+                    End Try
 
                     txt_msj.SelectionStart = txt_msj.Text.Length
                     txt_msj.ScrollToCaret()
@@ -649,7 +655,10 @@ Partial Public Class Eventos
                                 Windows.Forms.Application.DoEvents()
                                 ArchiveBitacora.WriteLine(txt_msj.Text)
                                 ArchiveBitacora.Close()
-                                Shell("Notepad.exe " & StrPathBit & "Bit_ac" & sFile & ".txt", AppWinStyle.MaximizedFocus, False)
+                                Try
+                                    Shell("Notepad.exe " & StrPathBit & "Bit_ac" & sFile & ".txt", AppWinStyle.MaximizedFocus, False)
+                                Catch ex As Exception ' without Notepad the log is still on disk
+                                End Try
                                 txt_msj.SelectionStart = txt_msj.Text.Length
                                 txt_msj.ScrollToCaret()
                                 Windows.Forms.Application.DoEvents()
@@ -665,6 +674,8 @@ Partial Public Class Eventos
                         End If
 
                     Else
+                        ArchiveBitacora.WriteLine(txt_msj.Text)
+                        ArchiveBitacora.Close()
                         App.MessageBox("Nada en el rango especificado", 1, "Ok", "", "")
                     End If
             End Select

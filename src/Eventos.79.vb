@@ -70,7 +70,7 @@ Partial Public Class Eventos
 
             Dim cmbranch As SAPbouiCOM.ComboBox = frm.Items.Item("cmbranch").Specific
             ' The chosen branch is passed to SetSucursal before the summary runs.
-            SetSucursal(cmbranch.Selected.Value.ToString())
+            SetSucursal(cmbranch.Value)
 
             Dim i As Integer
             i = Imprime_frmlstcbe(FormUID, pVal, BubbleEvent)
@@ -224,25 +224,25 @@ Partial Public Class Eventos
                     End Select
                     If cuentaS = "" Or cuentaoff = "" Then
                         cuentaR = rsComp.Rows(tope)("ow_BalInvntAc").ToString()
-                        cuentaS = rsComp.Rows(x)("ow_stk_rval").ToString()
-                        cuentaoff = rsComp.Rows(x)("ow_stk_off").ToString()
+                        cuentaS = rsComp.Rows(tope)("ow_stk_rval").ToString()
+                        cuentaoff = rsComp.Rows(tope)("ow_stk_off").ToString()
                     End If
                     If cuentaS = "" Or cuentaoff = "" Then
-                        cuentaS = rsComp.Rows(x)("tw_stk_rval").ToString()
-                        cuentaoff = rsComp.Rows(x)("tw_stk_off").ToString()
+                        cuentaS = rsComp.Rows(tope)("tw_stk_rval").ToString()
+                        cuentaoff = rsComp.Rows(tope)("tw_stk_off").ToString()
                         cuentaR = rsComp.Rows(tope)("tw_BalInvntAc").ToString()
                     End If
                     If cuentaS = "" Or cuentaoff = "" Then
                         cuentaR = rsComp.Rows(tope)("tb_BalInvntAc").ToString()
-                        cuentaS = rsComp.Rows(x)("tb_stk_rval").ToString()
-                        cuentaoff = rsComp.Rows(x)("tb_stk_off").ToString()
+                        cuentaS = rsComp.Rows(tope)("tb_stk_rval").ToString()
+                        cuentaoff = rsComp.Rows(tope)("tb_stk_off").ToString()
                     End If
                     ' With expanded accounts ("Y"), the ow_ accounts replace whatever the steps
                     ' above chose.
                     If uso_cuenta_ampliada = "Y" Then
                         cuentaR = rsComp.Rows(tope)("ow_BalInvntAc").ToString()
-                        cuentaS = rsComp.Rows(x)("ow_stk_rval").ToString()
-                        cuentaoff = rsComp.Rows(x)("ow_stk_off").ToString()
+                        cuentaS = rsComp.Rows(tope)("ow_stk_rval").ToString()
+                        cuentaoff = rsComp.Rows(tope)("ow_stk_off").ToString()
                     End If
 
 

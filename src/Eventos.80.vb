@@ -320,7 +320,10 @@ Partial Public Class Eventos
                 ' disk first. Shell returns without waiting for Notepad.
                 Bitacora.Close()
 
-                Shell("Notepad.exe " & NomArchivo, AppWinStyle.NormalFocus)
+                Try
+                    Shell("Notepad.exe " & NomArchivo, AppWinStyle.NormalFocus)
+                Catch ex As Exception ' without Notepad the log is still on disk
+                End Try
 
                 ' This clears the progress text once the log has been opened.
                 oUserDataSources.Item("txtproceso").Value = " "

@@ -134,15 +134,16 @@ Partial Public Class Eventos
             MyLibros.Inicio()
 
             ' OBJSCOREREPORT is Nothing if Inicio could not connect. That throws here and also
-            ' ends in the "C:\" fallback.
+            ' ends in the fallback, the user's temporary folder (a "C:\" root does not exist
+            ' under Mono).
             Try
                 StrPathBit = OBJSCOREREPORT.GetExcelPath
             Catch ex As Exception
-                StrPathBit = "C:\"
+                StrPathBit = System.IO.Path.GetTempPath()
             End Try
 
             If StrPathBit = "" Then
-                StrPathBit = "C:\"
+                StrPathBit = System.IO.Path.GetTempPath()
             End If
 
             ' Runs only after Inicio. An exception here goes to the outer handler, and the message

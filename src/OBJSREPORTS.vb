@@ -1,5 +1,6 @@
 Partial Public Class OBJSREPORTS
-    Private Shared OBJSCOREREPORT As Object
+    ' Taken from Eventos when the first report is built, as PlistView does.
+    Private Shared OBJSCOREREPORT As Object = Eventos.OBJSCOREREPORT
 
     ''' <summary>
     ''' Builds the ledger rows for one report and sends them to print or to a spreadsheet. dtt must
