@@ -117,6 +117,8 @@ Namespace SAPbouiCOM
             Dim app = f.App
             If Not it.Enabled OrElse Not it.Visible Then Throw New ArgumentException(it.UniqueID & " is " & If(it.Visible, "disabled", "hidden"))
             If Not app.RaiseItem(f, BoEventTypes.et_CLICK, it.UniqueID) Then Return
+            ' A form the click closed gets no further events.
+            If app.Forms.Find(f.UniqueID) IsNot f Then Return
             Dim toggle As Action = Nothing
             If TypeOf it.Specific Is CheckBox Then
                 Dim c = CType(it.Specific, CheckBox)

@@ -26,9 +26,10 @@ Namespace SAPbouiCOM
                 mValue = Cells.ToStored(DataType, If(v, ""))
             End Set
         End Property
+        ''' <summary>The value as the user sees it: dates in the user's date format (ValueEx keeps yyyyMMdd).</summary>
         Public Property Value As String
             Get
-                Return mValue
+                Return Cells.ToShown(DataType, mValue)
             End Get
             Set(ByVal v As String)
                 ValueEx = v
