@@ -374,10 +374,7 @@ Partial Public Class Eventos
         sw.Close()
 
         ' Wait is False, so the method returns while Notepad stays open.
-        Try
-            Shell("Notepad.exe " & StrPathBit & "Bit_LIB_" & sHora & ".txt", AppWinStyle.MaximizedFocus, False, -1)
-        Catch ex As Exception ' without Notepad the log is still on disk
-        End Try
+        Shell("Notepad.exe " & StrPathBit & "Bit_LIB_" & sHora & ".txt", AppWinStyle.MaximizedFocus, False, -1)
         GC.Collect()
 
     End Function

@@ -359,10 +359,7 @@ Partial Public Class Eventos
             ' The file is written and closed before Notepad opens it, so the full text is on disk.
             StreamW2.WriteLine(ElTextBox.Text)
             StreamW2.Close()
-            Try
-                Shell("Notepad.exe " & StrPathBit & "Bit_cp" & Hora & ".txt", AppWinStyle.MaximizedFocus, False)
-            Catch ex As Exception ' without Notepad the log is still on disk
-            End Try
+            Shell("Notepad.exe " & StrPathBit & "Bit_cp" & Hora & ".txt", AppWinStyle.MaximizedFocus, False)
             ElTextBox.SelectionStart = ElTextBox.Text.Length
             ElTextBox.ScrollToCaret()
 

@@ -188,10 +188,7 @@ Partial Public Class Eventos
             sw.Close()
 
             'Se abre con el Bloc de Notas de Windows.
-            Try
-                Shell("Notepad.exe " & StrPathBit & "Bit_mp" & st_milisecond & ".txt", AppWinStyle.MaximizedFocus)
-            Catch ex As Exception ' without Notepad the log is still on disk
-            End Try
+            Shell("Notepad.exe " & StrPathBit & "Bit_mp" & st_milisecond & ".txt", AppWinStyle.MaximizedFocus)
 
             xmsg.SelectionStart = xmsg.Text.Length
             xmsg.ScrollToCaret()

@@ -96,7 +96,7 @@ Partial Public Class Eventos
 
             ' The description is looked up again each time the currency field loses focus.
             moned.String = OBJSCORE.Getmoneda(vmoneda)
-        ElseIf (pVal.EventType = SAPbouiCOM.BoEventTypes.et_LOST_FOCUS Or pVal.EventType = SAPbouiCOM.BoEventTypes.et_COMBO_SELECT) And pVal.ItemUID = "cmbsituac" And pVal.Before_Action = False Then
+        ElseIf pVal.EventType = SAPbouiCOM.BoEventTypes.et_LOST_FOCUS And pVal.ItemUID = "cmbsituac" And pVal.Before_Action = False Then
 
             frm = App.Forms.Item("frmfacmnt")
             Dim anio As SAPbouiCOM.EditText
@@ -109,9 +109,9 @@ Partial Public Class Eventos
             situac = combo.Selected.Value
             ' Without a selected situation the mode and button caption stay as they were.
             If situac <> "" Then
-                ' Only choosing or leaving the situation sets modo. Actualizar_factores reads it
-                ' to choose update or insert, and the OK click reads it to choose the message. If
-                ' neither happened, modo is Nothing: the save inserts, and neither Case below runs.
+                ' Only this event sets modo. Actualizar_factores reads it to choose update or
+                ' insert, and the OK click reads it to choose the message. If this event never
+                ' fired, modo is Nothing: the save inserts, and neither Case below runs.
                 modo = Valida_Factores_correc(FormUID, pVal, BubbleEvent)
                 If modo = "A" Then
                     Btn = frm.Items.Item("cmdOK").Specific

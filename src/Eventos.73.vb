@@ -601,10 +601,7 @@ Partial Public Class Eventos
                 ' to disk. Shell returns without waiting for Notepad.
                 stPd.WriteLine(x.Text)
                 stPd.Close()
-                Try
-                    Shell("Notepad.exe " & StrPathBit & "Bit_pt" & lstr_hour_ini & ".txt", vbMaximizedFocus)
-                Catch ex As Exception ' without Notepad the log is still on disk
-                End Try
+                Shell("Notepad.exe " & StrPathBit & "Bit_pt" & lstr_hour_ini & ".txt", vbMaximizedFocus)
                 x.SelectionStart = x.Text.Length
                 x.ScrollToCaret()
                 System.Windows.Forms.Application.DoEvents()

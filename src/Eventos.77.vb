@@ -261,10 +261,7 @@ Partial Public Class Eventos
             If Not ProcesaCorrecto Then
                 ArchiveBitacora.WriteLine(txt_msj.Text)
                 ArchiveBitacora.Close()
-                Try
-                    Shell("Notepad.exe " & StrPathBit & "Bit_ac" & sFile & ".txt", AppWinStyle.MaximizedFocus, False)
-                Catch ex As Exception ' without Notepad the log is still on disk
-                End Try
+                Shell("Notepad.exe " & StrPathBit & "Bit_ac" & sFile & ".txt", AppWinStyle.MaximizedFocus, False)
                 txt_msj.SelectionStart = txt_msj.Text.Length
                 txt_msj.ScrollToCaret()
                 Windows.Forms.Application.DoEvents()
@@ -450,10 +447,7 @@ Partial Public Class Eventos
                     Windows.Forms.Application.DoEvents()
                     ArchiveBitacora.WriteLine(txt_msj.Text)
                     ArchiveBitacora.Close()
-                    Try
-                        Shell("Notepad.exe " & StrPathBit & "Bit_ac" & sFile & ".txt", AppWinStyle.MaximizedFocus, False)
-                    Catch ex As Exception ' without Notepad the log is still on disk
-                    End Try
+                    Shell("Notepad.exe " & StrPathBit & "Bit_ac" & sFile & ".txt", AppWinStyle.MaximizedFocus, False)
 
                     txt_msj.SelectionStart = txt_msj.Text.Length
                     txt_msj.ScrollToCaret()
@@ -655,10 +649,7 @@ Partial Public Class Eventos
                                 Windows.Forms.Application.DoEvents()
                                 ArchiveBitacora.WriteLine(txt_msj.Text)
                                 ArchiveBitacora.Close()
-                                Try
-                                    Shell("Notepad.exe " & StrPathBit & "Bit_ac" & sFile & ".txt", AppWinStyle.MaximizedFocus, False)
-                                Catch ex As Exception ' without Notepad the log is still on disk
-                                End Try
+                                Shell("Notepad.exe " & StrPathBit & "Bit_ac" & sFile & ".txt", AppWinStyle.MaximizedFocus, False)
                                 txt_msj.SelectionStart = txt_msj.Text.Length
                                 txt_msj.ScrollToCaret()
                                 Windows.Forms.Application.DoEvents()

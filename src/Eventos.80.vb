@@ -320,10 +320,7 @@ Partial Public Class Eventos
                 ' disk first. Shell returns without waiting for Notepad.
                 Bitacora.Close()
 
-                Try
-                    Shell("Notepad.exe " & NomArchivo, AppWinStyle.NormalFocus)
-                Catch ex As Exception ' without Notepad the log is still on disk
-                End Try
+                Shell("Notepad.exe " & NomArchivo, AppWinStyle.NormalFocus)
 
                 ' This clears the progress text once the log has been opened.
                 oUserDataSources.Item("txtproceso").Value = " "

@@ -1,7 +1,7 @@
 ' Stand-in for the SAP Business One client: the commands a person types, one a line.
 '   menu UID                          a menu click (MenuEvent)
 '   set FORM ITEM VALUE               type into an edit text (then its validate and lost-focus events)
-'   select FORM ITEM VALUE            choose a combo value (et_COMBO_SELECT)
+'   select FORM ITEM VALUE            choose a combo value (et_COMBO_SELECT, then its lost-focus event)
 '   check FORM ITEM                   tick or untick a check box / choose an option button
 '   click FORM ITEM                   press a button or item (et_CLICK and et_ITEM_PRESSED)
 '   cell FORM MATRIX COLUMN ROW VALUE type into a matrix cell
@@ -72,7 +72,10 @@ Namespace SAPbouiCOM
                     Dim text = Rest(w, 3)
                     Dim v = If(c.ValidValues.Locate(text, BoSearchKey.psk_ByValue), c.ValidValues.Locate(text, BoSearchKey.psk_ByDescription))
                     If v Is Nothing Then Throw New ArgumentException("no value " & text & " in " & it.UniqueID)
-                    app.RaiseItem(f, BoEventTypes.et_COMBO_SELECT, it.UniqueID, action:=Sub() c.Select(v.Value), itemChanged:=True)
+                    ' The person then leaves the combo.
+                    If app.RaiseItem(f, BoEventTypes.et_COMBO_SELECT, it.UniqueID, action:=Sub() c.Select(v.Value), itemChanged:=True) Then
+                        app.RaiseItem(f, BoEventTypes.et_LOST_FOCUS, it.UniqueID, itemChanged:=True)
+                    End If
                 Case "check"
                     Need(w, 3, "check FORM ITEM")
                     Dim f = app.Forms.Item(w(1))
