@@ -60,9 +60,9 @@ Partial Public Class Eventos
                         oPer = OBJSCORE.GetCuenta_v2007(ltipo, 2, sCuenta)
                 End Select
 
-                ' An empty lookup means the account is not of the chosen ledger type. Stopping
-                ' here keeps the queries from running on a mismatched account.
-                If oPer = "" Then
+                ' A blank lookup (the engines answer " " for no row) means the account is not of the
+                ' chosen ledger type. Stopping here keeps the queries from running on a mismatched account.
+                If Trim(oPer) = "" Then
                     App.MessageBox("Cuenta no corresponde al auxiliar seleccionado")
                     Exit Function
                 End If
