@@ -11,8 +11,6 @@ Namespace Excel
     <ProgId("Excel.Application")>
     Public Class Application
         Public Property DisplayFullScreen As Boolean
-        Public Property Visible As Boolean
-        Public Property DisplayAlerts As Boolean
         Public ReadOnly Property Workbooks As New Workbooks
         Public Sub Quit()
         End Sub
@@ -111,7 +109,6 @@ Namespace Excel
 
     Public Class Font
         Public Property ColorIndex As Object
-        Public Property Bold As Object
     End Class
 
     ''' <summary>One cell, or the whole sheet where row and column are -1.</summary>
