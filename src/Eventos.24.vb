@@ -62,7 +62,7 @@ Partial Public Class Eventos
 
                 ' An empty lookup means the account is not of the chosen ledger type. Stopping
                 ' here keeps the queries from running on a mismatched account.
-                If oPer = "" Then
+                If Trim(oPer) = "" Then
                     App.MessageBox("Cuenta no corresponde al auxiliar seleccionado")
                     Exit Function
                 End If

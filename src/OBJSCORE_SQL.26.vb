@@ -408,6 +408,7 @@ Partial Public Class OBJSCORE_SQL
         Catch ex As Exception
             MessageBox.Show(ex.Message + " GetConfig")
         End Try
+        Return dtGeneric
     End Function
 
 

@@ -1,5 +1,5 @@
 Partial Public Class OBJSREPORTS
-    Private Shared OBJSCOREREPORT As Object
+    Private Shared OBJSCOREREPORT As Object = Eventos.OBJSCOREREPORT
 
     ''' <summary>
     ''' Builds the ledger rows for one report and sends them to print or to a spreadsheet. dtt must
