@@ -211,7 +211,7 @@ Partial Public Class Eventos
 
                     ' The branch is set before the load so that Carga_ZLIB runs for the chosen
                     ' branch.
-                    SetSucursal(cmbbrach.Value)
+                    SetSucursal(cmbbrach.Selected.Value.ToString())
 
                     Dim ireturn As Integer
                     Dim cmdok As SAPbouiCOM.Button

@@ -37,7 +37,7 @@ Partial Public Class Eventos
             frm = App.Forms.Item("frmlibmnt")
             Dim condetle1 As SAPbouiCOM.ComboBox
             condetle1 = frm.Items.Item("cmbranch").Specific
-            SetSucursal(condetle1.Value)
+            SetSucursal(condetle1.Selected.Value.ToString)
 
             Dim etcta, ettit As SAPbouiCOM.EditText
             ettit = frm.Items.Item("txtdes").Specific

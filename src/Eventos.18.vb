@@ -134,7 +134,7 @@ Partial Public Class Eventos
           frm = App.Forms.Item("frmlibPRT")
           Dim cmbsuc2 As SAPbouiCOM.ComboBox
           cmbsuc2 = frm.Items.Item("cmbranch").Specific
-          SetSucursal(cmbsuc2.Value)
+          SetSucursal(cmbsuc2.Selected.Value.ToString())
           Imprime_LIB("LIBI", FormUID, pVal, BubbleEvent)
           Actualizo = True
           Dim oBtn As SAPbouiCOM.Button

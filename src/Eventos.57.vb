@@ -158,11 +158,10 @@ Partial Public Class Eventos
     End Function
 
     ''' <summary>
-    ''' Branch and BranchNombre are shared, so this changes them for every instance. A branch
-    ''' combo with nothing chosen (no branch listed) gives "", taken as -1, all branches.
+    ''' Branch and BranchNombre are shared, so this changes them for every instance.
     ''' </summary>
     Private Sub SetSucursal(ByVal sSucursal As String)
-        Branch = IIf(sSucursal = "", "-1", sSucursal)
+        Branch = sSucursal
         BranchNombre = OBJSCORE.GetNombreSucursal(Branch)
     End Sub
 

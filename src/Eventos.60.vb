@@ -139,7 +139,7 @@ Partial Public Class Eventos
 
             ' The branch is applied from the combo on every OK click, even when the date is empty
             ' and nothing runs.
-            SetSucursal(oItems2.Value)
+            SetSucursal(oItems2.Selected.Value.ToString)
 
             Dim oItems As SAPbouiCOM.EditText
             oItems = frm.Items.Item("txtdesde").Specific

@@ -72,7 +72,7 @@ Partial Public Class Eventos
         If pVal.EventType = BoEventTypes.et_CLICK And pVal.ItemUID = "cmdOK" And pVal.Before_Action = False Then
             frm = App.Forms.Item("frmcormp")
             Dim oCmb_branch As SAPbouiCOM.ComboBox = frm.Items.Item("cmbranch").Specific
-            SetSucursal(oCmb_branch.Value)
+            SetSucursal(oCmb_branch.Selected.Value.ToString)
 
             Dim Retorno As Integer = Inicia_correccion_mp("COR", FormUID, pVal, BubbleEvent)
             Actualizo = True

@@ -38,8 +38,9 @@ Partial Public Class Eventos
         ElseIf pVal.EventType = SAPbouiCOM.BoEventTypes.et_CLICK And pVal.ItemUID = "cmdOK" And pVal.Before_Action = False Then
             frm = App.Forms.Item("frmlstcor")
             Combo = frm.Items.Item("cmbranch").Specific
-            ' The branch is set before the report runs.
-            SetSucursal(Combo.Value)
+            ' Selected is Nothing when no branch was loaded into the combo, so this line needs at
+            ' least one branch row for the user. The branch is set before the report runs.
+            SetSucursal(Combo.Selected.Value.ToString)
 
             rc = Imprime_frmlstcor("COR", FormUID, pVal, BubbleEvent)
             Actualizo = True
@@ -174,7 +175,7 @@ Partial Public Class Eventos
 
             frm = App.Forms.Item("frmcorcta")
             Combo = frm.Items.Item("cmbranch").Specific
-            SetSucursal(Combo.Value)
+            SetSucursal(Combo.Selected.Value.ToString)
 
             rc = Imprime_frmcorcta("CORCTA", FormUID, pVal, BubbleEvent)
             Actualizo = True

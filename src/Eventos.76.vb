@@ -13,7 +13,7 @@ Partial Public Class Eventos
             frm = App.Forms.Item("frmactcor")
             Dim i As Integer
             Dim cmbranch As SAPbouiCOM.ComboBox = frm.Items.Item("cmbranch").Specific
-            SetSucursal(cmbranch.Value)
+            SetSucursal(cmbranch.Selected.Value.ToString)
             i = Procesa_frmactcor(FormUID, pVal, BubbleEvent)
             Actualizo = True
 

@@ -186,7 +186,7 @@ Partial Public Class Eventos
             Dim obj_Combo As SAPbouiCOM.ComboBox
             Dim sucursal As String
             obj_Combo = frm.Items.Item("cmbran").Specific
-            sucursal = obj_Combo.Value
+            sucursal = obj_Combo.Selected.Value.ToString
 
             ' The chosen branch is passed on before the report is printed.
             SetSucursal(sucursal)

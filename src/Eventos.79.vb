@@ -70,7 +70,7 @@ Partial Public Class Eventos
 
             Dim cmbranch As SAPbouiCOM.ComboBox = frm.Items.Item("cmbranch").Specific
             ' The chosen branch is passed to SetSucursal before the summary runs.
-            SetSucursal(cmbranch.Value)
+            SetSucursal(cmbranch.Selected.Value.ToString())
 
             Dim i As Integer
             i = Imprime_frmlstcbe(FormUID, pVal, BubbleEvent)

@@ -10,7 +10,7 @@ Partial Public Class Eventos
 			frm = App.Forms.Item("frmcorpt")
 			Dim k As SAPbouiCOM.ComboBox = frm.Items.Item("cmbranch").Specific
 			' The branch must be set before the correction starts.
-			SetSucursal(k.Value)
+			SetSucursal(k.Selected.Value.ToString)
 			Dim i As Integer = Inicia_correccion_Pt("COR", FormUID, pVal, BubbleEvent)
 			Actualizo = True
 			Dim o As SAPbouiCOM.Button = frm.Items.Item("cmdOK").Specific

@@ -139,13 +139,6 @@ Friend Module BookDesk
         Return GetType(Eventos).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(TheAddOn(), args)
     End Function
 
-    ''' <summary>Selects the branch entry every company has ("-1 Todas", from OADM, which is empty here).</summary>
-    Public Function AllBranches(ByVal form As String) As String
-        Dim combo = CType(Eventos.App1.Forms.Item(form).Items.Item("cmbBran").Specific, SAPbouiCOM.ComboBox)
-        If combo.ValidValues.Count = 0 Then combo.ValidValues.Add("-1", "Todas")
-        Return Typed("select " & form & " cmbBran -1")
-    End Function
-
     ''' <summary>A finished PDF that the cups-pdf printer wrote (in its "Out" folder) after the time.</summary>
     Public Function PrintedPdf(ByVal since As DateTime) As String
         Dim home = Environment.GetEnvironmentVariable("HOME")

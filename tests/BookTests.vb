@@ -12,7 +12,7 @@ Public Class BookTests
     ''' <summary>Checks the form's title, picks the branch, types the lines.</summary>
     Private Shared Function Fill(ByVal form As String, ByVal title As String, ParamArray lines() As String) As String
         Assert.Contains("form " & form & " """ & title, T("show " & form))
-        BookDesk.AllBranches(form)
+        AddOn.Current.AllBranches(form)
         Return T(lines)
     End Function
 

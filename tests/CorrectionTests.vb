@@ -15,6 +15,11 @@ Public Class CorrectionTests
         Return AddOn.Current.Type(lines)
     End Function
 
+    ''' <summary>Opens a job's form from its menu and chooses the branch, as the job needs one chosen.</summary>
+    Private Shared Function Open(ByVal form As String, Optional ByVal combo As String = "cmbranch") As String
+        Return Run("menu " & form) & AddOn.Current.AllBranches(form, combo)
+    End Function
+
     ''' <summary>The text of the newest log "name*.txt" written since the job started.</summary>
     Private Shared Function Log(ByVal name As String, ByVal since As DateTime) As String
         Dim f = New DirectoryInfo(Path.GetTempPath()).GetFiles(name & "*.txt").Where(Function(x) x.LastWriteTime >= since.AddSeconds(-1)).OrderBy(Function(x) x.LastWriteTime).LastOrDefault()
@@ -25,7 +30,7 @@ Public Class CorrectionTests
     <Fact>
     Public Sub CargaLibroLoadsEachModuleAndWritesItsLog()
         Dim since = DateTime.Now
-        Dim output = Run("menu frmlibCLB", "click frmlibCLB cmdOK", "", "", "")
+        Dim output = Open("frmlibCLB") & Run("click frmlibCLB cmdOK", "", "", "")
         Assert.Contains("DI> EXEC SP_PROCEDIMIENTO_SQL 'CREATE View dbo.Comprobantes_BALANCE", output)
         Assert.Contains("[message] Nada en Rango para Saldos Contables", output)
         Assert.Contains("U_PkgID = 'GL' and U_ano = " & Ano, output)
@@ -37,7 +42,7 @@ Public Class CorrectionTests
 
     <Fact>
     Public Sub MantencionLibroLooksUpTheAccountInTheBook()
-        Dim output = Run("menu frmlibmnt", "set frmlibmnt txtcta 1101", "set frmlibmnt txtdes Caja", "click frmlibmnt cmdver", "")
+        Dim output = Open("frmlibmnt") & Run("set frmlibmnt txtcta 1101", "set frmlibmnt txtdes Caja", "click frmlibmnt cmdver", "")
         Assert.Contains("DI> Select AcctName FROM OACT WHERE FormatCode = '1101'", output)
         Assert.Contains("U_Ano = " & Ano & " AND U_Cuenta = '1101' AND U_PkgId = 'GL'", output)
         Assert.Contains("[message] Cuenta no Existe en libro Inventario y Balance", output)
@@ -46,7 +51,7 @@ Public Class CorrectionTests
 
     <Fact>
     Public Sub InformeLibroReadsTheBookOfTheYear()
-        Dim output = Run("menu frmlibPRT", "click frmlibPRT cmdOK", "")
+        Dim output = Open("frmlibPRT") & Run("click frmlibPRT cmdOK", "")
         Assert.Contains("select Z.* from [@ZLIB1] Z", output)
         Assert.Contains("[message] Nada en el rango especificado", output)
         Run("close frmlibPRT")
@@ -66,7 +71,7 @@ Public Class CorrectionTests
 
     <Fact>
     Public Sub CargaSaldosWantsADateThenRebuildsTheYear()
-        Dim output = Run("menu frmcarpro", "click frmcarpro cmdOK", "")
+        Dim output = Open("frmcarpro", "cmbran") & Run("click frmcarpro cmdOK", "")
         Assert.Contains("[message] Debe Seleccionar Fecha.", output)
         Dim since = DateTime.Now
         output = Run("set frmcarpro txtdesde " & Fecha, "check frmcarpro chktruncar", "1", "click frmcarpro cmdOK", "")
@@ -116,7 +121,7 @@ Public Class CorrectionTests
     <Fact>
     Public Sub CorreccionMateriasPrimasStopsWithoutFactors()
         Dim since = DateTime.Now
-        Dim output = Run("menu frmcormp", "set frmcormp txtano " & Ano, "click frmcormp cmdOK", "")
+        Dim output = Open("frmcormp") & Run("set frmcormp txtano " & Ano, "click frmcormp cmdOK", "")
         Assert.Contains("FROM [@ZFAC1] WHERE U_moneda = '' and U_ano = " & Ano & " and U_situac = 3", output)
         Assert.DoesNotContain("[U_UnitCost]", output)
         Assert.Contains("[form] closed frmcormp", output)
@@ -128,7 +133,7 @@ Public Class CorrectionTests
     <Fact>
     Public Sub CorreccionProductosTerminadosLogsAnEmptyStock()
         Dim since = DateTime.Now
-        Dim output = Run("menu frmcorpt", "set frmcorpt txtano " & Ano, "click frmcorpt cmdOK", "")
+        Dim output = Open("frmcorpt") & Run("set frmcorpt txtano " & Ano, "click frmcorpt cmdOK", "")
         Assert.Contains("FROM SaldosXBodega a INNER JOIN SaldosXCompañia b", output)
         Assert.Contains("[form] closed frmcorpt", output)
         Assert.Contains("Creando Tabla análisis Recursiva", Log("Bit_pt", since))
@@ -157,9 +162,9 @@ Public Class CorrectionTests
 
     <Fact>
     Public Sub InformeCorreccionRefusesAWrongYear()
-        Dim output = Run("menu frmlstcor", "set frmlstcor txtano abc", "click frmlstcor cmdOK", "", "")
+        Dim output = Open("frmlstcor") & Run("set frmlstcor txtano abc", "click frmlstcor cmdOK", "", "")
         Assert.Contains("[message] Error en Año ingresado, favor reingresar.", output)
-        output = Run("menu frmlstcor", "click frmlstcor cmdOK", "", "")
+        output = Open("frmlstcor") & Run("click frmlstcor cmdOK", "", "")
         Assert.Contains("WHERE a.U_Year = " & Ano & " AND a.U_Origin <> 'L'", output)
         Assert.Contains("[message] Nada en el rango especificado", output)
         Assert.Contains("[form] closed frmlstcor", output)
@@ -175,7 +180,7 @@ Public Class CorrectionTests
 
     <Fact>
     Public Sub InformeProductosTerminadosReadsTheYearOrders()
-        Dim output = Run("menu frmlstord", "click frmlstord cmdOK", "", "")
+        Dim output = Open("frmlstord", "cmbran") & Run("click frmlstord cmdOK", "", "")
         Assert.Contains("DI> select top 100 PERCENT a.*, b.U_Origin as Origen", output)
         Assert.Contains("[message] Nada en el rango especificado", output)
         Assert.Contains("[form] closed frmlstord", output)
@@ -183,7 +188,7 @@ Public Class CorrectionTests
 
     <Fact>
     Public Sub InformePorCuentaReadsTheCorrectionAccounts()
-        Dim output = Run("menu frmcorcta", "click frmcorcta cmdOK", "", "")
+        Dim output = Open("frmcorcta") & Run("click frmcorcta cmdOK", "", "")
         Assert.Contains("OITB.StokRvlAct AS tb_stk_rval", output)
         Assert.Contains("[message] Nada en el rango especificado", output)
         Assert.Contains("[form] closed frmcorcta", output)
@@ -191,7 +196,7 @@ Public Class CorrectionTests
 
     <Fact>
     Public Sub ResumenContabilizacionReadsTheAccountsOfTheYear()
-        Dim output = Run("menu frmlstcbe", "set frmlstcbe txtdesde " & Fecha, "click frmlstcbe cmdOK", "", "")
+        Dim output = Open("frmlstcbe") & Run("set frmlstcbe txtdesde " & Fecha, "click frmlstcbe cmdOK", "", "")
         Assert.Contains("OWHS.StokRvlAct AS ow_stk_rval", output)
         Assert.Contains("[message] Nada en el rango especificado", output)
         Assert.Contains("[form] closed frmlstcbe", output)
@@ -199,15 +204,15 @@ Public Class CorrectionTests
 
     <Fact>
     Public Sub ContabilizacionChecksTheDateThenPostsWhatTheYearHolds()
-        Dim output = Run("menu frmactcor", "set frmactcor txtdesde 12/12/" & (Today.Year + 1), "click frmactcor cmdOK", "", "")
+        Dim output = Open("frmactcor") & Run("set frmactcor txtdesde 12/12/" & (Today.Year + 1), "click frmactcor cmdOK", "", "")
         Assert.Contains("[message] Fecha de proceso NO debe ser mayor a la fecha actual", output)
         Dim since = DateTime.Now
-        output = Run("menu frmactcor", "set frmactcor txtdesde " & Fecha, "click frmactcor cmdOK", "", "")
+        output = Open("frmactcor") & Run("set frmactcor txtdesde " & Fecha, "click frmactcor cmdOK", "", "")
         Assert.Contains("AND (OITM.frozenFor = 'N') AND ([@ZCIN1].U_UnitCost <> ROUND([@ZCIN1].U_C_UntCst,2))", output)
         Assert.DoesNotContain("MaterialRevaluation", output)
         Assert.Contains("comprobantes contabilizados : 0", Log("Bit_ac", since))
         since = DateTime.Now
-        output = Run("menu frmactcor", "set frmactcor txtdesde " & Fecha, "select frmactcor cmbTipo VCH", "click frmactcor cmdOK", "", "")
+        output = Open("frmactcor") & Run("set frmactcor txtdesde " & Fecha, "select frmactcor cmbTipo VCH", "click frmactcor cmdOK", "", "")
         Assert.Contains("[message] Nada en el rango especificado", output)
         Assert.Contains("Tipo Contabilización : Solo Comprobante Contable (IFRS)", Log("Bit_ac", since))
     End Sub
