@@ -134,16 +134,15 @@ Partial Public Class Eventos
             MyLibros.Inicio()
 
             ' OBJSCOREREPORT is Nothing if Inicio could not connect. That throws here and also
-            ' ends in the fallback, the user's temporary folder (a "C:\" root does not exist
-            ' under Mono).
+            ' ends in the "C:\" fallback.
             Try
                 StrPathBit = OBJSCOREREPORT.GetExcelPath
             Catch ex As Exception
-                StrPathBit = System.IO.Path.GetTempPath()
+                StrPathBit = "C:\"
             End Try
 
             If StrPathBit = "" Then
-                StrPathBit = System.IO.Path.GetTempPath()
+                StrPathBit = "C:\"
             End If
 
             ' Runs only after Inicio. An exception here goes to the outer handler, and the message

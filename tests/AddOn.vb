@@ -24,6 +24,8 @@ Public NotInheritable Class AddOn
     Private Sub New()
         Console.SetOut(mScreen)
         Console.SetIn(mKeyboard)
+        ' The company has no Excel folder, so logs and spreadsheets go to "C:\", here the folder C:.
+        Directory.CreateDirectory("C:")
         Dim client As New Thread(AddressOf SAP_Libros_50.Eventos.Main)
         client.SetApartmentState(ApartmentState.STA)
         client.IsBackground = True

@@ -1,5 +1,6 @@
 Imports System.IO
 Imports System.Reflection
+Imports System.Windows.Forms
 Imports SAP_Libros_50
 
 ''' <summary>The legal books, from the menu to what they make of an empty company: form, DI statements, answer, PDF or file.</summary>
@@ -236,9 +237,8 @@ Public Class BookTests
         Return dt
     End Function
 
-    ''' <summary>Opens a report as the books do; with no Excel folder the code saves in "C:\" (here ./C:).</summary>
+    ''' <summary>Opens a report as the books do; with no Excel folder the code saves in "C:\".</summary>
     Private Shared Function Spreadsheet(ByVal report As Report, ByVal key As String) As String
-        Directory.CreateDirectory("C:")
         Dim seen = BookDesk.Shown().Length
         Dim result = Function() BookDesk.Shown().Skip(seen).FirstOrDefault(Function(w) w.Contains("Resultado de la Generación"))
         report.excelflag = "Y"
@@ -256,6 +256,28 @@ Public Class BookTests
         Assert.Contains("Anulada", sheet)
         ' The print settings come from the company through the report object.
         Assert.Contains("DI> Select * from dbo.[@ZCON1] WHERE U_Clave = '1'", AddOn.Current.Printed.Substring(mark))
+    End Sub
+
+    <Fact>
+    Public Sub AVoidDocumentsBookGoesThroughItsDialogsToThePreviewAndThePrinter()
+        Dim report As New Report With {.ltipo = "NUL", .titulo1 = "DOCUMENTOS NULOS", .tipo_inf = "0", .excelflag = "N",
+            .dtt = Table("TIPO,DOCUM,NUMERO,FECHA,RUT,DESCRIPCION,FOLIO,CLASIF,ORIGEN", {"1", "Factura", "10", "05/01/2026", "76.000.000-0", "Anulada", "1234", "V", "13"})}
+        Dim seen = BookDesk.Shown().Length
+        Dim since = DateTime.UtcNow
+        Dim preview As PrintPreviewDialog = Nothing
+        ' The person looks at the preview, then prints it from there.
+        BookDesk.Hold(AddressOf report.OpenReport,
+                      Function()
+                          If preview Is Nothing Then
+                              preview = Application.OpenForms.OfType(Of PrintPreviewDialog)().FirstOrDefault()
+                              If preview IsNot Nothing Then preview.BeginInvoke(New Action(Sub() preview.Document.Print()))
+                          End If
+                          Return BookDesk.PrintedPdf(since) IsNot Nothing AndAlso Not BookDesk.IsOpen("frmReport")
+                      End Function)
+        ' The titles of the font, page setup and printer dialogs, then the untitled preview.
+        Dim windows = BookDesk.Shown().Skip(seen).Select(Function(w) w.Split({" | "}, StringSplitOptions.None)(0)).ToArray()
+        Assert.Equal({"Font", "Page Setup", "Print", ""}, windows)
+        Assert.True(BookDesk.Pages(BookDesk.PrintedPdf(since)) > 0)
     End Sub
 
     <Fact>

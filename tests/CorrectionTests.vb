@@ -22,7 +22,7 @@ Public Class CorrectionTests
 
     ''' <summary>The text of the newest log "name*.txt" written since the job started.</summary>
     Private Shared Function Log(ByVal name As String, ByVal since As DateTime) As String
-        Dim f = New DirectoryInfo(Path.GetTempPath()).GetFiles(name & "*.txt").Where(Function(x) x.LastWriteTime >= since.AddSeconds(-1)).OrderBy(Function(x) x.LastWriteTime).LastOrDefault()
+        Dim f = New DirectoryInfo("C:").GetFiles(name & "*.txt").Where(Function(x) x.LastWriteTime >= since.AddSeconds(-1)).OrderBy(Function(x) x.LastWriteTime).LastOrDefault()
         Assert.True(f IsNot Nothing, "no log " & name)
         Return File.ReadAllText(f.FullName, Text.Encoding.UTF8)
     End Function
@@ -90,7 +90,7 @@ Public Class CorrectionTests
         Dim since = DateTime.Now
         output = Run("click frmchkprev cmdAceptar", "")
         Assert.Contains("Descripcion del Error:Conversion from string """" to type 'Integer'", output)
-        Assert.True(File.GetLastWriteTime(Path.Combine(Path.GetTempPath(), "BitacoraCM.txt")) >= since.AddSeconds(-1))
+        Assert.True(File.GetLastWriteTime(Path.Combine("C:", "BitacoraCM.txt")) >= since.AddSeconds(-1))
         Run("click frmchkprev cmdCanc")
     End Sub
 
