@@ -139,10 +139,13 @@ Friend Module BookDesk
         Return GetType(Eventos).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(TheAddOn(), args)
     End Function
 
-    ''' <summary>A finished PDF that the cups-pdf printer wrote (in its "Out" folder) after the time.</summary>
+    ''' <summary>
+    ''' A finished PDF that the cups-pdf printer wrote (in its "Out" folder, under the printing user's
+    ''' home from the user database, whatever HOME says) after the time.
+    ''' </summary>
     Public Function PrintedPdf(ByVal since As DateTime) As String
-        Dim home = Environment.GetEnvironmentVariable("HOME")
-        Dim dirs = File.ReadAllLines("/etc/cups/cups-pdf.conf").Where(Function(l) l.StartsWith("Out ")).Select(Function(l) l.Substring(4).Trim().Replace("${HOME}", home))
+        Dim homes = File.ReadAllLines("/etc/passwd").Select(Function(l) l.Split(":"c)).Where(Function(f) f.Length > 5).Select(Function(f) f(5))
+        Dim dirs = File.ReadAllLines("/etc/cups/cups-pdf.conf").Where(Function(l) l.StartsWith("Out ")).SelectMany(Function(l) homes.Select(Function(h) l.Substring(4).Trim().Replace("${HOME}", h)))
         Return dirs.Concat({"/var/spool/cups-pdf/ANONYMOUS"}).Where(AddressOf Directory.Exists).SelectMany(Function(d) Directory.GetFiles(d, "*.pdf")) _
             .FirstOrDefault(Function(f) File.GetLastWriteTimeUtc(f) > since AndAlso File.GetLastWriteTimeUtc(f) < DateTime.UtcNow.AddSeconds(-1))
     End Function
