@@ -6,7 +6,8 @@ Imports Microsoft.Office.Interop
 Imports System.Math
 Partial Public Class OBJSREPORTS
 
-    Private Property App1 As SAPbouiCOM.Application
+    ' The client the add-on connected to, which the spreadsheet export relieves every 2000 rows.
+    Private Property App1 As SAPbouiCOM.Application = Eventos.App1
 
     ''' <summary>
     ''' Writes every row of the list to a semicolon-separated CSV in the report output folder, with

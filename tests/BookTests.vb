@@ -250,10 +250,12 @@ Public Class BookTests
     <Fact>
     Public Sub AVoidDocumentsBookGoesToExcelWithTheCompanySettings()
         Dim mark = AddOn.Current.Printed.Length
+        ' Past 2000 rows the export pauses and relieves the client of its timer messages.
+        Dim rows = Enumerable.Range(1, 2001).Select(Function(n) New Object() {"1", "Factura", CStr(n), "05/01/2026", "76.000.000-0", "Anulada " & n, "1234", "V", "13"}).ToArray()
         Dim report As New Report With {.ltipo = "NUL", .titulo1 = "DOCUMENTOS NULOS", .tipo_inf = "0",
-            .dtt = Table("TIPO,DOCUM,NUMERO,FECHA,RUT,DESCRIPCION,FOLIO,CLASIF,ORIGEN", {"1", "Factura", "10", "05/01/2026", "76.000.000-0", "Anulada", "1234", "V", "13"})}
+            .dtt = Table("TIPO,DOCUM,NUMERO,FECHA,RUT,DESCRIPCION,FOLIO,CLASIF,ORIGEN", rows)}
         Dim sheet = File.ReadAllText(Spreadsheet(report, "LNUL"), Text.Encoding.GetEncoding(28591))
-        Assert.Contains("Anulada", sheet)
+        Assert.Contains("Anulada 2001", sheet)
         ' The print settings come from the company through the report object.
         Assert.Contains("DI> Select * from dbo.[@ZCON1] WHERE U_Clave = '1'", AddOn.Current.Printed.Substring(mark))
     End Sub
