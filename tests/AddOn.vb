@@ -48,16 +48,6 @@ Public NotInheritable Class AddOn
         Return mScreen.Text(mark)
     End Function
 
-    ''' <summary>
-    ''' Lists the branch entry that every company's one OADM row gives ("-1 Todas"; the empty company
-    ''' has no row) in a form's branch combo and chooses it, as the jobs need a branch chosen.
-    ''' </summary>
-    Public Function AllBranches(ByVal form As String, Optional ByVal item As String = "cmbBran") As String
-        Dim combo = CType(SAP_Libros_50.Eventos.App1.Forms.Item(form).Items.Item(item).Specific, SAPbouiCOM.ComboBox)
-        If combo.ValidValues.Count = 0 Then combo.ValidValues.Add("-1", "Todas")
-        Return Type("select " & form & " " & item & " -1")
-    End Function
-
     ''' <summary>The DI statements in a piece of printed output.</summary>
     Public Shared Function Statements(ByVal output As String) As List(Of String)
         Return output.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Select(Function(l) l.TrimEnd(vbCr(0))).Where(Function(l) l.StartsWith("DI> ")).Select(Function(l) l.Substring(4)).ToList()

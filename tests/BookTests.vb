@@ -10,10 +10,11 @@ Public Class BookTests
         Return BookDesk.Typed(lines)
     End Function
 
-    ''' <summary>Checks the form's title, picks the branch, types the lines.</summary>
+    ''' <summary>Checks the form's title and that it chose the branch the company lists, types the lines.</summary>
     Private Shared Function Fill(ByVal form As String, ByVal title As String, ParamArray lines() As String) As String
-        Assert.Contains("form " & form & " """ & title, T("show " & form))
-        AddOn.Current.AllBranches(form)
+        Dim shown = T("show " & form)
+        Assert.Contains("form " & form & " """ & title, shown)
+        Assert.Contains("cmbBran [combo_box] = ""-1"" {-1=Todas}", shown)
         Return T(lines)
     End Function
 

@@ -15,9 +15,9 @@ Public Class CorrectionTests
         Return AddOn.Current.Type(lines)
     End Function
 
-    ''' <summary>Opens a job's form from its menu and chooses the branch, as the job needs one chosen.</summary>
-    Private Shared Function Open(ByVal form As String, Optional ByVal combo As String = "cmbranch") As String
-        Return Run("menu " & form) & AddOn.Current.AllBranches(form, combo)
+    ''' <summary>Opens a job's form from its menu; the form chooses the first branch the company lists.</summary>
+    Private Shared Function Open(ByVal form As String) As String
+        Return Run("menu " & form)
     End Function
 
     ''' <summary>The text of the newest log "name*.txt" written since the job started.</summary>
@@ -71,7 +71,10 @@ Public Class CorrectionTests
 
     <Fact>
     Public Sub CargaSaldosWantsADateThenRebuildsTheYear()
-        Dim output = Open("frmcarpro", "cmbran") & Run("click frmcarpro cmdOK", "")
+        Dim output = Open("frmcarpro") & Run("show frmcarpro", "click frmcarpro cmdOK", "")
+        ' The branch combo holds what the company lists: "-1 Todas" from OADM's one row.
+        Assert.Contains("FROM OADM UNION ALL SELECT OBPL.BPLId, OBPL.BPLName AS NOMBRE FROM OBPL", output)
+        Assert.Contains("cmbran [combo_box] = ""-1"" {-1=Todas}", output)
         Assert.Contains("[message] Debe Seleccionar Fecha.", output)
         Dim since = DateTime.Now
         output = Run("set frmcarpro txtdesde " & Fecha, "check frmcarpro chktruncar", "1", "click frmcarpro cmdOK", "")
@@ -122,7 +125,7 @@ Public Class CorrectionTests
     Public Sub CorreccionMateriasPrimasStopsWithoutFactors()
         Dim since = DateTime.Now
         Dim output = Open("frmcormp") & Run("set frmcormp txtano " & Ano, "click frmcormp cmdOK", "")
-        Assert.Contains("FROM [@ZFAC1] WHERE U_moneda = '' and U_ano = " & Ano & " and U_situac = 3", output)
+        Assert.Contains("FROM [@ZFAC1] WHERE U_moneda = 'CLP' and U_ano = " & Ano & " and U_situac = 3", output)
         Assert.DoesNotContain("[U_UnitCost]", output)
         Assert.Contains("[form] closed frmcormp", output)
         Dim text = Log("Bit_mp", since)
@@ -180,7 +183,7 @@ Public Class CorrectionTests
 
     <Fact>
     Public Sub InformeProductosTerminadosReadsTheYearOrders()
-        Dim output = Open("frmlstord", "cmbran") & Run("click frmlstord cmdOK", "", "")
+        Dim output = Open("frmlstord") & Run("click frmlstord cmdOK", "", "")
         Assert.Contains("DI> select top 100 PERCENT a.*, b.U_Origin as Origen", output)
         Assert.Contains("[message] Nada en el rango especificado", output)
         Assert.Contains("[form] closed frmlstord", output)

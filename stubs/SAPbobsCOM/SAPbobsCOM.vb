@@ -1,10 +1,19 @@
 ' Stand-in for the SAP Business One DI API (SAPbobsCOM) and the company database behind it.
-' No served package runs T-SQL or HANA SQLScript, so every statement the add-on sends is written to
-' standard output as one "DI> <sql>" line and answered with an empty result whose columns are the
-' ones the statement selects. The metadata and business objects keep the values set and answer
-' Add/Update as succeeded, writing one "DI> " line each.
+' The company database is a SQLite file beside the program, made on first use from Company.sql: the
+' tables SAP Business One fills for every company and the add-on reads (OADM and CINF with their one
+' row, OBPL and USR6 with none: a new company without branches). It is opened read-only and answers
+' under the names the statements use: plain, dbo. and the company DB's. Every statement the add-on
+' sends is written to standard output as one "DI> <sql>" line and run there; one SQLite cannot run
+' (T-SQL or HANA SQL it lacks, EXEC/CALL, a write, a table it does not hold) is answered with an
+' empty result whose columns are the ones the statement selects. The metadata and business objects
+' keep the values set and answer Add/Update as succeeded, writing one "DI> " line each.
+Imports System.Globalization
+Imports System.IO
 Imports System.Text
 Imports System.Text.RegularExpressions
+Imports System.Xml
+Imports System.Xml.Linq
+Imports Mono.Data.Sqlite
 
 Namespace SAPbobsCOM
 
@@ -95,6 +104,56 @@ Namespace SAPbobsCOM
         End Sub
     End Module
 
+    ''' <summary>The company database, opened once a company connects.</summary>
+    Friend Module CompanyDatabase
+        Private mConnection As SqliteConnection
+
+        Public Sub Open(ByVal company As Company)
+            If mConnection IsNot Nothing Then Return
+            Dim file As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, company.CompanyDB & ".sqlite")
+            If Not IO.File.Exists(file) Then
+                Using made As New SqliteConnection("Data Source=" & file), cmd = made.CreateCommand(),
+                      script As New StreamReader(GetType(CompanyDatabase).Assembly.GetManifestResourceStream("Company.sql"))
+                    made.Open()
+                    cmd.CommandText = script.ReadToEnd()
+                    cmd.Parameters.AddWithValue("@CompanyName", company.CompanyName)
+                    cmd.ExecuteNonQuery()
+                End Using
+            End If
+            mConnection = New SqliteConnection("Data Source=" & file & ";Read Only=True")
+            mConnection.Open()
+            Using cmd = mConnection.CreateCommand()
+                cmd.CommandText = "ATTACH DATABASE @file AS dbo; ATTACH DATABASE @file AS """ & company.CompanyDB.Replace("""", """""") & """"
+                cmd.Parameters.AddWithValue("@file", file)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Sub
+
+        ''' <summary>The rows of a statement, its column names in names; Nothing when SQLite cannot run it.</summary>
+        Public Function Run(ByVal sql As String, ByVal names As List(Of String)) As List(Of Object())
+            If mConnection Is Nothing Then Return Nothing
+            Try
+                Using cmd = mConnection.CreateCommand()
+                    cmd.CommandText = sql
+                    Using reader = cmd.ExecuteReader()
+                        Dim rows As New List(Of Object())
+                        For i As Integer = 0 To reader.FieldCount - 1
+                            names.Add(reader.GetName(i))
+                        Next
+                        While reader.Read()
+                            Dim row(reader.FieldCount - 1) As Object
+                            reader.GetValues(row)
+                            rows.Add(row)
+                        End While
+                        Return rows
+                    End Using
+                End Using
+            Catch ex As SqliteException
+                Return Nothing
+            End Try
+        End Function
+    End Module
+
     Public Interface ICompany
         Function GetBusinessObject(ByVal Object_Type As BoObjectTypes) As Object
     End Interface
@@ -117,6 +176,7 @@ Namespace SAPbobsCOM
         Private mLastKey As Integer
 
         Public Function Connect() As Integer
+            CompanyDatabase.Open(Me)
             mConnected = True
             Return 0
         End Function
@@ -200,10 +260,12 @@ Namespace SAPbobsCOM
         End Property
         Public ReadOnly Property Type As BoFieldTypes
             Get
+                If TypeOf Value Is Long Then Return BoFieldTypes.db_Numeric
+                If TypeOf Value Is Double Then Return BoFieldTypes.db_Float
                 Return BoFieldTypes.db_Alpha
             End Get
         End Property
-        ''' <summary>An empty result holds no value.</summary>
+        ''' <summary>The current row's value; an empty result holds none.</summary>
         Public Property Value As Object
     End Class
 
@@ -236,30 +298,39 @@ Namespace SAPbobsCOM
         End Function
     End Class
 
-    ''' <summary>Takes every statement, writes it as a "DI> " line and holds an empty result.</summary>
+    ''' <summary>Writes each statement as a "DI> " line and holds the rows the company database gives.</summary>
     Public Class Recordset
         Private mFields As New Fields(New String() {})
+        Private mRows As New List(Of Object())
+        Private mRow As Integer
 
         Public Sub DoQuery(ByVal QueryStr As String)
             DiLog.Write(QueryStr)
-            mFields = New Fields(SelectedColumns(QueryStr))
+            Dim names As New List(Of String)
+            mRows = CompanyDatabase.Run(QueryStr, names)
+            If mRows Is Nothing Then
+                mRows = New List(Of Object())
+                names = SelectedColumns(QueryStr)
+            End If
+            mFields = New Fields(names)
+            MoveFirst()
         End Sub
 
         Public ReadOnly Property RecordCount As Integer
             Get
-                Return 0
+                Return mRows.Count
             End Get
         End Property
 
         Public ReadOnly Property EoF As Boolean
             Get
-                Return True
+                Return mRow >= mRows.Count
             End Get
         End Property
 
         Public ReadOnly Property BoF As Boolean
             Get
-                Return True
+                Return mRows.Count = 0 OrElse mRow <= 0
             End Get
         End Property
 
@@ -270,14 +341,26 @@ Namespace SAPbobsCOM
         End Property
 
         Public Sub MoveNext()
+            MoveTo(mRow + 1)
         End Sub
         Public Sub MoveFirst()
+            MoveTo(0)
         End Sub
         Public Sub MoveLast()
+            MoveTo(mRows.Count - 1)
+        End Sub
+
+        Private Sub MoveTo(ByVal row As Integer)
+            mRow = Math.Max(0, Math.Min(row, mRows.Count))
+            If EoF Then Return
+            For i As Integer = 0 To mFields.Count - 1
+                mFields.Item(i).Value = mRows(mRow)(i)
+            Next
         End Sub
 
         Public Function GetAsXML() As String
-            Return "<?xml version=""1.0"" encoding=""UTF-16""?><BOM><BO><AdmInfo><Object>oRecordSet</Object></AdmInfo><RecordSet/></BO></BOM>"
+            Dim rows = mRows.Select(Function(r) New XElement("row", r.Select(Function(v, i) New XElement(XmlConvert.EncodeLocalName(mFields.Item(i).Name), Convert.ToString(v, CultureInfo.InvariantCulture)))))
+            Return "<?xml version=""1.0"" encoding=""UTF-16""?>" & New XElement("BOM", New XElement("BO", New XElement("AdmInfo", New XElement("Object", "oRecordSet")), New XElement("RecordSet", rows))).ToString(SaveOptions.DisableFormatting)
         End Function
 
         ''' <summary>The column names of the outermost SELECT list, as an empty result still has them.</summary>

@@ -1,5 +1,6 @@
 ' Stand-in for the SAP Business One client's UI API: a form's data sources. A DB data source asks the
-' company database (the DI stand-in) and so holds no rows here; user data sources keep what is set.
+' company database (the DI stand-in), which holds none of the add-on's user tables that the forms
+' bind, and so holds no rows here; user data sources keep what is set.
 Namespace SAPbouiCOM
 
     Public Class DataSources
