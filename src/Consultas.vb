@@ -143,6 +143,7 @@ Public Class Consultas
         End Try
 
 
+        LiberarObjetos(s_C)
         Return tax_c
 
     End Function
@@ -178,6 +179,7 @@ Public Class Consultas
             End If
         Catch ex As Exception
             MessageBox.Show(ex.ToString)
+            LiberarObjetos(oRS)
             Return Nothing
         End Try
 
@@ -211,6 +213,7 @@ Public Class Consultas
         Catch ex As Exception
             MessageBox.Show(ex.ToString)
             ' Callers get Nothing after the error message and must check for it.
+            LiberarObjetos(oRS)
             Return Nothing
         End Try
 
