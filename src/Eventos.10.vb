@@ -69,6 +69,7 @@ Partial Public Class Eventos
             FileX.Close()
 
         Catch ex As Exception
+            If Not FileX Is Nothing Then FileX.Close()
             App.MessageBox(ex.Message)
             GrabaArchivo3328 = False
         End Try
@@ -236,6 +237,7 @@ Partial Public Class Eventos
             oReader.Close()
 
         Catch ex As Exception
+            oReader.Close()
             App.MessageBox(ex.Message)
             Return False
         End Try
