@@ -167,7 +167,10 @@ Partial Public Class Eventos
         Catch ex As Exception
             App.MessageBox("No se pudo Cargar Formulario" & vbNewLine & vbNewLine & ex.Message)
             ' Closes the half-built form so that no partial form stays open.
-            App.Forms.Item("frmlibCLB").Close()
+            Try
+                App.Forms.Item("frmlibCLB").Close()
+            Catch
+            End Try
             Exit Sub
         End Try
 
@@ -217,6 +220,7 @@ Partial Public Class Eventos
                     Dim cmdok As SAPbouiCOM.Button
 
                     ireturn = Carga_ZLIB("CLB", FormUID, pVal, BubbleEvent)
+                    If ireturn = 0 Then Exit Sub
 
                     Actualizo = True
 
@@ -298,6 +302,13 @@ Partial Public Class Eventos
             Exit Function
         End If
 
+        Dim anio As Integer
+        If Not Integer.TryParse(sAno, anio) Then
+            App.MessageBox("Año no válido", 1, "Ok", "", "")
+            Carga_ZLIB = 0
+            Exit Function
+        End If
+
         Version_SQL = OBJSCORE.GetVersion_SQL("")
 
         bSQLNuevo = False
@@ -305,9 +316,9 @@ Partial Public Class Eventos
         ' Carga_Analisis.
         If Version_SQL > 800000 Then bSQLNuevo = True
 
-        ' The parts are not zero-padded. For example, 9:05:07.030 gives "95730". The same string
+        ' The parts are zero-padded and include the date. The same string
         ' is used again to open the file in Notepad.
-        Dim sHora As String = DateTime.Now.Hour & DateTime.Now.Minute & DateTime.Now.Second & DateTime.Now.Millisecond
+        Dim sHora As String = DateTime.Now.ToString("yyyyMMddHHmmssfff")
         Dim txtEstadistica As System.Windows.Forms.TextBox
 
         Try
@@ -348,6 +359,7 @@ Partial Public Class Eventos
         ' The modules run in a fixed order: accounting balances, then related accounts, then
         ' inventory. Each one appends its lines to txtEstadistica. Only the balances step receives
         ' bRecrea.
+        Try
         If bGL Then
             carga_Saldos_Contables(bRecrea, txtEstadistica, sAno, sMes, sTipoLibro)
             GC.Collect()
@@ -371,11 +383,14 @@ Partial Public Class Eventos
 
         ' The whole log is written in one call, after all modules have finished.
         sw.WriteLine(txtEstadistica.Text)
+        Finally
         sw.Close()
+        End Try
 
         ' Wait is False, so the method returns while Notepad stays open.
         Shell("Notepad.exe " & StrPathBit & "Bit_LIB_" & sHora & ".txt", AppWinStyle.MaximizedFocus, False, -1)
         GC.Collect()
+        Carga_ZLIB = 1
 
     End Function
 End Class
