@@ -80,7 +80,7 @@ Partial Public Class Eventos
 
             Catch ex As Exception
                 App.MessageBox("No fue posible Crear Barra de Avance de Proceso")
-                oProgressBar.Stop()
+                If oProgressBar IsNot Nothing Then oProgressBar.Stop()
                 oProgressBar = Nothing
 
                 dtcuentas = Nothing
@@ -94,12 +94,14 @@ Partial Public Class Eventos
 
                 Try
 
-                    oProgressBar.Value = I
-                    oProgressBar.Text = "Cargando " & I & " de un total de " & CantidadRegistros & "  Cuentas"
+                    If oProgressBar IsNot Nothing Then
+                        oProgressBar.Value = I
+                        oProgressBar.Text = "Cargando " & I & " de un total de " & CantidadRegistros & "  Cuentas"
+                    End If
 
                 Catch ex As Exception
                     App.MessageBox(ex.Message)
-                    oProgressBar.Stop()
+                    If oProgressBar IsNot Nothing Then oProgressBar.Stop()
                     oProgressBar = Nothing
 
                 End Try
@@ -141,7 +143,7 @@ Partial Public Class Eventos
                 Dim RecordCount_dttransacciones As Integer = dttransacciones.Rows.Count - 1
                 For contador = 0 To RecordCount_dttransacciones
 
-                    oProgressBar.Text = "Cargando " & I & " de un total de " & CantidadRegistros & "  Cuentas " & contador
+                    If oProgressBar IsNot Nothing Then oProgressBar.Text = "Cargando " & I & " de un total de " & CantidadRegistros & "  Cuentas " & contador
 
                     ''Cada 100 recordset permite al sistema responder
 
@@ -247,7 +249,7 @@ Partial Public Class Eventos
 Sigue:
 
             Next
-            oProgressBar.Stop()
+            If oProgressBar IsNot Nothing Then oProgressBar.Stop()
             oProgressBar = Nothing
 
             If Not (Version_SQL < 882000) Then
@@ -256,7 +258,7 @@ Sigue:
             End If
         Catch ex As Exception
             App.MessageBox(ex.Message)
-            oProgressBar.Stop()
+            If oProgressBar IsNot Nothing Then oProgressBar.Stop()
             oProgressBar = Nothing
             dttransacciones = Nothing
             txtbitacora.Text = txtbitacora.Text & "ERROR al cargar Análisis Cuentas Relacionadas" & vbCrLf
