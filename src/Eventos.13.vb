@@ -67,12 +67,12 @@ Partial Public Class Eventos
             App.MessageBox("Error : " & vbCrLf & exc.Message(), 1, "Ok", "", "")
             Exit Sub
         End Try
-        n = dt_SQL.Rows.Count - 1
+        n = dt_SQL.Rows.Count
         If dt_SQL.Rows.Count <> 0 Then
             Try
                 objpbar = App.StatusBar.CreateProgressBar("Espere...", n, True)
                 objpbar.Text() = "Cargando Saldos Contables, Espere ..."
-                objpbar.Value = 1
+                objpbar.Value = 0
             Catch ex As Exception
                 Dim exc As Exception = ex
                 App.MessageBox("No fue posible Crear Barra de Avance de Proceso " & exc.Message(), 1, "Ok", "", "")
@@ -114,11 +114,11 @@ Partial Public Class Eventos
             App.RemoveWindowsMessage(SAPbouiCOM.BoWindowsMessageType.bo_WM_TIMER, True)
         Catch ex As Exception
             Dim exc As Exception = ex
-            ' One failing row stops the loop, so later rows are not loaded and no count is logged.
+            ' One failing row stops the loop, so later rows are not loaded.
             dt_SQL = Nothing
             objpbar.Stop()
             objpbar = Nothing
-            txtbitacora.Text += "ERROR al cargar Saldos Contables" & vbCrLf
+            txtbitacora.Text += "ERROR al cargar Saldos Contables en fila (" & i & "), (" & lngregs & ") Registros Cargados: " & exc.Message & vbCrLf
             Exit Sub
         End Try
         txtbitacora.Text += "Saldos Contables" & vbCrLf
