@@ -176,7 +176,9 @@ Partial Public Class Eventos
                 j = j + 1
             End While
 
-            mtx.DeleteRow(j)
+            If j <= row Then
+                mtx.DeleteRow(j)
+            End If
 
             Dim col5 As SAPbouiCOM.Column
 
