@@ -123,7 +123,10 @@ Partial Public Class Eventos
         Catch ex As Exception
             App.MessageBox("No se pudo Cargar Formulario" & vbNewLine & vbNewLine & ex.Message)
             ' Closing the partly built form lets the next open load it again under the same UID.
-            App.Forms.Item("frmlibmnt").Close()
+            Try
+                App.Forms.Item("frmlibmnt").Close()
+            Catch
+            End Try
             Exit Sub
         End Try
         ' The form is only shown once setup has succeeded.
@@ -160,6 +163,11 @@ Partial Public Class Eventos
         Dim mtsql As String
 
         Dim FechaFin As Date
+        Dim anio As Integer
+        If Not Integer.TryParse(ano, anio) Then
+            App.MessageBox("Año no válido")
+            Return False
+        End If
         FechaFin = DateSerial(ano, 12, 31)
         Dim impdec As Boolean
         impdec = OBJSCORE.Imprime_decimales
