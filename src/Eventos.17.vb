@@ -12,17 +12,17 @@ Partial Public Class Eventos
         Dim dttotal As New DataTable
         Dim fMain As SAPbouiCOM.Form
         Dim mMain As SAPbouiCOM.Matrix
-        Dim rows As Integer = dttana.Rows.Count - 1
+        Dim rows As Integer = dttana.Rows.Count
         Dim contad As Integer
 
         ' With no rows no progress bar is created, and pro stays Nothing.
         If dttana.Rows.Count <> 0 Then
             Try
-                ' The bar's maximum is the row count minus one; for 10 rows it is 9, with the
-                ' value starting at 1.
+                ' The bar's maximum is the row count; for 10 rows it is 10, with the
+                ' value starting at 0.
                 pro = App.StatusBar.CreateProgressBar("Espere...", rows, True)
                 pro.Text = "Espere ..."
-                pro.Value = 1
+                pro.Value = 0
             Catch ex As Exception
 
             End Try
@@ -108,10 +108,10 @@ Partial Public Class Eventos
                             fMain.DataSources.UserDataSources.Item("LBcol6").Value = dttana.Rows(i)("U_Refer").ToString
                             mMain.SetLineData(i + 1)
 
-                            pro.Value = pro.Value + 1
+                            If pro IsNot Nothing Then pro.Value = pro.Value + 1
 
                         Next
-                        pro.Stop()
+                        If pro IsNot Nothing Then pro.Stop()
 
                         ' Dropping the reference and collecting releases the COM progress bar now
                         ' rather than at some later collection.
@@ -178,7 +178,7 @@ Partial Public Class Eventos
                         fMain.DataSources.UserDataSources.Item("IMcol6").Value = dttana.Rows(i)("U_Refer").ToString
                         mMain.SetLineData(i + 1)
 
-                        pro.Value = pro.Value + 1
+                        If pro IsNot Nothing Then pro.Value = pro.Value + 1
 
                     Next
                     If pro IsNot Nothing Then
@@ -253,8 +253,10 @@ Partial Public Class Eventos
 
                         ' i is zero-based, so with 10 rows the text runs from "(0)" to "(9)" of
                         ' 10.
-                        pro.Text = "(" & i & ") registros de un total de " & dttana.Rows.Count
-                        pro.Value = pro.Value + 1
+                        If pro IsNot Nothing Then
+                            pro.Text = "(" & i & ") registros de un total de " & dttana.Rows.Count
+                            pro.Value = pro.Value + 1
+                        End If
 
                     Next
                     If pro IsNot Nothing Then
@@ -264,6 +266,10 @@ Partial Public Class Eventos
                     pro = Nothing
                     GC.Collect()
             End Select
+            If pro IsNot Nothing Then
+                pro.Stop()
+                pro = Nothing
+            End If
             fMain.Items.Item("mtx").Visible = True
             ' Audit mode keeps the grid read-only and hides delete and new. The other modes enable
             ' the grid and show both buttons again.
