@@ -101,7 +101,10 @@ Partial Public Class Eventos
 
     Catch ex As Exception
       App.MessageBox("No se pudo Cargar Formulario" & vbCrLf & vbCrLf & ex.Message)
-      App.Forms.Item("frmlibPRT").Close()
+      Try
+        App.Forms.Item("frmlibPRT").Close()
+      Catch
+      End Try
       Exit Sub
     End Try
 
@@ -228,9 +231,13 @@ Partial Public Class Eventos
     End If
     titulo3 = ""
     Dim cuentas3 As String
-    ' The year box must hold a whole number. CInt turns "2024" into 2024, and this call is outside
-    ' the earlier Try.
-    dtTemp = OBJSCORE.GetZLIB(CInt(paran), cuentas2)
+    ' The year box must hold a whole number, otherwise a message is shown and nothing is printed.
+    Dim anio As Integer
+    If Not Integer.TryParse(paran, anio) Then
+      App.MessageBox("Año no válido")
+      Exit Function
+    End If
+    dtTemp = OBJSCORE.GetZLIB(anio, cuentas2)
 
     If dtTemp.Rows.Count <> 0 Then
 
