@@ -128,7 +128,10 @@ Partial Public Class Eventos
             ' Form-level setup failure: the user sees the error, and the partly built form is
             ' closed.
             App.MessageBox("No se pudo Cargar Formulario" & vbNewLine & vbNewLine & ex.Message)
-            App.Forms.Item("frmlibro").Close()
+            Try
+                App.Forms.Item("frmlibro").Close()
+            Catch
+            End Try
             Exit Sub
         End Try
 
