@@ -138,9 +138,8 @@ Partial Public Class Eventos
                     ProcessADOThread = New Thread(New ThreadStart(AddressOf ProcesaStatusParalelo))
                     ProcessADOThread.SetApartmentState(ApartmentState.STA)
                     ProcessADOThread.Start()
-                    ' If the fetch throws, the outer Catch only clears the flag. oDataTable then
-                    ' still holds the emptied view-check table, so the user sees "Nada en el rango
-                    ' especificado".
+                    ' If the fetch throws, the outer Catch clears the flag, shows the error
+                    ' message and the function returns 0.
                     oDataTable = OBJSCORE.GetBoletas(FechaDesde, FechaHasta)
                     bProcessADOActive = False
                     Try
@@ -149,6 +148,8 @@ Partial Public Class Eventos
                     End Try
                 Catch ex As Exception
                     bProcessADOActive = False
+                    App.MessageBox(ex.Message, 1, "Ok", "", "")
+                    Exit Function
                 End Try
 
             Case "VTA"
@@ -201,13 +202,15 @@ Partial Public Class Eventos
                     End Try
                 Catch ex As Exception
                     bProcessADOActive = False
+                    App.MessageBox(ex.Message, 1, "Ok", "", "")
+                    Exit Function
                 End Try
 
             Case "COM"
                 '  com, 2
                 BoletaRef = DetdeTipo.Selected.Value
                 If pintareporte = True Then
-                    oDataTable = OBJSCORE.GetCamposTabla("LIBRO_COMPRAS", "COLUMN_NAME NOT IN ('TOTAL')")
+                    oDataTable = OBJSCORE.GetCamposTabla("LIBRO_COMPRAS", "COLUMN_NAME = 'TOTAL'")
                 Else
                     oDataTable = OBJSCORE.GetCamposTabla("LIBRO_COMPRAS_SY", "COLUMN_NAME = 'TOTAL'")
                 End If
@@ -242,6 +245,8 @@ Partial Public Class Eventos
                     End Try
                 Catch ex As Exception
                     bProcessADOActive = False
+                    App.MessageBox(ex.Message, 1, "Ok", "", "")
+                    Exit Function
                 End Try
 
             Case "F29"
@@ -300,6 +305,8 @@ Partial Public Class Eventos
                         End Try
                     Catch ex As Exception
                         bProcessADOActive = False
+                        App.MessageBox(ex.Message, 1, "Ok", "", "")
+                        Exit Function
                     End Try
                 Else
                     App.MessageBox("No Existen clasificaciones ni ordenamientos" & vbNewLine & "para la emisión de este informe. Verifique...", 1, "Ok", "", "")
@@ -345,6 +352,8 @@ Partial Public Class Eventos
                         End Try
                     Catch ex As Exception
                         bProcessADOActive = False
+                        App.MessageBox(ex.Message, 1, "Ok", "", "")
+                        Exit Function
                     End Try
                 Else
                     App.MessageBox("No Existen clasificaciones ni ordenamientos", 1, "Ok", "", "")
@@ -393,6 +402,8 @@ Partial Public Class Eventos
                     End Try
                 Catch ex As Exception
                     bProcessADOActive = False
+                    App.MessageBox(ex.Message, 1, "Ok", "", "")
+                    Exit Function
                 End Try
 
             Case "DIA"
@@ -420,6 +431,8 @@ Partial Public Class Eventos
                     End Try
                 Catch ex As Exception
                     bProcessADOActive = False
+                    App.MessageBox(ex.Message, 1, "Ok", "", "")
+                    Exit Function
                 End Try
 
             Case "NUL"
@@ -435,8 +448,7 @@ Partial Public Class Eventos
                     ProcessADOThread = New Thread(New ThreadStart(AddressOf ProcesaStatusParalelo))
                     ProcessADOThread.SetApartmentState(ApartmentState.STA)
                     ProcessADOThread.Start()
-                    ' NUL has no view check, so a failed fetch leaves the empty table created
-                    ' before the Select and ends in the "nothing in range" message.
+                    ' NUL has no view check; a failed fetch shows the error and returns 0.
                     oDataTable = OBJSCORE.GetNulos(FechaDesde, FechaHasta, cmptipo)
                     bProcessADOActive = False
                     Try
@@ -445,6 +457,8 @@ Partial Public Class Eventos
                     End Try
                 Catch ex As Exception
                     bProcessADOActive = False
+                    App.MessageBox(ex.Message, 1, "Ok", "", "")
+                    Exit Function
                 End Try
         End Select
 
