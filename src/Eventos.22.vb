@@ -18,7 +18,7 @@ Partial Public Class Eventos
         Dim oXMLDoc As New XmlDocument
         Call Verifica_Configuracion()
 
-        Dim oForm As SAPbouiCOM.Form
+        Dim oForm As SAPbouiCOM.Form = Nothing
         Try
             Dim sPath As String = System.Windows.Forms.Application.StartupPath & "\frmlibCXC.srf"
             oXMLDoc.Load(sPath)
@@ -27,11 +27,11 @@ Partial Public Class Eventos
             strxml = oXMLDoc.InnerXml
 
             Try
-                ' If the batch load fails, the method returns with no message and no form is
-                ' opened.
+                ' If the batch load fails, the message is shown and no form is opened.
                 App.LoadBatchActions(strxml)
                 oXMLDoc.InnerXml = strxml
             Catch ex As Exception
+                App.MessageBox("No se pudo Cargar Formulario" & vbCrLf & vbCrLf & ex.Message)
                 Exit Sub
             End Try
 
@@ -205,7 +205,7 @@ Partial Public Class Eventos
 
         Catch ex As Exception
             App.MessageBox("No se pudo Cargar Formulario" & vbCrLf & vbCrLf & ex.Message)
-            App.Forms.Item("frmlibCXC").Close()
+            If oForm IsNot Nothing Then oForm.Close()
             Exit Sub
         End Try
 
