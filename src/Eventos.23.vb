@@ -70,6 +70,7 @@ Partial Public Class Eventos
                         bProcessADOActive = False
                     Catch ex As Exception
                         bProcessADOActive = False
+                        App.MessageBox(ex.Message)
                     End Try
                     ' Reached whether printing succeeded or threw, so the button caption is always
                     ' put back to "OK".
