@@ -230,7 +230,7 @@ Partial Public Class Eventos
                         Else
                             'Todos los valores de cuenta y saldo inicial corridos
                             sFechaD2 = "{d'1980-01-01'}"
-                            dttSALDO = OBJSCORE.GetSaldoAROPNFIL_V2007(sPor, "ARR1", sFiltro2, sFiltro3, sFechaD2, "", sHistorico)
+                            dttSALDO = OBJSCORE.GetSaldoAROPNFIL_V2007(sPor, "ARR2", sFiltro2, sFiltro3, sFechaD2, "", sHistorico)
                             oDt = OBJSCORE.GetAROPNFIL_V2007_ANALITICO(sPor, "ARR2", sFiltro2, sFiltro3, sFechaD2, sFechaH2, " order by Lictradnum,FormatCode,Refdate,IntrnMatch, tipo, TransID", Imprime_decimales, sHistorico, sFechaD)
                         End If
                     Case "PXR"
