@@ -21,10 +21,11 @@ Partial Public Class Eventos
             oXmlDoc.Load(oXmlFile)
             Dim oDt As System.Data.DataTable
             Try
-                ' If the batch cannot be applied, the method returns with no message and no form
-                ' setup.
+                ' If the batch cannot be applied, the message is shown and the method returns with
+                ' no form setup.
                 App.LoadBatchActions(oXmlDoc.InnerXml)
             Catch ex As Exception
+                App.MessageBox("No se pudo Cargar Formulario" & vbCrLf & vbCrLf & ex.Message)
                 Exit Sub
             End Try
             FrmGen = App.Forms.Item("frmlibcon")
@@ -83,7 +84,10 @@ Partial Public Class Eventos
         Catch ex As Exception
             ' Closing the half-built form lets a later call load the same form UID again.
             App.MessageBox("No se pudo Cargar Formulario" & vbCrLf & vbCrLf & ex.Message)
-            App.Forms.Item("frmlibcon").Close()
+            Try
+                App.Forms.Item("frmlibcon").Close()
+            Catch
+            End Try
             Exit Sub
         End Try
 
@@ -158,6 +162,11 @@ Partial Public Class Eventos
 
 
         ' The year text goes through CInt, and the client's decimal separator is passed with it.
+        Dim anoNum As Integer
+        If Not Integer.TryParse(ano, anoNum) Then
+            App.MessageBox("Año no válido: " & ano)
+            Exit Function
+        End If
         IPC = OBJSCORE.GetZIPC(CInt(ano), CStr(SepDecimalB1))
 
         ' Without price index factors for the year, the consolidated data is not queried at all.
@@ -338,7 +347,10 @@ Partial Public Class Eventos
 
         Catch ex As Exception
             App.MessageBox("No se pudo Cargar Formulario" & vbCrLf & vbCrLf & ex.Message)
-            App.Forms.Item("frmlibcer").Close()
+            Try
+                App.Forms.Item("frmlibcer").Close()
+            Catch
+            End Try
             Exit Sub
         End Try
         ' Cleared only after the form has loaded; the error path returns before this line.
