@@ -114,6 +114,7 @@ Partial Public Class Eventos
 
             oano = DirectCast(oform.Items.Item("txtano").Specific, EditText)
             ano = oano.String
+            Dim anoVal As Integer = CInt(ano)
 
             orut = DirectCast(oform.Items.Item("txtrut").Specific, EditText)
             rut = orut.String
@@ -371,6 +372,8 @@ Partial Public Class Eventos
             If dtt2.Rows.Count = 0 Then
 
                 App.MessageBox("No existen impuestos con retencion..proceso abortado", 1, "Ok")
+                Consultas.LiberarObjetos(Revision)
+                oform.Close()
                 Exit Sub
             End If
 
@@ -424,7 +427,7 @@ Partial Public Class Eventos
 
         Catch ex As Exception
             App.MessageBox("No se pudo Cargar Formulario" & vbCrLf & vbCrLf & ex.Message, 1, "Ok")
-            App.Forms.Item(Pantalla).Close()
+            If oform IsNot Nothing Then oform.Close()
             Exit Sub
         End Try
 
