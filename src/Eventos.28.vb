@@ -25,10 +25,11 @@ Partial Public Class Eventos
                 Dim txml As String
                 txml = oXmlDoc.InnerXml
                 ' The form is built from the XML in frmlibfol.srf. If SAP rejects that XML, the
-                ' method returns without showing any message.
+                ' message is shown and the method returns.
                 App.LoadBatchActions(txml)
                 oXmlDoc.InnerXml = txml
             Catch ex As Exception
+                App.MessageBox("No se pudo Cargar Formulario" & vbNewLine & vbNewLine & ex.Message, 1, "Ok", "", "")
                 Exit Sub
             End Try
 
@@ -39,8 +40,8 @@ Partial Public Class Eventos
             ' These user data sources must exist before the SetBound calls below, which refer to
             ' them by name.
             oFLag.DataSources.UserDataSources.Add("chkpant", SAPbouiCOM.BoDataType.dt_SHORT_TEXT, 254)
-            oFLag.DataSources.UserDataSources.Add("txtdesde", SAPbouiCOM.BoDataType.dt_DATE, 254)
-            oFLag.DataSources.UserDataSources.Add("txthasta", SAPbouiCOM.BoDataType.dt_DATE, 254)
+            oFLag.DataSources.UserDataSources.Add("txtdesde", SAPbouiCOM.BoDataType.dt_LONG_NUMBER, 254)
+            oFLag.DataSources.UserDataSources.Add("txthasta", SAPbouiCOM.BoDataType.dt_LONG_NUMBER, 254)
 
             oEdit1 = oFLag.Items.Item("txtdesde").Specific
             oEdit2 = oFLag.Items.Item("txthasta").Specific
@@ -111,7 +112,7 @@ Partial Public Class Eventos
         Catch ex As Exception
             App.MessageBox("No se pudo Cargar Formulario" & vbNewLine & vbNewLine & ex.Message, 1, "Ok", "", "")
             ' Closes the half-built form so a later attempt can load it again.
-            App.Forms.Item("frmlibfol").Close()
+            If oFLag IsNot Nothing Then oFLag.Close()
             Exit Sub
         End Try
 
