@@ -103,6 +103,7 @@ Partial Public Class Eventos
             ' With no matching codes the form is never shown.
             If codimp.Rows.Count = 0 Then
                 App.MessageBox("No Hay Codigos Impuestos Asignados a Ventas . Verifique ...", 1, "Ok", "", "")
+                fcre3323.Close()
                 Exit Sub
             End If
 
@@ -208,7 +209,9 @@ Partial Public Class Eventos
         Catch ex As Exception
             ' Any error while filling the form closes it, so a half-filled form is not left open.
             App.MessageBox("No se pudo Cargar Formulario" & vbCrLf & vbCrLf & ex.Message, 1, "Ok", "", "")
-            App.Forms.Item("frmlib3323").Close()
+            If fcre3323 IsNot Nothing Then
+                fcre3323.Close()
+            End If
             Exit Sub
         End Try
 
