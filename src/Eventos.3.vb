@@ -17,9 +17,9 @@ Partial Public Class Eventos
                 Case "SBOFrmAsigSII"
                     ' The removal entry is offered only when the click is on column col0 of the
                     ' matrix mtx.
-                    If eventInfo.ColUID = "col0" And eventInfo.ItemUID = "mtx" Then
+                    If eventInfo.BeforeAction = True Then
                         'MENU PARA Q EL USUARIO PUEDA ELIMINAR LINEAS
-                        If eventInfo.BeforeAction = True Then
+                        If eventInfo.ColUID = "col0" And eventInfo.ItemUID = "mtx" Then
                             Dim objForm As SAPbouiCOM.Form
                             objForm = App.Forms.Item(eventInfo.FormUID)
                             Try
