@@ -67,9 +67,9 @@ Partial Public Class Eventos
         vhasta = ohasta.String
         Dim lfecha As Date
         ' mes_y_ano is set only when an end date exists. The empty-range check below returns
-        ' before the file names use it. The string-to-Date assignment follows the current culture.
+        ' before the file names use it. The date is read from the stored year-month-day value.
         If Trim(vhasta) <> "" Then
-            lfecha = vhasta
+            lfecha = Date.ParseExact(ohasta.Value, "yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture)
             ' Month name, underscore and four-digit year. This text is the suffix of both CSV file
             ' names.
             mes_y_ano = Microsoft.VisualBasic.Strings.Format(lfecha, "MMMMM_yyyy")
@@ -270,9 +270,11 @@ Partial Public Class Eventos
                         End Try
 
                     Catch ex As Exception
-                        ' On a query error the status thread is not aborted and the error is
-                        ' swallowed. Whatever tables were loaded fall through to the row check.
+                        ' On a query error the status thread is not aborted. The error is shown
+                        ' and the function ends without the row check.
                         bProcessADOActive = False
+                        Call App.MessageBox(ex.Message)
+                        Exit Function
                     End Try
 
                 ElseIf sTipoMoneda = "2" Then
@@ -298,6 +300,8 @@ Partial Public Class Eventos
 
                     Catch ex As Exception
                         bProcessADOActive = False
+                        Call App.MessageBox(ex.Message)
+                        Exit Function
                     End Try
 
 
