@@ -24,9 +24,9 @@ Partial Public Class Eventos
         Try
             stPath = System.Windows.Forms.Application.StartupPath & "\frmlibkar.srf"
             oXML.Load(stPath)
-            ' If the batch load fails, for example because the form cannot be created, the method
-            ' returns silently with no form and no message.
-            Try : App.LoadBatchActions(oXML.InnerXml) : Catch ex As Exception : Exit Sub : End Try
+            ' If the batch load fails, for example because the form cannot be created, the message
+            ' is shown and the method returns with no form.
+            Try : App.LoadBatchActions(oXML.InnerXml) : Catch ex As Exception : App.MessageBox("No se pudo Cargar Formulario" & vbNewLine & vbNewLine & ex.Message) : Exit Sub : End Try
 
             Dim oItem As SAPbouiCOM.Item
             Dim oEdit As SAPbouiCOM.EditText
@@ -128,7 +128,7 @@ Partial Public Class Eventos
         Catch ex As Exception
             App.MessageBox("No se pudo Cargar Formulario" & vbNewLine & vbNewLine & ex.Message)
             ' Any setup failure closes the half-built form so it does not stay open.
-            App.Forms.Item("frmlibkar").Close()
+            Try : App.Forms.Item("frmlibkar").Close() : Catch : End Try
             Exit Sub
         End Try
 
