@@ -20,10 +20,10 @@ Partial Public Class Eventos
 
             Xmldoc.Load(m_sXMLFile)
             Try
-                ' If the batch load fails, the method returns with no message and no form.
+                ' If the batch load fails, the message is shown and the method returns with no form.
                 App.LoadBatchActions(Xmldoc.InnerXml)
             Catch ex As Exception
-
+                App.MessageBox("No se pudo Cargar Formulario" & vbCrLf & vbCrLf & ex.Message)
                 Exit Sub
             End Try
 
@@ -124,7 +124,7 @@ Partial Public Class Eventos
             btn.Image = System.Windows.Forms.Application.StartupPath & "\srch2.jpg"
         Catch ex As Exception
             App.MessageBox("No se pudo Cargar Formulario" & vbCrLf & vbCrLf & ex.Message)
-            App.Forms.Item("frmlibmay").Close()
+            If frm IsNot Nothing Then frm.Close()
 
             Exit Sub
         End Try
