@@ -123,6 +123,9 @@ Partial Public Class Eventos
                         bProcessADOActive = False
                     Catch ex As Exception
                         bProcessADOActive = False
+                        App.MessageBox(ex.Message)
+                        Imprime_Mayor = 0
+                        Exit Function
                     End Try
                 Else
                     Try
@@ -141,6 +144,8 @@ Partial Public Class Eventos
                         bProcessADOActive = False
                     Catch ex As Exception
                         bProcessADOActive = False
+                        App.MessageBox(ex.Message)
+                        Exit Function
                     End Try
                 End If
         End Select
