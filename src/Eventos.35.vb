@@ -33,10 +33,11 @@ Partial Public Class Eventos
             miXml.Load(sRutaXml)
 
             Try
-                ' If the batch load fails, the method returns without a message.
+                ' If the batch load fails, the message is shown and the method returns.
                 App.LoadBatchActions(miXml.InnerXml)
 
             Catch ex As Exception
+                App.MessageBox("No se pudo Cargar Formulario" & vbCrLf & vbCrLf & ex.Message, 1, "Ok")
                 Exit Sub
             End Try
 
@@ -169,7 +170,7 @@ Partial Public Class Eventos
         Catch ex As Exception
             App.MessageBox("No se pudo Cargar Formulario" & vbCrLf & vbCrLf & ex.Message, 1, "Ok")
 
-            App.Forms.Item("frmlibbod").Close()
+            If oform IsNot Nothing Then oform.Close()
             Exit Sub
         End Try
 
@@ -192,7 +193,7 @@ Partial Public Class Eventos
 
                 Catch ex As Exception
                     App.MessageBox("No se pudo Cargar Formulario" & vbCrLf & vbCrLf & ex.Message, 1, "Ok")
-                    App.Forms.Item("frmlibro").Close()
+                    oform.Close()
                     Exit Sub
                 End Try
         End Select
@@ -265,6 +266,7 @@ Partial Public Class Eventos
             frm.Freeze(False)
         Catch ex As Exception
             frm.Freeze(False)
+            App.MessageBox("No se pudo Cargar Bodegas" & vbCrLf & vbCrLf & ex.Message, 1, "Ok")
         Finally
             frm.Freeze(False)
         End Try
