@@ -24,10 +24,11 @@ Partial Public Class Eventos
 
             oXmlDoc.Load(sXmlPath)
             Try
-                ' If the batch load fails, the method returns without a message and the form is
-                ' never shown.
+                ' If the batch load fails, a message is shown and the method returns without
+                ' showing the form.
                 App.LoadBatchActions(oXmlDoc.InnerXml)
             Catch ex As Exception
+                App.MessageBox("No se pudo Cargar Formulario" + vbNewLine + vbNewLine + ex.Message, , "Ok")
                 Exit Sub
             End Try
 
@@ -158,7 +159,7 @@ Partial Public Class Eventos
             End If
         Catch ex As Exception
             App.MessageBox("No se pudo Cargar Formulario" + vbNewLine + vbNewLine + ex.Message, , "Ok")
-            App.Forms.Item("frmbalance").Close()
+            If oForm IsNot Nothing Then oForm.Close()
             Exit Sub
         End Try
 
@@ -212,7 +213,11 @@ Partial Public Class Eventos
             Catch ex As Exception
                 ' Unlike Carga_Balance, a failed batch load here closes the form, which may have
                 ' been partly created.
-                App.Forms.Item("frmbalancexx").Close()
+                App.MessageBox("No se pudo Cargar Formulario" + vbNewLine + vbNewLine + ex.Message, , "Ok")
+                Try
+                    App.Forms.Item("frmbalancexx").Close()
+                Catch
+                End Try
                 Exit Sub
             End Try
 
@@ -302,7 +307,7 @@ Partial Public Class Eventos
             End If
         Catch ex As Exception
             App.MessageBox("No se pudo Cargar Formulario" + vbNewLine + vbNewLine + ex.Message, , "Ok")
-            App.Forms.Item("frmbalancexx").Close()
+            If oForm IsNot Nothing Then oForm.Close()
             Exit Sub
         End Try
 
