@@ -122,13 +122,14 @@ Partial Public Class Eventos
                 ProcessADOThread = New Threading.Thread(AddressOf ProcesaStatusParalelo)
                 ProcessADOThread.SetApartmentState(System.Threading.ApartmentState.STA)
                 ProcessADOThread.Start()
-                ' CInt(strano) sits inside the Try, so a non-numeric year is swallowed just like
-                ' any failure of GetBalance8. dtt then stays the empty table and the user only
-                ' sees the "nothing found" message.
+                ' CInt(strano) sits inside the Try, so a non-numeric year is handled just like
+                ' any failure of GetBalance8: the error is shown and no report is produced.
                 dtt = OBJSCORE.GetBalance8(stipolibro, CInt(strano), fecha1, fecha2, blBaseLocal, val)
                 bProcessADOActive = False
             Catch ex As Exception
                 bProcessADOActive = False
+                App.MessageBox(ex.Message)
+                Return 0
             End Try
         End If
 
@@ -144,6 +145,8 @@ Partial Public Class Eventos
                 bProcessADOActive = False
             Catch ex As Exception
                 bProcessADOActive = False
+                App.MessageBox(ex.Message)
+                Return 0
             End Try
         End If
 
@@ -151,7 +154,7 @@ Partial Public Class Eventos
 
         titulo3 = ""
 
-        ' Zero rows, whether from an empty result or a swallowed error, gives a message instead of
+        ' Zero rows from an empty result gives a message instead of
         ' a report.
         If dtt.Rows.Count <> 0 Then
 
@@ -294,6 +297,8 @@ Partial Public Class Eventos
                 bProcessADOActive = False
             Catch ex As Exception
                 bProcessADOActive = False
+                App.MessageBox(ex.Message)
+                Return 0
             End Try
         End If
 
@@ -309,6 +314,8 @@ Partial Public Class Eventos
                 bProcessADOActive = False
             Catch ex As Exception
                 bProcessADOActive = False
+                App.MessageBox(ex.Message)
+                Return 0
             End Try
         End If
 
