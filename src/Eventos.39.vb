@@ -9,12 +9,11 @@ Partial Public Class Eventos
         Dim a As Scripting.TextStream
         Dim OADP As Data.DataTable
         Dim ruta, s As String
-        ' The totals are Integer, and VB checks integer addition, so a sum above 2,147,483,647
-        ' throws OverflowException partway through writing.
-        Dim totdf As Integer = 0
-        Dim totdt As Integer = 0
-        Dim totcf As Integer = 0
-        Dim totct As Integer = 0
+        ' The totals are Long, so sums beyond the Integer range still add up while writing.
+        Dim totdf As Long = 0
+        Dim totdt As Long = 0
+        Dim totcf As Long = 0
+        Dim totct As Long = 0
         Dim cant As Integer = 0
 
         OADP = OBJSCORE.GetUnaTabla("OADP", "")
@@ -46,9 +45,13 @@ Partial Public Class Eventos
         Dim strrut1 = Right("0000000000" & Trim(strrut), 12)
         RutEmp = Split(strrut1, "-", -1, CompareMethod.Text)
         Dim rut1 As String = RutEmp(0)
-        ' strrut must contain a hyphen, because without one Split returns a single element and
-        ' RutEmp(1) throws.
-        Dim dv1 As String = RutEmp(1)
+        ' A company RUT without a hyphen gets "X" as its check digit instead of failing.
+        Dim dv1 As String
+        If RutEmp.Length = 2 Then
+            dv1 = RutEmp(1)
+        Else
+            dv1 = "X"
+        End If
 
         ' Only the year of strhasta is used. CDate parses with the current culture and throws if
         ' the text is not a date.
@@ -228,8 +231,12 @@ Partial Public Class Eventos
         Dim strrutr1 = Right("0000000000" & Trim(strrutr), 12)
         rrr = Split(strrutr1, "-", -1, CompareMethod.Text)
         rutcr = rrr(0)
-        ' strrutr must also contain a hyphen, or rrr(1) throws.
-        dvcr = rrr(1)
+        ' A representative RUT without a hyphen also gets "X" as its check digit.
+        If rrr.Length = 2 Then
+            dvcr = rrr(1)
+        Else
+            dvcr = "X"
+        End If
         '----------------------------------------------**********--------------------
 
         s = ""
@@ -261,8 +268,8 @@ Partial Public Class Eventos
         Dim a As Scripting.TextStream
         Dim OADP As Data.DataTable
         Dim ruta, s As String
-        Dim totdf As Integer = 0
-        Dim totdt As Integer = 0
+        Dim totdf As Long = 0
+        Dim totdt As Long = 0
         Dim totcf As Integer = 0
         Dim totct As Integer = 0
         Dim cant As Integer = 0
@@ -385,8 +392,8 @@ Partial Public Class Eventos
         Dim a As Scripting.TextStream
         Dim OADP As Data.DataTable
         Dim ruta, s As String
-        Dim totdf As Integer = 0
-        Dim totdt As Integer = 0
+        Dim totdf As Long = 0
+        Dim totdt As Long = 0
         Dim totcf As Integer = 0
         Dim totct As Integer = 0
         Dim cant As Integer = 0
