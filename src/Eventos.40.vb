@@ -132,10 +132,10 @@ Partial Public Class Eventos
                 ' "12345678-9". The hyphen and check digit stay.
                 rutcontra = RTrim(LTrim(Trim(dttCompras.Rows(cont).Item("rut").ToString.Replace(".", ""))))
                 razoncontra = dttCompras.Rows(cont).Item("descripcion").ToString
-                ' Names longer than 50 characters are cut to their first 49. A 50-character name
-                ' stays whole, and a 60-character one becomes 49.
+                ' Names longer than 50 characters are cut to their first 50. A 50-character name
+                ' stays whole, and a 60-character one becomes 50.
                 If razoncontra.Length > 50 Then
-                    razoncontra = razoncontra.Substring(0, 49).ToString
+                    razoncontra = razoncontra.Substring(0, 50).ToString
                 End If
                 col4 = "1"
                 nFecha = Format(dttCompras.Rows(cont).Item("fecha"), "yyyy-MM-dd")
@@ -462,7 +462,7 @@ Partial Public Class Eventos
                                 rutcontra = RTrim(LTrim(Trim(dttCompras.Rows(cont).Item("rut").ToString.Replace(".", ""))))
                                 razoncontra = dttCompras.Rows(cont).Item("descripcion").ToString
                                 If razoncontra.Length > 50 Then
-                                    razoncontra = razoncontra.Substring(0, 49).ToString
+                                    razoncontra = razoncontra.Substring(0, 50).ToString
                                 End If
                                 col4 = "1"
                                 nFecha = Format(dttCompras.Rows(cont).Item("fecha"), "yyyy-MM-dd")
@@ -728,7 +728,7 @@ Partial Public Class Eventos
                             rutcontra = RTrim(LTrim(Trim(dttCompras.Rows(cont).Item("rut").ToString.Replace(".", ""))))
                             razoncontra = dttCompras.Rows(cont).Item("descripcion").ToString
                             If razoncontra.Length > 50 Then
-                                razoncontra = razoncontra.Substring(0, 49).ToString
+                                razoncontra = razoncontra.Substring(0, 50).ToString
                             End If
                             col4 = "1"
                             nFecha = Format(dttCompras.Rows(cont).Item("fecha"), "yyyy-MM-dd")
@@ -925,13 +925,14 @@ Partial Public Class Eventos
                                 'Proceso 914
                                 Neto = 0
                                 ' For type 914 the extra line puts 0 in the net column and the tax
-                                ' amount in the VAT column, and its total equals that amount.
-                                TotalVentas = MontoOtros
+                                ' amount in the VAT column, or with code 2 in the non-recoverable
+                                ' VAT column when dias exceeds 90, and its total equals that amount.
+                                TotalVentas = MontoOtros + MontoOtrosSinCredito
 
                                 linea_archivo = ""
                                 linea_archivo = TipoDoc & ";" & nFolio & ";" & rutcontra & ";" & TasaIva & ";"
                                 linea_archivo = linea_archivo & razoncontra & ";" & col4 & ";" & nFecha & ";;;"
-                                linea_archivo = linea_archivo & Neto & ";" & MontoOtros & ";;;;;;;;;;;;;;;;;;" & TotalVentas
+                                linea_archivo = linea_archivo & Neto & ";" & MontoOtros & ";" & CodOtros & ";" & IIf(MontoOtrosSinCredito = 0, "", MontoOtrosSinCredito) & ";;;;;;;;;;;;;;;;" & TotalVentas
                                 oFile.WriteLine(linea_archivo)
                             End If
                         End If
@@ -942,7 +943,7 @@ Partial Public Class Eventos
 
             ' sMsgCompras receives the full file path only after the file is closed on a
             ' successful run.
-            oFile.Close()
+            oFile.Close() : oFile = Nothing
             sMsgCompras = rutafile
             App.StatusBar.SetText("Fin del Proceso generacion formulario 3327.......", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Success)
 
@@ -950,7 +951,9 @@ Partial Public Class Eventos
 
         Catch ex As Exception
 
-            ' Any other failure returns False without a message.
+            ' Any other failure closes the file, shows the error and returns False.
+            If oFile IsNot Nothing Then oFile.Close()
+            App.StatusBar.SetText("Error al generar formulario 3327: " & ex.Message, SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
             Return False
         End Try
     End Function
