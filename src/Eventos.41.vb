@@ -24,6 +24,7 @@ Partial Public Class Eventos
         Dim BO_Aux3 As String = ""
 
         Dim Total As Double = OBJSCORE.GetTasa(CodIva)
+        Dim TasaIva As Double = Total
 
         Dim RazonSoc As String = ""
         Dim FechaEmision As String = ""
@@ -134,6 +135,7 @@ Partial Public Class Eventos
                 TotalValorNetos = 0 : TotalValorExentos = 0 : TotaValorIva = 0
                 CodigoSucursalSII = "" : contraparte = "" : gencontraparte = ""
                 MontoTotal = 0
+                Total = TasaIva
                 'Modificacion Articulo 14 F
 
                 BO_Aux1 = dttVentas.Rows(i)("CodSII").ToString()
@@ -146,7 +148,7 @@ Partial Public Class Eventos
                 RazonSoc = dttVentas.Rows(i)("descripcion").ToString()
                 'Para cortar el nombre de Empresas mayores de 50 
                 If RazonSoc.Length > 50 Then
-                    RazonSoc = RazonSoc.Substring(0, 49).ToString()
+                    RazonSoc = RazonSoc.Substring(0, 50).ToString()
                 End If
 
                 ' Dates are written year first with two-digit month and day.
@@ -448,7 +450,7 @@ Partial Public Class Eventos
                                 RazonSoc = dttVentas.Rows(i)("descripcion").ToString()
                                 'Para cortar el nombre de Empresas mayores de 50 
                                 If RazonSoc.Length > 50 Then
-                                    RazonSoc = RazonSoc.Substring(0, 49).ToString()
+                                    RazonSoc = RazonSoc.Substring(0, 50).ToString()
                                 End If
 
                                 FechaEmision = Format(dttVentas.Rows(i)("fecha"), "yyyy-MM-dd")
@@ -456,6 +458,13 @@ Partial Public Class Eventos
                                 If dttVentas.Rows(i)("CLASIF").ToString() = IndicadorNulo Or (dttVentas.Rows(i)("CLASIF").ToString() = "" And dttVentas.Rows(i)("DOCUM").ToString() = "0") Then
                                     Anuladas = "A"
                                 Else
+                                    Anuladas = ""
+                                End If
+
+                                If dttVentas.Rows(i)("TIPO").ToString = "6" Or dttVentas.Rows(i)("TIPO").ToString = "7" Then
+                                    BO_Aux2 = ""
+                                    contraparte = ""
+                                    FechaEmision = ""
                                     Anuladas = ""
                                 End If
 
@@ -687,6 +696,7 @@ Partial Public Class Eventos
 
             ' Any error after the file is opened, including bad data in a row, ends here with
             ' False and no message.
+            If objStream IsNot Nothing Then objStream.Close()
             Return (False)
         End Try
     End Function
