@@ -296,7 +296,10 @@ Partial Public Class Eventos
 
         Catch
             App.MessageBox("No se pudo Cargar Formulario frmIPCmnt")
-            App.Forms.Item("frmIPCmnt").Close()
+            Try
+                App.Forms.Item("frmIPCmnt").Close()
+            Catch
+            End Try
             Exit Sub
         End Try
 
