@@ -114,7 +114,7 @@ Partial Public Class Eventos
                 ' repeated for every factor below.
                 Dim comaa As String = tb.Rows(0).Item("U_FacMen1")
                 Dim comab As String = Replace(comaa, ",", ".")
-                oDS_PH.Item("txtene").Value = comab
+                oDS_PH.Item("txtene").ValueEx = comab
                 oene = oform.Items.Item("txtene").Specific
                 oene.Value = comab
                 'Febrero
