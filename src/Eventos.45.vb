@@ -48,7 +48,7 @@ Partial Public Class Eventos
 
         Catch ex As Exception
             App.MessageBox("No se pudo Cargar Formulario" & vbNewLine & vbNewLine & ex.Message, 1, "Ok", "", "")
-            App.Forms.Item("frmdsfmnt").Close()
+            If oForm IsNot Nothing Then oForm.Close()
             Exit Sub
         End Try
         Dim cmbtipo As SAPbouiCOM.ComboBox
@@ -59,7 +59,7 @@ Partial Public Class Eventos
         cmbtipo.ValidValues.Add("3", "Factura Anticipo Acreedor")
         cmbtipo.ValidValues.Add("4", "Nota Crédito Acreedor")
         cmbtipo.ValidValues.Add("5", "Honorarios Acreedor")
-        cmbtipo.Select("1", BoSearchKey.psk_Index)
+        cmbtipo.Select("1", BoSearchKey.psk_ByValue)
         
 
         Dim txtDesde As EditText = oForm.Items.Item("txtdesde").Specific
@@ -258,7 +258,7 @@ Partial Public Class Eventos
             Folios = oTxtbox9.String
 
             oCmbBox10 = Cols10.Cells.Item(g + 1).Specific
-            Clasif = oCmbBox10.Selected.Value
+            Clasif = If(oCmbBox10.Selected Is Nothing, "", oCmbBox10.Selected.Value)
             ' "##" is the "no indicator" entry and is saved back as an empty classification.
             If Clasif = "##" Then Clasif = ""
 
@@ -267,11 +267,12 @@ Partial Public Class Eventos
             If Trim(prefijo) <> "" And Trim(Folios) <> "" Then
                 Try
                     ' A row whose update throws, including when DocEntry or folio is not an
-                    ' integer, adds nothing to the count, and no message is shown.
+                    ' integer, adds nothing to the count, and a message is shown.
                     cant += OBJSCORE.UpdateFoliosConBO(tipo, CInt(numero), prefijo, CInt(Folios), Clasif)
 
                 Catch ex As Exception
                     cant += 0
+                    App.MessageBox("No se pudo actualizar el documento " & numero & vbNewLine & vbNewLine & ex.Message, 1, "Ok", "", "")
                 End Try
 
             End If
