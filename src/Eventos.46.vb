@@ -19,7 +19,7 @@ Partial Public Class Eventos
             PK = oedit_pk.String
             ' The lookup runs only once number, type, origin and branch are all filled; otherwise
             ' the button keeps its caption.
-            If PK <> "" And Not IsNothing(ocombo_TIP.Selected) And Not IsNothing(ocombo_ORI.Selected) And ocombo_Sucu.Selected.Value <> "" Then
+            If PK <> "" AndAlso Not IsNothing(ocombo_TIP.Selected) AndAlso Not IsNothing(ocombo_ORI.Selected) AndAlso Not IsNothing(ocombo_Sucu.Selected) AndAlso ocombo_Sucu.Selected.Value <> "" Then
                 ' "A" means no entry exists yet and the button creates; any other mode is treated
                 ' as an update.
                 modo = Valida_Nulos(FormUID, pVal, BubbleEvent)
@@ -58,7 +58,7 @@ Partial Public Class Eventos
 
                         Resetea_Formulario(FormUID, pVal, BubbleEvent)
                     Else
-                        App.StatusBar.SetText("Error al eliminar Registro ", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Success)
+                        App.StatusBar.SetText("Error al eliminar Registro ", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
                     End If
                 Else
                     App.MessageBox("Debe Indicar la sucursal")
@@ -78,7 +78,7 @@ Partial Public Class Eventos
                 ElseIf Actualizo = False Then
                     Dim suc As String
 
-                    suc = ocombo_suc.Selected.Description.ToString()
+                    suc = If(IsNothing(ocombo_suc.Selected), "", ocombo_suc.Selected.Description.ToString())
                     If suc <> "" Then
                         Dim result As Integer
                         result = Actualiza_Nulos(FormUID, pVal, BubbleEvent)
@@ -161,7 +161,7 @@ Partial Public Class Eventos
 
         Catch ex As Exception
             App.MessageBox("No se pudo Cargar Formulario" & vbNewLine & vbNewLine & ex.Message)
-            App.Forms.Item("frmnulmnt").Close()
+            If Not IsNothing(frm) Then frm.Close()
             Exit Sub
         End Try
         ocombo_ori = frm.Items.Item("cmborigen").Specific
@@ -278,6 +278,8 @@ Partial Public Class Eventos
         ocombo_indic.DataBind.SetBound(True, "", "cmbindic")
         ocombo_tip.DataBind.SetBound(True, "", "cmbtipo")
         ocombo_prefijo.DataBind.SetBound(True, "", "cmbprefijo")
+        ocombo_ori.Select("V", SAPbouiCOM.BoSearchKey.psk_ByValue)
+        ocombo_tip.Select("1", SAPbouiCOM.BoSearchKey.psk_ByValue)
         ' Set after binding so the default text lands in the txtobserv data source.
         oedit_obser.String = "** N U L A **"
         ' Deshabilita el boton Eliminar 
