@@ -39,10 +39,16 @@ Partial Public Class Eventos
                     If eddSigcert.String = "" Then
                         eddSigcert.String = "1"
                     End If
-                    Dim sigcertvar As Integer = eddSigcert.String
+                    Dim sigcertvar As Integer
+                    Dim sigcerttxt As String = eddSigcert.String
+                    Try
+                        sigcertvar = eddSigcert.String
+                        sigcerttxt = sigcertvar.ToString
+                    Catch ex As InvalidCastException
+                    End Try
                     ' Comparing the re-stringified integer means, for example, "01" typed against
-                    ' a stored "1" is not a change.
-                    If sigcert <> sigcertvar.ToString Then
+                    ' a stored "1" is not a change. Non-numeric text is compared as typed.
+                    If sigcert <> sigcerttxt Then
                         Dim btn As SAPbouiCOM.Button = frm.Items.Item("cmdOK").Specific
                         btn.Caption = "Actualizar"
                         Actualizo = False
