@@ -253,10 +253,14 @@ Partial Public Class Eventos
                     oForm.DataSources.UserDataSources.Item("cmbubcbol").Value = oComboUbcBol.Selected.Value
                     oForm.DataSources.UserDataSources.Item("cmbfactcom").Value = oComboFactCom.Selected.Value
                     oForm.DataSources.UserDataSources.Item("cmbKardex").Value = oComboKardex.Selected.Value
-                    oForm.DataSources.UserDataSources.Item("cmbDi").Value = oComboDi.Selected.Value
+                    If Not oComboDi.Selected Is Nothing Then
+                        oForm.DataSources.UserDataSources.Item("cmbDi").Value = oComboDi.Selected.Value
+                    End If
                     ocheck_alwaysin.DataBind.SetBound(True, "@ZCON1", "U_ShowInd")
                     ocheck_decimales.DataBind.SetBound(True, "@ZCON1", "U_ShowDec")
                     ' These use the defaults computed before the form was loaded.
+                    oEditIvaExe.DataBind.SetBound(True, "", "txtivaexe")
+                    oEditIva.DataBind.SetBound(True, "", "txtiva")
                     oForm.DataSources.UserDataSources.Item("txtivaexe").Value = DefIVAExe
                     oForm.DataSources.UserDataSources.Item("txtiva").Value = DefIVA
                     modo = "A"
@@ -291,9 +295,14 @@ Partial Public Class Eventos
                     modo = "M"
                 End If
             Catch ex As Exception
-                ' Any failure while binding or reading stored values leaves the screen in
-                ' first-setup mode.
-                modo = "A"
+                ' Any failure while binding or reading stored values is reported, and the mode
+                ' follows whether a stored configuration row exists.
+                App.MessageBox("Error al Cargar Configuración" & vbCrLf & ex.Message)
+                If dt_Di.Rows.Count = 0 Then
+                    modo = "A"
+                Else
+                    modo = "M"
+                End If
             End Try
 
 
