@@ -39,8 +39,8 @@ Partial Public Class Eventos
         Sys_Dir = System.Windows.Forms.Application.StartupPath & "\"
         Sys_Dir = System.Windows.Forms.Application.StartupPath & "\"
 
-        ' Menu 43520 stays disabled while items are added beneath it. It is enabled again only
-        ' after the XML has been saved.
+        ' Menu 43520 stays disabled while items are added beneath it. It is enabled again after
+        ' the XML has been saved, or at Error_Menu.
         App.Menus.Item("43520").Enabled = False
 
         oCreationPackage.Type = SAPbouiCOM.BoMenuType.mt_POPUP
@@ -737,9 +737,12 @@ Partial Public Class Eventos
         ' Jumps over the error handler so the progress bar is stopped only once.
         GoTo Sub_Menu
 ' Reached on any error after On Error was set. The progress bar is stopped so it does not stay in
-' the status bar, and execution falls through to Return True.
+' the status bar, menu 43520 is enabled again, the error is shown, and execution falls through to
+' Return True.
 Error_Menu:
         Bar_Stat.Stop()
+        App.Menus.Item("43520").Enabled = True
+        App.StatusBar.SetText(Err.Description, SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
 Sub_Menu:
         Return True
     End Function
