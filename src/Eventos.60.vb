@@ -90,7 +90,7 @@ Partial Public Class Eventos
 
         Catch ex As Exception
             App.MessageBox("No se pudo Cargar Formulario" & vbNewLine & vbNewLine & ex.Message, 1, "Ok", "", "")
-            App.Forms.Item("frmcarpro").Close()
+            If oForm IsNot Nothing Then oForm.Close()
             Exit Sub
         End Try
 
@@ -145,7 +145,7 @@ Partial Public Class Eventos
             oItems = frm.Items.Item("txtdesde").Specific
 
             If oItems.Value.ToString <> "" Then
-                Carga_ZCIN1("COr", FormUID, pVal, BubbleEvent)
+                If Carga_ZCIN1("COr", FormUID, pVal, BubbleEvent) <> 0 Then Exit Sub
                 Actualizo = True
                 Dim oBouton As SAPbouiCOM.Button
                 oBouton = frm.Items.Item("cmdOK").Specific
@@ -208,18 +208,17 @@ Partial Public Class Eventos
 
         Dim StreamW2 As StreamWriter
 
-        ' Parts are not zero-padded, so 9:05:03.007 gives "9537". Because the writer opens with
-        ' append False, an existing file with the same name is overwritten.
-        Dim Hora As String = Date.Now.Hour & Date.Now.Minute & Date.Now.Second & Date.Now.Millisecond
+        ' Parts are zero-padded and include the date, so each run gets its own file.
+        Dim Hora As String = Date.Now.ToString("yyyyMMddHHmmssfff")
 
         Try
-            ' ASCII encoding writes characters outside 0-127, such as the ñ and accented vowels in
-            ' the log text, as '?'.
-            StreamW2 = New StreamWriter(StrPathBit & "Bit_cp" & Hora & ".txt", False, System.Text.Encoding.ASCII)
+            ' UTF-8 encoding keeps characters outside 0-127, such as the ñ and accented vowels in
+            ' the log text.
+            StreamW2 = New StreamWriter(StrPathBit & "Bit_cp" & Hora & ".txt", False, System.Text.Encoding.UTF8)
         Catch ex As Exception
             App.MessageBox(ex.Message, 1, "Ok", "", "")
             If StreamW2 IsNot Nothing Then StreamW2.Close()
-            Exit Function
+            Return -1
         End Try
 
         ' This TextBox only collects the statistics text, which is written to the log file at the
@@ -272,8 +271,8 @@ Partial Public Class Eventos
             'fecha actual y cierre
             strDateEntry = OBJSCORE.Getfecha(fp_fecha.ToShortDateString())
             ' Characters 4 to 7 of the Getfecha result are taken as the year. If they are not
-            ' numeric, the conversion throws, the catch below shows "error 3", DiaMod stays 0 and
-            ' Rst_cierre stays False.
+            ' numeric, the conversion throws, the catch below shows "error 3", closes the log file
+            ' and ends the run.
             DiaMod = Mid(strDateEntry, 4, 4)
             Mid(strDate, 4, 4) = DiaMod
 
@@ -288,6 +287,8 @@ Partial Public Class Eventos
         Catch ex As Exception
             App.MessageBox(ex.Message, 1, "Ok", "", "")
             App.MessageBox("error 3", 1, "Ok", "", "")
+            StreamW2.Close()
+            Return -1
         End Try
 
         ' When closing rows already exist for the year, nothing is rebuilt or loaded, and the log
