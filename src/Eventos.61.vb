@@ -88,8 +88,10 @@ Partial Public Class Eventos
             TotalMultiBoxCount = 0
         Catch ex As Exception
             ' k counts the steps reached, so the message shows which screen read failed. The
-            ' method then goes on with whatever values were set so far.
-            App.MessageBox(CStr(k))
+            ' method then ends without processing.
+            App.MessageBox(CStr(k) & " " & ex.Message)
+            txtbitacora.Text &= "ERROR al cargar Compras ..." & vbCrLf
+            Exit Sub
         End Try
 
         'Seccion de Compras
@@ -109,10 +111,16 @@ Partial Public Class Eventos
             Catch exAbort As Exception
             End Try
         Catch ex As Exception
-            ' After a failed GetCompras, orecordset is still the empty table created at the top,
-            ' so the item loop is skipped.
+            ' After a failed GetCompras, the error is shown and logged, and the method ends.
             bProcessADOActive = False
+            App.MessageBox(ex.Message)
+            txtbitacora.Text &= "ERROR al cargar Compras ..." & vbCrLf
+            Exit Sub
         End Try
+        If orecordset Is Nothing Then
+            txtbitacora.Text &= "ERROR al cargar Compras ..." & vbCrLf
+            Exit Sub
+        End If
 
         If tipo = "N" Then
             ' Only the national pass writes the item count to the log.
