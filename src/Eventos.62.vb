@@ -228,7 +228,13 @@ Partial Public Class Eventos
             bProcessADOActive = False
         Catch ex As Exception
             bProcessADOActive = False
+            txtbitacora.Text = txtbitacora.Text + "ERROR al validar saldos de inventario: " + ex.Message + vbCrLf
+            Return True
         End Try
+        If rs Is Nothing Then
+            txtbitacora.Text = txtbitacora.Text + "ERROR al validar saldos de inventario" + vbCrLf
+            Return True
+        End If
 
         ' Any returned row means company stock differs from the warehouse total. Each item is
         ' listed and its status is written as an empty string.
