@@ -59,7 +59,10 @@ Partial Public Class Eventos
 
         Catch ex As Exception
             App.MessageBox("No se pudo Cargar Formulario" & vbCrLf & vbCrLf & ex.Message)
-            App.Forms.Item("frmcormp").Close()
+            Try
+                App.Forms.Item("frmcormp").Close()
+            Catch
+            End Try
             Exit Sub
         End Try
 
@@ -122,8 +125,8 @@ Partial Public Class Eventos
         Dim oFact As New XmlDocument
         Dim sPath As String
 
-        ' The parts are not zero-padded. For example, 14:05:09.120 gives "1459120".
-        Dim st_milisecond As String = System.DateTime.Now.Hour & System.DateTime.Now.Minute & System.DateTime.Now.Second & System.DateTime.Now.Millisecond
+        ' The parts are zero-padded and include the date.
+        Dim st_milisecond As String = System.DateTime.Now.ToString("yyyyMMddHHmmssfff")
 
         Try
             ' The log is opened before the year is read. If it cannot be created, the function
@@ -135,6 +138,7 @@ Partial Public Class Eventos
             Exit Function
         End Try
 
+        Try
         xmsg = New System.Windows.Forms.TextBox
         xmsg.Multiline = True
 
@@ -158,6 +162,8 @@ Partial Public Class Eventos
 
         If existe_correcion Then
             MessageBox.Show("Proceso correccion actualizado para año seleccionado", "Proceso Correc. Materias Primas", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            sw.Close()
+            File.Delete(StrPathBit & "Bit_mp" & st_milisecond & ".txt")
         Else
             xmsg.Text = ""
             xmsg.Text = "Estadísticas del Proceso : " & vbCrLf & vbCrLf
@@ -197,6 +203,11 @@ Partial Public Class Eventos
             Datos.Clear()
             GC.Collect()
         End If
+        Catch ex As Exception
+            App.MessageBox(ex.Message, 1, "Ok", "", "")
+        Finally
+            sw.Close()
+        End Try
     End Function
 
     Function Corrige_materias_primas(ByVal ano As Integer, ByVal moneda_local As String, ByVal moneda_cia As String)
