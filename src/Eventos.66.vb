@@ -71,8 +71,7 @@ Partial Public Class Eventos
             ' The status thread runs in a single-threaded apartment, the model COM UI objects use.
             ProcessADOThread.SetApartmentState(ApartmentState.STA)
             ProcessADOThread.Start()
-            ' A failure here is swallowed. data_set_compras keeps the empty table from its
-            ' declaration, so nothing is loaded and nothing is logged.
+            ' On failure nothing is loaded, and the error is shown and logged.
             data_set_compras = OBJSCORE.GetCompras(mes)
             Eventos.bProcessADOActive = False
             Try
@@ -85,7 +84,13 @@ Partial Public Class Eventos
             ' The flag is lowered on the failure path too, so it is always false once control
             ' leaves a query call.
             Eventos.bProcessADOActive = False
+            App.MessageBox(ex.Message, 1, "Ok", "", "")
+            txtbitacora.Text += "ERROR al cargar Compras ..." & vbNewLine
         End Try
+        If data_set_compras Is Nothing Then
+            txtbitacora.Text += "ERROR al cargar Compras ..." & vbNewLine
+            Exit Sub
+        End If
 
         Dim cargando_msj As String = "Cargando compras Importadas, Espere..."
         ' This lets pending Windows Forms messages run so the log and progress text repaint before
