@@ -69,7 +69,7 @@ Partial Public Class Eventos
             Btnsrch.Image = System.Windows.Forms.Application.StartupPath & "\srch2.jpg"
         Catch err As Exception
             App.MessageBox("No se pudo Cargar Formulario frmfacmnt", 1, "Ok")
-            App.Forms.Item("frmfacmnt").Close()
+            If f IsNot Nothing Then f.Close()
             Exit Sub
         End Try
         f.Visible = True
@@ -109,9 +109,9 @@ Partial Public Class Eventos
             situac = combo.Selected.Value
             ' Without a selected situation the mode and button caption stay as they were.
             If situac <> "" Then
-                ' Only this event sets modo. Actualizar_factores reads it to choose update or
-                ' insert, and the OK click reads it to choose the message. If this event never
-                ' fired, modo is Nothing: the save inserts, and neither Case below runs.
+                ' This event sets modo for the button caption. Actualizar_factores sets it again
+                ' from the current key to choose update or insert, and the OK click reads it to
+                ' choose the message.
                 modo = Valida_Factores_correc(FormUID, pVal, BubbleEvent)
                 If modo = "A" Then
                     Btn = frm.Items.Item("cmdOK").Specific
@@ -175,10 +175,14 @@ Partial Public Class Eventos
             ' The delete uses the same key as the lookup: year, currency and situation.
             num1 = OBJSCORE.DeleteZFAC1(Anio, Moneda, situac)
         Catch exx As Exception
-            ' The error is only reported. The clearing and the "eliminated" message below still
-            ' run.
+            ' The error is reported and the fields are left as they are.
             App.MessageBox("Mensaje: " & exx.Message & " Pila: " & exx.StackTrace, 1, "Ok")
+            Exit Sub
         End Try
+        If num1 <= 0 Then
+            App.MessageBox("No se eliminó ningún registro", 1, "Ok")
+            Exit Sub
+        End If
         Try
 
             Dim MenuIU As SAPbouiCOM.MenuItem
@@ -265,12 +269,21 @@ Partial Public Class Eventos
         txtfactor = f.Items.Item("txtfactor").Specific
         txtmon = f.Items.Item("txtmoneda").Specific
         cmb = f.Items.Item("cmbsituac").Specific
-        ' These values are the display strings, so fact keeps the form's decimal separator. CInt
-        ' fails on an empty year.
+        ' These values are the display strings, so fact keeps the form's decimal separator. An
+        ' empty year returns -1 without saving.
         anio = txtyear.String
         mon = txtmon.String
         fact = txtfactor.String
         situac = cmb.Selected.Value
+        If anio = "" Then
+            App.MessageBox("Debe ingresar el año", 1, "Ok")
+            Return -1
+        End If
+        If OBJSCORE.Getfaccorr(CInt(anio), mon, situac, SepDecimalB1).Rows.Count() = 0 Then
+            modo = "A"
+        Else
+            modo = "M"
+        End If
         If modo = "M" Then
             respuesta = OBJSCORE.UpdateZFAC1(CInt(anio), mon, situac, fact)
         Else
