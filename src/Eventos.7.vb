@@ -14,6 +14,7 @@ Partial Public Class Eventos
         Dim uds As SAPbouiCOM.UserDataSources
         Dim i As Integer = 0
         Dim k As Integer = 0
+        Dim congelado As Boolean = False
         Try
             ' The returned table must have the columns U_TIPO, U_CODSII, U_DEPCRIPSII, U_INDICADOR
             ' and Descripcion, or reading a row throws and the catch shows the message.
@@ -28,6 +29,7 @@ Partial Public Class Eventos
             ' already had.
             If DttAsigSii.Rows.Count > 0 Then
                 frm.Freeze(True)
+                congelado = True
                 mtxd.Clear()
                 k = 1
                 For i = 0 To DttAsigSii.Rows.Count - 1
@@ -55,9 +57,11 @@ Partial Public Class Eventos
                 uds.Item("col4").Value = ""
                 uds.Item("col5").Value = ""
                 frm.Freeze(False)
+                congelado = False
             End If
 
         Catch ex As Exception
+            If congelado Then frm.Freeze(False)
             App.MessageBox("Mensaje: " & ex.Message & " Pila: " & ex.StackTrace, 1, "Ok", "", "")
         End Try
 
@@ -355,7 +359,7 @@ Partial Public Class Eventos
                 End If
             End If
         Catch ex As Exception
-            Throw ex
+            App.MessageBox(ex.Message, 1, "Ok", "", "")
         End Try
     End Sub
 
