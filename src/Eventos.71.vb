@@ -169,6 +169,7 @@ Partial Public Class Eventos
                     oForm.Items.Item("lnk_remimp").Visible = False
                     oForm.Items.Item("lnk_remimp").Enabled = False
                 Else
+                    oForm.Items.Item("lnk_remimp").Visible = True
                     oForm.Items.Item("lnk_remimp").Enabled = True
                 End If
 
@@ -225,6 +226,7 @@ Partial Public Class Eventos
                     oForm.Items.Item("lnk_remnac").Visible = False
                     oForm.Items.Item("lnk_remnac").Enabled = False
                 Else
+                    oForm.Items.Item("lnk_remnac").Visible = True
                     oForm.Items.Item("lnk_remnac").Enabled = True
                 End If
 
