@@ -58,7 +58,10 @@ Partial Public Class Eventos
             End If
         Catch exc As Exception
             App.MessageBox("No se pudo Cargar Formulario" + vbNewLine + vbNewLine + exc.Message)
-            App.Forms.Item("frmcorpt").Close()
+            Try
+                App.Forms.Item("frmcorpt").Close()
+            Catch
+            End Try
             Exit Sub
         End Try
         ' Reached only when loading succeeded, because the Catch block exits first.
