@@ -365,7 +365,7 @@ Partial Public Class Eventos
         Catch ex As Exception
             ' On any setup error the user sees the message and the form is closed.
             App.MessageBox("No se pudo Cargar Formulario" & vbCrLf & vbCrLf & ex.Message, 1, "Ok", "", "")
-            App.Forms.Item("frmlstcor").Close()
+            If oForm IsNot Nothing Then oForm.Close()
             Exit Sub
         End Try
 
