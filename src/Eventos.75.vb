@@ -148,7 +148,7 @@ Partial Public Class Eventos
 
         Catch ex As Exception
             App.MessageBox("No se pudo Cargar Formulario" & vbCrLf & vbCrLf & ex.Message, 1, "Ok")
-            App.Forms.Item("frmcorcta").Close()
+            If oForm IsNot Nothing Then oForm.Close()
             Exit Sub
         End Try
 
@@ -209,8 +209,7 @@ Partial Public Class Eventos
                 App.LoadBatchActions(strInnerXML)
                 xmlDoc.InnerXml = strInnerXML
             Catch ex As Exception
-                ' Unlike frmcorcta, a batch load failure here exits without a message and without
-                ' closing the form.
+                App.MessageBox("No se pudo Cargar Formulario" & vbCrLf & vbCrLf & ex.Message, 1, "Ok")
                 Exit Sub
             End Try
 
@@ -270,7 +269,7 @@ Partial Public Class Eventos
 
         Catch ex As Exception
             App.MessageBox("No se pudo Cargar Formulario" & vbCrLf & vbCrLf & ex.Message, 1, "Ok")
-            App.Forms.Item("frmactcor").Close()
+            If oForm IsNot Nothing Then oForm.Close()
             Exit Sub
         End Try
 
