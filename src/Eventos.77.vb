@@ -29,9 +29,9 @@ Partial Public Class Eventos
         Dim bOk As Boolean
         bOk = False
         Dim er As Long
-        ' The log name joins time parts without padding. For example, 9:05:03.007 gives
-        ' "Bit_ac9537.txt". The writer overwrites any existing file with that name.
-        Dim sFile As String = DateTime.Now.Hour & DateTime.Now.Minute & DateTime.Now.Second & DateTime.Now.Millisecond
+        ' The log name joins the zero-padded date and time. For example, 5 March 2026 at
+        ' 9:05:03.007 gives "Bit_ac20260305090503007.txt".
+        Dim sFile As String = DateTime.Now.ToString("yyyyMMddHHmmssfff")
         Try
             ArchiveBitacora = New StreamWriter(StrPathBit & "Bit_ac" & sFile & ".txt", False)
         Catch ex As Exception
@@ -49,6 +49,11 @@ Partial Public Class Eventos
         Dim TCbalan As String
         Dim Fechahoy As Date = Today
 
+        If Not IsDate(val) Then
+            App.MessageBox("Fecha de proceso no valida", 1, "Ok", "", "")
+            ArchiveBitacora.Close()
+            Exit Function
+        End If
         Dim fecha_Proceso As Date = CDate(val)
         Dim fecha1 As String = OBJSCORE.Getfecha(fecha_Proceso.ToShortDateString)
         Dim fechactual As String = OBJSCORE.Getfecha(Fechahoy.ToShortDateString)
@@ -57,6 +62,7 @@ Partial Public Class Eventos
         If fecha1 > fechactual Then
 
             App.MessageBox("Fecha de proceso NO debe ser mayor a la fecha actual", 1, "Ok", "", "")
+            ArchiveBitacora.Close()
             Exit Function
 
         Else
@@ -76,6 +82,7 @@ Partial Public Class Eventos
             If Not ANO_PRO = Today.Year - 1 Then
                 mensaje = App.MessageBox("()Usted va a contabilizar el proceso en el año actual. ? ", 2, "Si", "No")
                 If mensaje = 2 Then
+                    ArchiveBitacora.Close()
                     Exit Function
                 End If
             End If
@@ -100,6 +107,7 @@ Partial Public Class Eventos
             If odtDocsEnc.Rows.Count <> 0 Then
                 mensaje = App.MessageBox("Existen Items con costeo distinto a promedio (Average). Desea Continuar? ", 2, "Si", "No")
                 If mensaje = 2 Then
+                    ArchiveBitacora.Close()
                     Exit Function
                 End If
             End If
@@ -170,7 +178,14 @@ Partial Public Class Eventos
                 End Try
             Catch ex2 As Exception
                 bProcessADOActive = False
+                App.MessageBox(ex2.Message, 1, "Ok", "", "")
+                ArchiveBitacora.Close()
+                Exit Function
             End Try
+            If odtDocsEnc Is Nothing Then
+                ArchiveBitacora.Close()
+                Exit Function
+            End If
             If odtDocsEnc.Rows.Count <> 0 Then
                 ' This validation pass covers every row before anything is posted. Errors
                 ' accumulate in the log, and a single bad row stops the whole run.
@@ -290,6 +305,7 @@ Partial Public Class Eventos
             Else
                 MaxAdON = 400
             End If
+            objReader.Close()
 
             ' A non-numeric prefix (parsed as 0) or a value outside 1 to 999 falls back to 400.
             If MaxAdON <= 0 Or MaxAdON > 999 Then
@@ -332,7 +348,7 @@ Partial Public Class Eventos
                             End If
 
                             oMtData_lines = oMtData.Lines
-                            For fila = 1 To MaxAdON + 1
+                            For fila = 1 To MaxAdON
                                 ' A change of branch closes the current document before this row
                                 ' is written. BPLId is updated so the next document is created for
                                 ' the new branch, and the row itself is not consumed.
@@ -360,8 +376,16 @@ Partial Public Class Eventos
                                 End If
 
                                 If ctaORT = "" Or ctaOFF = "" Then
-                                    ctaORT = ctaORTDefecto
-                                    ctaOFF = ctaOFFDefecto
+                                    ctaORT = odtDocsEnc.Rows(fila_CMBTE).Item("ow_stk_rval").ToString
+                                    ctaOFF = odtDocsEnc.Rows(fila_CMBTE).Item("ow_stk_off").ToString
+                                End If
+                                If ctaORT = "" Or ctaOFF = "" Then
+                                    ctaORT = odtDocsEnc.Rows(fila_CMBTE).Item("tw_stk_rval").ToString
+                                    ctaOFF = odtDocsEnc.Rows(fila_CMBTE).Item("tw_stk_off").ToString
+                                End If
+                                If ctaORT = "" Or ctaOFF = "" Then
+                                    ctaORT = odtDocsEnc.Rows(fila_CMBTE).Item("tb_stk_rval").ToString
+                                    ctaOFF = odtDocsEnc.Rows(fila_CMBTE).Item("tb_stk_off").ToString
                                 End If
 
                                 cLibro = odtDocsEnc.Rows(fila_CMBTE).Item("U_ItemCode")
@@ -594,8 +618,8 @@ Partial Public Class Eventos
 
                                         oLines1.Add()
                                     Else
-                                        Dim DeBeHaber As Boolean = (SaldoDebe - SaldoHaber) <> 0
-                                        Select Case DeBeHaber
+                                        Dim DeBeHaber As Double = SaldoDebe - SaldoHaber
+                                        Select Case True
                                             Case DeBeHaber > 0
                                                 oLines1.Debit = SaldoHaber * -1
                                             Case DeBeHaber < 0
@@ -657,6 +681,7 @@ Partial Public Class Eventos
                                 OCMBTE = Nothing
                             Catch ex As Exception
                                 System.Windows.Forms.MessageBox.Show(ex.ToString)
+                                ArchiveBitacora.Close()
                                 Exit Function
                             End Try
                         Else
@@ -670,6 +695,7 @@ Partial Public Class Eventos
                         App.MessageBox("Nada en el rango especificado", 1, "Ok", "", "")
                     End If
             End Select
+            ArchiveBitacora.Close()
         End If
 
     End Function
