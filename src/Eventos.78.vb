@@ -46,7 +46,7 @@ Partial Public Class Eventos
             ' The half-built form is closed so that opening the screen again starts from a new
             ' load.
             App.MessageBox("No se pudo Cargar Formulario" & vbCrLf & vbCrLf & e.Message, 1, "Ok", "", "")
-            App.Forms.Item("frmlstcom").Close()
+            If form2 IsNot Nothing Then form2.Close()
             Exit Sub
         End Try
 
@@ -161,7 +161,7 @@ Partial Public Class Eventos
 
         Catch e As Exception
             App.MessageBox("No se pudo Cargar Formulario" & vbCrLf & vbCrLf & e.Message, 1, "Ok", "", "")
-            App.Forms.Item("frmlstord").Close()
+            If form2 IsNot Nothing Then form2.Close()
             Exit Sub
         End Try
 
@@ -236,7 +236,7 @@ Partial Public Class Eventos
 
         Catch e As Exception
             App.MessageBox("No se pudo Cargar Formulario" & vbCrLf & vbCrLf & e.Message, 1, "Ok", "", "")
-            App.Forms.Item("frmlstfac").Close()
+            If form2 IsNot Nothing Then form2.Close()
             Exit Sub
         End Try
 
