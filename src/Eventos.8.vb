@@ -9,7 +9,7 @@ Partial Public Class Eventos
     Private Function GrabaArchivo3327(ByVal sPath As String) As Boolean
         Dim bx As Boolean = True
         Dim objFSO As New Scripting.FileSystemObject
-        Dim objFile As Scripting.TextStream
+        Dim objFile As Scripting.TextStream = Nothing
         Dim oForm As SAPbouiCOM.Form
         Dim oMtx As SAPbouiCOM.Matrix
         Dim oDS As SAPbouiCOM.UserDataSources
@@ -96,12 +96,13 @@ Partial Public Class Eventos
                 objFile.WriteLine(sLinea)
 
             Next dRow
-            objFile.Close()
 
 
         Catch ex As Exception
             App.MessageBox(ex.Message)
             bx = False
+        Finally
+            If objFile IsNot Nothing Then objFile.Close()
         End Try
         Return bx
     End Function
@@ -163,10 +164,11 @@ Partial Public Class Eventos
                     iC += 1
                 End If
             Loop Until sLinea Is Nothing
-            objFile.Close()
         Catch ex As Exception
             App.MessageBox(ex.Message)
             bx = False
+        Finally
+            objFile.Close()
         End Try
 
         Return bx
