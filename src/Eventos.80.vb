@@ -199,6 +199,7 @@ Partial Public Class Eventos
 
                 ' Append is False, so each run overwrites the previous log.
                 Dim Bitacora As New StreamWriter(NomArchivo, False)
+                Try
 
                 If oUserDataSources.Item("ckb1").Value = "Y" Then
                     Bitacora.WriteLine("** Factores de correción por moneda/situación del periodo **")
@@ -318,7 +319,9 @@ Partial Public Class Eventos
 
                 ' The writer is closed before Notepad starts so the buffered text is flushed to
                 ' disk first. Shell returns without waiting for Notepad.
-                Bitacora.Close()
+                Finally
+                    Bitacora.Close()
+                End Try
 
                 Shell("Notepad.exe " & NomArchivo, AppWinStyle.NormalFocus)
 
