@@ -231,7 +231,7 @@ Partial Public Class Eventos
                     ' The item code column is fixed at 20 characters so that names line up after
                     ' the tab. For example, "A1" becomes "A1" followed by 18 spaces.
                     If Trim(s_itemcode).Length > 20 Then
-                        s_itemcode = s_itemcode.Substring(0, 19)
+                        s_itemcode = s_itemcode.Substring(0, 20)
                     Else
                         s_itemcode = Left(s_itemcode & Space(20), 20)
                     End If
@@ -317,9 +317,9 @@ Partial Public Class Eventos
                     Dts1 = OBJSCORE.GetNivelItems(ano)
                     cant = Dts1.Rows.Count
                 Else
-                    ' This section queries only when arr_cuenta_ampliada has exactly two elements.
+                    ' This section queries only when arr_cuenta_ampliada has at least two elements.
                     ' Otherwise the table is left as Nothing and the count as 0.
-                    If arr_cuenta_ampliada.Length = 2 Then
+                    If arr_cuenta_ampliada.Length >= 2 Then
                         l_DefBranch = arr_cuenta_ampliada(1)
                         Dts1 = OBJSCORE.GetNivelGrupos_ampliada(ano, l_DefBranch)
                         cant = Dts1.Rows.Count
@@ -340,7 +340,7 @@ Partial Public Class Eventos
                 cant = 0
                 Throw New Exception(ex.Message.ToString)
             End Try
-            If a_inventario > 0 Then
+            If cant > 0 Then
                 i_flag = 1
                 For i = 0 To Dts1.Rows.Count - 1
                     s_art = Dts1.Rows(i).Item("itemCode").ToString
