@@ -61,7 +61,7 @@ Partial Public Class Eventos
                     ' Left cuts the result back to 20 columns. For example, "A100" gets 16
                     ' trailing spaces, making 20 characters.
                     If Trim(itemCode).Length > 20 Then
-                        itemCode = itemCode.Substring(0, 19)
+                        itemCode = itemCode.Substring(0, 20)
                     Else
                         itemCode = Left(itemCode + Space(20), 20)
                     End If
@@ -116,7 +116,7 @@ Partial Public Class Eventos
                 For i = 0 To RSAux.Rows.Count - 1
                     itemCode = RSAux.Rows(i)("ItemCode").ToString()
                     If Trim(itemCode).Length > 20 Then
-                        itemCode = itemCode.Substring(0, 19)
+                        itemCode = itemCode.Substring(0, 20)
                     Else
                         itemCode = Left(itemCode + Space(20), 20)
                     End If
@@ -166,7 +166,7 @@ Partial Public Class Eventos
                 For i = 0 To RSAux.Rows.Count - 1
                     itemCode = RSAux.Rows(i)("ItemCode").ToString()
                     If Trim(itemCode).Length > 20 Then
-                        itemCode = itemCode.Substring(0, 19)
+                        itemCode = itemCode.Substring(0, 20)
                     Else
                         itemCode = Left(itemCode + Space(20), 20)
                     End If
@@ -216,7 +216,7 @@ Partial Public Class Eventos
                 For i = 0 To RSAux.Rows.Count - 1
                     itemCode = RSAux.Rows(i)("ItemCode").ToString()
                     If Trim(itemCode).Length > 20 Then
-                        itemCode = itemCode.Substring(0, 19)
+                        itemCode = itemCode.Substring(0, 20)
                     Else
                         itemCode = Left(itemCode + Space(20), 20)
                     End If
@@ -414,7 +414,7 @@ Partial Public Class Eventos
                 For i = 0 To RSAux.Rows.Count - 1
                     itemCode = RSAux.Rows(i)("ItemCode").ToString()
                     If Trim(itemCode).Length > 20 Then
-                        itemCode = itemCode.Substring(0, 19)
+                        itemCode = itemCode.Substring(0, 20)
                     Else
                         itemCode = Left(itemCode + Space(20), 20)
                     End If
