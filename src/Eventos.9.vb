@@ -348,7 +348,7 @@ Partial Public Class Eventos
                 End If
             End If
         Catch ex As Exception
-            Throw (ex)
+            App.MessageBox(ex.Message)
         End Try
     End Sub
 End Class
