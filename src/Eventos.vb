@@ -154,9 +154,11 @@ Partial Public Class Eventos
             MessageBox.Show("Se ha producido un error de Inicio." & vbCrLf & ex.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
         ' With no form passed, Run keeps a message loop alive so the client's UI events reach this
-        ' add-on. It runs even after a startup error, so the process ends only through
-        ' Application.Exit or End.
-        System.Windows.Forms.Application.Run()
+        ' add-on. It does not run when the add-on could not connect; otherwise the process ends
+        ' only through Application.Exit or End.
+        If App1 IsNot Nothing Then
+            System.Windows.Forms.Application.Run()
+        End If
     End Sub
 #End Region
 
@@ -216,7 +218,7 @@ Partial Public Class Eventos
             ' that also fails. Crear_Permiso_Opciones runs only after a successful XML load.
             If Not Leer_Opciones_Desde_XML() Then
                 If Not Agregar_Opciones_Menu() Then
-                    Application.Exit()
+                    End
                 End If
             Else
                 Crear_Permiso_Opciones()
@@ -319,12 +321,12 @@ Partial Public Class Eventos
             ' After a successful save the caption becomes "OK", so a later click only closes the
             ' form without writing again.
             If btnOK.Caption <> "OK" Then
-                ' And, unlike AndAlso, evaluates all five calls. Later values, including
-                ' IsConfigured = "Y", are still written when an earlier call returns False.
-                If ParamHANA.SetHanaParam("DBServerType", IIf(cbxMotor.Value = "MSSQL Server", "6", "9")) And _
-                   ParamHANA.SetHanaParam("ServerHANA", txtServer.String.ToString) And _
-                   ParamHANA.SetHanaParam("UserHANA", txtUser.String.ToString) And _
-                   ParamHANA.SetHanaParam("PassHANA", txtPass.String.ToString) And _
+                ' AndAlso stops at the first call that returns False, so later values, including
+                ' IsConfigured = "Y", are not written.
+                If ParamHANA.SetHanaParam("DBServerType", IIf(cbxMotor.Value = "MSSQL Server", "6", "9")) AndAlso _
+                   ParamHANA.SetHanaParam("ServerHANA", txtServer.String.ToString) AndAlso _
+                   ParamHANA.SetHanaParam("UserHANA", txtUser.String.ToString) AndAlso _
+                   ParamHANA.SetHanaParam("PassHANA", txtPass.String.ToString) AndAlso _
                    ParamHANA.SetHanaParam("IsConfigured", "Y") Then
 
                     btnOK.Caption = "OK"
@@ -342,6 +344,7 @@ Partial Public Class Eventos
                     App.MessageBox("No fue posible guardar la configuración de conexión del AddOn. El AddOn se desconectará.")
                     App.Forms.Item("frmConnectAddOn").Close()
                     DesconectarAddOn()
+                    Exit Sub
                 End If
             End If
             App.Forms.Item("frmConnectAddOn").Close()
