@@ -46,7 +46,7 @@ Public Class OBJSCOREREPORTS_HANA
         sqlstr = "Select * from """ & Generales.BaseHANA & """.""OWHS"" WHERE ""WhsCode"" = '" & EscapeSql(Bodega) & "'"
         oRecordSet = SAP.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
         oRecordSet.DoQuery(sqlstr)
-        descBod = oRecordSet.Fields.Item("WhsName").Value
+        If oRecordSet.RecordCount > 0 Then descBod = oRecordSet.Fields.Item("WhsName").Value
         OBJSCORE_HANA.LiberarObjetos(oRecordSet)
         Return descBod
     End Function
@@ -122,6 +122,7 @@ Public Class OBJSCOREREPORTS_HANA
             UpdateConfig = 1
         Catch ex As Exception
             MessageBox.Show(ex.Message)
+            OBJSCORE_HANA.LiberarObjetos(oRecordSet)
             UpdateConfig = 0
             Exit Function
         End Try
