@@ -44,7 +44,7 @@ Public Class OBJSCOREREPORTS_SQL
         Dim NombreBodega As String = "** No Registrada **"
         oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
         oRss.DoQuery(Query)
-        NombreBodega = oRss.Fields.Item("WhsName").Value
+        If Not oRss.EoF Then NombreBodega = oRss.Fields.Item("WhsName").Value
         LiberarObjetos(oRss)
         Return NombreBodega
     End Function
@@ -127,6 +127,7 @@ Public Class OBJSCOREREPORTS_SQL
             UpdateConfig = 1
         Catch ex As Exception
             MessageBox.Show(ex.Message + " en  UpdateConfig")
+            LiberarObjetos(oRss1)
             GoTo salir
         End Try
 salir:
