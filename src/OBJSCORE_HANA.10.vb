@@ -330,8 +330,11 @@ Partial Public Class OBJSCORE_HANA
         Try
 
             oRss = diCnn.GetBusinessObject(BoObjectTypes.BoRecordset)
-            oRss.DoQuery(proc_Balance)
-            Consultas.LiberarObjetos(oRss)
+            Try
+                oRss.DoQuery(proc_Balance)
+            Finally
+                Consultas.LiberarObjetos(oRss)
+            End Try
 
             dt_res = DoQueryResultDT(Query) ' ejecuto la consulta
 
@@ -427,8 +430,11 @@ Partial Public Class OBJSCORE_HANA
         Try
 
             oRss = diCnn.GetBusinessObject(BoObjectTypes.BoRecordset)
-            oRss.DoQuery(proc_Balance)
-            Consultas.LiberarObjetos(oRss)
+            Try
+                oRss.DoQuery(proc_Balance)
+            Finally
+                Consultas.LiberarObjetos(oRss)
+            End Try
 
             dt_res = DoQueryResultDT(Query) ' ejecuto la consulta
 
@@ -522,8 +528,11 @@ Partial Public Class OBJSCORE_HANA
         ACTUALIZAR_TABLA_BRANCH()
 
         oRss = diCnn.GetBusinessObject(BoObjectTypes.BoRecordset)
-        oRss.DoQuery(proc)
-        Consultas.LiberarObjetos(oRss)
+        Try
+            oRss.DoQuery(proc)
+        Finally
+            Consultas.LiberarObjetos(oRss)
+        End Try
 
         Try
 
