@@ -279,9 +279,8 @@ Partial Public Class OBJSCORE_HANA
             If impr_ctas_sinmvto = "N" Then
             End If
 
-            oRss = Eventos.diCnn.GetBusinessObject(BoObjectTypes.BoRecordset)
-            ' #T1 is read before it is dropped. If any step in this block throws, the remaining
-            ' drops are skipped, the message is shown and the function returns Nothing.
+            ' #T1 is read before it is dropped. If any step in this block throws, the temporary
+            ' tables are dropped, the message is shown and the exception is raised again.
             tabl1 = DoQueryResultDT1(sql4)
             oRss = Eventos.diCnn.GetBusinessObject(BoObjectTypes.BoRecordset)
             sql8 = "CALL SP_PROCEDIMIENTO_HANA ('" & sql8 & "')"
@@ -300,9 +299,13 @@ Partial Public Class OBJSCORE_HANA
 
             Return tabl1
         Catch ee As OdbcException
+            LimpiarTemporalesMayor("#T1", "#T2", "#T3")
             MessageBox.Show(ee.Message)
+            Throw
         Catch ex As Exception
+            LimpiarTemporalesMayor("#T1", "#T2", "#T3")
             MessageBox.Show(ex.Message)
+            Throw
         End Try
 
     End Function
