@@ -174,7 +174,6 @@ Partial Public Class OBJSCORE_HANA
 
             End If
 
-            oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             dt_mayor_sin_cta_sldantes = DoQueryResultDT1(Qry_Detalle)
 
             oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
@@ -196,11 +195,34 @@ Partial Public Class OBJSCORE_HANA
 
             GetMayor_TIPO = dt_mayor_sin_cta_sldantes
         Catch ex As OdbcException
+            LimpiarTemporalesMayor("#T1", "#T2", "#T3")
             MessageBox.Show(ex.Message)
+            Throw
         Catch ex As Exception
+            LimpiarTemporalesMayor("#T1", "#T2", "#T3")
             MessageBox.Show(ex.Message)
+            Throw
         End Try
     End Function
+
+    Private Sub LimpiarTemporalesMayor(ByVal ParamArray tablas() As String)
+        Try
+            LiberarObjetos(oRss)
+        Catch ex As Exception
+        End Try
+        For Each tabla As String In tablas
+            Try
+                oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
+                oRss.DoQuery("CALL SP_PROCEDIMIENTO_HANA ('DROP TABLE """ & BaseHANA & """.""" & tabla & """ ')")
+                LiberarObjetos(oRss)
+            Catch ex As Exception
+                Try
+                    LiberarObjetos(oRss)
+                Catch ex2 As Exception
+                End Try
+            End Try
+        Next
+    End Sub
 
 
 End Class
