@@ -25,7 +25,7 @@ Partial Public Class OBJSCORE_HANA
 
         nro_decimales = 2
 
-        fecha_desde_txt = Mid(desde, 3, 12)
+        fecha_desde_txt = Mid(desde, 4, 10)
 
         fecha_desde = fecha_desde_txt
         fecha_hasta = fecha_desde_txt
@@ -165,8 +165,10 @@ Partial Public Class OBJSCORE_HANA
 
         Catch ex As Odbc.OdbcException
             MessageBox.Show(ex.Message)
+            If impr_ctas_sinmvto = "N" Then LimpiarTemporalesMayor("#t1", "#t2", "#t3")
         Catch ex As Exception
             MessageBox.Show(ex.Message)
+            If impr_ctas_sinmvto = "N" Then LimpiarTemporalesMayor("#t1", "#t2", "#t3")
         End Try
 
     End Function
@@ -209,7 +211,7 @@ Partial Public Class OBJSCORE_HANA
                                                   " 'SI' AS ""Tipo"",'Saldo Inicial' AS ""Desc_Trans"", 0 AS ""Docum"","
         SaldoInicial = SaldoInicial & desde & " AS ""FechaDoc"", "
         SaldoInicial = SaldoInicial & fhhactual_menos_un_dia & " AS ""FechaCont"","
-        SaldoInicial = SaldoInicial & " AVG(""Balance"") AS ""Saldo"", 'Saldo inicial al " & Mid(fecha_desde_txt, 2, 10) & "' AS ""Glosa"", " &
+        SaldoInicial = SaldoInicial & " AVG(""Balance"") AS ""Saldo"", 'Saldo inicial al " & Mid(fecha_desde_txt, 1, 10) & "' AS ""Glosa"", " &
                                                   " SUM(""Cantidad"") AS ""Cantidad"", SUM(""Precio"") AS ""Precio"", AVG(""CalcPrice"") AS ""Costo"", SUM(""TransValue"") AS ""TransValue"", 0 AS ""Balance"", 0 AS ""CalcPrice"", " &
                                                   fhhactual_menos_un_dia & " AS ""FecCreac"", 0 AS ""TransNum"" " &
                           " FROM """ & BaseHANA & """.""KARDEX"" WHERE" & CondFechaSaldo
