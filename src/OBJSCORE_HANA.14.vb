@@ -8,7 +8,7 @@ Partial Public Class OBJSCORE_HANA
         Dim desdeAnterior As String
         Dim fechaDesAnterior As Date
 
-        desdeAnterior = Mid(desde, 4, 10)
+        desdeAnterior = Mid(hasta, 4, 10)
         fechaDesAnterior = CDate(desdeAnterior)
         fechaDesAnterior = fechaDesAnterior.AddDays(-1)
         desdeAnterior = Getfecha(fechaDesAnterior)
@@ -165,7 +165,7 @@ ByVal al As String, ByVal condicion As String, ByVal historico As String) As Dat
                     SQLAP = SQLAP & " AND """ & BaseHANA & """.""OCRD"".""LicTradNum"" = '" & Replace(rut, "'", "''") & "'"
                 End If
                 If Not condicion = "" Then
-                    SQLAP = SQLAP & condicion
+                    SQLAP = SQLAP & " AND " & condicion
                 End If
 
                 SQLAP = SQLAP & " GROUP BY  """ & BaseHANA & """.""OCRD"".""LicTradNum"", ""CardName"" HAVING (SUM(""Debit"")- SUM(""Credit"")) <> 0"
@@ -319,8 +319,8 @@ ByVal al As String, ByVal condicion As String, ByVal historico As String) As Dat
 
         Select Case Informe
             Case "AR"
-                campo = " 'AP' AS ""Modulo"", "
-            Case "ARR1"
+                campo = " 'AR' AS ""Modulo"", "
+            Case "ARR1", "ARR2"
                 campo = " 'AR' AS ""Modulo"", "
         End Select
 
@@ -358,7 +358,7 @@ ByVal al As String, ByVal condicion As String, ByVal historico As String) As Dat
           "'' AS ""MainCurncy""," & _
           "'' AS ""SysCurrncy""," & _
           "0 AS ""DocRate"", " & _
-          IIf(Informe = "AR", " ""FormatCode"", ""AcctName"" as ""AcctName"",", "' ' as ""FormatCode"", ' ' as ""AcctName"", ") & " " & _
+          IIf(Informe <> "ARR1", " ""FormatCode"", ""AcctName"" as ""AcctName"",", "' ' as ""FormatCode"", ' ' as ""AcctName"", ") & " " & _
           "" & al & " AS ""RefDate"", """ & BaseHANA & """.""OCRD"".""LicTradNum"" AS ""LicTradNum"", 0 AS FCTotal_ME " & _
           "FROM """ & BaseHANA & """.""JDT1"" " & _
           " INNER JOIN """ & BaseHANA & """.""OACT"" " &
@@ -390,7 +390,7 @@ ByVal al As String, ByVal condicion As String, ByVal historico As String) As Dat
                     SQLAP = SQLAP & " AND """ & BaseHANA & """.""OCRD"".""LicTradNum"" = '" & Replace(rut, "'", "''") & "'"
                 End If
                 If Not condicion = "" Then
-                    SQLAP = SQLAP & condicion
+                    SQLAP = SQLAP & " AND " & condicion
                 End If
 
                 SQLAP = SQLAP & " GROUP BY """ & BaseHANA & """.""OCRD"".""LicTradNum"", ""CardName"" HAVING (SUM(""Debit"")- SUM(""Credit"")) <> 0"
