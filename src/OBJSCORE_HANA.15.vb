@@ -53,68 +53,30 @@ Partial Public Class OBJSCORE_HANA
                 End If
 
                 If rut <> "" Then
-                    str = str + ") AND ( Cardcode = '" & Replace(rut, "'", "''") & "'"
-                End If
-
-                If condicion <> "" Then
-                    str = str + ") AND ( " & condicion
-                End If
-
-                str = str + " )"
-
-            Case "ARR1"
-
-                'Por condiciones particulares, se da prioridad a RUT VENDEDOR 
-                If rut <> "" Then
-                    str = str + ") AND ( Lictradnum = '" & Replace(rut, "'", "''") & "'"
-                End If
-
-                If condicion <> "" Then
-                    str = str + ") " & condicion
-                End If
-
-            Case "ARR2"
-
-                'Por condiciones particulares, se da prioridad a RUT VENDEDOR 
-                If rut <> "" Then
-                    str = str + ") AND ( Lictradnum = '" & Replace(rut, "'", "''") & "'"
-                End If
-
-                If condicion <> "" Then
-                    str = str + ") AND ( " & condicion
-                End If
-
-        End Select
-
-        Select Case Informe
-
-            Case "AR"
-
-                If Cuenta <> "" Then
-                    str = str + ") AND ( ""FormatCode"" = '" & Replace(Cuenta, "'", "''") & "'"
-                End If
-
-                If rut <> "" Then
                     str = str + ") AND ( ""Cardcode"" = '" & Replace(rut, "'", "''") & "'"
                 End If
 
                 If condicion <> "" Then
                     str = str + ") AND ( " & condicion
                 End If
+
                 str = str + " )"
 
             Case "ARR1"
 
+                'Por condiciones particulares, se da prioridad a RUT VENDEDOR 
                 If rut <> "" Then
                     str = str + ") AND ( ""Lictradnum"" = '" & Replace(rut, "'", "''") & "'"
                 End If
+                str = str + " )"
 
                 If condicion <> "" Then
-                    str = str + ") " & condicion
+                    str = str + condicion
                 End If
 
             Case "ARR2"
 
+                'Por condiciones particulares, se da prioridad a RUT VENDEDOR 
                 If rut <> "" Then
                     str = str + ") AND ( ""Lictradnum"" = '" & Replace(rut, "'", "''") & "'"
                 End If
@@ -122,6 +84,7 @@ Partial Public Class OBJSCORE_HANA
                 If condicion <> "" Then
                     str = str + ") AND ( " & condicion
                 End If
+                str = str + " )"
 
         End Select
 
@@ -390,6 +353,7 @@ Partial Public Class OBJSCORE_HANA
             Return 1
         Catch ex As Exception
             MessageBox.Show(ex.Message & " InsertZIPC")
+            Consultas.LiberarObjetos(oRss)
         End Try
         Return _Salida
 
@@ -450,7 +414,7 @@ Partial Public Class OBJSCORE_HANA
         Dim Name As String = CodeNum8
 
         If Len(FolioPref) > 2 Then
-            FolioPref = FolioPref.Substring(0, 1)
+            FolioPref = FolioPref.Substring(0, 2)
         End If
         Try
             Dim str1 As String = "INSERT INTO """ & Generales.BaseHANA & """.""@ZLIB1"" (""Code"", ""Name"", ""U_ano"", ""U_Cuenta"", ""U_AcctCode"", ""U_Docum"", ""U_Dt"", ""U_Seq"", ""U_Analisis"", ""U_AcctName"", ""U_PkgID"", ""U_GlDBAmt"", ""U_GlCRAmt"", " & _
