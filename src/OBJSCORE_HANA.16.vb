@@ -76,8 +76,11 @@ Partial Public Class OBJSCORE_HANA
                             "WHERE K.""FechaCont"" < " & desde & " GROUP BY K.""Bodega"",K.""Articulo"",K.""InvntAct"" " +
                             "HAVING SUM(K.""TransValue"") <> 0 ORDER BY K.""InvntAct"", K.""Articulo"", K.""Bodega"" )"
         oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-        oRss.DoQuery(sql)
-        LiberarObjetos(oRss)
+        Try
+            oRss.DoQuery(sql)
+        Finally
+            LiberarObjetos(oRss)
+        End Try
 
         sql = "CREATE local temporary table """ + Generales.BaseHANA + """.#""T2"" AS " +
                             "(SELECT K.""Bodega"",K.""Articulo"",K.""InvntAct"" AS ""StockAct"", " +
@@ -91,8 +94,11 @@ Partial Public Class OBJSCORE_HANA
                             "WHERE K.""FechaCont"" >= " & desde & " AND K.""FechaCont"" <= " & hasta & " GROUP BY K.""Bodega"",K.""Articulo"",K.""InvntAct"" " +
                             "HAVING SUM(K.""TransValue"") <> 0 ORDER BY K.""InvntAct"", K.""Articulo"", K.""Bodega"" )"
         oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-        oRss.DoQuery(sql)
-        LiberarObjetos(oRss)
+        Try
+            oRss.DoQuery(sql)
+        Finally
+            LiberarObjetos(oRss)
+        End Try
 
         sql = " SELECT A.""Bodega"", A.""Articulo"", A.""StockAct"", " +
             "SUM(IFNULL(A.""SaldoUnidades"",0)) AS ""SaldoUnidades"", " +
@@ -108,6 +114,14 @@ Partial Public Class OBJSCORE_HANA
             DTSA = DoQueryResultDT(sql)
         Catch ex As Exception
             MessageBox.Show(ex.Message & "  GetSaldosIM")
+        End Try
+        oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
+        Try
+            oRss.DoQuery("DROP TABLE """ + Generales.BaseHANA + """.""#T1""")
+            oRss.DoQuery("DROP TABLE """ + Generales.BaseHANA + """.""#T2""")
+        Catch ex As Exception
+        Finally
+            LiberarObjetos(oRss)
         End Try
         Return DTSA
     End Function
@@ -248,17 +262,20 @@ Partial Public Class OBJSCORE_HANA
         Dim sql As String
         sql = "delete  FROM " +
                           "          """ + Generales.BaseHANA + """.""@ZLIB1""  " +
-                          "WHERE  EXISTS( " +
-                          "SELECT * FROM """ + Generales.BaseHANA + """.""@ZLIB1""  J     " +
+                          "WHERE  ""Code"" IN ( " +
+                          "SELECT J.""Code"" FROM """ + Generales.BaseHANA + """.""@ZLIB1""  J     " +
                           " LEFT JOIN (Select ""U_BPLId"", ""U_BPLUsr"" FROM """ + Generales.BaseHANA + """.""@ZBPL1"") ZB1 " +
                                                     "On  (Case When IFNULL(ZB1.""U_BPLId"",(-1)) = (-1)   Then (-1) Else J.""U_BPLId"" End) = IFNULL(ZB1.""U_BPLId"",(-1)) " +
                                 " JOIN (Select ""U_BPLUsr"" FROM """ + Generales.BaseHANA + """.""@ZBPL2"") ZB2  " +
                                                     "On ZB1.""U_BPLUsr"" = ZB2.""U_BPLUsr""  " +
-                                " WHERE ""U_ano"" = " & ano & ")"
+                                " WHERE J.""U_ano"" = " & ano & ")"
         ACTUALIZAR_TABLA_BRANCH()
         oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-        oRss.DoQuery(sql)
-        LiberarObjetos(oRss)
+        Try
+            oRss.DoQuery(sql)
+        Finally
+            LiberarObjetos(oRss)
+        End Try
         Return 1
     End Function
 
@@ -298,44 +315,54 @@ Partial Public Class OBJSCORE_HANA
            ano & ",'" &
            Replace(Trim(rut), "'", "''") & "','" &
            Replace(Trim(nombre), "'", "''") & "'," &
-           Bruto_01 & "," &
-           Reten_01 & "," &
-           Bruto_02 & "," &
-           Reten_02 & "," &
-           Bruto_03 & "," &
-           Reten_03 & "," &
-           Bruto_04 & "," &
-           Reten_04 & "," &
-           Bruto_05 & "," &
-           Reten_05 & "," &
-           Bruto_06 & "," &
-           Reten_06 & "," &
-           Bruto_07 & "," &
-           Reten_07 & "," &
-           Bruto_08 & "," &
-           Reten_08 & "," &
-           Bruto_09 & "," &
-           Reten_09 & "," &
-           Bruto_10 & "," &
-           Reten_10 & "," &
-           Bruto_11 & "," &
-           Reten_11 & "," &
-           Bruto_12 & "," &
-           Reten_12 & "," &
-           Bruto_Acum & "," &
-           Reten_Acum & "," & certif & ")"
+           SqlNum(Bruto_01) & "," &
+           SqlNum(Reten_01) & "," &
+           SqlNum(Bruto_02) & "," &
+           SqlNum(Reten_02) & "," &
+           SqlNum(Bruto_03) & "," &
+           SqlNum(Reten_03) & "," &
+           SqlNum(Bruto_04) & "," &
+           SqlNum(Reten_04) & "," &
+           SqlNum(Bruto_05) & "," &
+           SqlNum(Reten_05) & "," &
+           SqlNum(Bruto_06) & "," &
+           SqlNum(Reten_06) & "," &
+           SqlNum(Bruto_07) & "," &
+           SqlNum(Reten_07) & "," &
+           SqlNum(Bruto_08) & "," &
+           SqlNum(Reten_08) & "," &
+           SqlNum(Bruto_09) & "," &
+           SqlNum(Reten_09) & "," &
+           SqlNum(Bruto_10) & "," &
+           SqlNum(Reten_10) & "," &
+           SqlNum(Bruto_11) & "," &
+           SqlNum(Reten_11) & "," &
+           SqlNum(Bruto_12) & "," &
+           SqlNum(Reten_12) & "," &
+           SqlNum(Bruto_Acum) & "," &
+           SqlNum(Reten_Acum) & "," & certif & ")"
 
         oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-        oRss.DoQuery(sql)
-        LiberarObjetos(oRss)
+        Try
+            oRss.DoQuery(sql)
+        Finally
+            LiberarObjetos(oRss)
+        End Try
         Return 1
+    End Function
+
+    Private Function SqlNum(ByVal valor As Decimal) As String
+        Return valor.ToString(System.Globalization.CultureInfo.InvariantCulture)
     End Function
 
     Public Function DeleteZHON(ByVal Condicion As String) As Boolean
         Dim sql = "DELETE FROM """ + Generales.BaseHANA + """.""@ZHON1"" WHERE " & Condicion
         oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-        oRss.DoQuery(sql)
-        LiberarObjetos(oRss)
+        Try
+            oRss.DoQuery(sql)
+        Finally
+            LiberarObjetos(oRss)
+        End Try
         Return True
     End Function
 
@@ -346,10 +373,11 @@ Partial Public Class OBJSCORE_HANA
         Try
             oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             oRss.DoQuery(sql)
-            LiberarObjetos(oRss)
             Return True
         Catch ex As Exception
             Return False
+        Finally
+            LiberarObjetos(oRss)
         End Try
 
     End Function
@@ -382,11 +410,14 @@ Partial Public Class OBJSCORE_HANA
         Dim resp = "** No Registrada **"
         Dim sql As String = "SELECT * FROM """ + Generales.BaseHANA + """.""OWHS"" WHERE ""WhsCode"" = '" + Replace(Bodega, "'", "''") + "'"
         oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-        oRss.DoQuery(sql)
-        If oRss.RecordCount > 0 Then
-            resp = oRss.Fields.Item("WhsName").Value
-        End If
-        LiberarObjetos(oRss)
+        Try
+            oRss.DoQuery(sql)
+            If oRss.RecordCount > 0 Then
+                resp = oRss.Fields.Item("WhsName").Value
+            End If
+        Finally
+            LiberarObjetos(oRss)
+        End Try
         Return resp
     End Function
 
