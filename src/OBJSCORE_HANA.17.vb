@@ -9,9 +9,11 @@ Partial Public Class OBJSCORE_HANA
         Dim SQLpB As String = "UPDATE """ & Generales.BaseHANA & """.""@ZWHS1"" SET ""U_KardexFg"" = '" & SqlLiteral(Kardex_fg) & "', ""U_LvBodFg"" = '" & SqlLiteral(lvBod_fg) & "' WHERE ""Code"" = '" & SqlLiteral(Bodega) & "'"
 
         oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-        oRss.DoQuery(SQLpB)
-
-        Consultas.LiberarObjetos(oRss)
+        Try
+            oRss.DoQuery(SQLpB)
+        Finally
+            Consultas.LiberarObjetos(oRss)
+        End Try
         Return 1
     End Function
 
@@ -68,9 +70,11 @@ Partial Public Class OBJSCORE_HANA
         Dim SQLpB As String = "UPDATE """ & Generales.BaseHANA & """.""@ZCLA1"" SET ""U_Libro"" = '" & SqlLiteral(libro) & "',""U_Clasif"" = " & orden & " WHERE ""Code"" = '" & SqlLiteral(codigo) & "'"
 
         oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-        oRss.DoQuery(SQLpB)
-
-        Consultas.LiberarObjetos(oRss)
+        Try
+            oRss.DoQuery(SQLpB)
+        Finally
+            Consultas.LiberarObjetos(oRss)
+        End Try
         Return 1
     End Function
 
@@ -97,9 +101,11 @@ Partial Public Class OBJSCORE_HANA
         End If
 
         oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-        oRss.DoQuery(SQLpB)
-
-        Consultas.LiberarObjetos(oRss)
+        Try
+            oRss.DoQuery(SQLpB)
+        Finally
+            Consultas.LiberarObjetos(oRss)
+        End Try
         Return 1
     End Function
 
@@ -134,9 +140,11 @@ Partial Public Class OBJSCORE_HANA
             SQLpB = "UPDATE """ & Generales.BaseHANA & """.""@ZTAX1"" SET ""U_Lc_fg"" = '" & SqlLiteral(lc) & "', ""U_Lv_fg"" = '" & SqlLiteral(lv) & "', ""U_Lh_fg"" = '" & SqlLiteral(lh) & "', ""U_Lr_fg"" = '" & SqlLiteral(lr) & "', ""U_Lname"" = '" & SqlLiteral(Lname) & "', ""U_F3323"" = '" & SqlLiteral(F3323) & "', ""U_Credito"" = '" & SqlLiteral(Credito) & "' WHERE ""Code"" = '" & SqlLiteral(code) & "'"
 
             oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-            oRss.DoQuery(SQLpB)
-
-            Consultas.LiberarObjetos(oRss)
+            Try
+                oRss.DoQuery(SQLpB)
+            Finally
+                Consultas.LiberarObjetos(oRss)
+            End Try
             Return 1
         Catch ex As Exception
             MessageBox.Show(ex.Message & "  UpdateTaxCodes")
@@ -161,9 +169,11 @@ Partial Public Class OBJSCORE_HANA
 
         Try
             oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-            oRss.DoQuery(SQLpB)
-
-            Consultas.LiberarObjetos(oRss)
+            Try
+                oRss.DoQuery(SQLpB)
+            Finally
+                Consultas.LiberarObjetos(oRss)
+            End Try
             Return 1
         Catch ex As Exception
             MessageBox.Show(ex.Message)
