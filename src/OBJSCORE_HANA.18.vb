@@ -28,7 +28,7 @@ Partial Public Class OBJSCORE_HANA
 
             Case "2"
                 If SoloSinDatos Then
-                    sQuery = "SELECT 'Fact' AS ""TIPO"",O.""DocNum"" AS ""Docum"",O.""DocEntry"",O.""TaxDate"" AS ""FECHA"",O.""LicTradNum"" AS ""RUT"",O.""CardName"" AS ""Descripcion"",O.""DocTotal"" AS ""TOTAL"",O.""FolioPref"" AS PREFIJO,O.""FolioNum"" AS ""FOLIO"",O.""Indicator"" AS ""CLASIF"",Z.""Name"" AS CLA_DESC FROM """ & BaseHANA & """.""OPCH"" O LEFT JOIN """ & BaseHANA & """.""@ZCLA1"" Z ON O.""Indicator"" = Z.""Code"" WHERE (O.""Indicator"" IS NULL OR O.""FolioPref"" IS NULL OR O.""FolioNum"" IS NULL) AND (O.""ObjType"" = 18 AND ""DocSubType"" = '--' ) AND ((O.""VatSum"" = 0 AND O.""WTSum"" = 0) OR (O.""VatSum"" <> 0 AND O.""WTSum"" = 0) OR (O.""VatSum"" <> 0 AND O.""WTSum"" <> 0)) AND O.""TaxDate"" >= " & desde & " AND O.""TaxDate"" <= " & hasta & " ORDER BY O.""TaxDate"""
+                    sQuery = "SELECT 'Fact' AS ""TIPO"",O.""DocNum"" AS ""Docum"",O.""DocEntry"",O.""TaxDate"" AS ""FECHA"",O.""LicTradNum"" AS ""RUT"",O.""CardName"" AS ""Descripcion"",O.""DocTotal"" AS ""TOTAL"",O.""FolioPref"" AS PREFIJO,O.""FolioNum"" AS ""FOLIO"",O.""Indicator"" AS ""CLASIF"",Z.""Name"" AS CLA_DESC FROM """ & BaseHANA & """.""OPCH"" O LEFT JOIN """ & BaseHANA & """.""@ZCLA1"" Z ON O.""Indicator"" = Z.""Code"" WHERE (O.""Indicator"" IS NULL OR O.""FolioPref"" IS NULL OR O.""FolioNum"" IS NULL) AND (O.""ObjType"" = 18 AND ""DocSubType"" = '--' AND (O.""Indicator"" <> '" & rut_empresa & "' OR O.""Indicator"" IS NULL)) AND ((O.""VatSum"" = 0 AND O.""WTSum"" = 0) OR (O.""VatSum"" <> 0 AND O.""WTSum"" = 0) OR (O.""VatSum"" <> 0 AND O.""WTSum"" <> 0)) AND O.""TaxDate"" >= " & desde & " AND O.""TaxDate"" <= " & hasta & " ORDER BY O.""TaxDate"""
                 Else
                     sQuery = "SELECT 'Fact' AS ""TIPO"",O.""DocNum"" AS ""Docum"",O.""DocEntry"",O.""TaxDate"" AS ""FECHA"",O.""LicTradNum"" AS ""RUT"",O.""CardName"" AS ""Descripcion"",O.""DocTotal"" AS ""TOTAL"",O.""FolioPref"" AS PREFIJO,O.""FolioNum"" AS ""FOLIO"",O.""Indicator"" AS ""CLASIF"",Z.""Name"" AS CLA_DESC FROM """ & BaseHANA & """.""OPCH"" O LEFT JOIN """ & BaseHANA & """.""@ZCLA1"" Z ON O.""Indicator"" = Z.""Code"" WHERE (O.""ObjType"" = 18 AND ""DocSubType"" = '--' AND (O.""Indicator"" <> '" & rut_empresa & "' OR O.""Indicator"" IS NULL)) AND ((O.""VatSum"" = 0 AND O.""WTSum"" = 0) OR (O.""VatSum"" <> 0 AND O.""WTSum"" = 0) OR (O.""VatSum"" <> 0 AND O.""WTSum"" <> 0)) AND O.""TaxDate"" >= " & desde & " AND O.""TaxDate"" <= " & hasta & " ORDER BY O.""TaxDate"""
                 End If
@@ -98,6 +98,7 @@ Partial Public Class OBJSCORE_HANA
                     oDocuments.FolioPrefixString = Prefijo
                     oDocuments.Indicator = Indicator
                     Lret = oDocuments.Update()
+                    LiberarObjetos(oDocuments)
                     If Lret <> 0 Then
                         Lerrcode = 0
                         Return Lerrcode
@@ -106,6 +107,7 @@ Partial Public Class OBJSCORE_HANA
                         Return Lerrcode
                     End If
                 Else
+                    LiberarObjetos(oDocuments)
                     Lerrcode = -1
                     Return Lerrcode
                 End If
@@ -138,8 +140,11 @@ Partial Public Class OBJSCORE_HANA
         End If
         Try
             oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-            oRss.DoQuery(sQuery)
-            LiberarObjetos(oRss)
+            Try
+                oRss.DoQuery(sQuery)
+            Finally
+                LiberarObjetos(oRss)
+            End Try
             lRetCode = 1
             If lRetCode > 0 Then
                 Dim iRet As Integer = Update_ADOC_log(tipo, DocEntry, Prefijo, folio, Indicator)
@@ -181,7 +186,7 @@ Partial Public Class OBJSCORE_HANA
             Return 0
         End Try
 
-        sQuery = "Select ""COLUMN_NAME"" FROM ""SYS"".""VIEW_COLUMNS"" WHERE ""SCHEMA_NAME"" = '" + BaseHANA + "' AND ""TABLE_NAME"" = 'ADOC' ORDER BY ""POSITION"""
+        sQuery = "Select ""COLUMN_NAME"" FROM ""SYS"".""TABLE_COLUMNS"" WHERE ""SCHEMA_NAME"" = '" + BaseHANA + "' AND ""TABLE_NAME"" = 'ADOC' ORDER BY ""POSITION"""
         Dim oDt As New DataTable
         Try
             ds = DoQueryResultDT(sQuery)
@@ -224,7 +229,6 @@ Partial Public Class OBJSCORE_HANA
         Try
             ds = DoQueryResultDT(sQuery)
             i = Update_ADO1_Log(objType, DocEntry, LogInstanc)
-            i = 1
         Catch ex As Exception
             MessageBox.Show(ex.Message & " Update_ADOC_lo 3 ***")
             Return 0
