@@ -38,7 +38,7 @@ Partial Public Class OBJSCORE_HANA
                     Case "LogInstanc"
                         strsql &= CStr(LogInstanc + 1) & ", "
                     Case Else
-                        strsql &= tablaADO1.Rows(x).Item("Column_Name").ToString & ", "
+                        strsql &= """" & tablaADO1.Rows(x).Item("Column_Name").ToString & """, "
                 End Select
             End If
         Next
@@ -52,6 +52,7 @@ Partial Public Class OBJSCORE_HANA
             LiberarObjetos(oRss)
             Return 1
         Catch ex As Exception
+            LiberarObjetos(oRss)
             MessageBox.Show(ex.Message & " Update_ADO1_Log")
             Return 0
         End Try
@@ -84,8 +85,8 @@ Partial Public Class OBJSCORE_HANA
 
         ' Cambiando Codigos
         If vExisteConExiste > 0 Then
-            'Obtenemos data con Select Into
-            strSql = "SELECT identity(int, 1,1) AS ""Code"", ""U_TIPO"", ""U_DOCUM"", ""U_NUMERO"", ""U_FECHA"", ""U_RUT"", ""U_DESCRIP"", ""U_FOLIO"", ""U_INDIC"" " & IIf(hasOrig = False, "", ", ""U_ORIG_DOC"" ") & " INTO """ & BaseHANA & """.""#t1"" FROM """ & BaseHANA & """.""@ZNUL1"""
+            'Obtenemos data en una tabla temporal
+            strSql = "CREATE LOCAL TEMPORARY TABLE """ & BaseHANA & """.""#t1"" AS (SELECT ROW_NUMBER() OVER (ORDER BY ""Code"") AS ""Code"", ""U_TIPO"", ""U_DOCUM"", ""U_NUMERO"", ""U_FECHA"", ""U_RUT"", ""U_DESCRIP"", ""U_FOLIO"", ""U_INDIC"" " & IIf(hasOrig = False, "", ", ""U_ORIG_DOC"" ") & " FROM """ & BaseHANA & """.""@ZNUL1"")"
             oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             oRss.DoQuery(strSql)
             vExisteConExiste = 1
@@ -96,6 +97,7 @@ Partial Public Class OBJSCORE_HANA
             End If
 
             Try
+                diCnn.StartTransaction()
                 'Borramos los datos
                 strSql = "DELETE FROM """ & BaseHANA & """.""@ZNUL1"""
                 oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
@@ -107,6 +109,7 @@ Partial Public Class OBJSCORE_HANA
                 oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
                 oRss.DoQuery(strSql)
                 LiberarObjetos(oRss)
+                diCnn.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_Commit)
 
                 'Se borra la tabla temporal
                 strSql = "DROP TABLE """ & BaseHANA & """.""#t1"""
@@ -116,6 +119,9 @@ Partial Public Class OBJSCORE_HANA
                 LiberarObjetos(oRss)
 
             Catch ex As Exception
+                If diCnn.InTransaction Then
+                    diCnn.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_RollBack)
+                End If
                 MessageBox.Show(ex.Message & "  VerificaZNul")
                 LiberarObjetos(oRss)
             End Try
@@ -139,6 +145,15 @@ Partial Public Class OBJSCORE_HANA
         End If
         If tipo <> "" And numero = 0 And docum = 0 And desde <> "" And hasta = "" And fecha = "" Then
             strsql = "SELECT * FROM """ & BaseHANA & """.""@ZNUL1"" WHERE ""U_TIPO"" = '" & tipo & "' AND ""U_FECHA"" >= " & desde & ""
+        End If
+        If strsql = "" Then
+            strsql = "SELECT * FROM """ & BaseHANA & """.""@ZNUL1"" WHERE 1 = 1 "
+            If tipo <> "" Then strsql &= " AND ""U_TIPO"" = '" & tipo & "'"
+            If docum <> 0 Then strsql &= " AND ""U_DOCUM"" = '" & docum & "'"
+            If numero <> 0 Then strsql &= " AND ""U_NUMERO"" = '" & numero & "'"
+            If desde <> "" Then strsql &= " AND ""U_FECHA"" >= " & desde
+            If hasta <> "" Then strsql &= " AND ""U_FECHA"" <= " & hasta
+            If fecha <> "" Then strsql &= " AND ""U_FECHA"" = " & fecha
         End If
 
         If strorigen = "C" Then
@@ -394,7 +409,7 @@ Partial Public Class OBJSCORE_HANA
         End If
 
         If OrderBy <> "" Then
-            strsql = strsql & " ORDER BY " & buscapor
+            strsql = strsql & " ORDER BY " & OrderBy
         End If
 
         dtSearchOption = New DataTable
