@@ -227,7 +227,7 @@ Partial Public Class OBJSCORE_HANA
         Moneda = CStr(oRss.Fields.Item("Moneda").Value)
         LiberarObjetos(oRss)
 
-        If Trim(UCase(Moneda)) = "CLP" Or sSQL = "$" Then
+        If Trim(UCase(Moneda)) = "CLP" Or Trim(Moneda) = "$" Then
             aux_moneda = Trim(UCase(Moneda))
             Moneda = ""
         End If
