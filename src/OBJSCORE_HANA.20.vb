@@ -11,6 +11,7 @@ Partial Public Class OBJSCORE_HANA
             Getbodega = oRss.Fields.Item("WhsName").Value
             Call LiberarObjetos(oRss)
         Catch
+            Call LiberarObjetos(oRss)
             Getbodega = ""
         End Try
     End Function
@@ -23,6 +24,7 @@ Partial Public Class OBJSCORE_HANA
             GetGrupo = oRss.Fields.Item("ItmsGrpNam").Value
             Call LiberarObjetos(oRss)
         Catch
+            Call LiberarObjetos(oRss)
             GetGrupo = ""
         End Try
     End Function
@@ -34,6 +36,7 @@ Partial Public Class OBJSCORE_HANA
             country = oRss.Fields.Item("Country").Value
             Call LiberarObjetos(oRss)
         Catch
+            Call LiberarObjetos(oRss)
             country = ""
         End Try
         Return country
@@ -311,8 +314,8 @@ Partial Public Class OBJSCORE_HANA
         Return dtlista1
     End Function
     Public Function GetGrupoBodega(grupo As String) As DataTable
-        Dim sql = "SELECT U_GrpCorr AS Grupo, MIN(DISTINCT ""Name"") AS ""Name"", ""U_KardexFg"" AS ""U_KardexFg"" FROM """ & BaseHANA & """.""@ZWHS1"" " & _
-                  "GROUP BY U_GrpCorr, ""U_KardexFg"" HAVING ""U_KardexFg"" = 'Y'"
+        Dim sql = "SELECT ""U_GrpCorr"" AS Grupo, MIN(DISTINCT ""Name"") AS ""Name"", ""U_KardexFg"" AS ""U_KardexFg"" FROM """ & BaseHANA & """.""@ZWHS1"" " & _
+                  "GROUP BY ""U_GrpCorr"", ""U_KardexFg"" HAVING ""U_KardexFg"" = 'Y'"
         Dim dtlista As DataTable = New DataTable
         Try
             dtlista = Me.DoQueryResultDT(sql)
