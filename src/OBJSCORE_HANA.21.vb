@@ -33,7 +33,7 @@ Partial Public Class OBJSCORE_HANA
         " JOIN " & Chr(34) & Generales.BaseHANA & Chr(34) & "." & Chr(34) & "OITM" & Chr(34) & " c ON c." & Chr(34) & "ItemCode" & Chr(34) & " = a." & Chr(34) & "Articulo" & Chr(34) & " LEFT OUTER JOIN " & Chr(34) & Generales.BaseHANA & Chr(34) & "." & Chr(34) & "@ZCIN1" & Chr(34) & " d ON c." & Chr(34) & "ItemCode" & Chr(34) & " = d." & Chr(34) & "U_ItemCode" & Chr(34) & " " & _
         " WHERE a." & Chr(34) & "FechaCont" & Chr(34) & " <= " & Getfecha(fecha_corte.ToShortDateString) & _
         " AND b." & Chr(34) & "U_InRev_fg" & Chr(34) & " = 'Y' " & _
-        " AND D." & Chr(34) & "U_ItemCode" & Chr(34) & " IS NULL GROUP BY " & IIf(costoporbodega = True, "a." & Chr(34) & "Bodega" & Chr(34) & ", ", "") & " a." & Chr(34) & "Articulo" & Chr(34) & ", c." & Chr(34) & "ItemName" & Chr(34) & ", c." & Chr(34) & "U_Origin" & Chr(34) & " "
+        " AND D." & Chr(34) & "U_ItemCode" & Chr(34) & " IS NULL GROUP BY " & IIf(costoporbodega = True, "a." & Chr(34) & "Bodega" & Chr(34) & ", ", "") & " a." & Chr(34) & "Articulo" & Chr(34) & ", c." & Chr(34) & "ItemName" & Chr(34) & ", c." & Chr(34) & "U_Origin" & Chr(34) & ", c." & Chr(34) & "U_Currency" & Chr(34) & " "
 
         Dim oRs As New DataTable
         Try
@@ -175,12 +175,11 @@ Partial Public Class OBJSCORE_HANA
         Dim oRss As New DataTable
         Try
             oRss = DoQueryResultDT(consulta)
-            ' Return sits only inside Try, so on failure the function falls off the end and yields
-            ' Nothing, not an empty table as the other getters do.
             Return oRss
         Catch ex As Exception
             MessageBox.Show(ex.Message & " GetOitw")
         End Try
+        Return oRss
 
     End Function
 
@@ -192,11 +191,11 @@ Partial Public Class OBJSCORE_HANA
         Dim oRss As New DataTable
         Try
             oRss = DoQueryResultDT(consulta)
-            ' On failure this yields Nothing, since Return is only reached inside Try.
             Return oRss
         Catch ex As Exception
             MessageBox.Show(ex.Message & " GetOitm")
         End Try
+        Return oRss
 
     End Function
 
@@ -213,11 +212,11 @@ Partial Public Class OBJSCORE_HANA
         Dim oRss As New DataTable
         Try
             oRss = DoQueryResultDT(consulta)
-            ' On failure this yields Nothing, since Return is only reached inside Try.
             Return oRss
         Catch ex As Exception
             MessageBox.Show(ex.Message & " Getcompras")
         End Try
+        Return oRss
 
     End Function
 
