@@ -211,10 +211,10 @@ Partial Public Class OBJSCORE_HANA
             sSqlstr = sSqlstr & "(IFNULL(b.""LineTotal"",0)) AS tot_recep, (IFNULL(c.""LineTotal"",0)) AS tot_imp "
             sSqlstr = sSqlstr & " FROM """ & Generales.BaseHANA & """.""PCH1"" a "
             sSqlstr = sSqlstr & " INNER JOIN """ & Generales.BaseHANA & """.""PDN1"" b"
-            sSqlstr = sSqlstr & " ON a.""BaseRef"" = b.""DocEntry"" "
+            sSqlstr = sSqlstr & " ON a.""BaseEntry"" = b.""DocEntry"" "
             sSqlstr = sSqlstr & " AND a.""ItemCode"" = b.""ItemCode"" "
             sSqlstr = sSqlstr & " INNER JOIN """ & Generales.BaseHANA & """.""IPF1"" c"
-            sSqlstr = sSqlstr & " ON a.""BaseRef"" = c.""BaseEntry"" "
+            sSqlstr = sSqlstr & " ON a.""BaseEntry"" = c.""BaseEntry"" "
             sSqlstr = sSqlstr & " AND a.""ItemCode"" = c.""ItemCode"" "
             sSqlstr = sSqlstr & " INNER JOIN """ & Generales.BaseHANA & """.""OPCH"" d "
             sSqlstr = sSqlstr & " ON a.""DocEntry"" = d.""DocEntry"" "
@@ -228,7 +228,7 @@ Partial Public Class OBJSCORE_HANA
             ' Matched against the invoice DocNum, not DocEntry as in the other two branches.
             sSqlstr = sSqlstr & " WHERE d.""DocNum"" = " & CreatedBy & " "
             sSqlstr = sSqlstr & "AND a.""ItemCode"" = '" & Item_Code & "' "
-            ' Keeps only invoice lines copied from a base document. BaseRef is matched above to
+            ' Keeps only invoice lines copied from a base document. BaseEntry is matched above to
             ' the receipt DocEntry and to the landed-cost BaseEntry.
             sSqlstr = sSqlstr & " AND a.""BaseRef""<> '' " & BranchWH
         Else
