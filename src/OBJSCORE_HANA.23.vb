@@ -52,6 +52,7 @@ Partial Public Class OBJSCORE_HANA
         Catch ex As Exception
             MessageBox.Show(ex.Message & " GetZCIN1_INF_PT_por_ORDEN")
         End Try
+        Return ds
 
     End Function
 
@@ -123,7 +124,7 @@ Partial Public Class OBJSCORE_HANA
         If Eventos.Branch = "-1" Then
             queryString3 = " WHERE  ""OITM"".""InvntItem"" = 'Y' "
         Else
-            queryString3 = " WHERE ( D.""BPLid"" = " & Eventos.Branch & " ) AND  ""OITM"".""InvntItem"" = 'Y' "
+            queryString3 = " WHERE ""OITM"".""InvntItem"" = 'Y' AND EXISTS (SELECT 1 FROM """ & BaseHANA & """.""OITW"" W2 INNER JOIN """ & BaseHANA & """.""OWHS"" D2 ON W2.""WhsCode"" = D2.""WhsCode"" WHERE W2.""ItemCode"" = ""OITM"".""ItemCode"" AND D2.""BPLid"" = " & Eventos.Branch & " ) "
         End If
 
         queryString =
@@ -356,6 +357,8 @@ Partial Public Class OBJSCORE_HANA
         Else
             If Bodega = "" Then
                 queryString = queryString & " WHERE ""U_ItemCode"" = '" & codigo & "' AND ""U_Year"" = " & ano & "  "
+            ElseIf codigo = "" Then
+                queryString = queryString & " WHERE ""U_Year"" = " & ano & " AND ""U_Wh"" = '" & Bodega & "' "
             Else
                 queryString = queryString & " WHERE ""U_ItemCode"" = '" & codigo & "' AND ""U_Year"" = " & ano & " AND ""U_Wh"" = '" & Bodega & "' "
             End If
