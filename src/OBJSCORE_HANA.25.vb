@@ -55,7 +55,7 @@ Partial Public Class OBJSCORE_HANA
                     " """ & Generales.BaseHANA & """.""OITM"" ON ""OITW"".""ItemCode"" = ""OITM"".""ItemCode"" " & _
                     "    " & _
                     " JOIN  """ & Generales.BaseHANA & """.""OWHS"" ON " & _
-                    """" & Generales.BaseHANA & """.""OITW"".""WhsCode"" = OWHS.WhsCode " & _
+                    """" & Generales.BaseHANA & """.""OITW"".""WhsCode"" = ""OWHS"".""WhsCode"" " & _
                     "    " & _
                     " JOIN  """ & Generales.BaseHANA & """.""OITB"" ON " & _
                     """OITM"".""ItmsGrpCod"" = ""OITB"".""ItmsGrpCod"" " & _
@@ -74,7 +74,7 @@ Partial Public Class OBJSCORE_HANA
                     " LEFT JOIN (SELECT ""U_BPLId"", ""U_BPLUsr"" FROM """ & Generales.BaseHANA & """.""@ZBPL1"") ZB1 ON " & _
                     "(CASE WHEN IFNULL(ZB1.""U_BPLId"",(-1)) = (-1) THEN (-1) ELSE ""@ZCIN1"".""U_BPLId"" END) = IFNULL(ZB1.""U_BPLId"",(-1))" & _
                     " JOIN (SELECT ""U_BPLUsr"" FROM """ & Generales.BaseHANA & """.""@ZBPL2"") ZB2 ON ZB1.""U_BPLUsr"" = ZB2.""U_BPLUsr"" " & _
-                    " WHERE ""@ZCIN1"".""U_Qty"" > 0) " & _
+                    " WHERE (""@ZCIN1"".""U_Qty"" > 0) " & _
                     str_valid_for & _
                     " AND (""OITM"".""frozenFor"" = 'N') " & _
                     " AND (""@ZCIN1"".""U_UnitCost"" <> ROUND(""@ZCIN1"".""U_C_UntCst"",2)) " & _
@@ -96,18 +96,18 @@ Partial Public Class OBJSCORE_HANA
                     " ""CTASOITB"".""U_Valor"" AS tb_BalInvntAc, " & _
                     """CTASOITM"".""U_Valor"" AS tw_BalInvntAc, " & _
                     """CTASOWHS"".""U_Valor"" AS ow_BalInvntAc, " & _
-                    """CTASOITBCM.""U_Valor"" AS tb_stk_rval, " & _
-                    """CTASOITMCM.""U_Valor"" AS tw_stk_rval, " & _
-                    """CTASOWHSCM.""U_Valor"" AS ow_stk_rval, " & _
-                    """CTASOITBCM.""U_Valor"" AS tb_stk_off, " & _
-                    """CTASOITMCM.""U_Valor"" AS tw_stk_off, " & _
-                    """CTASOWHSCM.""U_Valor"" AS ow_stk_off, " & _
+                    """CTASOITBCM"".""U_Valor"" AS tb_stk_rval, " & _
+                    """CTASOITMCM"".""U_Valor"" AS tw_stk_rval, " & _
+                    """CTASOWHSCM"".""U_Valor"" AS ow_stk_rval, " & _
+                    """CTASOITBCM"".""U_Valor"" AS tb_stk_off, " & _
+                    """CTASOITMCM"".""U_Valor"" AS tw_stk_off, " & _
+                    """CTASOWHSCM"".""U_Valor"" AS ow_stk_off, " & _
                     " """ & Generales.BaseHANA & """.""@ZCIN1"".*, " & _
                     """OITM"".""ItmsGrpCod"" AS tb_GrpCod, " & _
                     " ""OITM"".""GLMethod"" AS GLMethod " & _
                     "FROM """ & Generales.BaseHANA & """.""OITM"" " & _
                     "LEFT OUTER JOIN " & _
-                    "  """ & Generales.BaseHANA & """.""OWHS"" ON ""OITM"".DfltWH = ""OWHS"".""WhsCode"" " & _
+                    "  """ & Generales.BaseHANA & """.""OWHS"" ON ""OITM"".""DfltWH"" = ""OWHS"".""WhsCode"" " & _
                     "RIGHT OUTER JOIN " & _
                     """" & Generales.BaseHANA & """.""@ZCIN1"" ON ""OITM"".""ItemCode"" = ""@ZCIN1"".""U_ItemCode"" " & _
                     "LEFT OUTER JOIN " & _
@@ -127,10 +127,10 @@ Partial Public Class OBJSCORE_HANA
                     "Left JOIN  """ & Generales.BaseHANA & """.""@OACT_IFRS"" ""CTASOWHSCM"" ON ""CTASOWHSCM"".""U_Valor2"" = " & _
                     """OITM"".""DfltWH"" AND ""CTASOWHSCM"".""U_Tipo"" = '4' " & _
                     "Left JOIN  """ & Generales.BaseHANA & """.""@OACT_IFRS"" ""CTASOITBCM"" ON ""CTASOITBCM"".""U_Valor2"" = " & _
-                    "CONVERT(nvarchar(100),OITB.ItmsGrpCod) AND CTASOITBCM.U_Tipo = '2' " & _
+                    "CONVERT(nvarchar(100),""OITB"".""ItmsGrpCod"") AND ""CTASOITBCM"".""U_Tipo"" = '2' " & _
                     "LEFT JOIN (SELECT ""U_BPLId"", ""U_BPLUsr"" FROM """ & Generales.BaseHANA & """.""@ZBPL1"") ZB1 ON (CASE WHEN IFNULL(ZB1.""U_BPLId"",(-1)) = (-1) THEN (-1) ELSE ""@ZCIN1"".""U_BPLId"" END) = IFNULL(ZB1.""U_BPLId"",(-1)) " & _
                     "JOIN (SELECT ""U_BPLUsr"" FROM """ & Generales.BaseHANA & """.""@ZBPL2"") ZB2 ON ZB1.""U_BPLUsr"" = ZB2.""U_BPLUsr"" " & _
-                    " WHERE (""@ZCIN1"".""U_Origin"" <> 'L') AND (""OITM"".EvalSystem = 'A') AND (""@ZCIN1"".""U_Qty"" > 0) AND (""@ZCIN1"".""U_Year"" = " & ano & ") AND " & _
+                    " WHERE (""@ZCIN1"".""U_Origin"" <> 'L') AND (""OITM"".""EvalSystem"" = 'A') AND (""@ZCIN1"".""U_Qty"" > 0) AND (""@ZCIN1"".""U_Year"" = " & ano & ") AND " & _
                     " (""@ZCIN1"".""U_UnitCost"" <> ROUND(""@ZCIN1"".""U_C_UntCst"",2))  AND  (""OITM"".""frozenFor"" = 'N')  " & _
                     str_valid_for & _
                     " AND (""@ZCIN1"".""U_C_UntCst"" " & " <> 0 ) AND  ((""@ZCIN1"".""U_UnitCost"" - ""@ZCIN1"".""U_C_UntCst"") >= 1 OR (""@ZCIN1"".""U_UnitCost"" - ""@ZCIN1"".""U_C_UntCst"") <= -1) " & _
