@@ -91,7 +91,7 @@ Partial Public Class OBJSCORE_HANA
 
 
         Dim Qfechacomparar As String
-        Qfechacomparar = "{d'" + CStr(Mid(fecha_contabilizacion, 1, 4)) + "-" + CStr(Mid(fecha_contabilizacion, 5, 2)) + "-" + CStr(Mid(fecha_contabilizacion, 8, 2)) + "'}"
+        Qfechacomparar = "{d'" + CStr(Mid(Replace(fecha_contabilizacion, "-", ""), 1, 4)) + "-" + CStr(Mid(Replace(fecha_contabilizacion, "-", ""), 5, 2)) + "-" + CStr(Mid(Replace(fecha_contabilizacion, "-", ""), 7, 2)) + "'}"
 
         Dim Qupdate As String
         Qupdate = "call """ & Generales.BaseHANA & """.SBO_ActualizaCostos_CM_IFRS(" & año_proceso.ToString & ", '" & IIf(CostoPorBodega, "Y", "N") & "'," & Qfechacomparar & " )"
@@ -102,6 +102,7 @@ Partial Public Class OBJSCORE_HANA
         Catch ex As Exception
             MessageBox.Show(ex.Message & " ActualizaCosto_OITW_OINM_IFRS")
             LiberarObjetos(oRss)
+            Return 0
         End Try
 
         LiberarObjetos(oRss)
@@ -119,6 +120,8 @@ Partial Public Class OBJSCORE_HANA
             oRss.DoQuery(str_query)
         Catch ex As Exception
             MessageBox.Show(ex.Message & " update_costo_iguales")
+            LiberarObjetos(oRss)
+            Return 0
         End Try
 
         LiberarObjetos(oRss)
@@ -138,6 +141,8 @@ Partial Public Class OBJSCORE_HANA
             oRss.DoQuery(Squery)
         Catch ex As Exception
             MessageBox.Show(ex.Message & " update_status_i")
+            LiberarObjetos(oRss)
+            Return 0
         End Try
 
         LiberarObjetos(oRss)
@@ -313,7 +318,7 @@ Partial Public Class OBJSCORE_HANA
         Squery = " SELECT b.""DocEntry"", c.""ItemCode"", c.""Quantity"", c.""Price"", c.""DocEntry"" AS Ige1_DocEntry, b.""DocNum"", d.""U_Origin"", " _
                 & " e.""AvgPrice"" AS ""bodega_costo"", d.""AvgPrice"" AS ""company_costo"", a.""wareHouse"" " _
                 & " FROM """ & Generales.BaseHANA & """.""WOR1"" a INNER JOIN """ & Generales.BaseHANA & """.""OWOR"" b ON a.""DocEntry"" = b.""DocEntry"" INNER JOIN " _
-                & " """ & Generales.BaseHANA & """.""IGE1"" c ON b.""DocNum"" = c.""BaseEntry"" AND a.""ItemCode"" = c.""ItemCode"" AND a.""LineNum"" = c.""BaseLine"" INNER JOIN" _
+                & " """ & Generales.BaseHANA & """.""IGE1"" c ON b.""DocEntry"" = c.""BaseEntry"" AND a.""ItemCode"" = c.""ItemCode"" AND a.""LineNum"" = c.""BaseLine"" INNER JOIN" _
                 & " """ & Generales.BaseHANA & """.""OITM"" d ON a.""ItemCode"" = d.""ItemCode"" INNER JOIN " _
                 & " """ & Generales.BaseHANA & """.""OITW"" e ON a.""ItemCode"" = e.""ItemCode"" AND a.""wareHouse"" = e.""WhsCode"" WHERE (b.""DocEntry"" = " & docum & ") AND (d.""U_Origin"" = 'L') AND a.""ItemCode"" = '" & Replace(codigo, "'", "''") & "' "
 
@@ -367,6 +372,7 @@ Partial Public Class OBJSCORE_HANA
             Return 1
         Catch ex As Exception
             MessageBox.Show(ex.Message & " InsertZCIN1")
+            LiberarObjetos(oRss)
             Return 0
         End Try
     End Function
@@ -455,6 +461,8 @@ Partial Public Class OBJSCORE_HANA
             oRss.DoQuery(str_query)
         Catch ex As Exception
             MessageBox.Show(ex.Message & "  Get_count_ZCIN1")
+            LiberarObjetos(oRss)
+            Return 0
         End Try
 
 
