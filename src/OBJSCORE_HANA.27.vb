@@ -19,6 +19,8 @@ Partial Public Class OBJSCORE_HANA
 
         Catch ex As Exception
             MessageBox.Show(ex.Message + "  DeleteZCIN1 ")
+            Consultas.LiberarObjetos(oRss)
+            Return 0
         End Try
 
         Consultas.LiberarObjetos(oRss)
@@ -73,6 +75,8 @@ Partial Public Class OBJSCORE_HANA
 
         Catch ex As Exception
             MessageBox.Show(ex.Message + "   UpdateZCIN1 ")
+            Consultas.LiberarObjetos(oRss)
+            Return 0
         End Try
 
         Consultas.LiberarObjetos(oRss)
@@ -229,7 +233,7 @@ Partial Public Class OBJSCORE_HANA
             UpdateZCIN1_COM = 0
         End Try
         Consultas.LiberarObjetos(oRss)
-        Return 1
+        Return UpdateZCIN1_COM
     End Function
 
 #End Region
