@@ -302,6 +302,7 @@ Partial Public Class OBJSCORE_HANA
                 dt = CreaColumnas(oRss)
             End If
         Catch ex As Exception
+            Consultas.LiberarObjetos(oRss)
             MessageBox.Show(ex.ToString)
             Return Nothing
         End Try
