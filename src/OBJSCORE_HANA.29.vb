@@ -75,6 +75,7 @@ Partial Public Class OBJSCORE_HANA
                                     & " AND b.""InvntItem"" = 'Y' AND IFNULL(b.""U_Origin"", '') NOT IN ('N', 'P', 'L', 'I') "
 
         oRss = DirectCast(diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset), SAPbobsCOM.Recordset)
+        LiberarObjetos(oRss)
         Dim oDt As New DataTable
 
         Try
@@ -99,6 +100,7 @@ Partial Public Class OBJSCORE_HANA
                                     & " FROM """ & BaseHANA & """.""OCRN"" b WHERE b.""CurrCode"" = IFNULL(a.""U_Currency"",'')) "
 
         oRss = DirectCast(diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset), SAPbobsCOM.Recordset)
+        LiberarObjetos(oRss)
         Dim oDt As New DataTable
 
         Try
@@ -291,8 +293,10 @@ Partial Public Class OBJSCORE_HANA
             GetInconsistenciaSaldos = oDt
 
         Catch ex As Exception
+            LiberarObjetos(oRss)
             MessageBox.Show(ex.Message & " GetInconsistenciaSaldos")
         End Try
+        GetInconsistenciaSaldos = oDt
     End Function
 
     Public Function GetItemCancelados() As DataTable
