@@ -32,10 +32,10 @@ Partial Public Class OBJSCORE_HANA
                 Case Else
                     strdate = DateSerial(CInt(fecha.Substring(6, 4)), CInt(fecha.Substring(3, 2)), CInt(fecha.Substring(0, 2)))
             End Select
+            strdate = strdate.AddDays(-1)
         Catch ex As Exception
             App.MessageBox("Problemas con la configuración Regional..puede causar problemas en proceso en ejecución", 1, "Ok")
         End Try
-        strdate = strdate.AddDays(-1)
         Dim ano As String = Right("00" & strdate.Year, 4)
         Dim mes As String = Right("00" & strdate.Month, 2)
         Dim dia As String = Right("00" & strdate.Day, 2)
@@ -181,6 +181,7 @@ Partial Public Class OBJSCORE_HANA
             Resp = oRss.Fields.Item("Numero").Value
             LiberarObjetos(oRss)
         Catch ex As Exception
+            LiberarObjetos(oRss)
             Resp = 0
             Exit Function
         End Try
@@ -233,7 +234,7 @@ Partial Public Class OBJSCORE_HANA
         decimales = Imprime_decimales()
         If IDF <> "" Then
             dtDatos = GetTaxCode(IDF)
-            If dtDatos.Rows.Count <> 0 And Trim(dtDatos.Rows(0)("U_lname").ToString()) <> "" Then
+            If dtDatos.Rows.Count <> 0 AndAlso Trim(dtDatos.Rows(0)("U_lname").ToString()) <> "" Then
                 campoIDF = Trim(dtDatos.Rows(0)("U_lname").ToString())
             Else
                 campoIDF = IDF.ToUpper
@@ -246,7 +247,7 @@ Partial Public Class OBJSCORE_HANA
         If ICF <> "" Then
 
             dtDatos = GetTaxCode(ICF)
-            If dtDatos.Rows.Count <> 0 And Trim(dtDatos.Rows(0)("U_lname").ToString()) <> "" Then
+            If dtDatos.Rows.Count <> 0 AndAlso Trim(dtDatos.Rows(0)("U_lname").ToString()) <> "" Then
                 campoICF = Trim(dtDatos.Rows(0)("U_lname").ToString())
             Else
                 campoICF = ICF.ToUpper()
@@ -259,7 +260,7 @@ Partial Public Class OBJSCORE_HANA
         If IDFret <> "" Then
 
             dtDatos = GetTaxCode(IDFret)
-            If dtDatos.Rows.Count <> 0 And Trim(dtDatos.Rows(0)("U_lname").ToString()) <> "" Then
+            If dtDatos.Rows.Count <> 0 AndAlso Trim(dtDatos.Rows(0)("U_lname").ToString()) <> "" Then
                 campoIDFret = Trim(dtDatos.Rows(0)("U_lname").ToString())
             Else
                 campoIDFret = IDFret.ToUpper()
@@ -272,7 +273,7 @@ Partial Public Class OBJSCORE_HANA
         If ICFret <> "" Then
 
             dtDatos = GetTaxCode(ICFret)
-            If dtDatos.Rows.Count <> 0 And Trim(dtDatos.Rows(0)("U_lname").ToString()) <> "" Then
+            If dtDatos.Rows.Count <> 0 AndAlso Trim(dtDatos.Rows(0)("U_lname").ToString()) <> "" Then
                 campoICFret = Trim(dtDatos.Rows(0)("U_lname").ToString())
             Else
                 campoICFret = ICFret.ToUpper()
