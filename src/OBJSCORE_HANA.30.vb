@@ -126,7 +126,7 @@ Partial Public Class OBJSCORE_HANA
                     ' Copies the stock account only where OGAR has one and the count line's field
                     ' is still empty. Values already on a line are never overwritten, so running
                     ' this again changes nothing that is already set.
-                    sql = " UPDATE  """ & BaseHANA & """.""@ZCIN1""  set  """ & "U_StockAct" & """ = OG.""StockAct"" " & _
+                    sql = " UPDATE  """ & BaseHANA & """.""@ZCIN1"" A1 set  """ & "U_StockAct" & """ = OG.""StockAct"" " & _
                          " FROM """ & BaseHANA & """.""@ZCIN1"" A1" & _
                          " INNER JOIN """ & BaseHANA & """.""OITM"" B ON " & _
                          " A1.""U_ItemCode""  = B.""ItemCode"" " & _
@@ -158,7 +158,7 @@ Partial Public Class OBJSCORE_HANA
                     End Try
                     ' Each of the three accounts is filled by its own statement. A rule that lacks
                     ' one account still supplies the other two.
-                    sql = " UPDATE  """ & BaseHANA & """.""@ZCIN1""  set  """ & "U_StockRvAct" & """ = OG.""StockRvAct"" " & _
+                    sql = " UPDATE  """ & BaseHANA & """.""@ZCIN1"" A1 set  """ & "U_StockRvAct" & """ = OG.""StockRvAct"" " & _
                         " FROM """ & BaseHANA & """.""@ZCIN1"" A1" & _
                         " INNER JOIN """ & BaseHANA & """.""OITM"" B ON " & _
                         " A1.""U_ItemCode""  = B.""ItemCode"" " & _
@@ -181,7 +181,7 @@ Partial Public Class OBJSCORE_HANA
                         LiberarObjetos(oRss)
                         MessageBox.Show(ex.Message & " Error cuenta ampliada Grupo-StockRvAct")
                     End Try
-                    sql = " UPDATE  """ & BaseHANA & """.""@ZCIN1""  set  """ & "U_StkRvOfAct" & """ = OG.""StkRvOfAct"" " & _
+                    sql = " UPDATE  """ & BaseHANA & """.""@ZCIN1"" A1 set  """ & "U_StkRvOfAct" & """ = OG.""StkRvOfAct"" " & _
                          " FROM """ & BaseHANA & """.""@ZCIN1"" A1" & _
                          " INNER JOIN """ & BaseHANA & """.""OITM"" B ON " & _
                          " A1.""U_ItemCode""  = B.""ItemCode"" " & _
@@ -209,7 +209,7 @@ Partial Public Class OBJSCORE_HANA
                     ' This is the item level. The joins and filters match the level-2 query in
                     ' GetNivelGrupos_ampliada, so the lines updated here are the ones that query
                     ' reports.
-                    sql = " UPDATE  """ & BaseHANA & """.""@ZCIN1""  " & _
+                    sql = " UPDATE  """ & BaseHANA & """.""@ZCIN1"" c1 " & _
                        " set  """ & "U_StockAct" & """ = OG.""StockAct""  " & _
                        " FROM """ & BaseHANA & """.""@ZCIN1"" c1 " & _
                        " INNER JOIN  """ & BaseHANA & """.""OITM"" a  on c1.""U_ItemCode"" = a.""ItemCode"" " & _
@@ -230,7 +230,7 @@ Partial Public Class OBJSCORE_HANA
                         LiberarObjetos(oRss)
                         MessageBox.Show(ex.Message & " Error cuenta ampliada ITEM-StkRvOfAct")
                     End Try
-                    sql = " UPDATE  """ & BaseHANA & """.""@ZCIN1""  " & _
+                    sql = " UPDATE  """ & BaseHANA & """.""@ZCIN1"" c1 " & _
                          " set  """ & "U_StockRvAct" & """ = OG.""StockRvAct""  " & _
                          " FROM """ & BaseHANA & """.""@ZCIN1"" c1 " & _
                          " INNER JOIN  """ & BaseHANA & """.""OITM"" a  on c1.""U_ItemCode"" = a.""ItemCode"" " & _
@@ -251,7 +251,7 @@ Partial Public Class OBJSCORE_HANA
                         LiberarObjetos(oRss)
                         MessageBox.Show(ex.Message & " Error cuenta ampliada ITEM-StockRvAct")
                     End Try
-                    sql = " UPDATE  """ & BaseHANA & """.""@ZCIN1""  " & _
+                    sql = " UPDATE  """ & BaseHANA & """.""@ZCIN1"" c1 " & _
                           " set  """ & "U_StkRvOfAct" & """ = OG.""StkRvOfAct""  " & _
                           " FROM """ & BaseHANA & """.""@ZCIN1"" c1 " & _
                           " INNER JOIN  """ & BaseHANA & """.""OITM"" a  on c1.""U_ItemCode"" = a.""ItemCode"" " & _
