@@ -74,7 +74,7 @@ Partial Public Class OBJSCORE_HANA
 
         If ICF <> "" Then
             dtTaxCode = GetTaxCode_nuevo(ICF, cad)
-            ' With no tax codes, IVAC stays empty and the SELECT has no column list.
+            ' With no tax codes, IVAC stays empty and SUM(0) is selected instead.
             If dtTaxCode.Rows.Count <> 0 Then
                 For i = 0 To dtTaxCode.Rows.Count - 1
                     ' U_Lname, when filled, is taken as the LIBRO_COMPRAS column to sum; otherwise
@@ -94,7 +94,11 @@ Partial Public Class OBJSCORE_HANA
                         Case 3
                             iva4 = TempVALIDA
                         Case 4
+                            iva5 = TempVALIDA
+                        Case 5
                             iva6 = TempVALIDA
+                        Case Else
+                            iva6 = iva6 & ") + SUM(" & TempVALIDA
                     End Select
 
                 Next
@@ -126,6 +130,7 @@ Partial Public Class OBJSCORE_HANA
             End If
         End If
 
+        If IVAC = "" Then IVAC = " SUM(0) AS IVA"
         ' Rows with a NULL CLASIF are kept explicitly, because "<>" alone never matches NULL.
         ' Quotes in the indicator are doubled so it stays one literal.
         sQuery = ("SELECT " & IVAC & " FROM """ & Generales.BaseHANA + """.""LIBRO_COMPRAS"" WHERE ""FECHACON"" BETWEEN " & desde & " AND " & hasta & " AND ""FECHA"" < " & FECHA & " AND (""CLASIF"" <> '" & Replace(ind, "'", "''") & "' OR ""CLASIF"" IS NULL) ")
@@ -179,7 +184,11 @@ Partial Public Class OBJSCORE_HANA
                         Case 3
                             iva4 = TempVALIDA
                         Case 4
+                            iva5 = TempVALIDA
+                        Case 5
                             iva6 = TempVALIDA
+                        Case Else
+                            iva6 = iva6 & ") + SUM(" & TempVALIDA
                     End Select
 
                 Next
@@ -208,6 +217,7 @@ Partial Public Class OBJSCORE_HANA
             End If
         End If
 
+        If IVAC = "" Then IVAC = " SUM(0) AS IVA"
         ' Same NULL handling of CLASIF as the previous query.
         sQuery = ("SELECT " & IVAC & " FROM """ & Generales.BaseHANA + """.""LIBRO_COMPRAS""" & " WHERE ""FECHA"" BETWEEN " & desde & " AND " & hasta & " AND ""FECHACON"" > " & FECHA & " AND (""CLASIF"" <> '" & Replace(ind, "'", "''") & "' OR ""CLASIF"" IS NULL)")
 
