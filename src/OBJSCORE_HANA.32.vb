@@ -100,6 +100,9 @@ Partial Public Class OBJSCORE_HANA
                             str_tax_c4 = str_tax_c_modif
 
                         Case 4
+                            str_tax_c5 = str_tax_c_modif
+
+                        Case 5
                             str_tax_c6 = str_tax_c_modif
 
 
@@ -246,6 +249,9 @@ Partial Public Class OBJSCORE_HANA
             str_tax_vacio = str_tax_vacio & ") AND "
         End If
 
+        If str_tax_i1 = "" Then
+            s = s & "  ((0"
+        End If
         s = s & ") "
         If decimales_bool = False Then
             s = s & "),18,0) AS IVA_Ventas, TO_DECIMAL(0,18,0) as IVA_Compras"
@@ -324,6 +330,9 @@ Partial Public Class OBJSCORE_HANA
             str_tax_vacio = str_tax_vacio & " OR " & str_tax_c6 & " <> 0 "
         End If
 
+        If str_tax_c1 = "" Then
+            s_compras = s_compras & "  ((0"
+        End If
         s_compras = s_compras & "))AS IVA_Compras"
 
 
@@ -424,6 +433,9 @@ Partial Public Class OBJSCORE_HANA
             str_tax_vacio = str_tax_vacio & " OR " & str_tax_i6 & " <> 0 "
         End If
 
+        If str_tax_i1 = "" Then
+            s_credito_ventas = s_credito_ventas & "  ((0"
+        End If
         s_credito_ventas = s_credito_ventas & ") "
         If Not str_tax_vacio = "" Then
             str_tax_vacio = str_tax_vacio & ") AND "
@@ -478,10 +490,13 @@ Partial Public Class OBJSCORE_HANA
             str_tax_vacio = str_tax_vacio & " OR " & str_tax_c6 & " <> 0 "
         End If
 
+        If str_tax_c1 = "" Then
+            s_credito_compras = s_credito_compras & "  (((0"
+        End If
         If decimales_bool = False Then
             s_credito_compras = s_credito_compras & ")) * -1) AS CreditoCompras"
         Else
-            s_credito_compras = s_credito_compras & ") * -1) AS CreditoCompras"
+            s_credito_compras = s_credito_compras & ")) * -1) AS CreditoCompras"
         End If
 
         If Not str_tax_vacio = "" Then
@@ -531,8 +546,17 @@ Partial Public Class OBJSCORE_HANA
             Return ds
 
         Catch ex As Exception
+            LiberarObjetos(oRss)
             MessageBox.Show(ex.Message & " GetResumenVentasCompras2006_agrupado")
+            Try
+                oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
+                oRss.DoQuery("CALL SP_PROCEDIMIENTO_HANA (' DROP TABLE #T1 ')")
+                LiberarObjetos(oRss)
+            Catch
+                LiberarObjetos(oRss)
+            End Try
         End Try
+        Return New DataTable
     End Function
     Public Function GetTaxCodes_F3323(ByVal condicion As String) As DataTable
         Dim s As String 'String con la sentencia SQL a ejecutar
