@@ -16,6 +16,7 @@ Partial Public Class OBJSCORE_HANA
         Try
             oRss = Eventos.diCnn.GetBusinessObject(BoObjectTypes.BoRecordset)
             oRss.DoQuery(sql)
+            Call Consultas.LiberarObjetos(oRss)
 
         Catch ex As Exception
             Call Consultas.LiberarObjetos(oRss)
@@ -25,6 +26,7 @@ Partial Public Class OBJSCORE_HANA
         Try
             oRss = Eventos.diCnn.GetBusinessObject(BoObjectTypes.BoRecordset)
             oRss.DoQuery(sql)
+            Call Consultas.LiberarObjetos(oRss)
 
         Catch ex As Exception
             Call Consultas.LiberarObjetos(oRss)
@@ -43,6 +45,7 @@ Partial Public Class OBJSCORE_HANA
             SBO_SP_CARGA_SDO_ZCIN1 = True
         Catch ex As Exception
             Windows.Forms.MessageBox.Show(ex.Message & "  SBO_SP_CARGA_SDO_ZCIN1")
+            Call Consultas.LiberarObjetos(oRss)
             Exit Function
         End Try
 
