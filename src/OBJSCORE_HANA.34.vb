@@ -153,6 +153,7 @@ Partial Public Class OBJSCORE_HANA
             LiberarObjetos(oRss)
         Catch ex As Exception
             MessageBox.Show(ex.Message + "  CodigoTasaOtrosImpuestos3328")
+            LiberarObjetos(oRss)
         End Try
     End Sub
 
