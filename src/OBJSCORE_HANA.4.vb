@@ -66,7 +66,7 @@ Partial Public Class OBJSCORE_HANA
         If decimales = False Then
             sqlsel = sqlsel & """),0),18,0) AS ""IVA_Ventas"", TO_DECIMAL(0,18,0) AS ""IVA_Compras"""
         Else
-            sqlsel = sqlsel & """),2),18,0) AS ""IVA_Ventas"", TO_DECIMAL(0,18,0) AS ""IVA_Compras"""
+            sqlsel = sqlsel & """),2),18,2) AS ""IVA_Ventas"", TO_DECIMAL(0,18,2) AS ""IVA_Compras"""
         End If
 
         If IVA_Rv <> "" Then
@@ -81,7 +81,7 @@ Partial Public Class OBJSCORE_HANA
             sqlsel = sqlsel & ",TO_DECIMAL(0,18,0) AS ""Retencion_Compras"""
         End If
         'cambio
-        sqlsel = sqlsel & ",TO_DECIMAL(0,18,0) AS ""CreditoVentas"",TO_DECIMAL(0,18,0) AS ""DocCreditoVtas"",  TO_DECIMAL(0,18,0) AS ""CreditoCompras"",TO_DECIMAL(0,18,0) AS ""DocCreditoCompras""   FROM """ & Generales.BaseHANA & """.""LIBRO_VENTAS"" WHERE "
+        sqlsel = sqlsel & ",TO_DECIMAL(0,18," & If(decimales, "2", "0") & ") AS ""CreditoVentas"",TO_DECIMAL(0,18,0) AS ""DocCreditoVtas"",  TO_DECIMAL(0,18," & If(decimales, "2", "0") & ") AS ""CreditoCompras"",TO_DECIMAL(0,18,0) AS ""DocCreditoCompras""   FROM """ & Generales.BaseHANA & """.""LIBRO_VENTAS"" WHERE "
         If tipofecha = "E" Then 'Libro Electronico
             sqlsel = sqlsel & " ""IVA"" <> 0 AND ""FECHA"" BETWEEN " & desde & " AND " & hasta & " AND ""FOLIO"" IS NOT NULL AND ("
             sqlsel = sqlsel & """CLASIF"" IS NULL OR ""CLASIF"" <> '" & indnulo & "' )"
@@ -177,6 +177,7 @@ Partial Public Class OBJSCORE_HANA
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show(ex.Message)
             Consultas.LiberarObjetos(oRss)
+            Return New DataTable
         End Try
     End Function
 
@@ -328,7 +329,7 @@ Partial Public Class OBJSCORE_HANA
         Dim sqlsel As String
         Dim dt As New DataTable
         sqlsel = " SELECT ""COLUMN_NAME"" FROM ""SYS"".""VIEW_COLUMNS"" " & _
-                 " WHERE ""SCHEMA_NAME"" = '" & Generales.BaseHANA & "' AND ""TABLE_NAME"" = 'LIBRO_VENTAS_SY' " & _
+                 " WHERE ""SCHEMA_NAME"" = '" & Generales.BaseHANA & "' AND ""VIEW_NAME"" = 'LIBRO_VENTAS_SY' " & _
                  " AND ""COLUMN_NAME"" NOT IN " & _
                  " ('TIPO', 'DOCUM', 'NUMERO', 'FECHA', 'RUT', 'DESCRIPCION', 'FOLIO', 'CLASIF', 'FECHACON', 'DUMMY' ) " & _
                  " ORDER BY ""POSITION"" "
