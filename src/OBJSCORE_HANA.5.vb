@@ -113,7 +113,7 @@ Partial Public Class OBJSCORE_HANA
         If ICF <> "" Then
             oRecordset1 = GetTaxCode(ICF)
 
-            If (oRecordset1.Rows.Count <> 0) And (Trim(oRecordset1.Rows(0).Item("U_lname").ToString()) <> "") Then
+            If (oRecordset1.Rows.Count <> 0) AndAlso (Trim(oRecordset1.Rows(0).Item("U_lname").ToString()) <> "") Then
                 CValue = Trim(oRecordset1.Rows(0).Item("U_lname").ToString())
             Else
                 CValue = ICF.ToUpper
@@ -151,7 +151,7 @@ Partial Public Class OBJSCORE_HANA
         If ICF <> "" Then
             oRecordset1 = GetTaxCode(ICF)
 
-            If (oRecordset1.Rows.Count <> 0) And (Trim(oRecordset1.Rows(0).Item("U_lname").ToString()) <> "") Then
+            If (oRecordset1.Rows.Count <> 0) AndAlso (Trim(oRecordset1.Rows(0).Item("U_lname").ToString()) <> "") Then
                 CValue = Trim(oRecordset1.Rows(0).Item("U_lname").ToString())
             Else
                 CValue = ICF.ToUpper
