@@ -175,7 +175,7 @@ Partial Public Class OBJSCORE_HANA
         Return DT_0
     End Function
     Function GetBoletas(desde As String, hasta As String) As DataTable
-        Dim DT_0 As DataTable
+        Dim DT_0 As New DataTable
         Dim SQL_0 As String
         Dim DT_1 As New DataTable
         Dim DT_2 As New DataTable
@@ -218,7 +218,7 @@ Partial Public Class OBJSCORE_HANA
         Return DT_0
     End Function
     Function GetBoletas(lv As ListView, desde As String, hasta As String) As DataTable
-        Dim DT_0 As DataTable
+        Dim DT_0 As New DataTable
         Dim SQL_0 As String
         Dim i, cont As Integer
         Dim t_where As String
