@@ -94,7 +94,7 @@ Partial Public Class OBJSCORE_HANA
 
         sql = " SELECT * FROM ( SELECT " & ColImpsql
         If tipo_informe = 1 Then
-            sql = Replace(sql, "SELECT ""TIPO"" ,", "SELECT CASE WHEN ""TIPO"" = '8' THEN '1' ELSE ""TIPO"" END AS ""TIPO"" ,")
+            sql = Replace(sql, "SELECT ""TIPO"",", "SELECT CASE WHEN ""TIPO"" = '8' THEN '1' ELSE ""TIPO"" END AS ""TIPO"" ,")
         End If
         sql = sql & "," & IIf(bRownumber, " IFNULL(F.""U_WhsCode"",'XX') ", "(SELECT TOP 1 IFNULL(F.""U_WhsCode"",'XX') FROM """ & BaseHANA & """.""@ZFOL1"" F WHERE LV.""FOLIO"" = F.""U_FolPref"" AND LV.""TIPO"" = F.""U_Tipo"" )") & " AS ""BODEGA"" FROM """ & BaseHANA & """.""LIBRO_VENTAS"" LV " & IIf(bRownumber, " LEFT OUTER JOIN """ & BaseHANA & """.""@ZFOL1"" F ON LV.""FOLIO"" = F.""U_FolPref"" AND LV.""TIPO"" = F.""U_Tipo"" AND F.""U_Tipo""=(SELECT MIN(C.""U_Tipo"") FROM """ & BaseHANA & """.""@ZFOL1"" C WHERE LV.""FOLIO"" = C.""U_FolPref"" AND LV.""TIPO"" = C.""U_Tipo"") ", "") & " WHERE (""CLASIF"" IS NULL OR ""CLASIF"" <> '" & IndNULO & "') AND ""FECHA"" BETWEEN " & desde & " AND " & hasta & " AND " & IIf(bRownumber, " IFNULL(F.""U_WhsCode"",'XX') ", "(SELECT TOP 1 IFNULL(F.""U_WhsCode"",'XX') FROM """ & BaseHANA & """.""@ZFOL1"" F WHERE LV.""FOLIO"" = F.""U_FolPref"" AND LV.""TIPO"" = F.""U_Tipo"" )") & " IN " & str_where & " "
         If incl_boletas = "N" Then
@@ -106,7 +106,7 @@ Partial Public Class OBJSCORE_HANA
 
         sql_er = "SELECT " & ColImpsql
         If tipo_informe = 1 Then
-            sql_er = Replace(sql_er, "SELECT ""TIPO"" ,", "SELECT CASE WHEN ""TIPO"" = '8' THEN '1' ELSE ""TIPO"" END AS ""TIPO"" ,")
+            sql_er = Replace(sql_er, "SELECT ""TIPO"",", "SELECT CASE WHEN ""TIPO"" = '8' THEN '1' ELSE ""TIPO"" END AS ""TIPO"" ,")
         End If
         sql_er = sql_er & ", " & IIf(bRownumber, " IFNULL(F.""U_WhsCode"",'XX') ", "(SELECT TOP 1 IFNULL(F.""U_WhsCode"",'XX') FROM """ & BaseHANA & """.""@ZFOL1"" F WHERE LV.""FOLIO"" = F.""U_FolPref"" AND LV.""TIPO"" = '9' )") & " AS ""BODEGA"" FROM """ & BaseHANA & """.""LIBRO_VENTAS"" LV " & IIf(bRownumber, " LEFT OUTER JOIN """ & BaseHANA & """.""@ZFOL1"" F ON LV.""FOLIO"" = F.""U_FolPref"" AND LV.""TIPO"" = F.""U_Tipo"" AND F.""U_Tipo""='9' ", "") & " WHERE (""CLASIF"" IS NULL OR ""CLASIF"" <> '" & IndNULO & "') AND ""FECHA"" BETWEEN " & desde & " AND " & hasta & " " & " AND " & IIf(bRownumber, " IFNULL(F.""U_WhsCode"",'XX') ", "(SELECT TOP 1 IFNULL(F.""U_WhsCode"",'XX') FROM """ & BaseHANA & """.""@ZFOL1"" F WHERE LV.""FOLIO"" = F.""U_FolPref"" AND LV.""TIPO""  = '9' )") & " IN " & str_where & " "
         If incl_boletas = "N" Then
@@ -115,7 +115,7 @@ Partial Public Class OBJSCORE_HANA
 
         sql_nc = "SELECT " & ColImpsql
         If tipo_informe = 1 Then
-            sql_nc = Replace(sql_nc, "SELECT ""TIPO"" ,", "SELECT CASE WHEN ""TIPO"" = '8' THEN '1' ELSE ""TIPO"" END AS ""TIPO"" ,")
+            sql_nc = Replace(sql_nc, "SELECT ""TIPO"",", "SELECT CASE WHEN ""TIPO"" = '8' THEN '1' ELSE ""TIPO"" END AS ""TIPO"" ,")
         End If
         sql_nc = sql_nc & ", " & IIf(bRownumber, " IFNULL(F.""U_WhsCode"",'XX') ", "(SELECT TOP 1 IFNULL(F.""U_WhsCode"",'XX') FROM """ & BaseHANA & """.""@ZFOL1"" F WHERE LV.""FOLIO"" = F.""U_FolPref"" AND LV.""TIPO"" = 'A' )") & " AS ""BODEGA"" " & " FROM """ & BaseHANA & """.""LIBRO_VENTAS"" LV " & IIf(bRownumber, " LEFT OUTER JOIN """ & BaseHANA & """.""@ZFOL1"" F ON LV.""FOLIO"" = F.""U_FolPref"" AND LV.""TIPO"" ='A' ", "") & " WHERE (""CLASIF"" IS NULL OR ""CLASIF"" <> '" & IndNULO & "') AND ""FECHA"" " & " BETWEEN " & desde & " AND " & hasta & " AND " & IIf(bRownumber, " IFNULL(F.""U_WhsCode"",'XX') ", "(SELECT TOP 1 IFNULL(F.""U_WhsCode"",'XX') FROM """ & BaseHANA & """.""@ZFOL1"" F WHERE LV.""FOLIO"" = F.""U_FolPref"" AND LV.""TIPO"" = 'A' )") & " IN " & str_where & " "
         If incl_boletas = "N" Then
@@ -143,6 +143,8 @@ Partial Public Class OBJSCORE_HANA
         Catch ex As Exception
             App.MessageBox("Error al crear vista " & strView & "", 1, "Ok", "", "")
             LiberarObjetos(oRss)
+            GetVentas = dt_sql
+            Exit Function
         End Try
 
         Try
@@ -160,18 +162,18 @@ Partial Public Class OBJSCORE_HANA
             dt_sql = Nothing
         End Try
 
+        dt_sql = DoQueryResultDT1(sql_union)
+
         Try
             LiberarObjetos(oRss)
             oRss = CType(diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset), SAPbobsCOM.Recordset)
             vConsulta = "DROP VIEW  """ & BaseHANA & """.""" & strView & """"
-            str_sql = "CALL SP_PROCEDIMIENTO_SQL '" & vConsulta & "'"
+            str_sql = "CALL SP_PROCEDIMIENTO_HANA ('" & vConsulta & "')"
             oRss.DoQuery(str_sql)
-            oRss = CType(diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset), SAPbobsCOM.Recordset)
+            LiberarObjetos(oRss)
         Catch ex As Exception
-            oRss = CType(diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset), SAPbobsCOM.Recordset)
+            LiberarObjetos(oRss)
         End Try
-
-        dt_sql = DoQueryResultDT1(sql_union)
 
         GetVentas = dt_sql
 
