@@ -154,6 +154,9 @@ Public Class OBJSCORE_HANA_ANALYTICS
             str_Impuesto_C = ""
             str_Impuesto_3ro = ""
             str_Impuesto_3 = ""
+            str_lista_in_4 = ""
+            str_lista_in_5 = ""
+            Cont_Impto = 0
 
             ' Cleared before the call so that, if GetTaxCodes throws, dttcodigos stays Nothing
             ' rather than holding an earlier run's codes. The caller's Rows check then throws and
@@ -318,6 +321,7 @@ Public Class OBJSCORE_HANA_ANALYTICS
             + str_iva_exe + "' AND ""ObjectType"" = 18),0)))  " + _
             """NO_AFECTO"", "
 
+        str_Impuesto_T = " 0 "
         If str_lista_in_4 <> "" Then _
             str_Impuesto_T = vbCrLf + " (IFNULL((SELECT SUM(""TaxSum"") FROM """ + Generales.BaseHANA + _
             """.""PCH4"" WHERE  ""OPCH"".""DocEntry"" = ""PCH4"".""DocEntry"" " + _
@@ -353,8 +357,8 @@ Public Class OBJSCORE_HANA_ANALYTICS
             """.""PCH4"" left join  """ + Generales.BaseHANA + _
             """.""PCH5"" on ""AbsEntry"" = ""DocEntry"" " + _
             "where ""DocSubType"" <> 'DM' and  ""PCH4"".""StaCode"" IN (" + _
-            str_lista_in + ") AND (""PCH5"".""AbsEntry"" IS NULL ) OR " + _
-            "(""PCH5"".""AbsEntry"" IS NOT NULL AND ""PCH5"".""TaxbleAmnt"" = 0 AND ""PCH5"".""WTAmnt"" = 0)))  " + _
+            str_lista_in + ") AND (""PCH5"".""AbsEntry"" IS NULL OR " + _
+            "(""PCH5"".""AbsEntry"" IS NOT NULL AND ""PCH5"".""TaxbleAmnt"" = 0 AND ""PCH5"".""WTAmnt"" = 0))))  " + _
             vbCrLf + " AS ""A"" ORDER BY ""TIPO"", DUMMY, ""FECHA"", ""NUMERO"" " + vbCrLf + " /* FIN FACTURAS */ " + vbCrLf
 
         str = str_fac
@@ -394,6 +398,7 @@ Public Class OBJSCORE_HANA_ANALYTICS
                """.""PCH4"" WHERE  ""OPCH"".""DocEntry"" = ""PCH4"".""DocEntry"" AND ""LogInstanc"" = 0 AND ""StaCode"" = '" + _
                str_iva_exe + "' AND ""ObjType"" = 18),0))) ""NO_AFECTO"", " + vbCrLf
 
+        str_Impuesto_T = " 0 "
         If str_lista_in_4 <> "" Then _
             str_Impuesto_T = vbCrLf + " (IFNULL((SELECT SUM(""TaxSum"") FROM """ _
             + Generales.BaseHANA + """.""PCH4"" WHERE  ""OPCH"".""DocEntry"" = ""PCH4"".""DocEntry"" " + _
@@ -446,7 +451,7 @@ Public Class OBJSCORE_HANA_ANALYTICS
 
         str_impto_nul = ""
         str_NC_tot = ""
-        str_tot_nul = ""
+        str_tot_nul = " 0 "
         str = "CREATE VIEW """ + Generales.BaseHANA + """.""LIBRO_COMPRAS_NCRE"" as" + _
             " SELECT ""A"".*, case when ""TIPO""=5 then ""NUMERO"" else '0' end as DUMMY FROM " + vbCrLf + _
             "  /* NOTAS DE CREDITO */ " + vbCrLf + _
@@ -529,6 +534,7 @@ Public Class OBJSCORE_HANA_ANALYTICS
         " AND ""StaCode"" = '" + str_iva_exe + "' AND ""ObjectType"" = 204),0)))  " + _
         """NO_AFECTO"", " + vbCrLf
 
+        str_Impuesto_3ro_tot = " 0 "
         If str_lista_in_4 <> "" Then _
             str_Impuesto_3ro_tot = vbCrLf + " (IFNULL((SELECT SUM(""TaxSum"") FROM """ + Generales.BaseHANA + _
             """.""DPO4"" WHERE ""ODPO"".""DocEntry"" = ""DPO4"".""DocEntry"" " + _
@@ -540,7 +546,7 @@ Public Class OBJSCORE_HANA_ANALYTICS
 
         str_tot = " ( (SELECT IFNULL(SUM(""LineTotal""),0) from """ + Generales.BaseHANA + _
         """.""DPO1"" WHERE ""DPO1"".""DocEntry"" = ""ODPO"".""DocEntry"" and IFNULL(""DPO1"".""TaxOnly"",'N') = 'N') - " + _
-        "  ""DiscSum"" +  ""TotalExpns"" - ""RoundDif"" + "
+        "  ""DiscSum"" +  ""TotalExpns"" + ""RoundDif"" + "
         ' This string opens two parentheses that it does not close. Str_Factura_3ro closes the
         ' inner one (AS a) and str_fac_nul closes the outer one (AS FIN). The three strings form
         ' valid SQL only when they are joined in that order.
@@ -573,6 +579,7 @@ Public Class OBJSCORE_HANA_ANALYTICS
             """.""PCH4"" WHERE  ""OPCH"".""DocEntry"" = ""PCH4"".""DocEntry"" AND ""LogInstanc"" = 0 AND ""StaCode"" = '" + _
             str_iva_exe + "' AND ""ObjType"" = 18),0))) ""NO_AFECTO"", " + vbCrLf
 
+        str_Impuesto_3_tot = " 0 "
         If str_lista_in_4 <> "" Then _
              str_Impuesto_3_tot = vbCrLf + " (IFNULL((SELECT SUM(""TaxSum"") FROM """ + Generales.BaseHANA + _
              """.""PCH4"" WHERE  ""OPCH"".""DocEntry"" = ""PCH4"".""DocEntry"" " + _
@@ -589,7 +596,7 @@ Public Class OBJSCORE_HANA_ANALYTICS
 
         str_tot = " ( (SELECT IFNULL(SUM(""LineTotal""),0) from """ + Generales.BaseHANA + _
             """.""PCH1"" WHERE ""PCH1"".""DocEntry"" = ""OPCH"".""DocEntry"" and IFNULL(""PCH1"".""TaxOnly"",'N') = 'N') - " + _
-            "  ""DiscSum"" +  ""TotalExpns"" - ""RoundDif"" + " + vbCrLf + " " + _
+            "  ""DiscSum"" +  ""TotalExpns"" + ""RoundDif"" + " + vbCrLf + " " + _
             str_Impuesto_3_tot
         ' Requiring PCH5.WTCode IN (...) turns the left join into a match requirement. Only
         ' invoices with a withholding line under a flagged code enter this arm.
@@ -770,6 +777,9 @@ Public Class OBJSCORE_HANA_ANALYTICS
             str_Impuesto_C = ""
             str_Impuesto_3ro = ""
             str_Impuesto_3 = ""
+            str_lista_in_4 = ""
+            str_lista_in_5 = ""
+            Cont_Impto = 0
 
             dttcodigos = Nothing
             dttcodigos = sapobj.GetTaxCodes("""U_Lc_fg"" = 'Y' ")
@@ -910,6 +920,7 @@ Public Class OBJSCORE_HANA_ANALYTICS
             + str_iva_exe + "' AND ""ObjectType"" = 18),0)))  " + _
             """NO_AFECTO"", "
 
+        str_Impuesto_T = " 0 "
         If str_lista_in_4 <> "" Then _
             str_Impuesto_T = vbCrLf + " (IFNULL((SELECT SUM(""TaxSumSys"") FROM """ + Generales.BaseHANA + _
             """.""PCH4"" WHERE  ""OPCH"".""DocEntry"" = ""PCH4"".""DocEntry"" " + _
@@ -933,8 +944,8 @@ Public Class OBJSCORE_HANA_ANALYTICS
             """.""PCH4"" left join  """ + Generales.BaseHANA + _
             """.""PCH5"" on ""AbsEntry"" = ""DocEntry"" " + _
             "where ""DocSubType"" <> 'DM' and  ""PCH4"".""StaCode"" IN (" + _
-            str_lista_in + ") AND (""PCH5"".""AbsEntry"" IS NULL ) OR " + _
-            "(""PCH5"".""AbsEntry"" IS NOT NULL AND ""PCH5"".""TaxbleAmnt"" = 0 AND ""PCH5"".""WTAmnt"" = 0)))  " + _
+            str_lista_in + ") AND (""PCH5"".""AbsEntry"" IS NULL OR " + _
+            "(""PCH5"".""AbsEntry"" IS NOT NULL AND ""PCH5"".""TaxbleAmnt"" = 0 AND ""PCH5"".""WTAmnt"" = 0))))  " + _
             vbCrLf + " AS ""A"" ORDER BY ""TIPO"", DUMMY, ""FECHA"", ""NUMERO"" " + vbCrLf + " /* FIN FACTURAS SY */ " + vbCrLf
 
         str = str_fac
@@ -970,6 +981,7 @@ Public Class OBJSCORE_HANA_ANALYTICS
                """.""PCH4"" WHERE  ""OPCH"".""DocEntry"" = ""PCH4"".""DocEntry"" AND ""LogInstanc"" = 0 AND ""StaCode"" = '" + _
                str_iva_exe + "' AND ""ObjType"" = 18),0))) ""NO_AFECTO"", " + vbCrLf
 
+        str_Impuesto_T = " 0 "
         If str_lista_in_4 <> "" Then _
             str_Impuesto_T = vbCrLf + " (IFNULL((SELECT SUM(""TaxSumSys"") FROM """ _
             + Generales.BaseHANA + """.""PCH4"" WHERE  ""OPCH"".""DocEntry"" = ""PCH4"".""DocEntry"" " + _
@@ -1023,6 +1035,7 @@ Public Class OBJSCORE_HANA_ANALYTICS
 
         str_impto_nul = ""
         str_NC_tot_SY = ""
+        str_tot_nul = " 0 "
         str = "CREATE VIEW """ + Generales.BaseHANA + """.""LIBRO_COMPRAS_SY_NCRE"" as" + _
             " SELECT ""A"".*, case when ""TIPO""=5 then ""NUMERO"" else 0 end as DUMMY FROM " + vbCrLf + _
             "  /* NOTAS DE CREDITO SY */ " + vbCrLf + _
@@ -1032,7 +1045,7 @@ Public Class OBJSCORE_HANA_ANALYTICS
             """TaxDate"" AS ""FECHA"", ""LicTradNum"" AS ""RUT"", ""CardName"" AS ""DESCRIPCION"", " + vbCrLf + _
             "( ((SELECT IFNULL(SUM(""TotalSumSy""),0) from """ + Generales.BaseHANA + _
             """.""RPC1"" WHERE ""RPC1"".""DocEntry"" = ""ORPC"".""DocEntry"" And IFNULL(""RPC1"".""TaxOnly"",'N')  = 'N') - ""DiscSumSy"" " + _
-            "+ ""RoundDifSy""     + ""TotalExpns"") * -1 )  AS ""NETO"", " + vbCrLf + _
+            "+ ""RoundDifSy""     + ""TotalExpSC"") * -1 )  AS ""NETO"", " + vbCrLf + _
             "  ( ( (IFNULL((SELECT SUM(""BaseSumSys"") FROM """ + Generales.BaseHANA + _
             """.""RPC4"" WHERE  ""ORPC"".""DocEntry"" = ""RPC4"".""DocEntry"" AND ""LogInstanc"" = 0 AND " + _
             """StaCode"" = '" + str_iva_exe + "' AND ""ObjectType"" = 19),0))) * -1 ) " + _
@@ -1102,6 +1115,7 @@ Public Class OBJSCORE_HANA_ANALYTICS
         " AND ""StaCode"" = '" + str_iva_exe + "' AND ""ObjectType"" = 204),0)))  " + _
         """NO_AFECTO"", " + vbCrLf
 
+        str_Impuesto_3ro_tot = " 0 "
         If str_lista_in_4 <> "" Then
             str_Impuesto_3ro_tot = vbCrLf + " (IFNULL((SELECT SUM(""TaxSumSys"") FROM """ + Generales.BaseHANA + _
                  """.""DPO4"" WHERE ""ODPO"".""DocEntry"" = ""DPO4"".""DocEntry"" " + _
@@ -1146,6 +1160,7 @@ Public Class OBJSCORE_HANA_ANALYTICS
          """.""PCH4"" WHERE  ""OPCH"".""DocEntry"" = ""PCH4"".""DocEntry"" AND ""LogInstanc"" = 0 AND ""StaCode"" = '" + _
          str_iva_exe + "' AND ""ObjType"" = 18),0))) ""NO_AFECTO"", " + vbCrLf
 
+        str_Impuesto_3_tot = " 0 "
         If str_lista_in_4 <> "" Then _
          str_Impuesto_3_tot = vbCrLf + " (IFNULL((SELECT SUM(""TaxSumSys"") FROM """ + Generales.BaseHANA + _
          """.""PCH4"" WHERE  ""OPCH"".""DocEntry"" = ""PCH4"".""DocEntry"" " + _
