@@ -173,7 +173,7 @@ Partial Public Class OBJSCORE_SQL
             End If
             listadorecord = DoQueryResultDT1(strQuery_2111)
             oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-            strQuery_5 = "EXEC SP_PROCEDIMIENTO_SQL '" & strQuery_5 & "'"
+            strQuery_5 = "EXEC SP_PROCEDIMIENTO_SQL 'drop table ##t1 '"
             Try
                 oRss.DoQuery(strQuery_5)
             Catch ex As Exception
@@ -183,7 +183,7 @@ Partial Public Class OBJSCORE_SQL
             Consultas.LiberarObjetos(oRss)
 
             oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-            strQuery_6 = "EXEC SP_PROCEDIMIENTO_SQL '" & strQuery_6 & "'"
+            strQuery_6 = "EXEC SP_PROCEDIMIENTO_SQL 'drop table ##t2 '"
             Try
                 oRss.DoQuery(strQuery_6)
             Catch ex As Exception
@@ -193,7 +193,7 @@ Partial Public Class OBJSCORE_SQL
             Consultas.LiberarObjetos(oRss)
 
             oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-            strQuery_7 = "EXEC SP_PROCEDIMIENTO_SQL '" & strQuery_7 & "'"
+            strQuery_7 = "EXEC SP_PROCEDIMIENTO_SQL 'drop table ##t3 '"
             Try
                 oRss.DoQuery(strQuery_7)
             Catch ex As Exception
@@ -217,15 +217,17 @@ Partial Public Class OBJSCORE_SQL
 
         Catch ex As SqlException
             MessageBox.Show(ex.Message)
+            Throw
         Catch ex As Exception
             MessageBox.Show(ex.Message)
+            Throw
         End Try
 
     End Function
     Public Function GetMayor_sql2000(ByVal CuentaDesde As String, ByVal CuentaHasta As String, ByVal desde As String, ByVal hasta As String, ByVal impr_ctas_sinmvto As String, ByVal moneda_mayor_local As Boolean, ByVal nro_dec As Integer) As DataTable
 
         Dim Querys As String
-        Dim fec As String = Mid(desde, 3, 12)
+        Dim fec As String = Mid(desde, 4, 10)
         Dim fecD As DateTime = fec
         Dim fecD2 As DateTime = fec
         Dim fecDohasta As DateTime = fec
@@ -324,8 +326,12 @@ Partial Public Class OBJSCORE_SQL
             Return listadorecord
         Catch ex As SqlException
             MessageBox.Show(ex.Message)
+            BorrarTemporales_sql2000()
+            Throw
         Catch ex As Exception
             MessageBox.Show(ex.Message)
+            BorrarTemporales_sql2000()
+            Throw
         End Try
 
     End Function
