@@ -257,8 +257,10 @@ Partial Public Class OBJSCORE_SQL
 
         Catch ex As SqlException
             MessageBox.Show(ex.Message)
+            Throw
         Catch ex As Exception
             MessageBox.Show(ex.Message)
+            Throw
 
         End Try
 
@@ -277,11 +279,11 @@ Partial Public Class OBJSCORE_SQL
         Dim v_ano_desde(), v_ano_hasta() As String
 
 
-        desde1 = Mid(desde, 3, 12)
+        desde1 = Mid(desde, 4, 10)
         desde1 = CDate(desde1)
-        hasta1 = Mid(desde, 3, 12)
+        hasta1 = Mid(desde, 4, 10)
         hasta1 = CDate(desde1)
-        ano_ant = Mid(desde, 3, 12)
+        ano_ant = Mid(desde, 4, 10)
         ano_ant = CDate(desde1)
         desde1 = desde1.AddDays(-1)
         hasta1 = Mid(hasta, 4, 10)
@@ -387,12 +389,31 @@ Partial Public Class OBJSCORE_SQL
 
         Catch ex As SqlException
             MessageBox.Show(ex.Message)
+            BorrarTemporales_sql2000()
+            Throw
 
         Catch ex As Exception
             MessageBox.Show(ex.Message)
+            BorrarTemporales_sql2000()
+            Throw
 
         End Try
 
     End Function
+
+    Private Sub BorrarTemporales_sql2000()
+        Try
+            LiberarObjetos(oRss)
+        Catch
+        End Try
+        For Each tabla As String In New String() {"#t1", "#t2", "#t3"}
+            oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
+            Try
+                oRss.DoQuery("EXEC SP_PROCEDIMIENTO_SQL 'drop table " & tabla & "'")
+            Catch
+            End Try
+            LiberarObjetos(oRss)
+        Next
+    End Sub
 
 End Class
