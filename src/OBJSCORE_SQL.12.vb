@@ -36,9 +36,9 @@ Partial Public Class OBJSCORE_SQL
         End If
 
 
-        Fecha_Contable = "Select  'SI' as Bodega,Articulo,Descripcion,0 as Numero,0 TipoTrans,'SI' as Tipo,'Saldo Inicial' as Desc_Trans, 0 as Docum," & desde & " as FechaDoc, " & primerdiames & " as FechaCOnt,  AVG(Balance) as Saldo, 'Saldo inicial al " & Mid(fechadesde, 2, 10) & "' as Glosa,  sum(Cantidad) as Cantidad, sum(precio) as Precio, AVG(CalcPrice) as Costo, sum(TransValue)  AS TransValue, 0 AS Balance, 0 AS CalcPrice, " & primerdiames & " as FecCreac, 0 as TransNum  from Kardex WHERE" & sCondicionWhereSI
+        Fecha_Contable = "Select  'SI' as Bodega,Articulo,Descripcion,0 as Numero,0 TipoTrans,'SI' as Tipo,'Saldo Inicial' as Desc_Trans, 0 as Docum," & desde & " as FechaDoc, " & primerdiames & " as FechaCOnt,  AVG(Balance) as Saldo, 'Saldo inicial al " & Mid(fechadesde, 1, 10) & "' as Glosa,  sum(Cantidad) as Cantidad, sum(precio) as Precio, AVG(CalcPrice) as Costo, sum(TransValue)  AS TransValue, 0 AS Balance, 0 AS CalcPrice, " & primerdiames & " as FecCreac, 0 as TransNum  from Kardex WHERE" & sCondicionWhereSI
 
-        Fecha_Real = "Select  Bodega,Articulo,Descripcion,0 as Numero,0 TipoTrans,'SI' as Tipo,'Saldo Inicial' as Desc_Trans, 0 as Docum," & desde & " as FechaDoc, " & primerdiames & " as FechaCOnt,  AVG(Balance) as Saldo, 'Saldo inicial al " & Mid(fechadesde, 2, 10) & "' as Glosa,  sum(Cantidad) as Cantidad, sum(precio) as Precio, AVG(CalcPrice) as Costo, sum(TransValue)  AS TransValue, 0 AS Balance, 0 AS CalcPrice,  " & primerdiames & " as FecCreac, 0 as TransNum   from Kardex WHERE" & sCondicionWhereSI
+        Fecha_Real = "Select  Bodega,Articulo,Descripcion,0 as Numero,0 TipoTrans,'SI' as Tipo,'Saldo Inicial' as Desc_Trans, 0 as Docum," & desde & " as FechaDoc, " & primerdiames & " as FechaCOnt,  AVG(Balance) as Saldo, 'Saldo inicial al " & Mid(fechadesde, 1, 10) & "' as Glosa,  sum(Cantidad) as Cantidad, sum(precio) as Precio, AVG(CalcPrice) as Costo, sum(TransValue)  AS TransValue, 0 AS Balance, 0 AS CalcPrice,  " & primerdiames & " as FecCreac, 0 as TransNum   from Kardex WHERE" & sCondicionWhereSI
 
         OtroItm = " UNION ALL Select Bodega,Articulo,Descripcion, Numero,TIpoTrans,Tipo,Desc_Trans,Docum,FechaDoc,FechaCOnt,saldo,Glosa,Cantidad,Precio,Cost as Costo, TransValue, Balance, CalcPrice, CreateDate as FecCreac, TransNum from Kardex WHERE " & sCondicionWhereFecha
 
@@ -339,7 +339,7 @@ Partial Public Class OBJSCORE_SQL
                 End If
 
                 If rut <> "" Then query = query & " AND OCRD.Lictradnum = '" & Replace(rut, "'", "''") & "'"
-                If condicion <> "" Then query = query & condicion
+                If condicion <> "" Then query = query & " AND " & condicion
                 query = query & " GROUP BY  OCRD.Lictradnum, CardName HAVING (sum(Debit)- sum(Credit)) <> 0"
 
             Case "APR2"
