@@ -145,7 +145,7 @@ Partial Public Class OBJSCORE_SQL
         Select Case Informe
             Case "AR"
                 If Criterio = "D" Then
-                    vSQL = "Select 'AP'as Modulo,'aSaldo' as Tipo,0 as IntrnMatch,0 as TransType,0 as TransID,0 as Docnum,0 as createdby, '  ' as FolioPref,0 as FolioNum, " & al & " as Taxdate, {d'2000-01-01'} as DocDUeDate,0 as dias_Pago, " &
+                    vSQL = "Select 'AR'as Modulo,'aSaldo' as Tipo,0 as IntrnMatch,0 as TransType,0 as TransID,0 as Docnum,0 as createdby, '  ' as FolioPref,0 as FolioNum, " & al & " as Taxdate, {d'2000-01-01'} as DocDUeDate,0 as dias_Pago, " &
                     " 0 as dias_doc,'' as Edad, Max(Shortname) as CardCode, Cardname as CardName, 0 as GroupCode,'' as GroupName,'Saldo Inicial' as memo, " &
                     " (sum(Debit)- sum(Credit)) as MontoDoc, (sum(BalDueDeb)- sum(BalDueCred)) as DOctotal, " &
                     " 0 as SysTotal,(sum(SYSDeb)- sum(SYSCred)) as SCTotal, " &
@@ -161,7 +161,7 @@ Partial Public Class OBJSCORE_SQL
                  " WHERE  " &
                  " CardType = 'C' AND Taxdate < " & al & " "
                 Else
-                    vSQL = "Select 'AP'as Modulo,'aSaldo' as Tipo,0 as IntrnMatch,0 as TransType,0 as TransID,0 as Docnum,0 as createdby, '  ' as FolioPref,0 as FolioNum, " & al & " as Taxdate, {d'2000-01-01'} as DocDUeDate,0 as dias_Pago, " &
+                    vSQL = "Select 'AR'as Modulo,'aSaldo' as Tipo,0 as IntrnMatch,0 as TransType,0 as TransID,0 as Docnum,0 as createdby, '  ' as FolioPref,0 as FolioNum, " & al & " as Taxdate, {d'2000-01-01'} as DocDUeDate,0 as dias_Pago, " &
                     " 0 as dias_doc,'' as Edad, Max(Shortname) as CardCode, Cardname as CardName, 0 as GroupCode,'' as GroupName,'Saldo Inicial' as memo, " &
                     " (sum(Debit)- sum(Credit)) as MontoDoc, (sum(BalDueDeb)- sum(BalDueCred)) as DOctotal, " &
                     " 0 as SysTotal,(sum(SYSDeb)- sum(SYSCred)) as SCTotal, " &
@@ -229,10 +229,24 @@ Partial Public Class OBJSCORE_SQL
                     vSQL = vSQL & " AND OCRD.Lictradnum = '" & rut & "'"
                 End If
                 If condicion <> "" Then
-                    vSQL = vSQL & condicion
+                    vSQL = vSQL & " AND " & condicion
                 End If
                 vSQL = vSQL & " GROUP BY OCRD.Lictradnum, CardName HAVING (sum(Debit)- sum(Credit)) <> 0"
             Case "ARR2"
+                vSQL = "Select 'AR'as Modulo,'aSaldo' as Tipo,0 as IntrnMatch,0 as TransType,0 as TransID,0 as Docnum,0 as createdby, '  ' as FolioPref,0 as FolioNum, " & al & " as Taxdate, {d'2000-01-01'} as DocDUeDate,0 as dias_Pago, " &
+                    " 0 as dias_doc,'' as Edad, Max(Shortname) as CardCode, Cardname as CardName, 0 as GroupCode,'' as GroupName,'Saldo Inicial' as memo, " &
+                    " (sum(Debit)- sum(Credit)) as MontoDoc, (sum(BalDueDeb)- sum(BalDueCred)) as DOctotal, " &
+                    " 0 as SysTotal,(sum(SYSDeb)- sum(SYSCred)) as SCTotal, " &
+                    " (sum(FCDebit)- sum(FCCredit)) as FCTotal, " &
+                    " '' as DocCur,'' as MainCurncy,'' as SysCurrncy,0 as Docrate,FormatCode, " &
+                    " Acctname as AcctName, " & al & " as Refdate, OCRD.Lictradnum as Lictradnum, 0 as FCTotal_ME " &
+                    " FROM JDT1 " &
+                    " INNER JOIN OACT " &
+                    " LEFT JOIN (SELECT U_BPLId, U_BPLUsr FROM [@ZBPL1]) ZB1 ON (CASE WHEN ISNULL(ZB1.U_BPLId,(-1)) = (-1) THEN (-1) ELSE OACT.BPLId END) = ISNULL(ZB1.U_BPLId,(-1))" &
+                    " JOIN (SELECT U_BPLUsr FROM [@ZBPL2]) ZB2 ON ZB1.U_BPLUsr = ZB2.U_BPLUsr " &
+                    " ON Account = AcctCode " &
+                    " INNER JOIN OCRD ON ShortName = CardCode AND CardType = 'C' AND LocmanTran = 'Y' " &
+                    " WHERE CardType = 'C' AND " & IIf(Criterio = "D", "Taxdate", "RefDate") & " < " & al
 
                 If rut <> "" Then
                     vSQL = vSQL & " AND OCRD.Lictradnum = '" & rut & "'"
@@ -313,8 +327,9 @@ Partial Public Class OBJSCORE_SQL
                 If rut <> "" Then
                     vSQL = vSQL & ") AND ( Lictradnum = '" & rut & "'"
                 End If
+                vSQL = vSQL & " )"
                 If condicion <> "" Then
-                    vSQL = vSQL & ") " & condicion
+                    vSQL = vSQL & condicion
                 End If
 
             Case "ARR2"
@@ -324,6 +339,7 @@ Partial Public Class OBJSCORE_SQL
                 If condicion <> "" Then
                     vSQL = vSQL & ") AND ( " & condicion
                 End If
+                vSQL = vSQL & " )"
         End Select
 
         Dim oRecordSet As New DataTable
