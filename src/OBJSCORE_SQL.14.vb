@@ -92,7 +92,7 @@ Partial Public Class OBJSCORE_SQL
             App.MessageBox(ex.Message)
         End Try
 
-        LiberarObjetos(crear_vista_1)
+        LiberarObjetos(oRss)
 
     End Function
 
@@ -157,6 +157,7 @@ Partial Public Class OBJSCORE_SQL
             Return 1
         Catch ex As Exception
             MessageBox.Show(ex.Message & " InsertZIPC")
+            LiberarObjetos(oRss)
         End Try
 
     End Function
@@ -224,7 +225,7 @@ Partial Public Class OBJSCORE_SQL
         Dim iname As String = idnumero
 
         If Len(FolioPref) > 2 Then
-            FolioPref = FolioPref.Substring(0, 1)
+            FolioPref = FolioPref.Substring(0, 2)
         End If
 
         Dim sSql As String
@@ -378,6 +379,14 @@ Partial Public Class OBJSCORE_SQL
             rs = DoQueryResultDT(strSQL)
         Catch ex As Exception
             MessageBox.Show(ex.Message & " GetConfig")
+        End Try
+        oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
+        Try
+            oRss.DoQuery("EXEC SP_PROCEDIMIENTO_SQL 'drop table #T1'")
+            oRss.DoQuery("EXEC SP_PROCEDIMIENTO_SQL 'drop table #T2'")
+        Catch ex As Exception
+        Finally
+            LiberarObjetos(oRss)
         End Try
 
         Return rs
