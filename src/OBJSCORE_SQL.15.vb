@@ -49,16 +49,23 @@ Partial Public Class OBJSCORE_SQL
         End If
         ACTUALIZAR_TABLA_BRANCH()
         oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-        oRss.DoQuery(sqlstr)
-        res = 1
-        Consultas.LiberarObjetos(oRss)
+        Try
+            oRss.DoQuery(sqlstr)
+            res = 1
+        Finally
+            Consultas.LiberarObjetos(oRss)
+        End Try
         Return res
+    End Function
+
+    Private Function NumSql(valor As Decimal) As String
+        Return valor.ToString(System.Globalization.CultureInfo.InvariantCulture)
     End Function
 
     Public Function InsertZHON(ano As Integer, rut As String, nombre As String, Bruto_01 As Decimal, Reten_01 As Decimal, Bruto_02 As Decimal, Reten_02 As Decimal, Bruto_03 As Decimal, Reten_03 As Decimal, Bruto_04 As Decimal, Reten_04 As Decimal, Bruto_05 As Decimal, Reten_05 As Decimal, Bruto_06 As Decimal, Reten_06 As Decimal, Bruto_07 As Decimal, Reten_07 As Decimal, Bruto_08 As Decimal, Reten_08 As Decimal, Bruto_09 As Decimal, Reten_09 As Decimal, Bruto_10 As Decimal, Reten_10 As Decimal, Bruto_11 As Decimal, Reten_11 As Decimal, Bruto_12 As Decimal, Reten_12 As Decimal, Bruto_Acum As Decimal, Reten_Acum As Decimal, certif As Integer) As Integer
         Dim sqlstr As String = "INSERT INTO [@ZHON1] " &
             "([Code],[Name],[U_ano],[U_rut],[U_Nombre],[U_Bruto_01],[U_Reten_01],[U_Bruto_02],[U_Reten_02],[U_Bruto_03],[U_Reten_03],[U_Bruto_04],[U_Reten_04],[U_Bruto_05],[U_Reten_05],[U_Bruto_06],[U_Reten_06],[U_Bruto_07],[U_Reten_07],[U_Bruto_08],[U_Reten_08],[U_Bruto_09],[U_Reten_09],[U_Bruto_10],[U_Reten_10],[U_Bruto_11],[U_Reten_11],[U_Bruto_12],[U_Reten_12],[U_Bruto_Ac],[U_Reten_Ac],[U_Certif]) " &
-            "VALUES (" & Format(ano, "0000") & Format(certif, "00000000") & ",'" & Format(ano, "0000") & "-" & Replace(Trim(rut), "'", "''") & "'," & ano & ",'" & Replace(Trim(rut), "'", "''") & "','" & Replace(Trim(nombre), "'", "''") & "'," & Bruto_01 & "," & Reten_01 & "," & Bruto_02 & "," & Reten_02 & "," & Bruto_03 & "," & Reten_03 & "," & Bruto_04 & "," & Reten_04 & "," & Bruto_05 & "," & Reten_05 & "," & Bruto_06 & "," & Reten_06 & "," & Bruto_07 & "," & Reten_07 & "," & Bruto_08 & "," & Reten_08 & "," & Bruto_09 & "," & Reten_09 & "," & Bruto_10 & "," & Reten_10 & "," & Bruto_11 & "," & Reten_11 & "," & Bruto_12 & "," & Reten_12 & "," & Bruto_Acum & "," & Reten_Acum & "," & certif & ")"
+            "VALUES (" & Format(ano, "0000") & Format(certif, "00000000") & ",'" & Format(ano, "0000") & "-" & Replace(Trim(rut), "'", "''") & "'," & ano & ",'" & Replace(Trim(rut), "'", "''") & "','" & Replace(Trim(nombre), "'", "''") & "'," & NumSql(Bruto_01) & "," & NumSql(Reten_01) & "," & NumSql(Bruto_02) & "," & NumSql(Reten_02) & "," & NumSql(Bruto_03) & "," & NumSql(Reten_03) & "," & NumSql(Bruto_04) & "," & NumSql(Reten_04) & "," & NumSql(Bruto_05) & "," & NumSql(Reten_05) & "," & NumSql(Bruto_06) & "," & NumSql(Reten_06) & "," & NumSql(Bruto_07) & "," & NumSql(Reten_07) & "," & NumSql(Bruto_08) & "," & NumSql(Reten_08) & "," & NumSql(Bruto_09) & "," & NumSql(Reten_09) & "," & NumSql(Bruto_10) & "," & NumSql(Reten_10) & "," & NumSql(Bruto_11) & "," & NumSql(Reten_11) & "," & NumSql(Bruto_12) & "," & NumSql(Reten_12) & "," & NumSql(Bruto_Acum) & "," & NumSql(Reten_Acum) & "," & certif & ")"
         Try
             oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             sqlstr = Replace(sqlstr, "'", "''")
@@ -75,8 +82,11 @@ Partial Public Class OBJSCORE_SQL
     Public Function DeleteZHON(Condicion As String) As Boolean
         Dim sqlstr As String = "Delete FROM [@ZHON1] where " & Condicion
         oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-        oRss.DoQuery(sqlstr)
-        Consultas.LiberarObjetos(oRss)
+        Try
+            oRss.DoQuery(sqlstr)
+        Finally
+            Consultas.LiberarObjetos(oRss)
+        End Try
         Return True
     End Function
     Public Function TruncarTabla(tabla As String) As Boolean
@@ -87,6 +97,7 @@ Partial Public Class OBJSCORE_SQL
             Consultas.LiberarObjetos(oRss)
             Return True
         Catch ex As Exception
+            Consultas.LiberarObjetos(oRss)
             Return False
         End Try
     End Function
@@ -128,11 +139,14 @@ Partial Public Class OBJSCORE_SQL
         Dim sqlstr As String = "Select * from dbo.OWHS WHERE WhsCode = '" & Replace(Bodega, "'", "''") & "'"
         Dim Descripcion As String = "** No Registrada **"
         oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-        oRss.DoQuery(sqlstr)
-        If oRss.RecordCount > 0 Then
-            Descripcion = oRss.Fields.Item("WhsName").Value
-        End If
-        Consultas.LiberarObjetos(oRss)
+        Try
+            oRss.DoQuery(sqlstr)
+            If oRss.RecordCount > 0 Then
+                Descripcion = oRss.Fields.Item("WhsName").Value
+            End If
+        Finally
+            Consultas.LiberarObjetos(oRss)
+        End Try
         Return Descripcion
     End Function
 
@@ -146,6 +160,7 @@ Partial Public Class OBJSCORE_SQL
             Consultas.LiberarObjetos(oRss)
             Return 1
         Catch ex As Exception
+            Consultas.LiberarObjetos(oRss)
             MessageBox.Show(ex.Message)
         End Try
     End Function
@@ -207,8 +222,11 @@ Partial Public Class OBJSCORE_SQL
         oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
         sqlstr = Replace(sqlstr, "'", "''")
         sqlstr = "EXEC SP_PROCEDIMIENTO_SQL '" & sqlstr & "'"
-        oRss.DoQuery(sqlstr)
-        Consultas.LiberarObjetos(oRss)
+        Try
+            oRss.DoQuery(sqlstr)
+        Finally
+            Consultas.LiberarObjetos(oRss)
+        End Try
         Return 1
     End Function
 
@@ -240,8 +258,11 @@ Partial Public Class OBJSCORE_SQL
         oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
         sqlstr = Replace(sqlstr, "'", "''")
         sqlstr = "EXEC SP_PROCEDIMIENTO_SQL '" & sqlstr & "'"
-        oRss.DoQuery(sqlstr)
-        Consultas.LiberarObjetos(oRss)
+        Try
+            oRss.DoQuery(sqlstr)
+        Finally
+            Consultas.LiberarObjetos(oRss)
+        End Try
         Return 1
     End Function
 
@@ -283,7 +304,9 @@ Partial Public Class OBJSCORE_SQL
             oRss.DoQuery(sqlstr)
             Consultas.LiberarObjetos(oRss)
         Catch ex As Exception
+            Consultas.LiberarObjetos(oRss)
             MessageBox.Show(ex.Message & "  UpdateTaxCodes")
+            Return 0
         End Try
         Return 1
     End Function
@@ -311,6 +334,7 @@ Partial Public Class OBJSCORE_SQL
             Consultas.LiberarObjetos(oRss)
             Return 1
         Catch ex As Exception
+            Consultas.LiberarObjetos(oRss)
             MessageBox.Show(ex.Message)
             Return 0
         End Try
