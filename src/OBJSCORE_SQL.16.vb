@@ -25,7 +25,7 @@ Partial Public Class OBJSCORE_SQL
                 End If
             Case "2" 'Facturas de Proveedores
                 If SoloSinDatos = True Then
-                    q = "SELECT 'Fact'  AS TIPO,O.Docnum AS DOCUM,O.Docentry,O.TaxDate AS FECHA,O.LicTradNum AS RUT,O.CardName AS DESCRIPCION,O.DocTotal AS TOTAL,O.FolioPref AS PREFIJO,O.FolioNum AS FOLIO,O.Indicator AS CLASIF,Z.Name AS CLA_DESC FROM 	OPCH O LEFT JOIN [@ZCLA1] Z ON O.Indicator = Z.Code WHERE (O.Indicator IS NULL  OR O.FolioPref IS NULL OR O.FolioNum IS NULL) and (O.Objtype = 18 and DocSubType = '--' ) and ((O.Vatsum = 0 AND O.WTSum = 0) OR (O.Vatsum <> 0 AND O.WTSum = 0) OR (O.Vatsum <> 0 AND O.WTSum <> 0)) AND O.Taxdate >= " & desde & " and O.Taxdate <= " & hasta & " ORDER BY O.Taxdate"
+                    q = "SELECT 'Fact'  AS TIPO,O.Docnum AS DOCUM,O.Docentry,O.TaxDate AS FECHA,O.LicTradNum AS RUT,O.CardName AS DESCRIPCION,O.DocTotal AS TOTAL,O.FolioPref AS PREFIJO,O.FolioNum AS FOLIO,O.Indicator AS CLASIF,Z.Name AS CLA_DESC FROM 	OPCH O LEFT JOIN [@ZCLA1] Z ON O.Indicator = Z.Code WHERE (O.Indicator IS NULL  OR O.FolioPref IS NULL OR O.FolioNum IS NULL) and (O.Objtype = 18 and DocSubType = '--' AND (O.Indicator <> '" & VInd_Ndeb & "' OR O.Indicator IS NULL)) and ((O.Vatsum = 0 AND O.WTSum = 0) OR (O.Vatsum <> 0 AND O.WTSum = 0) OR (O.Vatsum <> 0 AND O.WTSum <> 0)) AND O.Taxdate >= " & desde & " and O.Taxdate <= " & hasta & " ORDER BY O.Taxdate"
                 Else
                     q = "SELECT 'Fact'  AS TIPO,O.Docnum AS DOCUM,O.Docentry,O.TaxDate AS FECHA,O.LicTradNum AS RUT,O.CardName AS DESCRIPCION,O.DocTotal AS TOTAL,O.FolioPref AS PREFIJO,O.FolioNum AS FOLIO,O.Indicator AS CLASIF,Z.Name AS CLA_DESC FROM 	OPCH O LEFT JOIN [@ZCLA1] Z ON O.Indicator = Z.Code WHERE (O.Objtype = 18 and DocSubType = '--' AND (O.Indicator <> '" & VInd_Ndeb & "' OR O.Indicator IS NULL)) and  ((O.Vatsum = 0 AND O.WTSum = 0) OR (O.Vatsum <> 0 AND O.WTSum = 0) OR (O.Vatsum <> 0 AND O.WTSum <> 0)) AND O.TaxDate >= " & desde & " and O.TaxDate <= " & hasta & " ORDER BY O.Taxdate"
                 End If
@@ -100,6 +100,7 @@ Partial Public Class OBJSCORE_SQL
             Case "1", "3"
                 UpdateFoliosConBO = Resultado
         End Select
+        Consultas.LiberarObjetos(oDocument)
 
     End Function
 
@@ -135,6 +136,7 @@ Partial Public Class OBJSCORE_SQL
             End If
         Catch ex As Exception
             MessageBox.Show(ex.Message & " UpdateOpchFolioNum")
+            Consultas.LiberarObjetos(oRss)
         End Try
     End Function
 
@@ -217,13 +219,13 @@ Partial Public Class OBJSCORE_SQL
         Try
 
             DtADOC = DoQueryResultDT(q)
-            i = Update_ADO1_Log(Objtype, DocEntry, LogInstanc)
             i = 1
             If i > 0 Then
                 i = Update_ADO1_Log(Objtype, DocEntry, LogInstanc)
             End If
             Update_ADOC_log = i
         Catch exc As Exception
+            MessageBox.Show(exc.Message & " Update_ADOC_log")
             Update_ADOC_log = 0
         End Try
     End Function
