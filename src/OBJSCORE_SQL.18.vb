@@ -330,6 +330,7 @@ Partial Public Class OBJSCORE_SQL
             sqlstr = "EXEC SP_PROCEDIMIENTO_SQL '" & sqlstr & "'"
             oRss.DoQuery(sqlstr)
             LiberarObjetos(oRss)
+            Return 1
         Catch ex As Exception
             MessageBox.Show(ex.Message)
             LiberarObjetos(oRss)
@@ -370,7 +371,7 @@ Partial Public Class OBJSCORE_SQL
                 " LEFT OUTER JOIN dbo.[@ZCIN1] d ON c.ItemCode = d.U_ItemCode " & _
                 " where a.FechaCont <= " & Getfecha(fecha_corte.ToShortDateString()) & " AND b.U_InRev_fg = 'Y' " & _
                 " AND D.U_ITEMCODE IS NULL " & _
-                " GROUP BY a.Bodega, a.Articulo, c.ItemName, c.U_origin "
+                " GROUP BY a.Bodega, a.Articulo, c.ItemName, c.U_origin, c.U_Currency "
         Else
 
             sql = "SELECT a.Articulo, c.ItemName, CASE WHEN c.U_origin IS NULL OR c.U_origin = '' THEN 'N' ELSE c.U_origin END  AS origin, SUM(a.Cantidad) AS Saldo, AVG(Precio) AS Price, " &
@@ -381,7 +382,7 @@ Partial Public Class OBJSCORE_SQL
                 " LEFT OUTER JOIN dbo.[@ZCIN1] d ON c.ItemCode = d.U_ItemCode" &
                 " where a.FechaCont <= " & Getfecha(fecha_corte.ToShortDateString()) & " AND b.U_InRev_fg = 'Y' " &
                 " AND D.U_ITEMCODE IS NULL " &
-                " GROUP BY a.Articulo, c.ItemName, c.U_origin "
+                " GROUP BY a.Articulo, c.ItemName, c.U_origin, c.U_Currency "
         End If
 
         Dim dt As New DataTable
