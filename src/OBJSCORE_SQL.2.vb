@@ -288,11 +288,11 @@ Partial Public Class OBJSCORE_SQL
                 Case Else
                     varfecha = DateSerial(fecha.Substring(6, 4), fecha.Substring(3, 2), fecha.Substring(0, 2))
             End Select
+            'previa
+            varfecha = varfecha.AddDays(-1)
         Catch ex As Exception
             App.MessageBox("Problemas con la configuración Regional..puede causar problemas en proceso en ejecución", 1, "Ok", "", "")
         End Try
-        'previa
-        varfecha = varfecha.AddDays(-1)
 
         Dim esquema_ano, esquema_mes, esquema_dia As String
         Dim esquema_fecha As String
