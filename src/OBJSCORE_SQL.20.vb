@@ -308,7 +308,7 @@ Partial Public Class OBJSCORE_SQL
         If Eventos.Branch <> "-1" Then
             ' str2 has no WHERE of its own, so this filter supplies it. InvntItem = 'Y' applies
             ' with or without a branch.
-            str_Filtro_Branch = " WHERE (D.BPLid = " + Eventos.Branch + " ) AND  InvntItem = 'Y' "
+            str_Filtro_Branch = " WHERE InvntItem = 'Y' AND EXISTS (SELECT 1 FROM OITW W2 INNER JOIN OWHS D2 ON W2.WhsCode = D2.WhsCode WHERE W2.ItemCode = OITM.ItemCode AND D2.BPLid = " + Eventos.Branch + " ) "
         Else
             str_Filtro_Branch = " WHERE InvntItem = 'Y' "
         End If
@@ -570,6 +570,8 @@ Partial Public Class OBJSCORE_SQL
 
         If codigo = "" And Bodega = "" Then
             str = str + " WHERE U_Year = " + ano.ToString + " "
+        ElseIf codigo = "" Then
+            str = str + " WHERE U_Year = " + ano.ToString + " And U_Wh = '" + Bodega + "' "
         ElseIf Bodega = "" Then
             str = str + " WHERE U_ItemCode = '" + codigo + "'" _
              + " And U_Year = " + ano.ToString + "  "
