@@ -180,6 +180,7 @@ Partial Public Class OBJSCORE_SQL
             Catch ex As Exception
                 System.Windows.Forms.MessageBox.Show(ex.Message & " ActualizaCosto_OITW_OINM_IFRS")
                 Consultas.LiberarObjetos(oRss)
+                Return 0
             End Try
 
             Consultas.LiberarObjetos(oRss)
@@ -235,6 +236,7 @@ Partial Public Class OBJSCORE_SQL
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show(ex.Message & " update_status_i")
             Consultas.LiberarObjetos(oRss)
+            Return 0
         End Try
         Return 1
     End Function
@@ -257,6 +259,7 @@ Partial Public Class OBJSCORE_SQL
             sql = Replace(sql, "'", "''")
             sql = "EXEC SP_PROCEDIMIENTO_SQL '" & sql & "'"
             oRss.DoQuery(sql)
+            update_status_graba_i = 1
 
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show(ex.Message & " update_status_graba_i")
@@ -408,7 +411,7 @@ Partial Public Class OBJSCORE_SQL
                 & " e.Price AS bodega_costo, d.Price AS company_costo, a.wareHouse " _
                 & " FROM    dbo.WOR1 a" _
                 & " INNER JOIN dbo.OWOR b ON a.DocEntry = b.DocEntry" _
-                & " INNER JOIN dbo.IGE1 c ON b.DocNum = c.BaseEntry AND a.ItemCode = c.ItemCode AND a.LineNum = c.BaseLine" _
+                & " INNER JOIN dbo.IGE1 c ON b.DocEntry = c.BaseEntry AND a.ItemCode = c.ItemCode AND a.LineNum = c.BaseLine" _
                 & " INNER JOIN dbo.SaldosXCompañia d ON a.ItemCode = d.Articulo" _
                 & " INNER JOIN  dbo.SaldosXBodega e ON a.ItemCode = e.Articulo AND a.wareHouse = e.Bodega" _
                 & " WHERE   (b.DocEntry = " & docum & ") AND (d.origin = 'L') AND a.ItemCode = '" & Replace(codigo, "'", "''") & "' "
@@ -436,7 +439,7 @@ Partial Public Class OBJSCORE_SQL
         strcode = Microsoft.VisualBasic.Right("00000000" & codigo2, 8)
         Try
 
-            sql3 = "Select isnull(max(code),0) FROM [@ZCIN1]"
+            sql3 = "Select isnull(max(code),0) AS Code FROM [@ZCIN1]"
             oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
 
             oRss.DoQuery(sql3)
