@@ -58,8 +58,9 @@ Partial Public Class OBJSCORE_SQL
 
         Catch ex As Exception
             error_code2 = "Error en código2 : "
-            MessageBox.Show(error_code2)
+            MessageBox.Show(error_code2 & ex.Message)
         End Try
+        LiberarObjetos(oRss)
         Return Lv_maxcode
     End Function
     Public Function Act_fecha_N_I(ByVal ano As Integer, ByVal str_fecha As String, ByVal moneda_local As String) As Long
@@ -80,12 +81,13 @@ Partial Public Class OBJSCORE_SQL
             Lv_cadena = Replace(Lv_cadena, "'", "''")
             Lv_cadena = "EXEC SP_PROCEDIMIENTO_SQL '" & Lv_cadena & "'"
             oRss.DoQuery(Lv_cadena)
+            Lv_maxcode = 1
 
         Catch ex As Exception
             MessageBox.Show(ex.Message & "  Get_count_ZCIN1")
         End Try
         LiberarObjetos(oRss)
-        Return 1
+        Return Lv_maxcode
     End Function
 
     Public Function DeleteZCIN1(ByVal codigo As String, ByVal bodega As String, ByVal ano As Integer) As Integer
@@ -194,13 +196,14 @@ Partial Public Class OBJSCORE_SQL
             Lv_cadena = Replace(Lv_cadena, "'", "''")
             Lv_cadena = "EXEC SP_PROCEDIMIENTO_SQL '" & Lv_cadena & "'"
             oRss.DoQuery(Lv_cadena)
+            UpdateZCIN1 = 1
 
         Catch ex As Exception
             MessageBox.Show(ex.Message & "   UpdateZCIN1 ")
 
         End Try
         LiberarObjetos(oRss)
-        Return 1
+        Return UpdateZCIN1
     End Function
     Public Function UpdateZCIN1_MP(ByVal ano As Integer, _
                                 ByVal mes As Integer, _
@@ -394,7 +397,7 @@ Partial Public Class OBJSCORE_SQL
             UpdateZCIN1_COM = 0
         End Try
         LiberarObjetos(oRss)
-        Return 1
+        Return UpdateZCIN1_COM
     End Function
 
     Public Function GetBodegactcorr(ByVal item As String) As String
