@@ -88,9 +88,11 @@ Partial Public Class OBJSCORE_SQL
                 out = " "
             End If
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message + "   GetCuenta_Nombre ")
             out = ""
         End Try
+
+        Consultas.LiberarObjetos(oRss)
 
         Return out
 
@@ -250,6 +252,8 @@ Partial Public Class OBJSCORE_SQL
 
         Catch ex As Exception
             MessageBox.Show(ex.Message)
+        Finally
+            Consultas.LiberarObjetos(oRss)
         End Try
 
     End Function
