@@ -300,6 +300,8 @@ Partial Public Class OBJSCORE_SQL
                             Dx = result
                         Case 4
                             Fx = result
+                        Case Else
+                            X1 = X1 & ") + sum(" & result
                     End Select
                 Next
                 ods.Clear()
@@ -309,12 +311,14 @@ Partial Public Class OBJSCORE_SQL
                 If Dx <> "" Then Cuentas = Cuentas & ") + sum(" & Dx
                 If Ex <> "" Then Cuentas = Cuentas & ") + sum(" & Ex
                 If Fx <> "" Then Cuentas = Cuentas & ") + sum(" & Fx
+                If X1 <> "" Then Cuentas = Cuentas & X1
                 Cuentas = Cuentas & ")) AS IVA"
             Else
                 result = ""
             End If
         End If
 
+        If Cuentas = "" Then Cuentas = " SUM(0) AS IVA"
         Cuentas = "SELECT " & Cuentas & " FROM LIBRO_COMPRAS WHERE FECHACON BETWEEN " & desde & "  AND " & hasta & " AND FECHA < " & FECHA & " and (CLASIF <> '" & NoAg & "' or CLASIF IS NULL) "
 
         Try
@@ -371,6 +375,8 @@ Partial Public Class OBJSCORE_SQL
                             Dx = result
                         Case 4
                             Fx = result
+                        Case Else
+                            X1 = X1 & ") + sum(" & result
                     End Select
                 Next
                 ods.Clear()
@@ -380,12 +386,14 @@ Partial Public Class OBJSCORE_SQL
                 If Dx <> "" Then Cuentas = Cuentas & ") + sum(" & Dx
                 If Ex <> "" Then Cuentas = Cuentas & ") + sum(" & Ex
                 If Fx <> "" Then Cuentas = Cuentas & ") + sum(" & Fx
+                If X1 <> "" Then Cuentas = Cuentas & X1
                 Cuentas = Cuentas & "))AS IVA"
             Else
                 result = ""
             End If
         End If
 
+        If Cuentas = "" Then Cuentas = " SUM(0) AS IVA"
         Cuentas = "SELECT " & Cuentas & " FROM LIBRO_COMPRAS WHERE FECHA BETWEEN " & desde & "  AND " & hasta & " AND FECHACON > " & FECHA & " and (CLASIF <> '" & NoAg & "' or CLASIF IS NULL)"
 
         Try
