@@ -46,7 +46,10 @@ Partial Public Class Eventos
             ofrmLib = App.Forms.Item("frmclamnt")
         Catch ex As Exception
             App.MessageBox("No se pudo Cargar Formulario" & vbCrLf & vbCrLf & ex.Message, 1, "Ok", "", "")
-            App.Forms.Item("frmclamnt").Close()
+            Try
+                App.Forms.Item("frmclamnt").Close()
+            Catch
+            End Try
             Return
         End Try
         'RESCATA VECTOR DESTINOS
@@ -291,7 +294,10 @@ Partial Public Class Eventos
             ofrmLib = App.Forms.Item("frmfolmnt")
         Catch ex As Exception
             App.MessageBox("No se pudo Cargar Formulario" & vbCrLf & vbCrLf & ex.Message, 1, "Ok", "", "")
-            App.Forms.Item("frmfolmnt").Close()
+            Try
+                App.Forms.Item("frmfolmnt").Close()
+            Catch
+            End Try
             Return
         End Try
         'RESCATA VECTOR DESTINOS
