@@ -140,7 +140,10 @@ Partial Public Class Eventos
             frm = App.Forms.Item("frmbodmnt")
         Catch ex As Exception
             App.MessageBox("No se pudo Cargar Formulario" & vbNewLine & vbNewLine & ex.Message, 1, "Ok")
-            App.Forms.Item("frmbodmnt").Close()
+            Try
+                App.Forms.Item("frmbodmnt").Close()
+            Catch
+            End Try
             Exit Sub
         End Try
 
