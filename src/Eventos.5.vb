@@ -67,10 +67,13 @@ Partial Public Class Eventos
             Actualizo = False
             Carga_IPC()
             ' Relies on Carga_IPC having opened a form with UID "frmIPCmnt". Forms.Item throws if
-            ' it is not open, and nothing here catches that.
-            Dim oForm As SAPbouiCOM.Form = App.Forms.Item("frmIPCmnt")
-            Dim opcion As SAPbouiCOM.Item = oForm.Items.Item("txtano")
-            opcion.Click(SAPbouiCOM.BoCellClickType.ct_Regular)
+            ' it is not open, and then nothing more is done.
+            Try
+                Dim oForm As SAPbouiCOM.Form = App.Forms.Item("frmIPCmnt")
+                Dim opcion As SAPbouiCOM.Item = oForm.Items.Item("txtano")
+                opcion.Click(SAPbouiCOM.BoCellClickType.ct_Regular)
+            Catch
+            End Try
         ElseIf pVal.MenuUID = "frmlibCOM" And pVal.BeforeAction = False Then 'Libro de Compras y Ventas 
             ' Tipo is set before the configuration check, so it changes even when the book does
             ' not open.
