@@ -71,7 +71,10 @@ Partial Public Class Eventos
             oForm = App.Forms.Item("frmtaxmnt")
         Catch s_e As System.Exception
             App.MessageBox("No se pudo Cargar Formulario" + vbNewLine + vbNewLine + s_e.Message, 1, "Ok", "", "")
-            App.Forms.Item("frmtaxmnt").Close()
+            Try
+                App.Forms.Item("frmtaxmnt").Close()
+            Catch
+            End Try
             Exit Sub
         End Try
 
