@@ -25,7 +25,12 @@ Partial Public Class Eventos
         If txtsigcert.String = "" Then
             txtsigcert.String = "1"
         End If
-        codigo = txtsigcert.String
+        Try
+            codigo = txtsigcert.String
+        Catch ex As InvalidCastException
+            App.MessageBox("Siguiente N° Certificado no válido", , "Ok")
+            Return -1
+        End Try
 
 
         Dim txtExe As SAPbouiCOM.EditText = oform.Items.Item("txtivaexe").Specific
