@@ -311,7 +311,7 @@ Partial Public Class Eventos
 
             Catch ex As Exception
                 App.MessageBox("No se pudo Cargar Formulario", 1, "Ok", "", "")
-                App.Forms.Item("frmsrch").Close()
+                If frm IsNot Nothing Then frm.Close()
             End Try
         End If '  ----- Fin de la creacion del formulario
 
