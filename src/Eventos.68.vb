@@ -493,7 +493,7 @@ Partial Public Class Eventos
             ctssituac.ValidValues.Add("1", "1: Sin Compras en el Periodo")
             ctssituac.ValidValues.Add("2", "2: Compras en 1er Semestre")
             ctssituac.ValidValues.Add("3", "3: Compras en Segundo Semestre")
-            ctssituac.Select("1", SAPbouiCOM.BoSearchKey.psk_Index)
+            ctssituac.Select("1", SAPbouiCOM.BoSearchKey.psk_ByValue)
 
             ' From here the items belong to pane 3, the domestic purchase tab, and mirror the
             ' layout of pane 2.
@@ -685,7 +685,7 @@ Partial Public Class Eventos
             ctssitnac.ValidValues.Add("1", "1: Sin Compras en el Periodo")
             ctssitnac.ValidValues.Add("2", "2: Compras en 1er Semestre")
             ctssitnac.ValidValues.Add("3", "3: Compras en Segundo Semestre")
-            ctssitnac.Select("1", SAPbouiCOM.BoSearchKey.psk_Index)
+            ctssitnac.Select("1", SAPbouiCOM.BoSearchKey.psk_ByValue)
 
             Dim Dt_carlis As New DataTable
             Dim stSQL As String
@@ -760,7 +760,7 @@ Partial Public Class Eventos
             ' Any failure after the layout loaded shows the error text and closes the partly built
             ' form.
             App.MessageBox("No se pudo Cargar Formulario" & vbNewLine & vbNewLine & ex.Message, 1, "Ok", "", "")
-            App.Forms.Item("frmmntcor").Close()
+            If Forma IsNot Nothing Then Forma.Close()
             Exit Sub
         End Try
 
