@@ -67,10 +67,9 @@ Partial Public Class Eventos
         Dim nglosa As String
         Dim bNoPres As Boolean
 
-        ' Hour, minute, second and millisecond are joined without padding; for example 9:05:07.042
-        ' gives "95742". The same string is rebuilt into the path at the end, so both places must
-        ' build it the same way.
-        lstr_hour_ini = CStr(Date.Now.Hour & Date.Now.Minute & Date.Now.Second & Date.Now.Millisecond)
+        ' Date and time are joined zero-padded; for example 5 March 2026 at 9:05:07.042 gives
+        ' "20260305090507042". The same string is used in the path at the end.
+        lstr_hour_ini = Date.Now.ToString("yyyyMMddHHmmssfff")
 
         Try
             ' False overwrites any existing file of that name. If the log cannot be created, the
