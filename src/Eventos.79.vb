@@ -53,7 +53,7 @@ Partial Public Class Eventos
             End If
         Catch ex As Exception
             App.MessageBox("No se pudo Cargar Formulario" & vbCrLf & vbCrLf & ex.Message, 1, "Ok", "", "")
-            App.Forms.Item("frmlstcbe").Close()
+            If frml IsNot Nothing Then frml.Close()
             Exit Sub
         End Try
 
