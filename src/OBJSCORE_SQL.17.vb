@@ -38,6 +38,7 @@ Partial Public Class OBJSCORE_SQL
             If ntotal_registros = 0 Then Exit Sub
 
             Try
+                diCnn.StartTransaction()
                 str = "Delete from [@znul1]"
                 oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
                 oRss.DoQuery(str)
@@ -53,6 +54,7 @@ Partial Public Class OBJSCORE_SQL
                 str = "EXEC SP_PROCEDIMIENTO_SQL '" & str & "'"
                 oRss.DoQuery(str)
                 LiberarObjetos(oRss)
+                diCnn.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_Commit)
 
                 oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
                 str = "Drop table #t1"
@@ -61,6 +63,9 @@ Partial Public Class OBJSCORE_SQL
                 LiberarObjetos(oRss)
 
             Catch ex As Exception
+                If diCnn.InTransaction Then
+                    diCnn.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_RollBack)
+                End If
                 LiberarObjetos(oRss)
             End Try
         End If
@@ -73,7 +78,7 @@ Partial Public Class OBJSCORE_SQL
         Dim dt_return As New System.Data.DataTable
         tipo = Replace(tipo, "'", "''")
         If tipo = "" And numero = 0 And docum = 0 And desde = "" And hasta = "" And fecha = "" Then
-            strSQL = "Select * from dbo." + Chr(91) + "@ZNUL1" + Chr(93) + " "
+            strSQL = "Select * from dbo." + Chr(91) + "@ZNUL1" + Chr(93) + " WHERE 1 = 1 "
         End If
 
         If tipo <> "" And numero = 0 And docum = 0 And desde = "" And hasta = "" And fecha = "" Then
@@ -86,6 +91,15 @@ Partial Public Class OBJSCORE_SQL
 
         If tipo <> "" And numero = 0 And docum = 0 And desde <> "" And hasta = "" And fecha = "" Then
             strSQL = "Select * from dbo." + Chr(91) + "@ZNUL1" + Chr(93) + " WHERE U_TIPO = '" + tipo + "' and U_FECHA >= " + desde
+        End If
+        If strSQL = "" Then
+            strSQL = "Select * from dbo." + Chr(91) + "@ZNUL1" + Chr(93) + " WHERE 1 = 1 "
+            If tipo <> "" Then strSQL = strSQL & " and U_TIPO = '" + tipo + "'"
+            If docum <> 0 Then strSQL = strSQL & " and U_DOCUM = '" & docum & "'"
+            If numero <> 0 Then strSQL = strSQL & " and U_NUMERO = '" & numero & "'"
+            If desde <> "" Then strSQL = strSQL & " and U_FECHA >= " + desde
+            If hasta <> "" Then strSQL = strSQL & " and U_FECHA <= " + hasta
+            If fecha <> "" Then strSQL = strSQL & " and U_FECHA = " + fecha
         End If
 
         If strorigen = "C" Then
@@ -312,7 +326,7 @@ Partial Public Class OBJSCORE_SQL
             End Select
         End If
 
-        If OrderBy <> "" Then S_Cadena_Consulta = S_Cadena_Consulta + " Order By " + buscapor
+        If OrderBy <> "" Then S_Cadena_Consulta = S_Cadena_Consulta + " Order By " + OrderBy
 
         Try
             dt_result = DoQueryResultDT(S_Cadena_Consulta)
@@ -387,6 +401,7 @@ Partial Public Class OBJSCORE_SQL
             strbodega = oRss.Fields.Item("WhsName").Value
             LiberarObjetos(oRss)
         Catch ex As Exception
+            LiberarObjetos(oRss)
             strbodega = ""
         End Try
         Return strbodega
@@ -403,6 +418,7 @@ Partial Public Class OBJSCORE_SQL
             strgrupo = oRss.Fields.Item("ItmsGrpNam").Value
             LiberarObjetos(oRss)
         Catch ex As Exception
+            LiberarObjetos(oRss)
             strgrupo = ""
         End Try
         Return strgrupo
@@ -419,6 +435,7 @@ Partial Public Class OBJSCORE_SQL
             country = oRss.Fields.Item("Country").Value
             LiberarObjetos(oRss)
         Catch ex As Exception
+            LiberarObjetos(oRss)
             country = ""
         End Try
         Return country
