@@ -378,9 +378,9 @@ Partial Class OBJSCORE_SQL
             ' are cancelled landed costs.
             SQL = "select (isnull(e.NumInBuy,0)) as factor, (isnull(a.OpenQty,0)) as Qty, (isnull(a.Quantity,0)) as Qty_ped, a.ItemCode, (isnull(a.LineTotal,0)) as tot_fact, " & _
                   "(ISNULL(b.LineTotal,0)) as tot_recep, (ISNULL(c.LineTotal,0)) as tot_imp  from PCH1 a " & _
-                  " Inner JOIN Pdn1 b on a.BaseRef = b.DocEntry  " & _
+                  " Inner JOIN Pdn1 b on a.BaseEntry = b.DocEntry  " & _
                   "AND a.ItemCode = b.ItemCode " & _
-                  " Inner Join Ipf1 c on a.BaseRef = c.BaseEntry  " & _
+                  " Inner Join Ipf1 c on a.BaseEntry = c.BaseEntry  " & _
                   "AND a.ItemCode = c.ItemCode  " & _
                   "Inner Join OPCH d  on a.DocEntry = d.DocEntry  " & _
                   "INNER JOIN OITM e ON a.ItemCode = e.ItemCode  " & _
