@@ -154,6 +154,9 @@ Partial Public Class OBJSCORE_SQL
             condicion1 = condicion1 & ") AND "
         End If
 
+        If str_valor1 = "" Then
+            str_concat = str_concat & "  ((0"
+        End If
         str_concat = str_concat & ") "
         If DosDecimales = False Then
             str_concat = str_concat & "),0) AS IVA_Ventas, CONVERT(DECIMAL(18,0),0) as IVA_Compras"
@@ -297,6 +300,9 @@ Partial Public Class OBJSCORE_SQL
             str_concat3 = str_concat3 & ") + sum(" & str_valor6
             condicion1 = condicion1 & " OR " & str_valor6 & " <> 0 "
         End If
+        If str_valor1 = "" Then
+            str_concat3 = str_concat3 & "  ((0"
+        End If
         str_concat3 = str_concat3 & ") "
         If condicion1 <> "" Then
             condicion1 = condicion1 & ") AND "
@@ -348,7 +354,7 @@ Partial Public Class OBJSCORE_SQL
         If DosDecimales = False Then
             str_concat4 = str_concat4 & ")) * -1) AS CreditoCompras"
         Else
-            str_concat4 = str_concat4 & ") * -1) AS CreditoCompras"
+            str_concat4 = str_concat4 & ")) * -1) AS CreditoCompras"
         End If
         If condicion1 <> "" Then
             condicion1 = condicion1 & ") AND"
@@ -397,6 +403,15 @@ Partial Public Class OBJSCORE_SQL
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
+        LiberarObjetos(oRss)
+        Try
+            oRss = DirectCast(Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset), SAPbobsCOM.Recordset)
+            oRss.DoQuery("EXEC SP_PROCEDIMIENTO_SQL ' DROP TABLE #T1 '")
+            LiberarObjetos(oRss)
+        Catch
+            LiberarObjetos(oRss)
+        End Try
+        Return New System.Data.DataTable
     End Function
 
     Public Function GetTaxCodes_F3323(ByVal condicion As String) As System.Data.DataTable
