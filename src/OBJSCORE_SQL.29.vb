@@ -27,6 +27,7 @@ Partial Public Class OBJSCORE_SQL
                 tabla = CreaColumnas(oRss)
             End If
         Catch ex As Exception
+            Consultas.LiberarObjetos(oRss)
             MessageBox.Show(ex.ToString)
             Return Nothing
         End Try
@@ -302,6 +303,7 @@ Partial Public Class OBJSCORE_SQL
             Consultas.LiberarObjetos(oRss)
         Catch ex As Exception
             MessageBox.Show(ex.Message + "  CodigoTasaOtrosImpuestos3328")
+            Consultas.LiberarObjetos(oRss)
             Return
         End Try
 
