@@ -96,6 +96,7 @@ Partial Public Class OBJSCORE_SQL
             resultado = oRss.Fields.Item("Numero").Value
             Consultas.LiberarObjetos(oRss)
         Catch ex As Exception
+            Consultas.LiberarObjetos(oRss)
             Return 0
         End Try
         Return resultado
@@ -372,11 +373,11 @@ Partial Public Class OBJSCORE_SQL
         str = ""
 
 
-        Dim str1 As String = "Select  RIGHT('000000000' + replace(rut,'.',space(0)),12) as rut, COUNT(*) as DocVentas,0 as DocCompras, CONVERT(DECIMAL(18,0),ROUND(sum(" & strdocVent & ""
+        Dim str1 As String = "Select  RIGHT('000000000' + replace(rut,'.',space(0)),12) as rut, COUNT(*) as DocVentas,0 as DocCompras, CONVERT(DECIMAL(18," & If(Enteros, "2", "0") & "),ROUND(sum(" & strdocVent & ""
         If Enteros = False Then
             str1 = str1 & "),0)) AS IVA_Ventas, CONVERT(DECIMAL(18,0),0) as IVA_Compras"
         Else
-            str1 = str1 & "),2)) AS IVA_Ventas, CONVERT(DECIMAL(18,0),0) as IVA_Compras"
+            str1 = str1 & "),2)) AS IVA_Ventas, CONVERT(DECIMAL(18,2),0) as IVA_Compras"
         End If
 
         If strDocVentRet <> "" Then
@@ -391,7 +392,7 @@ Partial Public Class OBJSCORE_SQL
             str1 = str1 & ",CONVERT(DECIMAL(18,0),0) AS retencion_Compras"
         End If
 
-        str1 = str1 & ",CONVERT(DECIMAL(18,0),0) AS CreditoVentas,CONVERT(DECIMAL(18,0),0) As DocCreditoVtas,CONVERT(DECIMAL(18,0),0) as CreditoCompras,CONVERT(DECIMAL(18,0),0) As DocCreditoCompras  INTO #T1 FROM LIBRO_VENTAS  WHERE "
+        str1 = str1 & ",CONVERT(DECIMAL(18," & If(Enteros, "2", "0") & "),0) AS CreditoVentas,CONVERT(DECIMAL(18,0),0) As DocCreditoVtas,CONVERT(DECIMAL(18," & If(Enteros, "2", "0") & "),0) as CreditoCompras,CONVERT(DECIMAL(18,0),0) As DocCreditoCompras  INTO #T1 FROM LIBRO_VENTAS  WHERE "
         If tipofecha = "E" Then
             str1 = str1 & " IVA <> 0 AND FECHA between " & desde & " and " & hasta & " and FOLIO IS NOT NULL  " & _
                        " AND (CLASIF IS NULL OR CLASIF <> '" & Indicador_vacio & "' ) AND (Tipo <> '2' AND TIPO <> '6' AND TIPO <> '7') "
@@ -504,6 +505,7 @@ Partial Public Class OBJSCORE_SQL
         Catch ex As Exception
             MessageBox.Show(ex.Message)
             Consultas.LiberarObjetos(oRss)
+            Return New System.Data.DataTable
 
         End Try
 
