@@ -430,7 +430,7 @@ Partial Public Class OBJSCORE_SQL
 
         If oTaxCodes.Rows.Count = 0 Then
             MessageBox.Show("No Existe Codigo Asignado para Ventas", "En ZTAX", MessageBoxButtons.OK, MessageBoxIcon.Information)
-            Exit Function
+            Return rs_boletas
         End If
 
         Call ACTUALIZAR_TABLA_BRANCH()
