@@ -329,6 +329,7 @@ Partial Public Class OBJSCORE_SQL
             Catch ex As Exception
                 App.MessageBox("Error al crear vista " & View_LV & "")
                 Consultas.LiberarObjetos(oRss)
+                Return DT_ventas
             End Try
 
             Try
@@ -351,9 +352,9 @@ Partial Public Class OBJSCORE_SQL
                 Consulta_vista = "DROP VIEW  " & View_LV
                 Consulta = "EXEC SP_PROCEDIMIENTO_SQL '" & Consulta_vista & "'"
                 oRss.DoQuery(Consulta)
-                oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
+                Consultas.LiberarObjetos(oRss)
             Catch ex As Exception
-                oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
+                Consultas.LiberarObjetos(oRss)
             End Try
 
         End If
