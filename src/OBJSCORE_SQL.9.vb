@@ -112,6 +112,7 @@ Partial Public Class OBJSCORE_SQL
 
             Return dataset_sap
         Catch ex As Exception
+            LiberarObjetos(oRss)
             MessageBox.Show(ex.Message)
         Finally
 
@@ -199,6 +200,7 @@ Partial Public Class OBJSCORE_SQL
 
             Return dataset_sap
         Catch ex As Exception
+            LiberarObjetos(oRss)
             MessageBox.Show(ex.Message)
         Finally
 
@@ -300,8 +302,11 @@ Partial Public Class OBJSCORE_SQL
 
         ACTUALIZAR_TABLA_BRANCH()
         oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-        oRss.DoQuery(query_consolidado_diario)
-        LiberarObjetos(oRss)
+        Try
+            oRss.DoQuery(query_consolidado_diario)
+        Finally
+            LiberarObjetos(oRss)
+        End Try
 
         Try
             dataset_sap = DoQueryResultDT(query_consolidado_diario_imprimir)
