@@ -42,9 +42,9 @@ Partial Public Class OBJSREPORTS
 
             Dim txtSalida As Scripting.TextStream
             Try
-                ' Month and day are zero-padded but hour, minute and second are not; for example,
-                ' 3 March at 9:05:07 gives "0303957.CSV".
-                pArchivoFlujo = System.Windows.Forms.SystemInformation.UserName & "_" & ltipo & "_" & Strings.Right("0" & Now.Month, 2) & Strings.Right("0" & Now.Day, 2) & Now.Hour & Now.Minute & Now.Second & ".CSV"
+                ' Month, day, hour, minute and second are zero-padded; for example, 3 March at
+                ' 9:05:07 gives "0303090507.CSV".
+                pArchivoFlujo = System.Windows.Forms.SystemInformation.UserName & "_" & ltipo & "_" & Strings.Right("0" & Now.Month, 2) & Strings.Right("0" & Now.Day, 2) & Now.ToString("HHmmss") & ".CSV"
                 ' The folder is joined to the file name with no separator added, so the configured
                 ' path must end with a backslash, as the C:\ fallback does.
                 pPATHSALIDA = pPATHSALIDA & pArchivoFlujo
