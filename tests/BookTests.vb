@@ -119,6 +119,8 @@ Public Class BookTests
         Try
             Dim output = Fill("frmlibmay", "Libro Mayor", "set frmlibmay txtdesde 01/03/2026", "set frmlibmay txthasta 31/03/2026", "click frmlibmay cmdOK")
             Assert.Contains("DI> EXEC SBO_SP_LIBROMAYOR_LOCAL ' ',' ',{d'2026-03-01'},{d'2026-03-31'}", output)
+            ' Each drop of the temporary tables is sent once, as the statement the procedure runs.
+            Assert.DoesNotContain("SP_PROCEDIMIENTO_SQL 'EXEC", output)
             Assert.Contains("[message] Nada en el rango especificado", output)
         Finally
             T("close frmlibmay")
@@ -135,6 +137,7 @@ Public Class BookTests
             Dim output = T("set frmlibkar txtdesde 01/03/2026", "set frmlibkar txthasta 31/03/2026", "click frmlibkar cmdOK")
             Assert.Contains("{d'2026-03-01'} as FechaDoc, {d'2026-02-28'} as FechaCOnt", output)
             Assert.Contains("from Kardex WHERE fechacont < {d'2026-03-01'}", output)
+            Assert.Contains("'Saldo inicial al 2026-03-01' as Glosa", output)
             Assert.Contains("[message] Nada en el rango especificado", output)
         Finally
             T("close frmlibkar")
@@ -217,6 +220,10 @@ Public Class BookTests
             Dim output = T("click frmlibCXC cmdOK")
             Assert.Contains(statement, output)
             Assert.Contains("[message] Nada en el rango especificado", output)
+            If tipo = "CXR" Then
+                ' Without history the opening balances are grouped by account too, as the detail rows are.
+                Assert.Contains("GROUP BY FormatCode, CardName, OCRD.Lictradnum, AcctName", T("check frmlibCXC chkhis", "click frmlibCXC cmdOK"))
+            End If
         Finally
             T("close frmlibCXC")
             BookDesk.Regional(Nothing)

@@ -38,6 +38,12 @@ Public Class CorrectionTests
         Dim text = Log("Bit_LIB_", since)
         Assert.Contains("Año de Proceso : " & Ano, text)
         Assert.Contains("No Existen Saldos Contables cargados para el año, FALTA Cargar Saldos Contables.", text)
+        ' With no module ticked nothing is loaded: the form stays open and no end is announced.
+        Dim none = Open("frmlibCLB") & Run("check frmlibCLB chkgl", "check frmlibCLB chkapar", "check frmlibCLB chkim", "click frmlibCLB cmdOK", "")
+        Assert.Contains("[message] Debe Seleccionar al menos un módulo", none)
+        Assert.DoesNotContain("Finalizado", none)
+        Assert.DoesNotContain("[form] closed frmlibCLB", none)
+        Run("close frmlibCLB")
     End Sub
 
     <Fact>
