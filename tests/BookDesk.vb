@@ -88,6 +88,8 @@ Friend Module BookDesk
 
     ''' <summary>What a job's menu entry runs once its gate passed: Tipo, then the opener (Carga_Libro("DIA")).</summary>
     Public Function Behind(ByVal opener As String, ByVal tipo As String) As String
+        ' The last job's title mark turns on for a moment after it ends; it would write over the new form's title.
+        If Eventos.ProcessADOThread IsNot Nothing Then Eventos.ProcessADOThread.Join(5000)
         Return OnClient(Sub(target)
                             Eventos.Tipo = tipo
                             GetType(Eventos).GetMethod(opener, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, {tipo})
