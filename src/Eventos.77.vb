@@ -139,7 +139,6 @@ Partial Public Class Eventos
             Dim Tipo_canal As String = "P"
             Dim oLines1 As SAPbobsCOM.JournalEntries_Lines
             Dim MetodoCosteo As String
-            Dim ctaORTDefecto, ctaOFFDefecto As String
             Dim fila_CMBTE As Integer = 0
             ' OCMBTE holds one row per account, keyed and unique on U_Cuenta. Rows.Find sums
             ' amounts per account, so accounts shared by many items become one journal line each.

@@ -315,32 +315,32 @@ Partial Public Class OBJSCORE_HANA
            ano & ",'" &
            Replace(Trim(rut), "'", "''") & "','" &
            Replace(Trim(nombre), "'", "''") & "'," &
-           SqlNum(Bruto_01) & "," &
-           SqlNum(Reten_01) & "," &
-           SqlNum(Bruto_02) & "," &
-           SqlNum(Reten_02) & "," &
-           SqlNum(Bruto_03) & "," &
-           SqlNum(Reten_03) & "," &
-           SqlNum(Bruto_04) & "," &
-           SqlNum(Reten_04) & "," &
-           SqlNum(Bruto_05) & "," &
-           SqlNum(Reten_05) & "," &
-           SqlNum(Bruto_06) & "," &
-           SqlNum(Reten_06) & "," &
-           SqlNum(Bruto_07) & "," &
-           SqlNum(Reten_07) & "," &
-           SqlNum(Bruto_08) & "," &
-           SqlNum(Reten_08) & "," &
-           SqlNum(Bruto_09) & "," &
-           SqlNum(Reten_09) & "," &
-           SqlNum(Bruto_10) & "," &
-           SqlNum(Reten_10) & "," &
-           SqlNum(Bruto_11) & "," &
-           SqlNum(Reten_11) & "," &
-           SqlNum(Bruto_12) & "," &
-           SqlNum(Reten_12) & "," &
-           SqlNum(Bruto_Acum) & "," &
-           SqlNum(Reten_Acum) & "," & certif & ")"
+           NumSql(Bruto_01) & "," &
+           NumSql(Reten_01) & "," &
+           NumSql(Bruto_02) & "," &
+           NumSql(Reten_02) & "," &
+           NumSql(Bruto_03) & "," &
+           NumSql(Reten_03) & "," &
+           NumSql(Bruto_04) & "," &
+           NumSql(Reten_04) & "," &
+           NumSql(Bruto_05) & "," &
+           NumSql(Reten_05) & "," &
+           NumSql(Bruto_06) & "," &
+           NumSql(Reten_06) & "," &
+           NumSql(Bruto_07) & "," &
+           NumSql(Reten_07) & "," &
+           NumSql(Bruto_08) & "," &
+           NumSql(Reten_08) & "," &
+           NumSql(Bruto_09) & "," &
+           NumSql(Reten_09) & "," &
+           NumSql(Bruto_10) & "," &
+           NumSql(Reten_10) & "," &
+           NumSql(Bruto_11) & "," &
+           NumSql(Reten_11) & "," &
+           NumSql(Bruto_12) & "," &
+           NumSql(Reten_12) & "," &
+           NumSql(Bruto_Acum) & "," &
+           NumSql(Reten_Acum) & "," & certif & ")"
 
         oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
         Try
@@ -351,7 +351,7 @@ Partial Public Class OBJSCORE_HANA
         Return 1
     End Function
 
-    Private Function SqlNum(ByVal valor As Decimal) As String
+    Private Function NumSql(ByVal valor As Decimal) As String
         Return valor.ToString(System.Globalization.CultureInfo.InvariantCulture)
     End Function
 
