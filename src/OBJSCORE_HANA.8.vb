@@ -247,7 +247,7 @@ Partial Public Class OBJSCORE_HANA
 
             sQuery = sQuery & " FROM """ & Generales.BaseHANA & """.""" & Nomtable & """ WHERE ""FECHACON"" BETWEEN " & desde & " AND " & hasta & " AND (""CLASIF"" <> '" & sTipoNulo & "' OR ""CLASIF"" IS NULL)"
 
-            If tipo = "1" Then sQuery = sQuery & " ORDER BY ""TIPO"", ""FECHA"", ""NUMERO"" "
+            If tipo = "1" Then sQuery = sQuery & " ORDER BY ""TIPO"", ""FECHA"", LENGTH(""NUMERO""), ""NUMERO"" "
 
             dtTaxCode = Nothing
 

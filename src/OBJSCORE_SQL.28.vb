@@ -188,18 +188,24 @@ Partial Public Class OBJSCORE_SQL
             TotalBoletas = TotalBoletas & wsql_bol & sum_IVA & TotalDctoBE_NULL
             wsql = wsql_cab & sum_IVA & TotalDctoBE & TotalBoletas
 
-            ' These two calls are outside any Try, unlike the later views. A DI API error here
-            ' leaves the method before the remaining views are attempted.
-            oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-            ' Every quote in the finished view text is doubled so the whole statement can go as
-            ' one string literal to SP_PROCEDIMIENTO_SQL. Values escaped earlier are doubled a
-            ' second time. A code O'X becomes O''X in the view text and O''''X inside the EXEC
-            ' literal, so after the literal is parsed the view text again holds O''X. Keep both
-            ' escapes, in this order.
-            wsql = Replace(wsql, "'", "''")
-            wsql = "EXEC SP_PROCEDIMIENTO_SQL '" & wsql & "'"
-            oRss.DoQuery(wsql)
-            Call LiberarObjetos(oRss)
+            ' A DI API error in these calls is reported, and the remaining views are still
+            ' attempted.
+            Try
+                oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
+                ' Every quote in the finished view text is doubled so the whole statement can go as
+                ' one string literal to SP_PROCEDIMIENTO_SQL. Values escaped earlier are doubled a
+                ' second time. A code O'X becomes O''X in the view text and O''''X inside the EXEC
+                ' literal, so after the literal is parsed the view text again holds O''X. Keep both
+                ' escapes, in this order.
+                wsql = Replace(wsql, "'", "''")
+                wsql = "EXEC SP_PROCEDIMIENTO_SQL '" & wsql & "'"
+                oRss.DoQuery(wsql)
+                Call LiberarObjetos(oRss)
+            Catch exBol As Exception
+                i = False
+                MessageBox.Show("error en query Libro Boletas", " ", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
+                Call LiberarObjetos(oRss)
+            End Try
         Else
             System.Windows.Forms.MessageBox.Show("No Existen Códigos asociados a Ventas", "En @ZTAX1", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
             Call LiberarObjetos(oRss)
@@ -276,13 +282,19 @@ Partial Public Class OBJSCORE_SQL
         wsql = wsql_cab
         wsql = Replace(wsql, "'", "''")
 
-        ' Still tests the table read at 88. The summary is only rebuilt when the ticket view was,
-        ' since its columns come from that view.
+        ' Still tests the table read at 88. The summary reads its columns from the ticket view
+        ' as it now stands.
         If (dt_tax_codes.Rows.Count() <> 0) Then
-            consulta = "EXEC SP_PROCEDIMIENTO_SQL '" & wsql & "'"
-            oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-            oRss.DoQuery(consulta)
-            Call LiberarObjetos(oRss)
+            Try
+                consulta = "EXEC SP_PROCEDIMIENTO_SQL '" & wsql & "'"
+                oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
+                oRss.DoQuery(consulta)
+                Call LiberarObjetos(oRss)
+            Catch exBolRes As Exception
+                i = False
+                MessageBox.Show("error en query Libro Boletas Resumen", " ", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
+                Call LiberarObjetos(oRss)
+            End Try
         Else
             System.Windows.Forms.MessageBox.Show("No Existen Códigos asociados a Ventas", "En @ZTAX1", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
             Call LiberarObjetos(oRss)
@@ -681,7 +693,7 @@ Partial Public Class OBJSCORE_SQL
             ' In this view the down-payment tax columns and tail are appended straight into
             ' TotalGeneral. TotalAnticipo is then reused for the credit-note header, which is why
             ' 623 joins the pieces in a different order from 411.
-            TotalGeneral = TotalGeneral & sum_IVA_Ant & vbCrLf & " Doctotal AS TOTAL, FolioPref AS FOLIO, Indicator AS CLASIF, docdate AS FECHACON, "
+            TotalGeneral = TotalGeneral & sum_IVA_Ant & vbCrLf & " DocTotalSy AS TOTAL, FolioPref AS FOLIO, Indicator AS CLASIF, docdate AS FECHACON, "
             TotalGeneral = TotalGeneral & "DocEntry "
             If DocVinculados Then
                 TotalGeneral = TotalGeneral & ", Series "
@@ -1624,10 +1636,10 @@ Partial Public Class OBJSCORE_SQL
                 sum_IVA = sum_IVA & " AS [" & UCase(tax_lname) & "], "
                 w_tax_codes = w_tax_codes.Remove(w_tax_codes.Length - 1, 1)
 
-                ' FECHACON is chosen from the OWHT category of tax_type, which after the loop
-                ' holds the last code. Category 'P' takes the payment date, and any other category
+                ' FECHACON is chosen from the OWHT category of each row's own withholding code.
+                ' Category 'P' takes the payment date, and any other category
                 ' takes the invoice date. A missing date becomes 2000-01-01.
-                TotalGeneral = " (OPCH.BaseAmnt - OPCH.WTsum) AS TOTAL, Indicator AS CLASIF, case when (select OWHT.Category FROM OWHT WHERE WtCode = '" & tax_type & "') = 'P' THEN  ISNULL(OVPM.DocDate, {d'2000-01-01'}) ELSE  ISNULL(OPCH.DocDate,{d'2000-01-01'}) END AS FECHACON, OPCH.DocEntry, OPCH.BPLId FROM  OPCH  " & vbCrLf & _
+                TotalGeneral = " (OPCH.BaseAmnt - OPCH.WTsum) AS TOTAL, Indicator AS CLASIF, case when (select OWHT.Category FROM OWHT WHERE WtCode = PCH5.WTCode) = 'P' THEN  ISNULL(OVPM.DocDate, {d'2000-01-01'}) ELSE  ISNULL(OPCH.DocDate,{d'2000-01-01'}) END AS FECHACON, OPCH.DocEntry, OPCH.BPLId FROM  OPCH  " & vbCrLf & _
                     " LEFT JOIN (SELECT U_BPLId, U_BPLUsr FROM [@ZBPL1]) ZB1 ON (CASE WHEN ISNULL(ZB1.U_BPLId,(-1)) = (-1) THEN (-1) ELSE OPCH.BPLId END) = ISNULL(ZB1.U_BPLId,(-1)) JOIN (SELECT U_BPLUsr FROM [@ZBPL2]) ZB2 ON ZB1.U_BPLUsr = ZB2.U_BPLUsr " & vbCrLf & _
                     " JOIN PCH5 ON OPCH.DocEntry = PCH5.AbsEntry AND PCH5.loginstanc = 0 AND OPCH.OBJTYPE = 18  LEFT JOIN OVPM ON OVPM.DocEntry = OPCH.ReceiptNum  WHERE  PCH5.WTcode IN (" & w_tax_codes & ") AND PCH5.BASEABSENT = -1 AND PCH5.ABSENTRY NOT IN " & vbCrLf & _
                     " (SELECT A1.ABSENTRY FROM PCH5 A1 JOIN RPC5 A2 ON A1.ABSENTRY = A2.BASEABSENT OR A2.ABSENTRY = A1.BASEABSENT ) AND " & vbCrLf & _
@@ -1714,8 +1726,8 @@ Partial Public Class OBJSCORE_SQL
                 sum_IVA = sum_IVA & " AS [" & UCase(tax_lname) & "], "
                 w_tax_codes = w_tax_codes.Remove(w_tax_codes.Length - 1, 1)
 
-                ' Same FECHACON rule as 1406, again decided by the last code of the loop.
-                TotalGeneral = " (OPCH.BaseAmntSC - OPCH.WTsumSC) AS TOTAL, Indicator AS CLASIF, case when (select OWHT.Category FROM OWHT WHERE WtCode = '" & tax_type & "') = 'P' THEN  ISNULL(OVPM.DocDate, {d'2000-01-01'}) ELSE  ISNULL(OPCH.DocDate,{d'2000-01-01'}) END AS FECHACON, OPCH.DocEntry, OPCH.BPLId" & vbCrLf & _
+                ' Same FECHACON rule as Libro_Honorarios: the category of each row's own code.
+                TotalGeneral = " (OPCH.BaseAmntSC - OPCH.WTsumSC) AS TOTAL, Indicator AS CLASIF, case when (select OWHT.Category FROM OWHT WHERE WtCode = PCH5.WTCode) = 'P' THEN  ISNULL(OVPM.DocDate, {d'2000-01-01'}) ELSE  ISNULL(OPCH.DocDate,{d'2000-01-01'}) END AS FECHACON, OPCH.DocEntry, OPCH.BPLId" & vbCrLf & _
                     " FROM  OPCH  " & vbCrLf & _
                     " LEFT JOIN (SELECT U_BPLId, U_BPLUsr FROM [@ZBPL1]) ZB1 ON (CASE WHEN ISNULL(ZB1.U_BPLId,(-1)) = (-1) THEN (-1) ELSE OPCH.BPLId END) = ISNULL(ZB1.U_BPLId,(-1)) JOIN (SELECT U_BPLUsr FROM [@ZBPL2]) ZB2 ON ZB1.U_BPLUsr = ZB2.U_BPLUsr " & vbCrLf & _
                     " JOIN PCH5 ON OPCH.DocEntry = PCH5.AbsEntry AND PCH5.loginstanc = 0 AND OPCH.OBJTYPE = 18 " & vbCrLf & _

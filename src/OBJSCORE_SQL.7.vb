@@ -198,7 +198,7 @@ Partial Public Class OBJSCORE_SQL
             End If
             sql = sql & " from " & LIBRO & " where FECHACON BETWEEN " & desde & " and " & hasta & " and (CLASIF <> '" & INDICADOR_NULO & "' or CLASIF IS NULL)"
             If tipo = "1" Then
-                sql = sql & " ORDER BY TIPO, FECHA, NUMERO "
+                sql = sql & " ORDER BY TIPO, FECHA, LEN(NUMERO), NUMERO "
             End If
             coluimnas = Nothing
         Catch ex As Exception
