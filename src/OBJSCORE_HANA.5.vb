@@ -123,7 +123,7 @@ Partial Public Class OBJSCORE_HANA
             CValue = ""
         End If
 
-        ciertocomo = "SELECT SUM(" & ICF & ") AS ""IVA""" _
+        ciertocomo = "SELECT SUM(" & CValue & ") AS ""IVA""" _
             & " FROM """ & BaseHANA & """.""LIBRO_COMPRAS""" _
             & " WHERE ""FECHACON"" BETWEEN " & desde & " AND " & hasta _
             & " AND ""FECHA"" < " & FECHA &
@@ -161,7 +161,7 @@ Partial Public Class OBJSCORE_HANA
             CValue = ""
         End If
 
-        ciertocomo = "SELECT SUM(" & ICF & ") AS ""IVA""" _
+        ciertocomo = "SELECT SUM(" & CValue & ") AS ""IVA""" _
             & " FROM """ & BaseHANA & """.""LIBRO_COMPRAS""" _
             & " WHERE ""FECHA"" BETWEEN " & desde & " AND " & hasta _
             & " AND ""FECHACON"" > " & FECHA &

@@ -288,7 +288,7 @@ Partial Public Class OBJSCORE_SQL
         End If
 
         Dim sql As String
-        sql = "SELECT SUM(" & ICF & ") AS IVA FROM LIBRO_COMPRAS WHERE FECHACON BETWEEN " & desde & "  AND " & hasta & " AND FECHA < " & FECHA & " and (CLASIF <> '" & valorNulo & "' or CLASIF IS NULL) "
+        sql = "SELECT SUM(" & campo & ") AS IVA FROM LIBRO_COMPRAS WHERE FECHACON BETWEEN " & desde & "  AND " & hasta & " AND FECHA < " & FECHA & " and (CLASIF <> '" & valorNulo & "' or CLASIF IS NULL) "
         Dim total As Decimal
         Dim aux As Long
         oRss = DirectCast(diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset), SAPbobsCOM.Recordset)
@@ -326,7 +326,7 @@ Partial Public Class OBJSCORE_SQL
         End If
 
         Dim sql As String
-        sql = "SELECT SUM(" & ICF & ") AS IVA FROM LIBRO_COMPRAS WHERE FECHA BETWEEN " & desde & "  AND " & hasta & " AND FECHACON > " & FECHA & " and (CLASIF <> '" & valorNulo & "' or CLASIF IS NULL)"
+        sql = "SELECT SUM(" & campo & ") AS IVA FROM LIBRO_COMPRAS WHERE FECHA BETWEEN " & desde & "  AND " & hasta & " AND FECHACON > " & FECHA & " and (CLASIF <> '" & valorNulo & "' or CLASIF IS NULL)"
         Dim total As Decimal
         Dim aux As Long
         oRss = DirectCast(diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset), SAPbobsCOM.Recordset)
