@@ -122,6 +122,7 @@ Partial Public Class OBJSCORE_SQL
             App.MessageBox("Error al crear vista " & vista & "", 1, "Ok", "", "")
 
             Consultas.LiberarObjetos(oRss)
+            Return dt
         End Try
 
         Try
@@ -146,9 +147,10 @@ Partial Public Class OBJSCORE_SQL
             sqlrq = "DROP VIEW  " & vista
             sql = "EXEC SP_PROCEDIMIENTO_SQL '" & sqlrq & "'"
             oRss.DoQuery(sql)
-            oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
+            Consultas.LiberarObjetos(oRss)
         Catch ex As Exception
-            oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
+            App.MessageBox("Error al eliminar vista " & vista & "", 1, "Ok", "", "")
+            Consultas.LiberarObjetos(oRss)
         End Try
         Return dt
     End Function
