@@ -311,7 +311,7 @@ Partial Public Class OBJSCORE_HANA
             End Try
 
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message)
         End Try
     End Sub
 

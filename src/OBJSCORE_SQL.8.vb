@@ -189,7 +189,7 @@ Partial Public Class OBJSCORE_SQL
 
             End Try
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message)
         End Try
 
     End Sub
