@@ -349,6 +349,7 @@ Partial Public Class OBJSCORE_HANA
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
+        Return If(dt_res, New System.Data.DataTable)
 
     End Function
     Public Function GetBalance8_Tipo(ByVal TipoLibro As String, ByVal ano As Integer, ByVal desde As String, ByVal hasta As String, ByVal Moneda_Balance_local As Boolean, ByVal Nro_dec As Integer) As System.Data.DataTable
@@ -448,6 +449,7 @@ Partial Public Class OBJSCORE_HANA
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
+        Return If(dt_res, New System.Data.DataTable)
 
 
     End Function

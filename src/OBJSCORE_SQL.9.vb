@@ -103,6 +103,7 @@ Partial Public Class OBJSCORE_SQL
             LiberarObjetos(oRss)
 
             dataset_sap = DoQueryResultDT(query_balance_imprimir)
+            If dataset_sap Is Nothing Then dataset_sap = New DataTable
 
             query_balance_final = "drop table " & tabla_excel_balance
             oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
@@ -118,7 +119,7 @@ Partial Public Class OBJSCORE_SQL
 
         End Try
 
-
+        Return dataset_sap
 
     End Function
 
@@ -191,6 +192,7 @@ Partial Public Class OBJSCORE_SQL
             LiberarObjetos(oRss)
 
             dataset_sap = DoQueryResultDT(query_balance_imprimir)
+            If dataset_sap Is Nothing Then dataset_sap = New DataTable
 
             query_balance_final = "drop table " & Balance_Temporal
             oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
@@ -205,6 +207,8 @@ Partial Public Class OBJSCORE_SQL
         Finally
 
         End Try
+
+        Return dataset_sap
 
     End Function
 
