@@ -298,6 +298,7 @@ Partial Public Class OBJSCORE_HANA
         Catch
             ' Any query failure yields an empty string rather than an exception.
             val2 = ""
+            LiberarObjetos(oRss)
         End Try
         Return val2
     End Function
@@ -359,8 +360,8 @@ Partial Public Class OBJSCORE_HANA
 
         ssrut = Replace(Trim(Rut), ".", "")
         ' Takes the last character as the entered check digit, compared in upper case so "k"
-        ' matches "K". An empty Rut makes Mid raise here.
-        d = Mid(ssrut, Len(ssrut), 1)
+        ' matches "K".
+        d = Right(ssrut, 1)
         Pos = True
         DigitoVerificador = Rut_DigVer(ssrut)
 
@@ -445,8 +446,8 @@ Partial Public Class OBJSCORE_HANA
         Rut_DigVer = DigVer
     End Function
     ''' <summary>
-    ''' The RUT must have at least 2 characters, or Mid gets a start of 0 and raises. With exactly 2
-    ''' characters the body is empty and the result is False.
+    ''' A RUT shorter than 2 characters gives False. With exactly 2 characters the body is empty
+    ''' and the result is False.
     ''' </summary>
     Private Function ValidateStructure(ByVal Rut As String) As Boolean
 
@@ -456,6 +457,7 @@ Partial Public Class OBJSCORE_HANA
         Dim Pos As Boolean
 
         Largo = Len(Rut)
+        If Largo < 2 Then Return False
         Pos = True
 
         ' The hyphen must sit just before the last character, because Rut_DigVer drops the last

@@ -337,6 +337,7 @@ Partial Public Class OBJSCORE_SQL
             LiberarObjetos(oRss)
         Catch ex As Exception
             cuenta = ""
+            LiberarObjetos(oRss)
         End Try
 
         Return cuenta
@@ -404,7 +405,7 @@ Partial Public Class OBJSCORE_SQL
         Dim DV1 As String 'Para guardar el digito verificador contenido en la cadena
         Dim DV2 As String 'Para guardar el Digito verificador calculado por el modulo 11
 
-        DV1 = Mid(R1, Len(R1), 1) 'rescata ultimo digito (Verificador) en Rut
+        DV1 = Right(R1, 1) 'rescata ultimo digito (Verificador) en Rut
 
         DV2 = Rut_DigVer(R1) 'Calcula DV
 
@@ -476,11 +477,11 @@ Partial Public Class OBJSCORE_SQL
     End Function
     ''' <summary>
     ''' Requires a hyphen as the second-to-last character, digits before it, and 0-9 or K last.
-    ''' Input shorter than two characters gives Mid a start position below 1, which raises an
-    ''' exception instead of returning False.
+    ''' Input shorter than two characters returns False.
     ''' </summary>
     Private Function ValidateStructure(ByVal Rut As String) As Boolean
         Dim LargoRut As Integer = Len(Rut)
+        If LargoRut < 2 Then Return False
         Dim Resultado As Boolean = True 'Se parte de la base que la estructura es válida
         'Para que la estructura sea válida el penúltimo carácter debe ser el guion
 
