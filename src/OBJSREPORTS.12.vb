@@ -160,7 +160,7 @@ Partial Public Class OBJSREPORTS
                             rr.SubItems.Add("Saldo Inicial")
                             rr.SubItems.Add(" ")
                             rr.SubItems.Add(" ")
-                            rr.SubItems.Add(Replace(dtt.Rows(at).Item("TransValue"), ".", SepDecimal))
+                            rr.SubItems.Add(tot_mt_tran)
                             rr.SubItems.Add(cant)
                             punit = CDec(Replace(dtt.Rows(at).Item("TransValue"), ".", SepDecimal))
                             If cant > 0 Then
@@ -191,9 +191,9 @@ Partial Public Class OBJSREPORTS
                         rr.SubItems.Add(dtt.Rows(at).Item("Glosa").ToString)
                         rr.SubItems.Add(Replace(dtt.Rows(at).Item("Cantidad"), ".", SepDecimal))
                         costo = CDbl(Replace(dtt.Rows(at).Item("Costo").ToString, ".", SepDecimal))
-                        pre = CDbl(Replace(dtt.Rows(at).Item("Costo").ToString, ".", SepDecimal))
-                        ' For tipo "V" with zero cost, the Precio column is shown as the unit cost
-                        ' so the line is not blank.
+                        pre = CDbl(Replace(dtt.Rows(at).Item("Cantidad").ToString, ".", SepDecimal))
+                        ' For tipo "V" with zero cost and zero quantity, the Precio column is shown as
+                        ' the unit cost so the line is not blank.
                         If dtt.Rows(at).Item("tipo").ToString = "V" And costo = 0 And pre = 0 Then
                             rr.SubItems.Add(Replace(dtt.Rows(at).Item("Precio"), ".", SepDecimal))
                         Else
@@ -308,8 +308,7 @@ Partial Public Class OBJSREPORTS
                         rr.SubItems.Add(Replace(dtt.Rows(at).Item("Cantidad").ToString, ".", SepDecimal))
 
                         costo = CDbl(Replace(dtt.Rows(at).Item("Costo").ToString, ".", SepDecimal))
-                        ' Here pre reads Cantidad, so Precio is shown only when both Costo and
-                        ' Cantidad are zero.
+                        ' As above, Precio is shown only when both Costo and Cantidad are zero.
                         pre = CDbl(Replace(dtt.Rows(at).Item("Cantidad").ToString, ".", SepDecimal))
                         If dtt.Rows(at).Item("tipo").ToString = "V" And costo = 0 And pre = 0 Then
                             rr.SubItems.Add(Replace(dtt.Rows(at).Item("Precio"), ".", SepDecimal))
