@@ -199,13 +199,14 @@ Partial Public Class OBJSREPORTS
                 If Not i_D Then
                     BtoIPC = Math.Round(((1 + (DIPC / 100)) * CType(l_bto, Int64)), 2)
                     If DIPC <> 0 Then
-                        ' With whole amounts and a nonzero factor, adding 0.5 and keeping the text
-                        ' before the decimal separator rounds half up. Example: 123457 * 1.018 =
+                        ' With whole amounts and a nonzero factor, adding 0.5 with the amount's sign
+                        ' and keeping the text before the decimal separator rounds half away from
+                        ' zero. Example: 123457 * 1.018 =
                         ' 125679.226, rounded to 125679.23, plus 0.5 gives 125679.73, kept as
                         ' 125679. If the text has no separator, the value falls back to
                         ' Math.Round, which rounds .5 to the even integer. With a factor of 1 the
                         ' amount is already whole and is left as is.
-                        BtoIPC = BtoIPC + 0.5
+                        BtoIPC = BtoIPC + Math.Sign(BtoIPC) * 0.5D
                         Dim cad_store As String = BtoIPC
                         coma = cad_store.Split(CType(SepDecimal, Char))
                         If coma.Length > 1 Then
@@ -225,7 +226,7 @@ Partial Public Class OBJSREPORTS
                 If Not i_D Then
                     RetIPC = Math.Round(((1 + (DIPC / 100)) * CType(l_ret, Int64)), 2)
                     If DIPC <> 0 Then
-                        RetIPC = RetIPC + 0.5
+                        RetIPC = RetIPC + Math.Sign(RetIPC) * 0.5D
                         Dim cad_store As String = RetIPC
                         coma = cad_store.Split(CType(SepDecimal, Char))
                         If coma.Length > 1 Then
