@@ -37,9 +37,9 @@ Partial Public Class OBJSREPORTS
         totalDocCompras = 0
         Dim totalDocVentas As Long
         totalDocVentas = 0
-        Dim totalCreditoCompras As Long
+        Dim totalCreditoCompras As Decimal
         totalCreditoCompras = 0
-        Dim totalCreditoVentas As Long
+        Dim totalCreditoVentas As Decimal
         totalCreditoVentas = 0
         Dim totalDocCreditoCompras As Long
         totalDocCreditoCompras = 0
@@ -115,15 +115,15 @@ Partial Public Class OBJSREPORTS
                 totalCreditoVentas = totalCreditoVentas + Math.Round(dtt.Rows(mfor).Item("CreditoVentas"), 0)
 
             Else
-                lin.SubItems.Add(Format(Math.Round(dtt.Rows(mfor).Item("IVA_Compras"), 2), "#,###").ToString)
-                lin.SubItems.Add(Format(Math.Round(dtt.Rows(mfor).Item("Retencion_Compras"), 2), "#,###").ToString)
+                lin.SubItems.Add(Format(Math.Round(dtt.Rows(mfor).Item("IVA_Compras"), 2), "#,##0.00").ToString)
+                lin.SubItems.Add(Format(Math.Round(dtt.Rows(mfor).Item("Retencion_Compras"), 2), "#,##0.00").ToString)
                 lin.SubItems.Add(Format(Math.Round(dtt.Rows(mfor).Item("DocCompras"), 0), "#,###").ToString)
-                lin.SubItems.Add(Format(Math.Round(dtt.Rows(mfor).Item("CreditoCompras"), 2), "#,###").ToString)
+                lin.SubItems.Add(Format(Math.Round(dtt.Rows(mfor).Item("CreditoCompras"), 2), "#,##0.00").ToString)
                 lin.SubItems.Add(Format(Math.Round(dtt.Rows(mfor).Item("DocCreditoCompras"), 0), "#,###").ToString)
-                lin.SubItems.Add(Format(Math.Round(dtt.Rows(mfor).Item("IVA_Ventas"), 2), "#,###").ToString)
-                lin.SubItems.Add(Format(Math.Round(dtt.Rows(mfor).Item("Retencion_Ventas"), 2), "#,###").ToString)
+                lin.SubItems.Add(Format(Math.Round(dtt.Rows(mfor).Item("IVA_Ventas"), 2), "#,##0.00").ToString)
+                lin.SubItems.Add(Format(Math.Round(dtt.Rows(mfor).Item("Retencion_Ventas"), 2), "#,##0.00").ToString)
                 lin.SubItems.Add(Format(Math.Round(dtt.Rows(mfor).Item("DocVentas"), 0), "#,###").ToString)
-                lin.SubItems.Add(Format(Math.Round(dtt.Rows(mfor).Item("CreditoVentas"), 2), "#,###").ToString)
+                lin.SubItems.Add(Format(Math.Round(dtt.Rows(mfor).Item("CreditoVentas"), 2), "#,##0.00").ToString)
                 lin.SubItems.Add(Format(Math.Round(dtt.Rows(mfor).Item("DocCreditoVtas"), 0), "#,###").ToString)
 
                 lin.SubItems.Add(Format(Math.Round(sec, 0), "#,##0").ToString)
@@ -162,15 +162,15 @@ Partial Public Class OBJSREPORTS
             lin.SubItems.Add(Format(totalDocCreditoVentas, "#,##0"))
             lin.SubItems.Add(sec)
         Else
-            lin.SubItems.Add(Format(totalIvaCompras, "#,##0"))
-            lin.SubItems.Add(Format(totalRetenidoCompras, "#,##0"))
+            lin.SubItems.Add(Format(totalIvaCompras, "#,##0.00"))
+            lin.SubItems.Add(Format(totalRetenidoCompras, "#,##0.00"))
             lin.SubItems.Add(Format(totalDocCompras, "#,##0"))
-            lin.SubItems.Add(Format(totalCreditoCompras, "#,##0"))
+            lin.SubItems.Add(Format(totalCreditoCompras, "#,##0.00"))
             lin.SubItems.Add(Format(totalDocCreditoCompras, "#,##0"))
-            lin.SubItems.Add(Format(totalIvaVentas, "#,##0"))
-            lin.SubItems.Add(Format(totalRetenidoVentas, "#,##0"))
+            lin.SubItems.Add(Format(totalIvaVentas, "#,##0.00"))
+            lin.SubItems.Add(Format(totalRetenidoVentas, "#,##0.00"))
             lin.SubItems.Add(Format(totalDocVentas, "#,##0"))
-            lin.SubItems.Add(Format(totalCreditoVentas, "#,##0"))
+            lin.SubItems.Add(Format(totalCreditoVentas, "#,##0.00"))
             lin.SubItems.Add(Format(totalDocCreditoVentas, "#,##0"))
             lin.SubItems.Add(sec)
         End If
