@@ -234,7 +234,7 @@ Partial Public Class OBJSREPORTS
                     ' so they never carry over between accounts.
                     SubTotalDB = 0
                     SubTotalCR = 0
-                    Transid = dtt.Rows(i)("U_Cuenta")
+                    Transid = Trim(dtt.Rows(i)("U_Cuenta").ToString)
                     'llamada de formularios
                     Item = Objl.Items.Add("L")
                     Item.SubItems.Add(" ")
@@ -304,6 +304,7 @@ Partial Public Class OBJSREPORTS
                     Item.SubItems.Add(CDec(dtt.Rows(i)("U_GlBalAmt").ToString))
                     '    
                     If dtt.Rows(i)("U_PkgID").ToString <> "GL" Then
+                        transupc = True
                         SubTotalCR = SubTotalCR + CDec(dtt.Rows(i)("U_GlCrAmt").ToString)
                         SubTotalDB = SubTotalDB + CDec(dtt.Rows(i)("U_GlDbAmt").ToString)
                         TotalCredit = TotalCredit + CDec(dtt.Rows(i)("U_GlCrAmt").ToString)
