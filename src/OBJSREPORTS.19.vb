@@ -163,10 +163,11 @@ Partial Public Class OBJSREPORTS
                     Tot_credito_me = Tot_credito_me + Costo_total
                     Saldo_anterior = CDec(dtt.Rows(y).Item("U_UnitCost").ToString)
                     Saldo_cantidad = CDec(dtt.Rows(y).Item("U_C_UntCst").ToString)
-                    ' A zero unit cost is treated as 1 to avoid dividing by zero. For example, 10
-                    ' → 12 prints 20.00, but 0 → 5 prints 400.00.
+                    ' A zero original cost is treated as 1 to avoid dividing by zero, and so is a
+                    ' zero corrected cost when both are zero. For example, 10 → 12 prints 20.00,
+                    ' 10 → 0 prints -100.00, 0 → 5 prints 400.00 and 0 → 0 prints 0.00.
+                    If Saldo_cantidad = 0 And Saldo_anterior = 0 Then Saldo_cantidad = 1
                     If Saldo_anterior = 0 Then Saldo_anterior = 1
-                    If Saldo_cantidad = 0 Then Saldo_cantidad = 1
                     Costo_total = Saldo_cantidad - Saldo_anterior
                     Costo_total = (CType(Costo_total, Double) / Saldo_anterior) * 100
                     linea.SubItems.Add(Format(Costo_total, "#,##0.00"))
@@ -313,8 +314,8 @@ Partial Public Class OBJSREPORTS
                         Saldo_anterior = CDec(dtt.Rows(y).Item("U_UnitCost").ToString)
                         Saldo_cantidad = CDec(dtt.Rows(y).Item("U_C_UntCst").ToString)
 
+                        If Saldo_cantidad = 0 And Saldo_anterior = 0 Then Saldo_cantidad = 1
                         If Saldo_anterior = 0 Then Saldo_anterior = 1
-                        If Saldo_cantidad = 0 Then Saldo_cantidad = 1
                         Costo_total = Saldo_cantidad - Saldo_anterior
                         Costo_total = (CType(Costo_total, Double) / Saldo_anterior) * 100
                         linea.SubItems.Add(Format(Costo_total, "#,##0.00"))
