@@ -108,7 +108,7 @@ Partial Public Class OBJSREPORTS
                 ' all movements.
                 Sub_Total_02_2 = Sub_Total_02_2 + Saldo_Inicial
                 Total_Debe = Total_Debe + Saldo_Inicial
-                Codigo_Secundario = dtt.Rows(i).Item("FormatCode").ToString
+                Codigo_Secundario = Trim(dtt.Rows(i).Item("FormatCode").ToString)
                 Item = IMPRIME_LIBRO.Items.Add(" ")
                 Item.SubItems.Add(" ")
                 Item.SubItems.Add(" ")
