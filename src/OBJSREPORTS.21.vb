@@ -147,9 +147,9 @@ Partial Public Class OBJSREPORTS
                 oItem.SubItems.Add(Format(Tot_Articulo, "#,##0.00"))
 
                 ' Unit cost is total divided by completed quantity, for example 1,500 / 12 =
-                ' 125.00. If either value is zero, no division happens and the unit-cost line
-                ' repeats the total.
-                If TotArtic <> 0 And Tot_Cantid <> 0 Then
+                ' 125.00. If the quantity is zero, no division happens and the unit-cost line
+                ' repeats the totals.
+                If Tot_Cantid <> 0 Then
                     TotArtic = TotArtic / Tot_Cantid
                     Tot_Articulo = Tot_Articulo / Tot_Cantid
                 End If
@@ -304,7 +304,7 @@ Partial Public Class OBJSREPORTS
         oItem.SubItems.Add(" ")
         oItem.SubItems.Add(Tot_Articulo)
 
-        If TotArtic <> 0 And Tot_Cantid <> 0 Then
+        If Tot_Cantid <> 0 Then
             TotArtic = TotArtic / Tot_Cantid
             Tot_Articulo = Tot_Articulo / Tot_Cantid
         End If
@@ -314,10 +314,10 @@ Partial Public Class OBJSREPORTS
         oItem.SubItems.Add(" : " & ItemCode_Ant)
         oItem.SubItems.Add(" ")
         oItem.SubItems.Add(" ")
+        oItem.SubItems.Add(" ")
         oItem.SubItems.Add(Format(TotArtic, "#,##0.00"))
         oItem.SubItems.Add(" ")
         oItem.SubItems.Add(Format(Tot_Articulo, "#,##0.00"))
-        oItem.SubItems.Add(" ")
 
         Con_Color = True
 
