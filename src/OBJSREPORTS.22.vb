@@ -188,7 +188,7 @@ Partial Public Class OBJSREPORTS
             ' another blank line. Every row gets its item text, five text subitems and one cell
             ' per amount column, so its cells line up with the headers. Zeros fill the amount
             ' cells.
-            If i = 0 Then
+            If i = 0 And oListView_Original.Items.Count = 0 Then
                 odataitem = oListView_Original.Items.Add(dato)
                 odataitem.SubItems.Add(" ")
                 odataitem.SubItems.Add(" ")
@@ -259,7 +259,7 @@ Partial Public Class OBJSREPORTS
                                 dbl_dato = Math.Round(CDec(valor.ToString), 0)
                             Else
                                 valor = Replace(dtt.Rows(i)("NETO").ToString, ".", Eventos.SepDecimal)
-                                dbl_dato = Math.Round(CDec(dtt.Rows(i)("NETO").ToString), 2)
+                                dbl_dato = Math.Round(CDec(valor.ToString), 2)
                             End If
                         End If
                         odataitem.SubItems.Add(dbl_dato)
@@ -561,7 +561,7 @@ Partial Public Class OBJSREPORTS
                 odataitem.SubItems.Add(OBJSCOREREPORT.GetDescBodega(bodega_pivote))
                 ' For "VTA" with Imprime_Indicador set, the last cell of this heading is left
                 ' blank instead of 0.
-                For al = dcto_incial To dtt.Columns.Count - 3
+                For al = dcto_incial To dtt.Columns.Count - col_ind
                     If ltipo = "VTA" And Imprime_Indicador = True And al = dtt.Columns.Count - 3 Then
                         odataitem.SubItems.Add(" ")
                     Else
