@@ -144,6 +144,7 @@ Partial Public Class OBJSREPORTS
                         lista.SubItems.Add(" ")
                         saldo_Cuenta = 0 : saldo_Cuenta_ME = 0
                         total_pesos = True 'para no repetir encabezado cliente
+                        CodCliente_ant = ""
                     End If
 
 
@@ -180,7 +181,7 @@ Partial Public Class OBJSREPORTS
                     lista.SubItems.Add(" ")
                     lista.SubItems.Add(" ")
 
-                    CtaCtble_ant = dtt.Rows(i).Item("FormatCode").ToString
+                    CtaCtble_ant = Trim(dtt.Rows(i).Item("FormatCode").ToString)
 
                 End If
 
@@ -280,9 +281,9 @@ Partial Public Class OBJSREPORTS
                         SCTotal_doc = 0
                     End If
 
-                    ' These amounts sit at positions 11 and 13, the Monto C/D (ML) and (MS)
-                    ' columns. This lines the opening balance up with the movements and the totals
-                    ' below it.
+                    ' These amounts sit at positions 12 and 14, the Sdo Vencido (ML) and (MS)
+                    ' columns, as in the tax-ID ledger; the RUT keeps the wide column 11. They are
+                    ' added into the totals below like any movement.
                     lista.SubItems.Add(monto_doc)
 
                     ' Each amount goes into three running sums: partner (tot/ter), account
@@ -298,7 +299,7 @@ Partial Public Class OBJSREPORTS
 
                     lista.SubItems.Add("<-S.Inicial")
                     lista.SubItems.Add(SCTotal_doc)
-                    CodCliente_ant = dtt.Rows(i).Item("Cardcode").ToString
+                    CodCliente_ant = Trim(dtt.Rows(i).Item("Cardcode").ToString)
 
                     lista = lv.Items.Add(" ") 'vacio
                     lista.SubItems.Add(" ")
