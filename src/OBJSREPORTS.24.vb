@@ -163,7 +163,7 @@ Partial Public Class OBJSREPORTS
                         If Not historico Then
                             itmm.SubItems.Add(Total_cg_ini)
                         Else
-                            itmm.SubItems.Add(" ")
+                            itmm.SubItems.Add(Total_cg_ini)
                         End If
                         itmm.SubItems.Add(" ")
                         itmm.SubItems.Add(" ")
@@ -272,13 +272,13 @@ Partial Public Class OBJSREPORTS
                     Total_cg_ini = Total_cg_ini + Total_c_ini_f
                     Total_c_ini_gen_f = Total_c_ini_gen_f + Total_c_ini_f
                     itmm.SubItems.Add(" ")
-                    itmm.SubItems.Add(" ")
                     If Not historico Then
                         itmm.SubItems.Add(Total_c_ini_f)
                     Else
                         itmm.SubItems.Add(Total_c_ini_f)
                     End If
-                    lrut_codigo = dtt.Rows(ln).Item("Lictradnum").ToString
+                    itmm.SubItems.Add(" ")
+                    lrut_codigo = Trim(dtt.Rows(ln).Item("Lictradnum").ToString)
 
                     ' Clearing the previous account code forces an account header for the first
                     ' account of every tax ID, even if its code matches the last account of the
@@ -368,7 +368,7 @@ Partial Public Class OBJSREPORTS
                     itmm.SubItems.Add(" ")
                     itmm.SubItems.Add(" ")
 
-                    lFormatCode_ant = dtt.Rows(ln).Item("FormatCode").ToString
+                    lFormatCode_ant = Trim(dtt.Rows(ln).Item("FormatCode").ToString)
 
                     itmm = plist.Items.Add(" ")
                     itmm.SubItems.Add(" ")
