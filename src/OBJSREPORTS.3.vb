@@ -280,6 +280,8 @@ Partial Public Class OBJSREPORTS
                     Case "A"
                         cant_ncexport = total_doc
                         litem.SubItems.Add(" Nota Crédito Export : ")
+                    Case Else
+                        litem.SubItems.Add(" ")
                 End Select
                 If ltipo <> "NUL" Then
                     For y = 6 To dtt.Columns.Count - posi_inicado
