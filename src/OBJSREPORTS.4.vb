@@ -127,7 +127,7 @@ Partial Public Class OBJSREPORTS
                 listas.SubItems.Add(" ")
                 listas.SubItems.Add(" No Registra")
                 For h = 6 To dtt.Columns.Count - 2
-                    If (ltipo = "VTA" Or ltipo = "COM" Or ltipo = "NUL") And imprime_ind = True And h = dtt.Columns.Count - 1 Then
+                    If (ltipo = "VTA" Or ltipo = "COM" Or ltipo = "NUL") And imprime_ind = True And h = dtt.Columns.Count - 2 Then
                         listas.SubItems.Add(" ")
                     Else
                         listas.SubItems.Add("0")
@@ -395,7 +395,7 @@ Partial Public Class OBJSREPORTS
                     End If
                     If ltipo <> "NUL" Then
                         For i = 6 To dtt.Columns.Count - 2
-                            If (ltipo = "VTA" Or ltipo = "COM") And imprime_ind = True And i = dtt.Columns.Count - 1 Then
+                            If (ltipo = "VTA" Or ltipo = "COM") And imprime_ind = True And i = dtt.Columns.Count - 2 Then
                                 listas.SubItems.Add(" ")
                             Else
                                 listas.SubItems.Add(suma_liq(i - 6))
