@@ -350,9 +350,10 @@ Partial Public Class OBJSREPORTS
 
                         Dim c1x As String = dtt.Columns.Item(pti).ColumnName
 
-                        ' In the sales book a FOLIO amount column gets no cell in detail rows and
-                        ' adds to no total.
+                        ' In the sales book a FOLIO amount column gets a blank cell in detail rows
+                        ' and adds to no total.
                         If ltipo = "VTA" And c1x = "FOLIO" Then
+                            pti2.SubItems.Add(" ")
                             Continue For
                         End If
 
