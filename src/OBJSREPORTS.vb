@@ -165,6 +165,7 @@ Partial Public Class OBJSREPORTS
                             ' Marks the partner total as already printed, so the partner break
                             ' below does not print it a second time.
                             vimprimin = True
+                            lcta_ant = ""
                         End If
 
                         reg = lplistview.Items.Add(" ")
@@ -196,7 +197,7 @@ Partial Public Class OBJSREPORTS
                         reg.SubItems.Add(" ")
                         reg.SubItems.Add(" ")
                         reg.SubItems.Add(" ")
-                        lcodigo_Ant = dtt.Rows(fila).Item("FormatCode").ToString
+                        lcodigo_Ant = Trim(dtt.Rows(fila).Item("FormatCode").ToString)
                     End If
 
                     If lcta_ant <> Trim(dtt.Rows(fila).Item("Cardcode")).ToString Then
@@ -280,10 +281,9 @@ Partial Public Class OBJSREPORTS
                         ' The opening balance is taken only from the partner's first row. An
                         ' "aSaldo" row that is not first in its partner adds nothing anywhere. A
                         ' partner whose first row is a movement shows 0 here.
-                        If dtt.Rows(fila).Item("Tipo").ToString = "aSaldo" Then
+                        If dtt.Rows(fila).Item("Tipo").ToString = "aSaldo" AndAlso Not IsDBNull(dtt.Rows(fila).Item("Doctotal")) Then
                             ' The dot is swapped for Eventos.SepDecimal before CDec, which parses
-                            ' by the current culture. Doctotal is read here without the DBNull
-                            ' check used for movements, and an empty value makes CDec throw.
+                            ' by the current culture. A null Doctotal shows as 0, as for movements.
                             ldec = CDec(Replace(dtt.Rows(fila).Item("Doctotal").ToString, ".", Eventos.SepDecimal))
                         Else
                             ldec = 0
@@ -295,7 +295,7 @@ Partial Public Class OBJSREPORTS
                         lsaldototal = lsaldototal + ldec
                         lprint_total = lprint_total + ldec
                         reg.SubItems.Add("<-S.Inicial")
-                        lcta_ant = dtt.Rows(fila).Item("Cardcode").ToString
+                        lcta_ant = Trim(dtt.Rows(fila).Item("Cardcode").ToString)
 
                         reg = lplistview.Items.Add(" ")
                         reg.SubItems.Add(" ")
