@@ -31,7 +31,7 @@ Partial Public Class PlistView
         Dim ixa As Integer
         Dim line As Integer
         Dim txt As String
-        Dim F, F2, F3, F4, F5, F6 As Font
+        Dim F, F2, F3, F4, F5, F6, F7 As Font
         Dim ab As SolidBrush
         Dim pente As Brush
         Dim N As Pen
@@ -86,6 +86,7 @@ Partial Public Class PlistView
         F3 = New Font(Me.Font.FontFamily, 14, FontStyle.Bold, GraphicsUnit.Point)
         F4 = New Font(Me.Font.FontFamily, 12, FontStyle.Bold, GraphicsUnit.Point)
         F5 = New Font(Me.Font.FontFamily, 8, FontStyle.Bold, GraphicsUnit.Point)
+        F7 = New Font(Me.Font, FontStyle.Bold)
 
         ab = New SolidBrush(Color.Black)
         pente = Brushes.Black
@@ -235,15 +236,15 @@ Partial Public Class PlistView
                 ' width, truncated. Example: widths 100 and 300 on a 1000-wide page give 250 and
                 ' 750. The widths must not total zero.
                 ixa = Convert.ToInt32(Decimal.Truncate(New Decimal(CDbl(i(s) * wid) / tot)))
-                sizeF = e.Graphics.MeasureString(txt, New Font(Me.Font, FontStyle.Bold))
+                sizeF = e.Graphics.MeasureString(txt, F7)
                 sizeF.Height = sizeF.Height
                 alto = sizeF.Height
                 Dim rec As New Rectangle(leftmargin, topmargin, ixa, alto)
                 Dim rec2 As New RectangleF(leftmargin, topmargin, ixa, alto)
                 e.Graphics.DrawRectangle(N, rec)
                 rec2 = New RectangleF(leftmargin + ((ixa - sizeF.Width) / 2), topmargin, ixa, alto)
-                e.Graphics.DrawString(txt, New Font(Me.Font, FontStyle.Bold), ab, rec2, stringFormat)
-                Me.Font = New Font(Me.Font, FontStyle.Regular)
+                e.Graphics.DrawString(txt, F7, ab, rec2, stringFormat)
+                If Me.Font.Style <> FontStyle.Regular Then Me.Font = New Font(Me.Font, FontStyle.Regular)
                 leftmargin = leftmargin + ixa
             Next
 
@@ -252,14 +253,14 @@ Partial Public Class PlistView
             For s = 0 To Me.Columns.Count - 1
                 txt = Me.Columns(s).Text
                 ixa = Convert.ToInt32(Decimal.Truncate(New Decimal(CDbl(i(s) * wid) / tot)))
-                sizeF = e.Graphics.MeasureString(txt, New Font(Me.Font, FontStyle.Bold))
+                sizeF = e.Graphics.MeasureString(txt, F7)
                 sizeF.Height = sizeF.Height
                 alto = sizeF.Height
                 Dim rec As New Rectangle(leftmargin, topmargin, ixa, alto)
                 Dim rec2 As New RectangleF(leftmargin, topmargin, ixa, alto)
                 e.Graphics.DrawRectangle(N, rec)
                 rec2 = New RectangleF(leftmargin + ((ixa - sizeF.Width) / 2), topmargin, ixa, alto)
-                e.Graphics.DrawString(txt, New Font(Me.Font, FontStyle.Bold), ab, rec2, stringFormat)
+                e.Graphics.DrawString(txt, F7, ab, rec2, stringFormat)
                 leftmargin = leftmargin + ixa
             Next
         End If
@@ -369,13 +370,13 @@ Partial Public Class PlistView
                         Case HorizontalAlignment.Right
                             stringFormat.Alignment = StringAlignment.Far
                     End Select
-                    Dim rec As New RectangleF(leftmargin, topmargin, ixa, alto)
+                    Dim rec As New RectangleF(leftmargin, topmargin, ixa, sizeF.Height)
 
                     ' Rows on the summary page are bold in the control's font.
                     If primero = False Then
                         e.Graphics.DrawString(txt, F6, pente, rec, stringFormat)
                     Else
-                        e.Graphics.DrawString(txt, New Font(Me.Font, FontStyle.Bold), pente, rec, stringFormat)
+                        e.Graphics.DrawString(txt, F7, pente, rec, stringFormat)
                     End If
                     leftmargin = leftmargin + ixa
                 Else
@@ -433,7 +434,7 @@ Partial Public Class PlistView
                         ixa = Convert.ToInt32(Decimal.Truncate(New Decimal(CDbl(i(col) * wid) / tot)))
 
                         sizeF2 = New SizeF(ixa, 100)
-                        sizeF = e.Graphics.MeasureString(txt, New Font(Me.Font, FontStyle.Bold), sizeF2, stringFormat)
+                        sizeF = e.Graphics.MeasureString(txt, F7, sizeF2, stringFormat)
                         sizeF.Height = CSng(sizeF.Height + (vspacing / 2))
                         If sizeF.Height > lalto_max Then
                             lalto_max = CInt(sizeF.Height)
@@ -448,11 +449,11 @@ Partial Public Class PlistView
                                 stringFormat.Alignment = StringAlignment.Far
                         End Select
                         Dim rec As New RectangleF(leftmargin, topmargin + 6, ixa, alto)
-                        e.Graphics.DrawString(txt, New Font(Me.Font, FontStyle.Bold), pente, rec, stringFormat)
+                        e.Graphics.DrawString(txt, F7, pente, rec, stringFormat)
 
                         leftmargin = leftmargin + ixa
 
-                        Me.Font = New Font(Me.Font, FontStyle.Regular)
+                        If Me.Font.Style <> FontStyle.Regular Then Me.Font = New Font(Me.Font, FontStyle.Regular)
                     Next
                 End If
                 '--------------------------
@@ -472,7 +473,7 @@ Partial Public Class PlistView
                 e.Graphics.DrawLine(System.Drawing.Pens.Gray, Me.P29.DefaultPageSettings.Margins.Left, topmargin, Me.P29.DefaultPageSettings.Margins.Left + wid - 5, topmargin)
                 ' HasMorePages makes the framework call this handler again for the next page,
                 ' which picks up from the statics.
-                If pg_siguiente = False Then
+                If pg_siguiente = False And line < Items.Count - 1 Then
                     e.HasMorePages = True
                     pos_y = (line + 1)
                     ' clase_ant now holds the next page's class. Class "Z" makes that page the
@@ -480,6 +481,8 @@ Partial Public Class PlistView
                     If clase_ant = "Z" Then
                         primero = True
                     End If
+                    F2.Dispose() : F3.Dispose() : F4.Dispose() : F5.Dispose() : F7.Dispose()
+                    ab.Dispose() : N.Dispose() : stringFormat.Dispose()
                     Exit Sub
                 Else
                     Exit For
@@ -514,6 +517,8 @@ Partial Public Class PlistView
         leftmargin = Me.P29.DefaultPageSettings.Margins.Left
         topmargin = Me.P29.DefaultPageSettings.Margins.Top
         impreso = True
+        F2.Dispose() : F3.Dispose() : F4.Dispose() : F5.Dispose() : F7.Dispose()
+        ab.Dispose() : N.Dispose() : stringFormat.Dispose()
         'reinicio
     End Sub
 
