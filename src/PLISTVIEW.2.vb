@@ -481,8 +481,7 @@ Partial Public Class PlistView
                     If clase_ant = "Z" Then
                         primero = True
                     End If
-                    F2.Dispose() : F3.Dispose() : F4.Dispose() : F5.Dispose() : F7.Dispose()
-                    ab.Dispose() : N.Dispose() : stringFormat.Dispose()
+                    LiberarRecursos(F2, F3, F4, F5, F7, ab, N, stringFormat)
                     Exit Sub
                 Else
                     Exit For
@@ -517,8 +516,7 @@ Partial Public Class PlistView
         leftmargin = Me.P29.DefaultPageSettings.Margins.Left
         topmargin = Me.P29.DefaultPageSettings.Margins.Top
         impreso = True
-        F2.Dispose() : F3.Dispose() : F4.Dispose() : F5.Dispose() : F7.Dispose()
-        ab.Dispose() : N.Dispose() : stringFormat.Dispose()
+        LiberarRecursos(F2, F3, F4, F5, F7, ab, N, stringFormat)
         'reinicio
     End Sub
 

@@ -117,6 +117,7 @@ Partial Public Class PlistView
         brush = Brushes.Black
         pen = New Pen(Color.Black, 2)
         strFormat = New StringFormat(StringFormatFlags.FitBlackBox)
+        Dim fuente_negrita As Font = New Font(Me.Font, FontStyle.Bold)
 
         pagenumber += 1
         print_area_left = LIBMON.DefaultPageSettings.Margins.Left
@@ -246,7 +247,7 @@ Partial Public Class PlistView
                 ' width of 800 give 200, 400 and 200. The columns must have a nonzero total width.
                 col_width = System.Convert.ToInt32(Decimal.Truncate((column_widths(col) * print_area_wid) / total_width))
 
-                Dim FONTSIZE As SizeF = e.Graphics.MeasureString(col_text, New Font(Font, FontStyle.Bold))
+                Dim FONTSIZE As SizeF = e.Graphics.MeasureString(col_text, fuente_negrita)
                 FONTSIZE.Height *= 1.0F
                 headerheight = FONTSIZE.Height
                 Dim r As Rectangle = New Rectangle(print_area_left, print_area_top, col_width, headerheight)
@@ -256,10 +257,10 @@ Partial Public Class PlistView
                 ' Text starts half the leftover width into the box, which centres it. Example: a
                 ' box 120 wide with text 80 wide starts 20 in.
                 rf = New RectangleF(print_area_left + (col_width - FONTSIZE.Width) / 2, print_area_top, col_width, headerheight)
-                e.Graphics.DrawString(col_text, New Font(Font, FontStyle.Bold), dbrush, rf, strFormat)
-                ' This replaces the control's own Font. Later New Font(Me.Font, ...) calls build
-                ' on it.
-                Me.Font = New Font(Font, FontStyle.Regular)
+                e.Graphics.DrawString(col_text, fuente_negrita, dbrush, rf, strFormat)
+                ' When it is not already regular, this replaces the control's own Font. Later
+                ' New Font(Me.Font, ...) calls build on it.
+                If Me.Font.Style <> FontStyle.Regular Then Me.Font = New Font(Font, FontStyle.Regular)
 
                 print_area_left = print_area_left + col_width
 
@@ -271,7 +272,7 @@ Partial Public Class PlistView
                 col_text = Columns(col).Text
                 col_width = System.Convert.ToInt32(Decimal.Truncate((column_widths(col) * print_area_wid) / total_width))
 
-                Dim FONTSIZE As SizeF = e.Graphics.MeasureString(col_text, New Font(Font, FontStyle.Bold))
+                Dim FONTSIZE As SizeF = e.Graphics.MeasureString(col_text, fuente_negrita)
                 FONTSIZE.Height *= 1.0F
                 headerheight = FONTSIZE.Height
                 Dim r As Rectangle = New Rectangle(print_area_left, print_area_top, col_width, headerheight)
@@ -279,7 +280,7 @@ Partial Public Class PlistView
                 e.Graphics.DrawRectangle(pen, r)
 
                 rf = New RectangleF(print_area_left + (col_width - FONTSIZE.Width) / 2, print_area_top, col_width, headerheight)
-                e.Graphics.DrawString(col_text, New Font(Font, FontStyle.Bold), dbrush, rf, strFormat)
+                e.Graphics.DrawString(col_text, fuente_negrita, dbrush, rf, strFormat)
                 print_area_left = print_area_left + col_width
 
             Next col
@@ -424,12 +425,12 @@ Partial Public Class PlistView
                             strFormat.Alignment = StringAlignment.Far
                     End Select
 
-                    Dim rf As RectangleF = New RectangleF(print_area_left, print_area_top, col_width, headerheight)
+                    Dim rf As RectangleF = New RectangleF(print_area_left, print_area_top, col_width, stringSize.Height)
 
                     If resumen = False Then
                         e.Graphics.DrawString(descripcion, col_font, brush, rf, strFormat)
                     Else
-                        e.Graphics.DrawString(descripcion, New Font(Me.Font, FontStyle.Bold), brush, rf, strFormat)
+                        e.Graphics.DrawString(descripcion, fuente_negrita, brush, rf, strFormat)
                     End If
 
                     print_area_left = print_area_left + col_width
@@ -495,7 +496,7 @@ Partial Public Class PlistView
 
                         col_width = System.Convert.ToInt32(Decimal.Truncate((column_widths(item) * print_area_wid) / total_width))
                         Dim sizeBounds As New SizeF(col_width, 100)
-                        Dim stringSize As SizeF = e.Graphics.MeasureString(descripcion, New Font(Me.Font, FontStyle.Bold), sizeBounds, strFormat)
+                        Dim stringSize As SizeF = e.Graphics.MeasureString(descripcion, fuente_negrita, sizeBounds, strFormat)
                         stringSize.Height += vspacing / 2
 
                         If stringSize.Height > cont_fila Then
@@ -513,9 +514,9 @@ Partial Public Class PlistView
 
                         ' The bold row is drawn 6 units lower than the normal row position.
                         Dim rf As RectangleF = New RectangleF(print_area_left, print_area_top + 6, col_width, headerheight)
-                        e.Graphics.DrawString(descripcion, New Font(Me.Font, FontStyle.Bold), brush, rf, strFormat)
+                        e.Graphics.DrawString(descripcion, fuente_negrita, brush, rf, strFormat)
                         print_area_left = print_area_left + col_width
-                        Me.Font = New Font(Me.Font, FontStyle.Regular)
+                        If Me.Font.Style <> FontStyle.Regular Then Me.Font = New Font(Me.Font, FontStyle.Regular)
                     Next item
                 End If
 
@@ -530,7 +531,7 @@ Partial Public Class PlistView
                 Next col
                 e.Graphics.DrawLine(System.Drawing.Pens.Gray, print_area_left, LIBMON.DefaultPageSettings.Margins.Top + sngfact, print_area_left, print_area_top)
                 e.Graphics.DrawLine(System.Drawing.Pens.Gray, LIBMON.DefaultPageSettings.Margins.Left, print_area_top, LIBMON.DefaultPageSettings.Margins.Left + print_area_wid - 5, print_area_top)
-                If lastpage = False Then
+                If lastpage = False And row < Items.Count - 1 Then
                     e.HasMorePages = True
                     ' The break is checked after the row is drawn, so that row stays on this page
                     ' even if it crosses the threshold. The next page resumes at the row after it.
@@ -541,6 +542,7 @@ Partial Public Class PlistView
                     If clave1 = "Z" Then
                         resumen = True
                     End If
+                    LiberarRecursos(DejavuSans6, DejavuSans6Bold, DejavuSans6Regular, DejavuSans8, DejavuSans10Bold, DejavuSans12Bold, fuente_negrita, dbrush, pen, strFormat)
                     Return
                 End If
                 ' On the last page, leaving the loop lets the closing rules and the reset below
@@ -570,6 +572,13 @@ Partial Public Class PlistView
         print_area_left = LIBMON.DefaultPageSettings.Margins.Left
         print_area_top = LIBMON.DefaultPageSettings.Margins.Top
         fin_impresion = True
+        LiberarRecursos(DejavuSans6, DejavuSans6Bold, DejavuSans6Regular, DejavuSans8, DejavuSans10Bold, DejavuSans12Bold, fuente_negrita, dbrush, pen, strFormat)
+    End Sub
+
+    Private Shared Sub LiberarRecursos(ByVal ParamArray recursos() As IDisposable)
+        For Each recurso As IDisposable In recursos
+            If recurso IsNot Nothing Then recurso.Dispose()
+        Next
     End Sub
 
 End Class
