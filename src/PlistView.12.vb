@@ -150,6 +150,8 @@ Partial Public Class PlistView
         ' pluma
         pen_cabecera = New Pen(Color.Black, 2)
         sf = New StringFormat(StringFormatFlags.FitBlackBox)
+        Dim fuente_negrita As New Font(Font, FontStyle.Bold)
+        Dim fuente_regular As New Font(Font, FontStyle.Regular)
 
         ' empiezan las hojas 
         cm = cm + 1
@@ -258,7 +260,7 @@ Partial Public Class PlistView
             ' width, truncated. Example: 150 of 600 screen units on a 1000-wide line gives 250.
             ' Truncation can leave the right edge a few units short.
             ll = Convert.ToInt32(Decimal.Truncate(ancho(cuenta) * ancho_linea / ancho_total))
-            dimensiones = e.Graphics.MeasureString(t1, New Font(Font, FontStyle.Bold))
+            dimensiones = e.Graphics.MeasureString(t1, fuente_negrita)
             dimensiones.Height = dimensiones.Height
             alto_letras = dimensiones.Height
             rec = New Rectangle(x, y, ll, alto_letras)
@@ -266,7 +268,7 @@ Partial Public Class PlistView
             e.Graphics.DrawRectangle(pen_cabecera, rec)
             ' dibuja el texto en el rectangulo
             rec_letras = New RectangleF(x + (ll - dimensiones.Width) / 2, y, ll, alto_letras)
-            e.Graphics.DrawString(t1, New Font(Font, FontStyle.Bold), brocha, rec_letras, sf)
+            e.Graphics.DrawString(t1, fuente_negrita, brocha, rec_letras, sf)
             x = x + ll
         Next
         ' From here on, alto_letras is the height of the last header box. Every detail row uses it
@@ -365,12 +367,12 @@ Partial Public Class PlistView
                 ' Marker rows Z, S, SF and SI are drawn bold. All other rows are drawn regular.
                 If Items.Item(escanea).SubItems.Item(0).Text = "Z" Or Items.Item(escanea).SubItems.Item(0).Text = "S" Or Items.Item(escanea).SubItems.Item(0).Text = "SF" Or Items.Item(escanea).SubItems.Item(0).Text = "SI" Then
                     rec_letras = New RectangleF(x, y, largo, alto_letras)
-                    e.Graphics.DrawString(lin1, New Font(Font, FontStyle.Bold), brocha, rec_letras, sf)
+                    e.Graphics.DrawString(lin1, fuente_negrita, brocha, rec_letras, sf)
                     ' el valor X se incrementa con el largo de la columna
                     x = x + largo
                 Else
                     rec_letras = New RectangleF(x, y, largo, alto_letras)
-                    e.Graphics.DrawString(lin1, New Font(Font, FontStyle.Regular), brocha, rec_letras, sf)
+                    e.Graphics.DrawString(lin1, fuente_regular, brocha, rec_letras, sf)
                     ' el valor X se incrementa con el largo de la columna
                     x = x + largo
                 End If
@@ -391,6 +393,7 @@ Partial Public Class PlistView
                 x = PBDIA.DefaultPageSettings.Margins.Left
                 e.HasMorePages = True
                 cl = escanea + 1
+                LiberarRecursos(fuente_numeras, fuente_pie, fuente_letras, fuente_cabecera, brocha, pen_cabecera, sf, fuente_negrita, fuente_regular)
                 Exit Sub
             End If
         Next
@@ -403,6 +406,7 @@ Partial Public Class PlistView
         cm = 0
         x = PBDIA.DefaultPageSettings.Margins.Left
         y = PBDIA.DefaultPageSettings.Margins.Top
+        LiberarRecursos(fuente_numeras, fuente_pie, fuente_letras, fuente_cabecera, brocha, pen_cabecera, sf, fuente_negrita, fuente_regular)
     End Sub
     ''' <summary>
     ''' Same flow as Print_Diario_Monedas, with PBMAY as the document.
