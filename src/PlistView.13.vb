@@ -78,6 +78,8 @@ Partial Public Class PlistView
         Dim bs As New SolidBrush(Color.Black)
         Dim bw As Brush = Brushes.Black
         Dim p As New Pen(Color.Black, 2)
+        Dim fBold As New Font(Me.Font, FontStyle.Bold)
+        Dim fReg As New Font(Me.Font, FontStyle.Regular)
 
         Dim drawFormat As New StringFormat(StringFormatFlags.FitBlackBox)
         Dim text As String
@@ -196,7 +198,7 @@ Partial Public Class PlistView
             ' width. Example: widths 100, 200 and 100 (total 400) on a printable width of 1000
             ' give cells of 250, 500 and 250.
             widthcelda = Convert.ToInt32(Decimal.Truncate(((wdt(j) * printable_width) / totwidth)))
-            szfont = e.Graphics.MeasureString(subitem, New Font(Me.Font, FontStyle.Bold))
+            szfont = e.Graphics.MeasureString(subitem, fBold)
             szfont.Height = szfont.Height
             fontHeight = szfont.Height
             Dim measure_area As New Rectangle(left_margin, top_margin, widthcelda, fontHeight)
@@ -206,7 +208,7 @@ Partial Public Class PlistView
             ' Header text is centered by offsetting half the unused cell width, not by drawFormat
             ' alignment.
             blk_rectangle = New RectangleF(left_margin + ((widthcelda - szfont.Width) / 2), top_margin, widthcelda, fontHeight)
-            e.Graphics.DrawString(subitem, New Font(Me.Font, FontStyle.Bold), bs, blk_rectangle, drawFormat)
+            e.Graphics.DrawString(subitem, fBold, bs, blk_rectangle, drawFormat)
             left_margin = left_margin + widthcelda
         Next
 
@@ -313,11 +315,11 @@ Partial Public Class PlistView
                     Me.Items(row).SubItems(0).Text = "SF" Or Me.Items(row).SubItems(0).Text = "SI" Then
 
                     Dim blk_rectangle As New RectangleF(left_margin, top_margin, widthcelda, fontHeight)
-                    e.Graphics.DrawString(subitem, New Font(Me.Font, FontStyle.Bold), bs, blk_rectangle, drawFormat)
+                    e.Graphics.DrawString(subitem, fBold, bs, blk_rectangle, drawFormat)
                     left_margin = left_margin + widthcelda
                 Else
                     Dim blk_rectangle As New RectangleF(left_margin, top_margin, widthcelda, fontHeight)
-                    e.Graphics.DrawString(subitem, New Font(Me.Font, FontStyle.Regular), bs, blk_rectangle, drawFormat)
+                    e.Graphics.DrawString(subitem, fReg, bs, blk_rectangle, drawFormat)
                     left_margin = left_margin + widthcelda
                 End If
             Next
@@ -338,6 +340,7 @@ Partial Public Class PlistView
                 ' cn and co carry state between PrintPage calls; the next page resumes at the row
                 ' after the one just drawn.
                 cn = row + 1
+                LiberarRecursos(fBold, fReg, mn8, bn8, bn14, bn12, bs, p, drawFormat)
                 Exit Sub
             End If
         Next row
@@ -348,6 +351,7 @@ Partial Public Class PlistView
         ' 1, as happens when a displayed preview is then printed.
         Me.cn = 0
         Me.co = 0
+        LiberarRecursos(fBold, fReg, mn8, bn8, bn14, bn12, bs, p, drawFormat)
         left_margin = PBMAY.DefaultPageSettings.Margins.Left
         top_margin = PBMAY.DefaultPageSettings.Margins.Top
     End Sub
