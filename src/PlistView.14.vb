@@ -20,7 +20,7 @@ Partial Public Class PlistView
         Dim mask_dec As String
         Dim dv As Integer
         Dim [cstr] As String
-        Dim fbase, f10b, f10, f14b, f12b As System.Drawing.Font
+        Dim fbase, f10b, f10, f14b, f12b, fbold, freg As System.Drawing.Font
         Dim Hbrush As SolidBrush
         Dim vBrush As Brush
         Dim Hpen As Pen
@@ -97,6 +97,8 @@ Partial Public Class PlistView
         f10b = New Font(Me.Font.FontFamily, 8, FontStyle.Bold, GraphicsUnit.Point)
         f14b = New Font(Me.Font.FontFamily, 14, FontStyle.Bold, GraphicsUnit.Point)
         f12b = New Font(Me.Font.FontFamily, 12, FontStyle.Bold, GraphicsUnit.Point)
+        fbold = New Font(Me.Font, FontStyle.Bold)
+        freg = New Font(Me.Font, FontStyle.Regular)
 
         Hbrush = New SolidBrush(Color.Black)
         vBrush = Brushes.Black
@@ -233,7 +235,7 @@ Partial Public Class PlistView
             ' is 0 the division gives infinity or NaN, and CDec throws.
             ancho = Convert.ToInt32(Decimal.Truncate(CDec(anchcol(w) * widths / total)))
             'Escribimos el encabezado de cada columna
-            Dim sfs As SizeF = e.Graphics.MeasureString([cstr], New Font(Me.Font, FontStyle.Bold))
+            Dim sfs As SizeF = e.Graphics.MeasureString([cstr], fbold)
             sfs.Height = sfs.Height
 
 
@@ -250,7 +252,7 @@ Partial Public Class PlistView
             ' cell and 80-wide text, the text starts at X + 60.
             rf = New RectangleF(X + (ancho - sfs.Width) / 2, Y, ancho, alto)
 
-            e.Graphics.DrawString([cstr], New Font(Me.Font, FontStyle.Bold), Hbrush, rf, fobj)
+            e.Graphics.DrawString([cstr], fbold, Hbrush, rf, fobj)
 
             X = X + ancho
 
@@ -301,7 +303,8 @@ Partial Public Class PlistView
                                 Else
                                     [cstr] = Format(CDec(Me.Items(w).SubItems(s).Text), mask_dec)
                                 End If
-
+                            Else
+                                [cstr] = Me.Items(w).SubItems(s).Text
                             End If
                         End If
                     Case Else
@@ -367,13 +370,13 @@ Partial Public Class PlistView
 
                 If Me.Items(w).SubItems.Item(0).Text = "Z" Or Me.Items(w).SubItems.Item(0).Text = "S" Or Me.Items(w).SubItems.Item(0).Text = "SF" Or Me.Items(w).SubItems.Item(0).Text = "SI" Then
                     Dim rf As New RectangleF(X, Y, ancho, alto)
-                    e.Graphics.DrawString([cstr], New Font(Me.Font, FontStyle.Bold), Hbrush, rf, fobj)
+                    e.Graphics.DrawString([cstr], fbold, Hbrush, rf, fobj)
                     X = X + ancho
                 Else
 
                     Dim rf As New RectangleF(X, Y, ancho, alto)
 
-                    e.Graphics.DrawString([cstr], New Font(Me.Font, FontStyle.Regular), Hbrush, rf, fobj)
+                    e.Graphics.DrawString([cstr], freg, Hbrush, rf, fobj)
 
 
                     X = X + ancho
@@ -395,6 +398,7 @@ Partial Public Class PlistView
                 ' cp holds the index of the first row for the next PrintPage call. Each page
                 ' resumes from it, so the row that crossed the limit stays on this page.
                 Me.cp = w + 1
+                LiberarRecursos(f10, f10b, f14b, f12b, fbold, freg, Hbrush, Hpen, fobj)
                 Exit Sub
             End If
         Next
@@ -403,6 +407,7 @@ Partial Public Class PlistView
         ' Reset both counters so the next print job starts at row 0 and page 1.
         Me.cp = 0
         Me.cq = 0
+        LiberarRecursos(f10, f10b, f14b, f12b, fbold, freg, Hbrush, Hpen, fobj)
         'Reiniciamos los valores
         X = PBMON.DefaultPageSettings.Margins.Left
         Y = PBMON.DefaultPageSettings.Margins.Top
