@@ -289,7 +289,6 @@ Partial Public Class PlistView
                 alto_texto = stringToPrintSize.Height
 
                 rect = New RectangleF(lmargin_left, lmargin_top, iColumnWidthToPaint, alto_texto)
-                e.Graphics.DrawString(data4print, FontGrid, DrawBrushGrid, rect, alfaStringForma)
 
 
                 lmargin_left = lmargin_left + iColumnWidthToPaint
@@ -405,6 +404,7 @@ Partial Public Class PlistView
                 lmargin_left = Me.PAUX.DefaultPageSettings.Margins.Left
                 e.HasMorePages = True
                 Me.ac = a1 + 1
+                LiberarRecursos(FontGrid, FontTitulo3, FontTitulo2, FontTitulo1, DrawBrush, lpen, alfaStringForma)
                 Exit Sub
             End If
         Next
@@ -416,6 +416,7 @@ Partial Public Class PlistView
         Me.ad = 0
         lmargin_left = Me.PAUX.DefaultPageSettings.Margins.Left
         lmargin_top = Me.PAUX.DefaultPageSettings.Margins.Top
+        LiberarRecursos(FontGrid, FontTitulo3, FontTitulo2, FontTitulo1, DrawBrush, lpen, alfaStringForma)
     End Sub
 
 End Class
