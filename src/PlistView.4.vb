@@ -116,6 +116,7 @@ Partial Public Class PlistView
         font3 = New Font(Me.Font.FontFamily, 10, FontStyle.Bold, GraphicsUnit.Point)
         font4 = New Font(Me.Font.FontFamily, 14, FontStyle.Bold, GraphicsUnit.Point)
         font5 = New Font(Me.Font.FontFamily, 12, FontStyle.Bold, GraphicsUnit.Point)
+        Dim fontBold As New Font(Me.Font, FontStyle.Bold)
 
         brush = New SolidBrush(Color.Black)
 
@@ -284,7 +285,7 @@ Partial Public Class PlistView
                 ' truncated, so their sum never exceeds anchoUtil. Example: widths 100, 200, 100
                 ' (total 400) and anchoUtil 1000 give 250, 500 and 250. total must not be zero.
                 gwidthn = Convert.ToInt32(Decimal.Truncate(CType(Widths(i) * anchoUtil / total, Decimal)))
-                sizet = e.Graphics.MeasureString(columna, New Font(Me.Font, FontStyle.Bold))
+                sizet = e.Graphics.MeasureString(columna, fontBold)
                 sizet.Height = sizet.Height
                 lheight = sizet.Height
 
@@ -292,8 +293,8 @@ Partial Public Class PlistView
                 rectF = New RectangleF(marginleft, margintop, gwidthn, lheight)
                 e.Graphics.DrawRectangle(lapiz, rect)
                 rectF = New RectangleF(marginleft + (gwidthn - sizet.Width) / 2, margintop, gwidthn, lheight)
-                e.Graphics.DrawString(columna, New Font(Me.Font, FontStyle.Bold), brush, rectF, sf)
-                Me.Font = New Font(Me.Font, FontStyle.Regular)
+                e.Graphics.DrawString(columna, fontBold, brush, rectF, sf)
+                If Me.Font.Style <> FontStyle.Regular Then Me.Font = New Font(Me.Font, FontStyle.Regular)
                 marginleft = marginleft + gwidthn
             Next i
 
@@ -304,7 +305,7 @@ Partial Public Class PlistView
                 columna = Columns(i).Text             '   Obtiene los titulos de la columna 
 
                 gwidthn = Convert.ToInt32(Decimal.Truncate(CType(Widths(i) * anchoUtil / total, Decimal)))
-                sizet = e.Graphics.MeasureString(columna, New Font(Me.Font, FontStyle.Bold))
+                sizet = e.Graphics.MeasureString(columna, fontBold)
                 sizet.Height = sizet.Height
                 lheight = sizet.Height
 
@@ -312,7 +313,7 @@ Partial Public Class PlistView
                 rectF = New RectangleF(marginleft, margintop, gwidthn, lheight)
                 e.Graphics.DrawRectangle(lapiz, rect)
                 rectF = New RectangleF(marginleft + (gwidthn - sizet.Width) / 2, margintop, gwidthn, lheight)
-                e.Graphics.DrawString(columna, New Font(Me.Font, FontStyle.Bold), brush, rectF, sf)
+                e.Graphics.DrawString(columna, fontBold, brush, rectF, sf)
 
                 marginleft = marginleft + gwidthn
             Next i
@@ -432,11 +433,11 @@ Partial Public Class PlistView
                             sf.Alignment = StringAlignment.Far
                     End Select
 
-                    rectF = New RectangleF(marginleft, margintop, gwidthn, lheight)
+                    rectF = New RectangleF(marginleft, margintop, gwidthn, sizet.Height)
                     If Not RESUMEN Then
                         e.Graphics.DrawString(str, itemFont, brush2, rectF, sf)
                     Else
-                        e.Graphics.DrawString(str, New Font(Me.Font, FontStyle.Bold), brush2, rectF, sf)
+                        e.Graphics.DrawString(str, fontBold, brush2, rectF, sf)
                     End If
                     marginleft = marginleft + gwidthn
                 Else
@@ -507,7 +508,7 @@ Partial Public Class PlistView
 
                         gwidthn = Convert.ToInt32(Decimal.Truncate(CType(Widths(col) * anchoUtil / total, Decimal)))
                         areaTexto = New SizeF(gwidthn, 100)
-                        sizet = e.Graphics.MeasureString(str, New Font(Me.Font, FontStyle.Bold), areaTexto, sf)
+                        sizet = e.Graphics.MeasureString(str, fontBold, areaTexto, sf)
                         sizet.Height = sizet.Height + vspacing / 2
                         If sizet.Height > nalto Then
                             nalto = CInt(sizet.Height)
@@ -523,9 +524,9 @@ Partial Public Class PlistView
                         End Select
 
                         rectF = New RectangleF(marginleft, margintop + 6, gwidthn, lheight)
-                        e.Graphics.DrawString(str, New Font(Me.Font, FontStyle.Bold), brush2, rectF, sf)
+                        e.Graphics.DrawString(str, fontBold, brush2, rectF, sf)
                         marginleft = marginleft + gwidthn
-                        Me.Font = New Font(Me.Font, FontStyle.Regular)
+                        If Me.Font.Style <> FontStyle.Regular Then Me.Font = New Font(Me.Font, FontStyle.Regular)
                     Next col
                 End If
 
@@ -550,6 +551,7 @@ Partial Public Class PlistView
                     If FolioAnterior = "Z" Then
                         RESUMEN = True
                     End If
+                    LiberarRecursos(fontitle, font1, font2, font3, font4, font5, fontBold, brush, lapiz, sf)
                     Exit Sub
                 End If
                 Exit For
@@ -579,6 +581,8 @@ Partial Public Class PlistView
         marginleft = PD.DefaultPageSettings.Margins.Left
         margintop = PD.DefaultPageSettings.Margins.Top
         Terminadopag = True
+
+        LiberarRecursos(fontitle, font1, font2, font3, font4, font5, fontBold, brush, lapiz, sf)
 
     End Sub
 
