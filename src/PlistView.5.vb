@@ -155,6 +155,9 @@ Partial Public Class PlistView
             y = PF.DefaultPageSettings.Margins.Left
             x = PF.DefaultPageSettings.Margins.Top
         End If
+        br.Dispose()
+        pe.Dispose()
+        sf.Dispose()
     End Sub
 
     Public Sub Print_Balance(ByVal tipo As String, ByVal icono As Icon, ByVal borrador As Boolean, ByVal Empresa As String, ByVal titulo1 As String, _
