@@ -93,6 +93,8 @@ Partial Public Class PlistView
         lFontStrB = New Font(Me.Font.FontFamily, 8, FontStyle.Bold, GraphicsUnit.Point)
         lFontTit = New Font(Me.Font.FontFamily, 14, FontStyle.Bold, GraphicsUnit.Point)
         lFontTitPie = New Font(Me.Font.FontFamily, 12, FontStyle.Bold, GraphicsUnit.Point)
+        Dim lFontCelB As New Font(Me.Font, FontStyle.Bold)
+        Dim lFontCelR As New Font(Me.Font, FontStyle.Regular)
         Dim sbrush As New SolidBrush(Color.Black)
         Dim Brush1 As Brush = Brushes.Black
         Dim pen1 As New Pen(Color.Black, 2.0F)
@@ -220,7 +222,7 @@ Partial Public Class PlistView
             ' truncated. For example, a width of 100 with w_utl 1000 and ws 300 gives 333, so the
             ' column total never exceeds w_utl.
             ancho = Convert.ToInt32(Decimal.Truncate((w(j) * w_utl) / ws))
-            Dim msjX As SizeF = e.Graphics.MeasureString(txtcol, New Font(Me.Font, FontStyle.Bold))
+            Dim msjX As SizeF = e.Graphics.MeasureString(txtcol, lFontCelB)
             msjX.Height = msjX.Height
             hb = msjX.Height
             Dim titulo As New Rectangle(m_i, m_s, ancho, hb)
@@ -229,7 +231,7 @@ Partial Public Class PlistView
             ' The header text is centred by hand, offset by half the spare width, because format1
             ' is new on each page and starts with near alignment.
             titulo1 = New RectangleF(((m_i) + ((ancho - msjX.Width) / 2)), m_s, ancho, hb)
-            e.Graphics.DrawString(txtcol, New Font(Me.Font, FontStyle.Bold), sbrush, titulo1, format1)
+            e.Graphics.DrawString(txtcol, lFontCelB, sbrush, titulo1, format1)
             m_i = m_i + ancho
 
         Next
@@ -486,17 +488,20 @@ Partial Public Class PlistView
                 ' Rows of type Z, S, SF and SI print in bold.
                 If Items(k).SubItems(0).Text = "Z" Or Items(k).SubItems(0).Text = "S" Or Items(k).SubItems(0).Text = "SF" Or Items(k).SubItems(0).Text = "SI" Then
                     Dim msjZ As New RectangleF(m_i, m_s, ancho, hb)
-                    e.Graphics.DrawString(txtcol, New Font(Me.Font, FontStyle.Bold), sbrush, msjZ, format1)
+                    e.Graphics.DrawString(txtcol, lFontCelB, sbrush, msjZ, format1)
                     m_i = m_i + ancho
                 Else
                     Dim msjZ As New RectangleF(m_i, m_s, ancho, hb)
-                    e.Graphics.DrawString(txtcol, New Font(Me.Font, FontStyle.Regular), sbrush, msjZ, format1)
+                    e.Graphics.DrawString(txtcol, lFontCelR, sbrush, msjZ, format1)
                     m_i = m_i + ancho
                 End If
 
             Next   'columna en impresión
 
 
+            If ltipo = "CER" Then
+                hb = ipr
+            End If
             m_s = m_s + hb   'salta otro renglon
 
 
@@ -513,6 +518,7 @@ Partial Public Class PlistView
                 e.HasMorePages = True
                 ' The next page resumes at the row after the last one printed.
                 ay = k + 1
+                LiberarRecursos(lFontStr, lFontStrB, lFontTit, lFontTitPie, lFontCelB, lFontCelR, sbrush, pen1, format1)
                 Exit Sub
             End If
         Next 'renglon en impresión
@@ -526,8 +532,10 @@ Partial Public Class PlistView
         az = 0
         m_i = PB.DefaultPageSettings.Margins.Left
         m_s = PB.DefaultPageSettings.Margins.Top    '  Margen Superior
+        LiberarRecursos(lFontStr, lFontStrB, lFontTit, lFontTitPie, lFontCelB, lFontCelR, sbrush, pen1, format1)
 
     End Sub ' del PB_Printpage
+
 
 #Region "Manejo de impresión vía ListView"
 
