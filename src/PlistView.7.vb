@@ -41,6 +41,7 @@ Partial Public Class PlistView
         Dim FSmall As Font
         Dim FSmallBold As Font
         Dim FMyDataGrid As Font
+        Dim FBold As Font
         Dim brush As SolidBrush
         Dim myBrush As Brush
         Dim myPen As Pen
@@ -93,6 +94,7 @@ Partial Public Class PlistView
         myBrush = Brushes.Black
         myPen = New Pen(Color.Black, 2)
         strFormat = New StringFormat(StringFormatFlags.FitBlackBox)
+        FBold = New Font(Font, FontStyle.Bold)
 
         CurrentPage = CurrentPage + 1
         XMargin = PL.DefaultPageSettings.Margins.Left
@@ -166,7 +168,7 @@ Partial Public Class PlistView
                 SizeF.Height = SizeF.Height
                 TextHeight = SizeF.Height
                 e.Graphics.DrawString(Txt,
-                FSubTitle, brush, (PrintableWidth / 2) - (TextWidth), YMargin)
+                FSubTitle, brush, (PrintableWidth / 2) - (SizeF.Width / 2), YMargin)
                 XMargin = PL.DefaultPageSettings.Margins.Left
                 YMargin = YMargin + TextHeight + vspacing
             End If
@@ -221,7 +223,7 @@ Partial Public Class PlistView
                 ' short of the full width. This needs the column widths to add up to more than
                 ' zero.
                 DataCellWidth = Convert.ToInt32(Decimal.Truncate((ColWidth(p) * PrintableWidth) / TotalWidth))
-                SizeF = e.Graphics.MeasureString(Txt, New Font(Font, FontStyle.Bold))
+                SizeF = e.Graphics.MeasureString(Txt, FBold)
                 SizeF.Height = SizeF.Height
                 TextHeight = SizeF.Height
                 DataCell = New Rectangle(XMargin,
@@ -233,11 +235,11 @@ Partial Public Class PlistView
 
                 DataCellF = New RectangleF(XMargin + (DataCellWidth - SizeF.Width) / 2, YMargin, DataCellWidth, TextHeight)
 
-                e.Graphics.DrawString(Txt, New Font(Font, FontStyle.Bold),
+                e.Graphics.DrawString(Txt, FBold,
                     brush, DataCellF, strFormat)
                 ' The control's Font property is reassigned here. Later bold fonts are derived
                 ' from it, so it is returned to regular after each bold use.
-                Font = New Font(Font, FontStyle.Regular)
+                If Font.Style <> FontStyle.Regular Then Font = New Font(Font, FontStyle.Regular)
                 XMargin = XMargin + DataCellWidth
 
             Next
@@ -247,7 +249,7 @@ Partial Public Class PlistView
 
                 Txt = Columns(p).Text
                 DataCellWidth = Convert.ToInt32(Decimal.Truncate((ColWidth(p) * PrintableWidth) / TotalWidth))
-                SizeF = e.Graphics.MeasureString(Txt, New Font(Font, FontStyle.Bold))
+                SizeF = e.Graphics.MeasureString(Txt, FBold)
                 SizeF.Height = SizeF.Height
                 TextHeight = SizeF.Height
                 DataCell = New Rectangle(XMargin,
@@ -259,7 +261,7 @@ Partial Public Class PlistView
 
                 DataCellF = New RectangleF(XMargin + (DataCellWidth - SizeF.Width) / 2, YMargin, DataCellWidth, TextHeight)
 
-                e.Graphics.DrawString(Txt, New Font(Font, FontStyle.Bold),
+                e.Graphics.DrawString(Txt, FBold,
                     brush, DataCellF, strFormat)
                 XMargin = XMargin + DataCellWidth
             Next
@@ -398,13 +400,13 @@ Partial Public Class PlistView
                     End Select
 
                     DataCellF = New RectangleF(XMargin, YMargin,
-                    DataCellWidth, TextHeight)
+                    DataCellWidth, SizeF.Height)
 
                     ' Heading, summary and total rows are drawn bold. All other rows use the
                     ' item's own Font.
                     If Items(i).SubItems.Item(3).Text = "Bodega :" Or Items(i).SubItems.Item(2).Text = "Resumen" Or Items(i).SubItems.Item(2).Text = "Total : " Then
 
-                        e.Graphics.DrawString(Txt, New Font(Font, FontStyle.Bold), myBrush, DataCellF, strFormat)
+                        e.Graphics.DrawString(Txt, FBold, myBrush, DataCellF, strFormat)
 
                     Else
 
@@ -473,7 +475,7 @@ Partial Public Class PlistView
 
                         DataCellWidth = Convert.ToInt32(Decimal.Truncate((ColWidth(i1) * PrintableWidth) / TotalWidth))
                         Dim constrainSize As SizeF = New SizeF(DataCellWidth, 100)
-                        SizeF = e.Graphics.MeasureString(Txt, New Font(Font, FontStyle.Bold), constrainSize, strFormat)
+                        SizeF = e.Graphics.MeasureString(Txt, FBold, constrainSize, strFormat)
                         SizeF.Height = SizeF.Height + vspacing / 2
 
                         If SizeF.Height > RowMaxHeight Then RowMaxHeight = SizeF.Height
@@ -490,11 +492,11 @@ Partial Public Class PlistView
                         DataCellF = New RectangleF(XMargin, YMargin + 6,
                         DataCellWidth, TextHeight)
 
-                        e.Graphics.DrawString(Txt, New Font(Font, FontStyle.Bold), myBrush, DataCellF, strFormat)
+                        e.Graphics.DrawString(Txt, FBold, myBrush, DataCellF, strFormat)
                         XMargin = XMargin + DataCellWidth
 
                         'Se cambia el estilo para dejarlo normal al momento de mandar a imprimir datos
-                        Font = New Font(Font, FontStyle.Regular)
+                        If Font.Style <> FontStyle.Regular Then Font = New Font(Font, FontStyle.Regular)
 
                     Next
 
@@ -535,6 +537,7 @@ Partial Public Class PlistView
                         Resumen = False
 
                     End If
+                    LiberarRecursos(FSubTitle, FSmall, FSmallBold, FBold, brush, myPen, strFormat)
                     Exit Sub
 
                 End If
@@ -569,6 +572,7 @@ Partial Public Class PlistView
         XMargin = PL.DefaultPageSettings.Margins.Left
         YMargin = PL.DefaultPageSettings.Margins.Top
         BorradorV = True
+        LiberarRecursos(FSubTitle, FSmall, FSmallBold, FBold, brush, myPen, strFormat)
 
     End Sub
 
