@@ -289,7 +289,7 @@ Partial Public Class PlistView
                     ' Parrafo texto
                     strDesc = CADENA
                     slen = hofs
-                    Dim fontt As Font = New Font(PrintFont3.Bold, 10)
+                    Dim fontt As Font = New Font(PrintFont3.FontFamily, 10)
 
                     ' The paragraph wraps at the printable width. Its measured height sets both
                     ' the drawing rectangle and the space before the headers.
@@ -302,6 +302,7 @@ Partial Public Class PlistView
                     Dim rectf As RectangleF = New RectangleF(hmarg, vmarg, slen, tope)
 
                     e.Graphics.DrawString(strDesc, fontt, Brush_Obj_, rectf, drawFormat)
+                    fontt.Dispose()
 
                     hmarg = PC.DefaultPageSettings.Margins.Left ' Margen IZQUIERDO
                     vmarg = vmarg + MaxDescHeight + 1 ' Margen SUPERIOR
@@ -426,8 +427,8 @@ Partial Public Class PlistView
                     End If
                 Next
 
-                ' The row advances by the height of the last cell measured plus vspacing.
-                vmarg = vmarg + MaxDescHeight ' Margen SUPERIOR
+                ' The row advances by the height of the tallest cell measured plus vspacing.
+                vmarg = vmarg + tope ' Margen SUPERIOR
 
 
                 If Items.Item(mj).SubItems(0).Text = "Totales" Then
@@ -528,6 +529,7 @@ Partial Public Class PlistView
                 e.HasMorePages = True
                 cliente = clientet
                 MX = mj
+                LiberarRecursos(PrintFont1, PrintFont2, PrintFont3, PrintFont4, PrintFont5, PrintFont6, PrintFont9, Brush_Obj, Pen_Obj, drawFormat)
                 Exit Sub
             End If
 
@@ -642,6 +644,7 @@ Partial Public Class PlistView
             e.HasMorePages = False
         End If
 
+        LiberarRecursos(PrintFont1, PrintFont2, PrintFont3, PrintFont4, PrintFont5, PrintFont6, PrintFont9, Brush_Obj, Pen_Obj, drawFormat)
     End Sub
 
 End Class
