@@ -194,7 +194,9 @@ Partial Public Class PlistView
             ' leave the row a few units short of the right margin. The total must not be zero, or
             ' the division gives infinity and CDec throws.
             col_width = CInt(Decimal.Truncate(CDec(icol(c) * PrintableWidth / tw_total)))
-            textSize = e.Graphics.MeasureString(texto, New Font(Me.Font, FontStyle.Regular))
+            Using headerFont As New Font(Me.Font, FontStyle.Regular)
+                textSize = e.Graphics.MeasureString(texto, headerFont)
+            End Using
             textSize.Height = textSize.Height
             row_height = textSize.Height
             'Formato para las Cajas
@@ -209,7 +211,9 @@ Partial Public Class PlistView
             layoutRect = New RectangleF(ix + (col_width - textSize.Width) / 2, iy, col_width, row_height)
             'Centrado en Columna de Codigo
 
-            e.Graphics.DrawString(texto, New Font(Me.Font, FontStyle.Regular), BlackBrush, layoutRect, drawFormat)
+            Using headerFont As New Font(Me.Font, FontStyle.Regular)
+                e.Graphics.DrawString(texto, headerFont, BlackBrush, layoutRect, drawFormat)
+            End Using
             ix = ix + col_width
 
         Next c
@@ -279,7 +283,9 @@ Partial Public Class PlistView
                 ' must have at least six subitems, or reading subitem 5 throws.
                 If Items.Item(item).SubItems.Item(0).Text = "Z" Or Items.Item(item).SubItems.Item(0).Text = "L" Or Items.Item(item).SubItems.Item(5).Text = "GL" Then
                     layoutRect = New RectangleF(ix, iy, col_width, row_height)
-                    e.Graphics.DrawString(texto, New Font(Me.Font, FontStyle.Bold), myBrush, layoutRect, drawFormat)
+                    Using boldFont As New Font(Me.Font, FontStyle.Bold)
+                        e.Graphics.DrawString(texto, boldFont, myBrush, layoutRect, drawFormat)
+                    End Using
                     ix = ix + col_width
                 Else
                     layoutRect = New RectangleF(ix, iy, col_width, row_height)
@@ -289,7 +295,7 @@ Partial Public Class PlistView
 
             Next subitem
 
-            iy = iy + row_height
+            iy = iy + row_height_max
 
             ' Page break test, run after the row is drawn, so the row that crosses the limit stays
             ' on this page and the next page resumes at item + 1. Example: landscape letter has a
@@ -692,7 +698,7 @@ Partial Public Class PlistView
 
             Next subitem
 
-            iy = iy + row_height
+            iy = iy + row_height_max
             If iy > 0.95 * (PaperHeight - PCOR.DefaultPageSettings.Margins.Bottom) Or totalpage = True Then
                 'Corte de Pagina
                 ix = PCOR.DefaultPageSettings.Margins.Left
