@@ -297,7 +297,7 @@ Partial Public Class OBJSREPORTS
                 GC.Collect()
                 mform.ShowDialog()
                 Application.DoEvents()
-                mform = Nothing
+                mform.Dispose()
                 Application.DoEvents()
 
             End Try

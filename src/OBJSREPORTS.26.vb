@@ -178,7 +178,7 @@ Partial Public Class OBJSREPORTS
                 GC.Collect()
                 lfrmMsgBox.ShowDialog()
                 System.Windows.Forms.Application.DoEvents()
-                lfrmMsgBox = Nothing
+                lfrmMsgBox.Dispose()
                 System.Windows.Forms.Application.DoEvents()
             End Try
 

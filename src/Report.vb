@@ -99,6 +99,7 @@ Public Class Report
         ' ShowDialog runs this thread's message loop, so the thread ends only when the window
         ' closes.
         MainForm.ShowDialog()
+        MainForm.Dispose()
     End Sub
 
 #End Region
