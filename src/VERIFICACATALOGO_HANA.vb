@@ -396,7 +396,7 @@ Public Class VERIFICACATALOGO_HANA
                 Orss1.DoQuery(Str)
                 OBJSCORE_HANA.LiberarObjetos(Orss1)
 
-                Str = "Delete FROM """ & Generales.BaseHANA & """.""@ZWHS1"" Where ""Code"" in(Select ""WhsCode"" from """ & Generales.BaseHANA & """.""OWHS"" WHERE ""WhsCode"" is NULL) "
+                Str = "Delete FROM """ & Generales.BaseHANA & """.""@ZWHS1"" Where ""Code"" not in(Select ""WhsCode"" from """ & Generales.BaseHANA & """.""OWHS"" WHERE ""WhsCode"" is not NULL) "
                 Orss1 = SAP1.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
                 Orss1.DoQuery(Str)
                 OBJSCORE_HANA.LiberarObjetos(Orss1)
@@ -648,6 +648,7 @@ Public Class VERIFICACATALOGO_HANA
                 LiberarObjetos(Orss1)
             Catch dbex As OdbcException
                 errores = 14
+                LiberarObjetos(Orss1)
                 ' Both catches set errores to 14. Any ODBC error other than 2627 is shown only as
                 ' its numeric code.
                 Select Case dbex.ErrorCode
@@ -661,6 +662,7 @@ Public Class VERIFICACATALOGO_HANA
                 End Select
             Catch ex As Exception
                 errores = 14
+                LiberarObjetos(Orss1)
                 App.MessageBox(ex.Message, 1, "Ok")
             End Try
         End If
@@ -1000,7 +1002,7 @@ Public Class VERIFICACATALOGO_HANA
     End Sub
 
     ''' <summary>
-    ''' The OINM_EXX_TOP text is tried first. Only an OdbcException switches to OINM_EXX_ROWNUMBER,
+    ''' The OINM_EXX_TOP text is tried first. Only a COMException switches to OINM_EXX_ROWNUMBER,
     ''' so both texts must create the same view, OINM_EXX. Any other exception sets errores to 18
     ''' without trying the second text.
     ''' </summary>
@@ -1012,7 +1014,7 @@ Public Class VERIFICACATALOGO_HANA
             Orss1 = SAP1.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             Orss1.DoQuery(Str)
             OBJSCORE_HANA.LiberarObjetos(Orss1)
-        Catch DBEX As OdbcException
+        Catch DBEX As System.Runtime.InteropServices.COMException
             Str = Replace(My.Forms.frmVistasHANA.OINM_EXX_ROWNUMBER.Text, "BASEDATO", Generales.BaseHANA)
             Try
                 OBJSCORE_HANA.LiberarObjetos(Orss1)
