@@ -46,9 +46,9 @@ Partial Public Class VERIFICACATALOGO_SBO
             Catch ex As Exception
                 MessageBox.Show(ex.ToString)
                 countC = countC + 1
+                Consultas.LiberarObjetos(userField)
                 userField = Nothing
-                ' The error paths skip ReleaseComObject, so dropping the reference and collecting
-                ' is what frees the COM object.
+                ' The COM object is released explicitly before the reference is dropped.
                 GC.Collect()
                 Return countC
             End Try
