@@ -56,9 +56,10 @@ Partial Public Class VERIFICACATALOGO_SBO
                     ' then the method returns.
                     System.Windows.Forms.MessageBox.Show(ErrMsg)
                     cont = cont + 1
-                    ' On failure the reference is dropped and a collection forced, instead of
-                    ' calling ReleaseComObject, and the method returns straight away. The
+                    ' On failure the object is released, the reference dropped and a collection
+                    ' forced, and the method returns straight away. The
                     ' remaining blocks do not run in this call.
+                    Consultas.LiberarObjetos(oUserField)
                     oUserField = Nothing
                     GC.Collect()
                     Return cont
@@ -68,6 +69,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 ' it, not just the message.
                 System.Windows.Forms.MessageBox.Show(ex.ToString())
                 cont = cont + 1
+                Consultas.LiberarObjetos(oUserField)
                 oUserField = Nothing
                 GC.Collect()
                 Return cont
