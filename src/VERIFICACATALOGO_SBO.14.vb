@@ -43,6 +43,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                     oCompany.GetLastError(i, errmsg)
                     MessageBox.Show(errmsg)
                     k = k + 1
+                    Consultas.LiberarObjetos(oUserFieldsMD)
                     oUserFieldsMD = Nothing
                     GC.Collect()
                     Return k
@@ -50,6 +51,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             Catch ex As Exception
                 MessageBox.Show(ex.ToString)
                 k = k + 1
+                Consultas.LiberarObjetos(oUserFieldsMD)
                 oUserFieldsMD = Nothing
                 GC.Collect()
 
@@ -79,6 +81,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                     oCompany.GetLastError(i, errmsg)
                     MessageBox.Show(errmsg)
                     k = k + 1
+                    Consultas.LiberarObjetos(oUserFieldsMD)
                     oUserFieldsMD = Nothing
                     GC.Collect()
                     Return k
@@ -86,6 +89,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             Catch ex As Exception
                 MessageBox.Show(ex.ToString)
                 k = k + 1
+                Consultas.LiberarObjetos(oUserFieldsMD)
                 oUserFieldsMD = Nothing
                 GC.Collect()
 
@@ -113,6 +117,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                     oCompany.GetLastError(i, errmsg)
                     MessageBox.Show(errmsg)
                     k = k + 1
+                    Consultas.LiberarObjetos(oUserFieldsMD)
                     oUserFieldsMD = Nothing
                     GC.Collect()
                     Return k
@@ -120,6 +125,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             Catch ex As Exception
                 MessageBox.Show(ex.ToString)
                 k = k + 1
+                Consultas.LiberarObjetos(oUserFieldsMD)
                 oUserFieldsMD = Nothing
                 GC.Collect()
 
@@ -147,6 +153,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                     oCompany.GetLastError(i, errmsg)
                     MessageBox.Show(errmsg)
                     k = k + 1
+                    Consultas.LiberarObjetos(oUserFieldsMD)
                     oUserFieldsMD = Nothing
                     GC.Collect()
                     Return k
@@ -154,6 +161,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             Catch ex As Exception
                 MessageBox.Show(ex.ToString)
                 k = k + 1
+                Consultas.LiberarObjetos(oUserFieldsMD)
                 oUserFieldsMD = Nothing
                 GC.Collect()
 
@@ -204,6 +212,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                     oCompany.GetLastError(i, errmsg)
                     MessageBox.Show(errmsg)
                     k = k + 1
+                    Consultas.LiberarObjetos(oUserFieldsMD)
                     oUserFieldsMD = Nothing
                     GC.Collect()
                     Return k
@@ -211,6 +220,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             Catch ex As Exception
                 MessageBox.Show(ex.ToString)
                 k = k + 1
+                Consultas.LiberarObjetos(oUserFieldsMD)
                 oUserFieldsMD = Nothing
                 GC.Collect()
 
@@ -239,6 +249,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                     oCompany.GetLastError(i, errmsg)
                     MessageBox.Show(errmsg)
                     k = k + 1
+                    Consultas.LiberarObjetos(oUserFieldsMD)
                     oUserFieldsMD = Nothing
                     GC.Collect()
                     Return k
@@ -246,6 +257,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             Catch ex As Exception
                 MessageBox.Show(ex.ToString)
                 k = k + 1
+                Consultas.LiberarObjetos(oUserFieldsMD)
                 oUserFieldsMD = Nothing
                 GC.Collect()
 
@@ -272,6 +284,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                     oCompany.GetLastError(i, errmsg)
                     MessageBox.Show(errmsg)
                     k = k + 1
+                    Consultas.LiberarObjetos(oUserFieldsMD)
                     oUserFieldsMD = Nothing
                     GC.Collect()
                     Return k
@@ -279,6 +292,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             Catch ex As Exception
                 MessageBox.Show(ex.ToString)
                 k = k + 1
+                Consultas.LiberarObjetos(oUserFieldsMD)
                 oUserFieldsMD = Nothing
                 GC.Collect()
 
@@ -305,6 +319,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                     oCompany.GetLastError(i, errmsg)
                     MessageBox.Show(errmsg)
                     k = k + 1
+                    Consultas.LiberarObjetos(oUserFieldsMD)
                     oUserFieldsMD = Nothing
                     GC.Collect()
                     Return k
@@ -312,6 +327,7 @@ Partial Public Class VERIFICACATALOGO_SBO
             Catch ex As Exception
                 MessageBox.Show(ex.ToString)
                 k = k + 1
+                Consultas.LiberarObjetos(oUserFieldsMD)
                 oUserFieldsMD = Nothing
                 GC.Collect()
 
