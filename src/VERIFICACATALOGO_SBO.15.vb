@@ -304,8 +304,8 @@ Partial Public Class VERIFICACATALOGO_SBO
             If Err_Ret <= 6 Then
                 Err_Ret = oUDT.Remove()
 
-                ' Only a zero result from Remove leads to the rebuild; any other result skips it
-                ' and falls through to the reset below without a message.
+                ' Only a zero result from Remove leads to the rebuild; any other result shows the
+                ' error and returns 1.
                 If Err_Ret = 0 Then
                     Consultas.LiberarObjetos(oUDT)
                     oUDT = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserKeys)
@@ -354,6 +354,14 @@ Partial Public Class VERIFICACATALOGO_SBO
                         End Try
                     End If
 
+                Else
+                    oCompany.GetLastError(i, descripcionErr)
+                    MessageBox.Show("ZLIB1: " & descripcionErr)
+                    Err_Ret = 1
+                    Consultas.LiberarObjetos(oUDT)
+                    oUDT = Nothing
+                    GC.Collect()
+                    Return Err_Ret
                 End If
             End If
 
@@ -442,13 +450,14 @@ Partial Public Class VERIFICACATALOGO_SBO
 
     ''' <summary>
     ''' Refreshes ZNUL data first, then drops key ZNUL1_K0. Returns 0 when the key was dropped or
-    ''' was not there, and 1 when the refresh or the removal threw. Crear_Indices adds the key again
+    ''' was not there, and 1 when the refresh threw or the removal failed. Crear_Indices adds the key again
     ''' the next time it runs, because the key is then missing.
     ''' </summary>
     Function Elimina_Indices_ZNUL() As Integer
         Dim i As Integer, Err_Ret As Integer = 0
         Dim oCompany As SAPbobsCOM.Company = dicnn
         Dim oUDT As SAPbobsCOM.UserKeysMD
+        Dim descripcionErr As String
 
         Try
             ' Only an exception stops the method here; the value returned into i is not checked,
@@ -466,8 +475,17 @@ Partial Public Class VERIFICACATALOGO_SBO
             Try
                 oUDT.TableName = "ZNUL1"
                 oUDT.KeyName = "ZNUL1_K0"
-                ' The result of Remove is not read, so only an exception counts as a failure.
-                oUDT.Remove()
+                ' A nonzero result from Remove counts as a failure, as does an exception.
+                i = oUDT.Remove()
+                If i <> 0 Then
+                    oCompany.GetLastError(i, descripcionErr)
+                    App.MessageBox("ZNUL1: " & descripcionErr)
+                    Err_Ret = Err_Ret + 1
+                    Consultas.LiberarObjetos(oUDT)
+                    oUDT = Nothing
+                    GC.Collect()
+                    Return Err_Ret
+                End If
             Catch ex As Exception
                 App.MessageBox(ex.ToString)
                 Err_Ret = Err_Ret + 1
