@@ -43,6 +43,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                         oCompany.GetLastError(RetVal, errMsg)
                         MessageBox.Show(errMsg)
                         TotalErr = TotalErr + 1
+                        Consultas.LiberarObjetos(oUserField)
                         oUserField = Nothing
                         GC.Collect() 'Release the handle to the User Fields
                         Return TotalErr
@@ -51,6 +52,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Catch ex As Exception
                     MessageBox.Show(ex.ToString)
                     TotalErr = TotalErr + 1
+                    Consultas.LiberarObjetos(oUserField)
                     oUserField = Nothing
                     GC.Collect() 'Release the handle to the User Fields
                     Return TotalErr
@@ -196,6 +198,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                         oCompany.GetLastError(RetVal, errMsg)
                         MessageBox.Show(errMsg)
                         TotalErr = TotalErr + 1
+                        Consultas.LiberarObjetos(oUserField)
                         oUserField = Nothing
                         GC.Collect() 'Release the handle to the User Fields
                         Return TotalErr
@@ -204,6 +207,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Catch ex As Exception
                     MessageBox.Show(ex.ToString)
                     TotalErr = TotalErr + 1
+                    Consultas.LiberarObjetos(oUserField)
                     oUserField = Nothing
                     GC.Collect() 'Release the handle to the User Fields
                     Return TotalErr
