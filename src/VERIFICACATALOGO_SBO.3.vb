@@ -848,6 +848,7 @@ Partial Public Class VERIFICACATALOGO_SBO
         End If
 
 
+        Consultas.LiberarObjetos(oUserFieldsMD)
         oUserFieldsMD = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
         If oUserFieldsMD.GetByKey("@ZLIB1", 24) = False Then
             oUserFieldsMD.TableName = "ZLIB1"
