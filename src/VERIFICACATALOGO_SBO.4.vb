@@ -29,8 +29,8 @@ Partial Public Class VERIFICACATALOGO_SBO
                     MessageBox.Show(errMsg)
                     contErrores = contErrores + 1
                     ' On failure the reference is dropped and a collection forced before leaving,
-                    ' so the wrapper can be collected. ReleaseComObject is not called on this
-                    ' path.
+                    ' so the wrapper can be collected. The object is released first on this path.
+                    Consultas.LiberarObjetos(oUserFieldMD)
                     oUserFieldMD = Nothing
                     GC.Collect()
                     ' contErrores never exceeds 1, because the first failure exits.
