@@ -44,9 +44,9 @@ Partial Public Class VERIFICACATALOGO_SBO
                     oCompany.GetLastError(lError, sErrDesc)
                     MessageBox.Show(sErrDesc)
                     iError += 1
-                    ' The failure path drops the reference and forces a collection instead of
-                    ' calling ReleaseComObject. The wrapper is then freed by finalization before
-                    ' the caller goes on.
+                    ' The failure path releases the metadata object before dropping the reference,
+                    ' so it is freed before the caller goes on.
+                    Consultas.LiberarObjetos(oUserFieldsMD)
                     oUserFieldsMD = Nothing
                     GC.Collect()
                     Return iError
