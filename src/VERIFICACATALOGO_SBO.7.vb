@@ -1,8 +1,8 @@
 Partial Public Class VERIFICACATALOGO_SBO
 
     ''' <summary>
-    ''' Returns 0 when the field already existed or was added, and 1 after the first failed add. The
-    ''' error is shown to the user before returning.
+    ''' Returns 0 when the field already existed or was added, and 1 after the first failed add or
+    ''' after any failed partner update. The error is shown to the user before returning.
     ''' </summary>
     Public Function Crear_Campos_OCRD() As Integer
         Dim lRetCode As Integer
@@ -46,6 +46,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                         loCmpSrv.GetLastError(lRetCode, nErr)
                         MessageBox.Show(nErr)
                         Crear_Campos_OCRD = Crear_Campos_OCRD + 1
+                        Consultas.LiberarObjetos(loUserFieldsMD)
                         loUserFieldsMD = Nothing
                         GC.Collect() 'Release the handle to the User Fields
                         Exit Function
@@ -53,6 +54,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Catch ex As Exception
                     MessageBox.Show(ex.ToString)
                     Crear_Campos_OCRD = Crear_Campos_OCRD + 1
+                    Consultas.LiberarObjetos(loUserFieldsMD)
                     loUserFieldsMD = Nothing
                     GC.Collect() 'Release the handle to the User Fields
                     Exit Function
@@ -83,7 +85,12 @@ Partial Public Class VERIFICACATALOGO_SBO
                                 ' The DI API exposes the user field created above as Tipo under
                                 ' the name U_Tipo.
                                 BuisnessPartner.UserFields.Fields.Item("U_Tipo").Value = "E"
-                                BuisnessPartner.Update()
+                                lRetCode = BuisnessPartner.Update()
+                                If lRetCode <> 0 Then
+                                    loCmpSrv.GetLastError(lRetCode, nErr)
+                                    MessageBox.Show(nErr)
+                                    Crear_Campos_OCRD = 1
+                                End If
                             End If
                         Next
                         ' The business object is released once after the loop, not per partner,
