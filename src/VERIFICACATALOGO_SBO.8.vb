@@ -47,6 +47,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                         oCompany.GetLastError(lRetCode, errstr)
                         MessageBox.Show(errstr)
                         market = market + 1
+                        Consultas.LiberarObjetos(oUsrFields)
                         oUsrFields = Nothing
                         GC.Collect()
                         Return market
@@ -54,6 +55,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 Catch ex As Exception
                     MessageBox.Show(ex.ToString())
                     market = market + 1
+                    Consultas.LiberarObjetos(oUsrFields)
                     oUsrFields = Nothing
                     GC.Collect()
                     Return market
