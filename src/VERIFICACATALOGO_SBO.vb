@@ -136,8 +136,8 @@ Partial Public Class VERIFICACATALOGO_SBO
         Dim lRetCode As Integer
         Dim sErrMsg As String = ""
         ' err counts only exceptions. The first exception returns 1 at once and leaves the
-        ' remaining tables unattempted. A table that already exists (GetByKey True) counts as
-        ' success.
+        ' remaining tables unattempted. A non-zero Add code is shown, as for ZFAC1, and does not
+        ' stop the run. A table that already exists (GetByKey True) counts as success.
         Dim err As Integer = 0
         Dim Company As SAPbobsCOM.Company = dicnn
 
@@ -154,8 +154,8 @@ Partial Public Class VERIFICACATALOGO_SBO
             usrTablesMD.TableDescription = "Factores de Correccion"
             Try
                 lRetCode = usrTablesMD.Add()
-                ' A non-zero DI API code is only reported for ZFAC1. It does not raise err, so
-                ' field creation still follows.
+                ' A non-zero DI API code is only reported, as for every table. It does not raise
+                ' err, so field creation still follows.
                 If lRetCode <> 0 Then
                     dicnn.GetLastError(lRetCode, sErrMsg)
                     MessageBox.Show("ZFAC1 Error DI-API : " & lRetCode & vbNewLine & " Desc: " & sErrMsg, "", MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -164,8 +164,9 @@ Partial Public Class VERIFICACATALOGO_SBO
             Catch ex As Exception
                 MessageBox.Show(ex.ToString)
                 err += 1
-                ' On this path the COM object is not passed to ReleaseComObject. Dropping the
-                ' reference and forcing a collection is what lets it go.
+                ' On this path the COM object is released before the early return so later
+                ' metadata objects can be created.
+                Consultas.LiberarObjetos(usrTablesMD)
                 usrTablesMD = Nothing
                 GC.Collect()
                 Return err
@@ -183,9 +184,11 @@ Partial Public Class VERIFICACATALOGO_SBO
             ' Add the table
             Try
                 lRetCode = usrTablesMD.Add()
+                If lRetCode <> 0 Then MessageBox.Show(usrTablesMD.TableName & " Error DI-API : " & lRetCode & vbNewLine & " Desc: " & dicnn.GetLastErrorDescription(), "", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Catch ex As Exception
                 MessageBox.Show(ex.ToString)
                 err += 1
+                Consultas.LiberarObjetos(usrTablesMD)
                 usrTablesMD = Nothing
                 GC.Collect()
                 Return err
@@ -205,9 +208,11 @@ Partial Public Class VERIFICACATALOGO_SBO
             ' Add the table
             Try
                 lRetCode = usrTablesMD.Add()
+                If lRetCode <> 0 Then MessageBox.Show(usrTablesMD.TableName & " Error DI-API : " & lRetCode & vbNewLine & " Desc: " & dicnn.GetLastErrorDescription(), "", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Catch ex As Exception
                 MessageBox.Show(ex.ToString)
                 err += 1
+                Consultas.LiberarObjetos(usrTablesMD)
                 usrTablesMD = Nothing
                 GC.Collect()
                 Return err
@@ -222,9 +227,11 @@ Partial Public Class VERIFICACATALOGO_SBO
             usrTablesMD.TableDescription = "Configuración Libros Legales"
             Try
                 lRetCode = usrTablesMD.Add()
+                If lRetCode <> 0 Then MessageBox.Show(usrTablesMD.TableName & " Error DI-API : " & lRetCode & vbNewLine & " Desc: " & dicnn.GetLastErrorDescription(), "", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Catch ex As Exception
                 MessageBox.Show(ex.ToString)
                 err += 1
+                Consultas.LiberarObjetos(usrTablesMD)
                 usrTablesMD = Nothing
                 GC.Collect()
                 Return err
@@ -238,9 +245,11 @@ Partial Public Class VERIFICACATALOGO_SBO
             usrTablesMD.TableDescription = "Certificados de Honorarios"
             Try
                 lRetCode = usrTablesMD.Add()
+                If lRetCode <> 0 Then MessageBox.Show(usrTablesMD.TableName & " Error DI-API : " & lRetCode & vbNewLine & " Desc: " & dicnn.GetLastErrorDescription(), "", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Catch ex As Exception
                 MessageBox.Show(ex.ToString)
                 err += 1
+                Consultas.LiberarObjetos(usrTablesMD)
                 usrTablesMD = Nothing
                 GC.Collect()
                 Return err
@@ -255,9 +264,11 @@ Partial Public Class VERIFICACATALOGO_SBO
             usrTablesMD.TableDescription = "Asignaciones Folios/Bodegas"
             Try
                 lRetCode = usrTablesMD.Add()
+                If lRetCode <> 0 Then MessageBox.Show(usrTablesMD.TableName & " Error DI-API : " & lRetCode & vbNewLine & " Desc: " & dicnn.GetLastErrorDescription(), "", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Catch ex As Exception
                 MessageBox.Show(ex.ToString)
                 err += 1
+                Consultas.LiberarObjetos(usrTablesMD)
                 usrTablesMD = Nothing
                 GC.Collect()
                 Return err
@@ -271,9 +282,11 @@ Partial Public Class VERIFICACATALOGO_SBO
             usrTablesMD.TableDescription = "Factores de I.P.C."
             Try
                 lRetCode = usrTablesMD.Add()
+                If lRetCode <> 0 Then MessageBox.Show(usrTablesMD.TableName & " Error DI-API : " & lRetCode & vbNewLine & " Desc: " & dicnn.GetLastErrorDescription(), "", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Catch ex As Exception
                 MessageBox.Show(ex.ToString)
                 err += 1
+                Consultas.LiberarObjetos(usrTablesMD)
                 usrTablesMD = Nothing
                 GC.Collect()
                 Return err
@@ -288,9 +301,11 @@ Partial Public Class VERIFICACATALOGO_SBO
             usrTablesMD.TableDescription = "Libro Inventario y Balance"
             Try
                 lRetCode = usrTablesMD.Add()
+                If lRetCode <> 0 Then MessageBox.Show(usrTablesMD.TableName & " Error DI-API : " & lRetCode & vbNewLine & " Desc: " & dicnn.GetLastErrorDescription(), "", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Catch ex As Exception
                 MessageBox.Show(ex.ToString)
                 err += 1
+                Consultas.LiberarObjetos(usrTablesMD)
                 usrTablesMD = Nothing
                 GC.Collect()
                 Return err
@@ -304,9 +319,11 @@ Partial Public Class VERIFICACATALOGO_SBO
             usrTablesMD.TableDescription = "Documentos Nulos Ventas"
             Try
                 lRetCode = usrTablesMD.Add()
+                If lRetCode <> 0 Then MessageBox.Show(usrTablesMD.TableName & " Error DI-API : " & lRetCode & vbNewLine & " Desc: " & dicnn.GetLastErrorDescription(), "", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Catch ex As Exception
                 MessageBox.Show(ex.ToString)
                 err += 1
+                Consultas.LiberarObjetos(usrTablesMD)
                 usrTablesMD = Nothing
                 GC.Collect()
                 Return err
@@ -320,9 +337,11 @@ Partial Public Class VERIFICACATALOGO_SBO
             usrTablesMD.TableDescription = "Búsquedas"
             Try
                 lRetCode = usrTablesMD.Add()
+                If lRetCode <> 0 Then MessageBox.Show(usrTablesMD.TableName & " Error DI-API : " & lRetCode & vbNewLine & " Desc: " & dicnn.GetLastErrorDescription(), "", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Catch ex As Exception
                 MessageBox.Show(ex.ToString)
                 err += 1
+                Consultas.LiberarObjetos(usrTablesMD)
                 usrTablesMD = Nothing
                 GC.Collect()
                 Return err
@@ -337,9 +356,11 @@ Partial Public Class VERIFICACATALOGO_SBO
             usrTablesMD.TableDescription = "Asignación de Impuestos"
             Try
                 lRetCode = usrTablesMD.Add()
+                If lRetCode <> 0 Then MessageBox.Show(usrTablesMD.TableName & " Error DI-API : " & lRetCode & vbNewLine & " Desc: " & dicnn.GetLastErrorDescription(), "", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Catch ex As Exception
                 MessageBox.Show(ex.ToString)
                 err += 1
+                Consultas.LiberarObjetos(usrTablesMD)
                 usrTablesMD = Nothing
                 GC.Collect()
                 Return err
@@ -353,9 +374,11 @@ Partial Public Class VERIFICACATALOGO_SBO
             usrTablesMD.TableDescription = "Asignación Bodegas/Libros"
             Try
                 lRetCode = usrTablesMD.Add()
+                If lRetCode <> 0 Then MessageBox.Show(usrTablesMD.TableName & " Error DI-API : " & lRetCode & vbNewLine & " Desc: " & dicnn.GetLastErrorDescription(), "", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Catch ex As Exception
                 MessageBox.Show(ex.ToString)
                 err += 1
+                Consultas.LiberarObjetos(usrTablesMD)
                 usrTablesMD = Nothing
                 GC.Collect()
                 Return err
@@ -370,9 +393,11 @@ Partial Public Class VERIFICACATALOGO_SBO
             usrTablesMD.TableDescription = "Relaccion Branch Usuario"
             Try
                 lRetCode = usrTablesMD.Add()
+                If lRetCode <> 0 Then MessageBox.Show(usrTablesMD.TableName & " Error DI-API : " & lRetCode & vbNewLine & " Desc: " & dicnn.GetLastErrorDescription(), "", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Catch ex As Exception
                 MessageBox.Show(ex.ToString)
                 err += 1
+                Consultas.LiberarObjetos(usrTablesMD)
                 usrTablesMD = Nothing
                 GC.Collect()
                 Return err
@@ -386,9 +411,11 @@ Partial Public Class VERIFICACATALOGO_SBO
             usrTablesMD.TableDescription = "Usuario Branch"
             Try
                 lRetCode = usrTablesMD.Add()
+                If lRetCode <> 0 Then MessageBox.Show(usrTablesMD.TableName & " Error DI-API : " & lRetCode & vbNewLine & " Desc: " & dicnn.GetLastErrorDescription(), "", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Catch ex As Exception
                 MessageBox.Show(ex.ToString)
                 err += 1
+                Consultas.LiberarObjetos(usrTablesMD)
                 usrTablesMD = Nothing
                 GC.Collect()
                 Return err
@@ -402,9 +429,11 @@ Partial Public Class VERIFICACATALOGO_SBO
             usrTablesMD.TableDescription = "Asignación Indicador SII"
             Try
                 lRetCode = usrTablesMD.Add()
+                If lRetCode <> 0 Then MessageBox.Show(usrTablesMD.TableName & " Error DI-API : " & lRetCode & vbNewLine & " Desc: " & dicnn.GetLastErrorDescription(), "", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Catch ex As Exception
                 MessageBox.Show(ex.ToString)
                 err += 1
+                Consultas.LiberarObjetos(usrTablesMD)
                 usrTablesMD = Nothing
                 GC.Collect()
                 Return err
