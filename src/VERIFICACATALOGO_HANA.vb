@@ -1053,6 +1053,7 @@ Public Class VERIFICACATALOGO_HANA
             Catch ex As Exception
                 App.MessageBox(ex.Message, 1, "Ok")
                 correcto = False
+                OBJSCORE_HANA.LiberarObjetos(Orss1)
             End Try
         Else
             Str = Replace("DROP PROCEDURE ""BASEDATO"".""EXISTS_VIEW""", "BASEDATO", Generales.BaseHANA)
@@ -1212,6 +1213,7 @@ Public Class VERIFICACATALOGO_HANA
             Catch ex As Exception
                 App.MessageBox(ex.Message, 1, "Ok")
                 correcto = False
+                OBJSCORE_HANA.LiberarObjetos(Orss1)
             End Try
         Else
             OBJSCORE_HANA.LiberarObjetos(Orss1)
@@ -1278,6 +1280,7 @@ Public Class VERIFICACATALOGO_HANA
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show(ex.Message)
             correcto = False
+            LiberarObjetos(Orss1)
         End Try
     End Sub
 

@@ -124,7 +124,7 @@ Public Class VERIFICACATALOGO_SQL
         Dim A As Integer = oRss4.Fields.Item("A").Value
         LiberarObjetos(oRss4)
 
-        If A = 0 Then
+        If A <> 0 Then
             Try
                 ' The delete names exactly the codes inserted below, so each insert recreates its
                 ' row instead of colliding with an old one.
@@ -302,9 +302,6 @@ Public Class VERIFICACATALOGO_SQL
                 If Tabla.Rows.Count <> 0 Then
                     Dim ii As Integer
                     For ii = 0 To Tabla.Rows.Count - 1
-                        oRss4 = Eventos.diCnn.GetBusinessObject(BoObjectTypes.BoRecordset)
-                        oRss4.DoQuery(Str)
-                        LiberarObjetos(oRss4)
                         Dim nId As String = Tabla.Rows(ii)("OIDC_Name")
                         ' Names from GetZCLA_Cambia_Name are cut to 30 characters before insert.
                         ' Each value is quote-doubled once for its own literal, and the whole
@@ -798,6 +795,7 @@ Public Class VERIFICACATALOGO_SQL
         Catch ex As Exception
             errores = 18
             App.MessageBox(ex.Message)
+            LiberarObjetos(oRss4)
         End Try
     End Sub
     Private Sub LIBRO_BOLETAS_Resumen()
@@ -930,6 +928,7 @@ Public Class VERIFICACATALOGO_SQL
             Catch ex As Exception
                 App.MessageBox(ex.Message)
                 errores = 20
+                LiberarObjetos(oRss4)
             End Try
         End If
     End Sub
@@ -1080,6 +1079,7 @@ Public Class VERIFICACATALOGO_SQL
         Catch ex As Exception
             App.MessageBox(ex.Message)
             errores = 22
+            LiberarObjetos(oRss4)
         End Try
 
     End Sub
@@ -1382,6 +1382,7 @@ Public Class VERIFICACATALOGO_SQL
         Catch ex As Exception
             MessageBox.Show(ex.Message)
             errores = 32
+            LiberarObjetos(oRss4)
         End Try
     End Sub
     Private Sub CM_Agrupa_Ord_Produc()
@@ -1767,6 +1768,7 @@ Public Class VERIFICACATALOGO_SQL
         Catch ex As Exception
             MessageBox.Show(ex.Message)
 
+            LiberarObjetos(oRss4)
         End Try
     End Sub
 
