@@ -505,6 +505,13 @@ Partial Public Class OBJSCORE_SQL
         Catch ex As Exception
             MessageBox.Show(ex.Message)
             Consultas.LiberarObjetos(oRss)
+            Try
+                oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
+                oRss.DoQuery("EXEC SP_PROCEDIMIENTO_SQL ' DROP TABLE #T1 '")
+                Consultas.LiberarObjetos(oRss)
+            Catch
+                Consultas.LiberarObjetos(oRss)
+            End Try
             Return New System.Data.DataTable
 
         End Try
