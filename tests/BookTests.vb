@@ -151,6 +151,8 @@ Public Class BookTests
         T("close frmlib3323")
         Assert.Contains("from dbo.[@ZTAX1] WHERE U_Lv_fg = 'Y' AND U_F3323 <> ''", output)
         Assert.Contains("[message] No Hay Codigos Impuestos Asignados a Ventas . Verifique ...", output)
+        ' The RUTs of its declaration: too short is refused like any wrong RUT.
+        Assert.Equal({False, False, True}, {".", "5", "12.345.678-5"}.Select(Function(r) CBool(Eventos.OBJSCORE.Rut_Validate(r))))
     End Sub
 
     <Fact>
@@ -255,6 +257,15 @@ Public Class BookTests
         Return Path.Combine("C:", Text.RegularExpressions.Regex.Match(result(), "\[(\S*_" & key & "_\d+\.xls)\]").Groups(1).Value)
     End Function
 
+    ''' <summary>The rows of a spreadsheet's first sheet, each cell as its text.</summary>
+    Private Shared Function Rows(ByVal file As String) As String()()
+        Using stream = IO.File.OpenRead(file)
+            Dim sheet = New NPOI.HSSF.UserModel.HSSFWorkbook(stream).GetSheetAt(0)
+            Return Enumerable.Range(0, sheet.LastRowNum + 1).Select(Function(r) sheet.GetRow(r)).Where(Function(r) r IsNot Nothing).
+                Select(Function(r) Enumerable.Range(0, Math.Max(0, CInt(r.LastCellNum))).Select(Function(c) If(r.GetCell(c)?.ToString(), "").Trim()).ToArray()).ToArray()
+        End Using
+    End Function
+
     <Fact>
     Public Sub AVoidDocumentsBookGoesToExcelWithTheCompanySettings()
         Dim mark = AddOn.Current.Printed.Length
@@ -298,6 +309,26 @@ Public Class BookTests
                                {"76.000.000-0", "Cliente Uno", "1-1-01", "Clientes", "Factura", "50", "2026-03-02", "Venta", "7", "8", "9", "2026-04-01", "0", "30", "CLP", "50", "1"})}
         Dim sheet = File.ReadAllText(Spreadsheet(report, "CXRAUXCOD"), Text.Encoding.GetEncoding(28591))
         Assert.All({"Saldo Inicial", "Cliente Uno", "Totales ", "Cuenta : ", "Rut : ", "General", "Venta"}, Sub(line) Assert.Contains(line, sheet))
+    End Sub
+
+    <Fact>
+    Public Sub AnAccountAuxiliaryTotalsAPartnerAgainInTheNextAccount()
+        Dim cols = "FormatCode,AcctName,Cardcode,Cardname,Lictradnum,Tipo,MontoDoc,Doctotal,SCTotal,FCTotal,FCTotal_ME,TaxDate,memo,TransId,Docnum,Folionum,DocDueDate,Dias_pago,Dias_doc,Doccur"
+        Dim row = Function(account As String, partner As String, amount As String) New Object() {account, "Cuenta " & account, partner, "Socio " & partner, "76.000.000-0", "Factura", amount, amount, amount, amount, amount, "2026-03-02", "Venta", "7", "8", "9", "2026-04-01", "0", "30", "CLP"}
+        Dim report As New Report With {.ltipo = "CXC", .Version_bd = "Y", .titulo1 = "AUXILIAR",
+            .dtt = Table(cols, row("1-1-01", "P1", "100"), row("1-1-02", "P1", "20"), row("1-1-02", "P2", "7"))}
+        ' The partner that ends one account and starts the next is headed and totalled in each.
+        Dim totals = Rows(Spreadsheet(report, "CXCAUXCTA")).Where(Function(r) r.Contains("Totales") AndAlso r.Contains("Código :")).Select(Function(r) r(Array.IndexOf(r, "Código :") + 1) & " " & r.Skip(Array.IndexOf(r, "Código :") + 2).First(Function(c) IsNumeric(c)))
+        Assert.Equal({"P1 100", "P1 20", "P2 7"}, totals)
+    End Sub
+
+    <Fact>
+    Public Sub AMonetaryCorrectionReportShowsEachItemsCostVariation()
+        Dim report As New Report With {.ltipo = "COR", .LCostoPorBodega = "N", .titulo1 = "CORRECCION",
+            .dtt = Table("U_Wh,U_ItemCode,Item_Name,U_Qty,U_UnitCost,U_Origin,U_N_Rcp_No,U_C_UntCst", {"01", "A1", "Uno", "2", "10", "C", "1", "0"}, {"01", "A2", "Dos", "3", "0", "C", "1", "0"})}
+        ' A cost corrected from 10 to 0 falls by 100%; an item without cost on either side does not vary.
+        Dim variation = Rows(Spreadsheet(report, "LCOR")).Where(Function(r) r.Contains("A1") Or r.Contains("A2")).Select(Function(r) CDbl(r.Last(Function(c) c <> "")))
+        Assert.Equal({-100.0, 0.0}, variation)
     End Sub
 
     <Fact>
