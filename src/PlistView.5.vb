@@ -155,9 +155,7 @@ Partial Public Class PlistView
             y = PF.DefaultPageSettings.Margins.Left
             x = PF.DefaultPageSettings.Margins.Top
         End If
-        br.Dispose()
-        pe.Dispose()
-        sf.Dispose()
+        LiberarRecursos(br, pe, sf)
     End Sub
 
     Public Sub Print_Balance(ByVal tipo As String, ByVal icono As Icon, ByVal borrador As Boolean, ByVal Empresa As String, ByVal titulo1 As String, _
