@@ -7,7 +7,7 @@ Partial Public Class Eventos
     ''' False after showing the exception message.
     ''' </summary>
     Private Function GrabaArchivo3327(ByVal sPath As String) As Boolean
-        Dim bx As Boolean = True
+        Dim correcto As Boolean = True
         Dim objFSO As New Scripting.FileSystemObject
         Dim objFile As Scripting.TextStream = Nothing
         Dim oForm As SAPbouiCOM.Form
@@ -100,18 +100,18 @@ Partial Public Class Eventos
 
         Catch ex As Exception
             App.MessageBox(ex.Message)
-            bx = False
+            correcto = False
         Finally
             If objFile IsNot Nothing Then objFile.Close()
         End Try
-        Return bx
+        Return correcto
     End Function
     ''' <summary>
     ''' Replaces the grid contents with the file's data lines and skips the header. Returns False at
     ''' the first line without exactly 29 fields, and rows already loaded stay in the grid.
     ''' </summary>
     Private Function LeeArchivo3327(ByVal sPath As String) As Boolean
-        Dim bx As Boolean = True
+        Dim correcto As Boolean = True
         Dim objFile As New System.IO.StreamReader(sPath, System.Text.Encoding.Default)
         Dim sLinea As String = ""
         Dim aLinea() As String
@@ -131,7 +131,7 @@ Partial Public Class Eventos
                     aLinea = sLinea.Split(";"c)
                     ' A blank line splits into one field, so it also stops the load.
                     If aLinea.Length <> 29 Then
-                        bx = False
+                        correcto = False
                         Exit Do
                     End If
                     ' iC is 0 only for the first line, which is the header and is not loaded.
@@ -166,11 +166,11 @@ Partial Public Class Eventos
             Loop Until sLinea Is Nothing
         Catch ex As Exception
             App.MessageBox(ex.Message)
-            bx = False
+            correcto = False
         Finally
             objFile.Close()
         End Try
 
-        Return bx
+        Return correcto
     End Function
 End Class
