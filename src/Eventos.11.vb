@@ -32,7 +32,7 @@ Partial Public Class Eventos
         Dim sPath As String
         Dim oForm As SAPbouiCOM.Form
         Dim cmbmes As SAPbouiCOM.ComboBox
-        Dim cmbhasta As SAPbouiCOM.ComboBox
+        Dim cmbtipo As SAPbouiCOM.ComboBox
         Dim txtano As SAPbouiCOM.EditText
         Dim chkrec As SAPbouiCOM.CheckBox
         Dim chk_GL As SAPbouiCOM.CheckBox
@@ -107,9 +107,9 @@ Partial Public Class Eventos
 
             cmbmes.Select("12", SAPbouiCOM.BoSearchKey.psk_ByValue)
 
-            cmbhasta = oForm.Items.Item("cmbtipo").Specific
-            cmbhasta.ValidValues.Add("TR", "TRIBUTARIO")
-            cmbhasta.Select("TR", SAPbouiCOM.BoSearchKey.psk_ByValue)
+            cmbtipo = oForm.Items.Item("cmbtipo").Specific
+            cmbtipo.ValidValues.Add("TR", "TRIBUTARIO")
+            cmbtipo.Select("TR", SAPbouiCOM.BoSearchKey.psk_ByValue)
 
             chkrec = oForm.Items.Item("chkrec").Specific
             chkrec.DataBind.SetBound(True, "", "chkrec")
