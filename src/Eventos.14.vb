@@ -15,29 +15,29 @@ Partial Public Class Eventos
     Sub Carga_Analisis_2007(ByRef txtbitacora As System.Windows.Forms.TextBox, ByVal strano As String, ByVal strmes As String, ByVal tipoLibro As String)
 
         Dim fechaini As Date
-        Dim strfecha_Inisql As String
-        Dim acumula As Boolean
+        Dim stringfecha As String
+        Dim decimales As Boolean
         Dim strfechared As String
-        Dim dtTaxdate As Date
-        Dim strTaxdate As String
+        Dim ultimoDia As Date
+        Dim strfechai As String
 
         fechaini = DateSerial(strano, 1, 1)
-        dtTaxdate = DateSerial(strano, strmes, 1)
+        ultimoDia = DateSerial(strano, strmes, 1)
         ' Moves to the last day of the chosen month. For example, month 4 gives the 30th and month
         ' 12 gives the 31st.
-        dtTaxdate = dtTaxdate.AddMonths(1).AddDays(-1)
+        ultimoDia = ultimoDia.AddMonths(1).AddDays(-1)
 
-        strfecha_Inisql = OBJSCORE.Getfecha(dtTaxdate)
-        strTaxdate = OBJSCORE.Getfecha(fechaini)
-        strfechared = OBJSCORE.Getfecha(dtTaxdate)
+        stringfecha = OBJSCORE.Getfecha(ultimoDia)
+        strfechai = OBJSCORE.Getfecha(fechaini)
+        strfechared = OBJSCORE.Getfecha(ultimoDia)
 
         Dim singsaldo As Double
-        Dim intcuenta As Integer
+        Dim factura As Integer
         Dim strcuenta As String
-        Dim strsequence As String
+        Dim pref As String
         Dim intnum As Integer
-        Dim strProperty As String
-        Dim strGrupo As String
+        Dim reftype As String
+        Dim rut As String
         Dim strfechadoc As String
 
         Dim dtCuentas As New DataTable
@@ -92,7 +92,7 @@ Partial Public Class Eventos
                     dtDetalle.Clear()
 
                     BarraAux.Text = "Cargando " + CStr(s) + " de un total de " + CStr(CantidadRegs) + "  Cuentas " + CStr(intanalisis)
-                    dtDetalle = OBJSCORE.Carga_Analisis_V2007(" ", "AR", strcuenta, strGrupo, strfechared, strfechared, " ", acumula, "N", strfechared, tipoLibro)
+                    dtDetalle = OBJSCORE.Carga_Analisis_V2007(" ", "AR", strcuenta, rut, strfechared, strfechared, " ", decimales, "N", strfechared, tipoLibro)
 
                     If dtDetalle.Rows.Count Then
                         For intanalisis = 0 To dtDetalle.Rows.Count - 1
@@ -101,18 +101,18 @@ Partial Public Class Eventos
 
                                 BarraAux.Text = "Cargando " + CStr(s) + " de un total de " + CStr(CantidadRegs) + "  Cuentas " + CStr(intanalisis)
 
-                                strGrupo = dtDetalle.Rows(intanalisis).Item("LictradNum").ToString
+                                rut = dtDetalle.Rows(intanalisis).Item("LictradNum").ToString
                                 ' An empty folio number becomes 0 and an empty prefix becomes
                                 ' "AN".
                                 If dtDetalle.Rows(intanalisis).Item("FolioNum").ToString = "" Then
-                                    intcuenta = 0
+                                    factura = 0
                                 Else
-                                    intcuenta = CInt(dtDetalle.Rows(intanalisis).Item("FolioNum"))
+                                    factura = CInt(dtDetalle.Rows(intanalisis).Item("FolioNum"))
                                 End If
                                 If dtDetalle.Rows(intanalisis).Item("FolioPref").ToString = "" Then
-                                    strsequence = "AN"
+                                    pref = "AN"
                                 Else
-                                    strsequence = dtDetalle.Rows(intanalisis).Item("FolioPref").ToString
+                                    pref = dtDetalle.Rows(intanalisis).Item("FolioPref").ToString
                                 End If
                             Catch ex As Exception
                                 App.MessageBox(ex.Message, 1, "Ok")
@@ -124,27 +124,27 @@ Partial Public Class Eventos
                                 ' its raw text, and -2 (opening) carries the year.
                                 Select Case dtDetalle.Rows(intanalisis).Item("Transtype").ToString
                                     Case "13"
-                                        strProperty = "Factura Vta"
+                                        reftype = "Factura Vta"
                                     Case "18"
-                                        strProperty = "Factura Prov"
+                                        reftype = "Factura Prov"
                                     Case "19"
-                                        strProperty = "N.Crédito. Prov"
+                                        reftype = "N.Crédito. Prov"
                                     Case "14"
-                                        strProperty = "N.Crédito Vta"
+                                        reftype = "N.Crédito Vta"
                                     Case "46"
-                                        strProperty = "Pago a Prov"
+                                        reftype = "Pago a Prov"
                                     Case "24"
-                                        strProperty = "Recep. de Caja"
+                                        reftype = "Recep. de Caja"
                                     Case "30"
-                                        strProperty = "Ajuste Contable"
+                                        reftype = "Ajuste Contable"
                                     Case "203"
-                                        strProperty = "Anticipo Cliente"
+                                        reftype = "Anticipo Cliente"
                                     Case "204"
-                                        strProperty = "Anticipo Prov"
+                                        reftype = "Anticipo Prov"
                                     Case "-2"
-                                        strProperty = "Apertura " + strano
+                                        reftype = "Apertura " + strano
                                     Case Else
-                                        strProperty = dtDetalle.Rows(intanalisis).Item("Transtype").ToString
+                                        reftype = dtDetalle.Rows(intanalisis).Item("Transtype").ToString
 
                                 End Select
                             Catch ex As Exception
@@ -182,10 +182,10 @@ Partial Public Class Eventos
                                 ' was not stored, and that 0 is the value passed to the next call.
                                 ' The line number is intanalisis + 1, so lines are numbered from 1
                                 ' within each account.
-                                SeqContador = OBJSCORE.InsertZLIB(SeqContador, SeqContador, CInt(strano), strcuenta, dtDetalle.Rows(intanalisis).Item("FormatCode").ToString, intnum, strfechared, intanalisis + 1, "N", " ", "AU", singdebmd, singcremd, singsaldo, " ", 0, 0, " ", strGrupo, dtDetalle.Rows(intanalisis).Item("DocNum"), strsequence, intcuenta, strfechadoc, strProperty, " ", dtDetalle.Rows(intanalisis).Item("Memo").ToString, dtDetalle.Rows(intanalisis).Item("BPLId").ToString)
+                                SeqContador = OBJSCORE.InsertZLIB(SeqContador, SeqContador, CInt(strano), strcuenta, dtDetalle.Rows(intanalisis).Item("FormatCode").ToString, intnum, strfechared, intanalisis + 1, "N", " ", "AU", singdebmd, singcremd, singsaldo, " ", 0, 0, " ", rut, dtDetalle.Rows(intanalisis).Item("DocNum"), pref, factura, strfechadoc, reftype, " ", dtDetalle.Rows(intanalisis).Item("Memo").ToString, dtDetalle.Rows(intanalisis).Item("BPLId").ToString)
 
                                 If SeqContador = 0 Then
-                                    txtbitacora.Text &= "Cta :(" + strcuenta + ") Doc :(" + CStr(intnum) + ") RUT :(" + strGrupo + ") no fue Cargado." & Chr(13) & Chr(10)
+                                    txtbitacora.Text &= "Cta :(" + strcuenta + ") Doc :(" + CStr(intnum) + ") RUT :(" + rut + ") no fue Cargado." & Chr(13) & Chr(10)
                                 Else
                                     SCont += 1
                                 End If
