@@ -27,17 +27,16 @@ Partial Public Class Eventos
             et2 = frm.Items.Item("txtdes").Specific
             ' An empty account skips the name lookup and leaves txtdes as it was.
             If et.String.ToString <> "" Then
-                Dim nombre_cuenta = OBJSCORE.GetNombreCuenta(et.String)
-                et2.String = nombre_cuenta
+                et2.String = OBJSCORE.GetNombreCuenta(et.String)
             End If
         End If
 
         '----------------
         If (pVal.EventType = SAPbouiCOM.BoEventTypes.et_ITEM_PRESSED And (pVal.ItemUID = "cmdver") And (pVal.Before_Action = False)) Then
             frm = App.Forms.Item("frmlibmnt")
-            Dim condetle1 As SAPbouiCOM.ComboBox
-            condetle1 = frm.Items.Item("cmbranch").Specific
-            SetSucursal(condetle1.Selected.Value.ToString)
+            Dim cmbranch As SAPbouiCOM.ComboBox
+            cmbranch = frm.Items.Item("cmbranch").Specific
+            SetSucursal(cmbranch.Selected.Value.ToString)
 
             Dim etcta, ettit As SAPbouiCOM.EditText
             ettit = frm.Items.Item("txtdes").Specific
