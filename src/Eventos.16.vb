@@ -14,7 +14,7 @@ Partial Public Class Eventos
         Dim Fm As SAPbouiCOM.Form
         Dim oopt As SAPbouiCOM.Button
         Dim odel As SAPbouiCOM.Button
-        Dim oVcol As SAPbouiCOM.ComboBox
+        Dim cmbranch As SAPbouiCOM.ComboBox
         Dim OEditT, oEditS, oEditD, oEditC, oEditsalacta As SAPbouiCOM.EditText
         Dim Sqlstr As String
         Dim imgbtn As SAPbouiCOM.Button
@@ -95,15 +95,15 @@ Partial Public Class Eventos
 
             ' combos
             Dim lRecordCount As Integer
-            oVcol = Fm.Items.Item("cmbranch").Specific
-            Dim Oivisor As System.Data.DataTable
-            Oivisor = New System.Data.DataTable
-            Oivisor = OBJSCORE.GetSucursalesUsuario(UsuarioSap)
-            For lRecordCount = 0 To Oivisor.Rows.Count - 1
-                oVcol.ValidValues.Add(Oivisor.Rows(lRecordCount)("BPLId").ToString, Oivisor.Rows(lRecordCount)("NOMBRE").ToString)
+            cmbranch = Fm.Items.Item("cmbranch").Specific
+            Dim oDt As System.Data.DataTable
+            oDt = New System.Data.DataTable
+            oDt = OBJSCORE.GetSucursalesUsuario(UsuarioSap)
+            For lRecordCount = 0 To oDt.Rows.Count - 1
+                cmbranch.ValidValues.Add(oDt.Rows(lRecordCount)("BPLId").ToString, oDt.Rows(lRecordCount)("NOMBRE").ToString)
             Next
             ' With no branches the combo is left without a selection.
-            If Oivisor.Rows.Count > 0 Then oVcol.Select(0, SAPbouiCOM.BoSearchKey.psk_Index)
+            If oDt.Rows.Count > 0 Then cmbranch.Select(0, SAPbouiCOM.BoSearchKey.psk_Index)
 
             ' Without active branches the branch choice is hidden and focus goes to the account
             ' field.
@@ -141,9 +141,9 @@ Partial Public Class Eventos
     Private Function Crea_Matrix(ByVal ltipo As String, ByVal FormUID As String, ByRef pVal As SAPbouiCOM.ItemEvent, ByRef BubbleEvent As Boolean) As Boolean
 
         Dim Oform As SAPbouiCOM.Form
-        Dim Oedit, oEdit2, OEditsaldoact, oEditT, oEditS As SAPbouiCOM.EditText
+        Dim Oedit, oEdit2, oEditD, oEditT, oEditS As SAPbouiCOM.EditText
         Dim oLinkedbutton As SAPbouiCOM.LinkedButton
-        Dim ano, cod, acctCODE As String
+        Dim ano, cod, nombre_cuenta As String
         Dim oDTC As New System.Data.DataTable
         Dim sdatatable As New System.Data.DataTable
 
@@ -153,8 +153,8 @@ Partial Public Class Eventos
         ano = Oedit.String
         oEdit2 = Oform.Items.Item("txtcta").Specific
         cod = oEdit2.String
-        OEditsaldoact = Oform.Items.Item("txtdes").Specific
-        acctCODE = OEditsaldoact.String
+        oEditD = Oform.Items.Item("txtdes").Specific
+        nombre_cuenta = oEditD.String
 
         oEditS = Oform.Items.Item("txtsala").Specific
         oEditT = Oform.Items.Item("txtsalc").Specific
@@ -177,7 +177,7 @@ Partial Public Class Eventos
         dmontopesos = 0 : dmontoULT = 0
 
         ' A blank account or description leaves without querying and returns False.
-        If Trim(cod) = "" Or Trim(acctCODE) = "" Then Exit Function
+        If Trim(cod) = "" Or Trim(nombre_cuenta) = "" Then Exit Function
 
         'realiza consulta de saldo
         oDTC.Clear()
