@@ -30,7 +30,7 @@ Partial Public Class Eventos
 
         fMain = App.Forms.Item("frmlibmnt")
         mMain = fMain.Items.Item("mtx").Specific
-        Dim btncancel As SAPbouiCOM.Button = DirectCast(fMain.Items.Item("cmdnew").Specific, SAPbouiCOM.Button)
+        Dim btnnew As SAPbouiCOM.Button = DirectCast(fMain.Items.Item("cmdnew").Specific, SAPbouiCOM.Button)
         Dim btndelete As SAPbouiCOM.Button = DirectCast(fMain.Items.Item("cmddelete").Specific, SAPbouiCOM.Button)
         ' Both buttons stay hidden while the grid loads. If loading throws, they stay hidden,
         ' because the catch block does not show them again.
