@@ -161,7 +161,7 @@ Partial Public Class Eventos
   Private Function Imprime_LIB(ltipo As String, FormUID As String, ByRef pVal As SAPbouiCOM.ItemEvent, ByRef BubbleEvent As Boolean) As Integer
 
     Dim frm As SAPbouiCOM.Form
-    Dim paran, parancta, parsuc, parbal, calculo, ques, csel As String
+    Dim paran, parancta, parsuc, parbal, calculo, borrador, excelflag As String
     Dim Checkbox As SAPbouiCOM.CheckBox
     Dim Checkbox2 As SAPbouiCOM.CheckBox
     Dim sel As String
@@ -186,16 +186,16 @@ Partial Public Class Eventos
       Checkbox = frm.Items.Item("chkbor").Specific
       ' The draft and Excel choices are handed to the report as "Y" or "N" flags.
       If Checkbox.Checked Then
-        ques = "Y"
+        borrador = "Y"
       Else
-        ques = "N"
+        borrador = "N"
       End If
 
       Checkbox2 = frm.Items.Item("chkexcel").Specific
       If Checkbox2.Checked Then
-        csel = "Y"
+        excelflag = "Y"
       Else
-        csel = "N"
+        excelflag = "N"
       End If
 
     Catch ex As Exception
@@ -245,9 +245,9 @@ Partial Public Class Eventos
 
       act.dtt = dtTemp
       act.ltipo = ltipo
-      act.excelflag = csel
+      act.excelflag = excelflag
       act.empresa = Eventos.BranchNombre
-      act.borrador = ques
+      act.borrador = borrador
       act.titulo1 = titulo1
       act.titulo2 = titulo2
       act.titulo3 = titulo3
