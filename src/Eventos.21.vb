@@ -15,7 +15,7 @@ Partial Public Class Eventos
         Dim sFiltro As String
         Dim sZCLA As String
         Dim oForms As SAPbouiCOM.Form
-        Dim FinFechaContable, FinFechaValida As SAPbouiCOM.EditText
+        Dim txtdesde, txthasta As SAPbouiCOM.EditText
         Dim chkBorrador, chkExcel, chkRezago As SAPbouiCOM.CheckBox
         Dim tipDetalle As SAPbouiCOM.ComboBox
         Dim DetdeTipo As SAPbouiCOM.ComboBox
@@ -28,9 +28,9 @@ Partial Public Class Eventos
         Dim Titulo, por, cmptipo As String
         Dim oDataTable As DataTable
         Dim m_Version, BoletaRef As Integer
-        Dim sFechaConta, sFechaDoc, FechaDesde, FechaHasta, fechaContable As String
+        Dim sDesde, sHasta, FechaDesde, FechaHasta, fechaContable As String
         Dim boleta, borrador, excelflag As String
-        Dim pintareporte As Boolean
+        Dim moneda_local As Boolean
         oDataTable = New DataTable
         ' Any failure reading config "1" leaves exclu empty, so no column-exclusion filter is
         ' added to any book.
@@ -49,14 +49,14 @@ Partial Public Class Eventos
         oForms = App.Forms.Item(pVal.FormUID)
         chkBorrador = oForms.Items.Item("chkbor").Specific
         chkExcel = oForms.Items.Item("chkexcel").Specific
-        FinFechaContable = oForms.Items.Item("txtdesde").Specific
-        FinFechaValida = oForms.Items.Item("txthasta").Specific
+        txtdesde = oForms.Items.Item("txtdesde").Specific
+        txthasta = oForms.Items.Item("txthasta").Specific
         tipDetalle = oForms.Items.Item("txtpor").Specific
         DetdeTipo = oForms.Items.Item("cmbtipo").Specific
-        ' sFechaConta holds the txtdesde text (range start) and sFechaDoc the txthasta text (range
+        ' sDesde holds the txtdesde text (range start) and sHasta the txthasta text (range
         ' end); both also appear in the subtitle.
-        sFechaConta = FinFechaContable.String
-        sFechaDoc = FinFechaValida.String
+        sDesde = txtdesde.String
+        sHasta = txthasta.String
         ' BoletaRef and boleta keep 0 and "N" unless the book reads them from the form; BoletaRef
         ' reaches the report as tipo_inf either way.
         BoletaRef = 0
@@ -85,31 +85,31 @@ Partial Public Class Eventos
         If chkExcel.Checked = True Then excelflag = "Y" Else excelflag = "N"
         BranchNombre = gral_CompnyName
 
-        FechaDesde = OBJSCORE.Getfecha(sFechaConta)
-        FechaHasta = OBJSCORE.Getfecha(sFechaDoc)
+        FechaDesde = OBJSCORE.Getfecha(sDesde)
+        FechaHasta = OBJSCORE.Getfecha(sHasta)
         ' FechaHasta and fechaContable both come from the end date, through two different
         ' converters.
-        fechaContable = OBJSCORE.Getfecha_1(sFechaDoc)
-        pintareporte = True
-        ' The button_loc/button_sis choice is read only above 800000; otherwise pintareporte stays
+        fechaContable = OBJSCORE.Getfecha_1(sHasta)
+        moneda_local = True
+        ' The button_loc/button_sis choice is read only above 800000; otherwise moneda_local stays
         ' True.
         If m_Version > 800000 Then
             Select Case ltipo
                 Case "VTA", "COM", "H62", "F29", "HON", "DIA"
                     RBN9 = oForms.Items.Item("button_loc").Specific
                     RBN10 = oForms.Items.Item("button_sis").Specific
-                    ' With neither option selected, or with button_loc selected, pintareporte
+                    ' With neither option selected, or with button_loc selected, moneda_local
                     ' stays True. Only button_sis alone sets it False, which switches the view
                     ' checks, decimals and print currency to their _SY or system variants.
                     If RBN9.Selected = False And RBN10.Selected = False Then
-                        pintareporte = True
+                        moneda_local = True
                     Else
                         If RBN9.Selected = True Then
 
 
-                            pintareporte = True
+                            moneda_local = True
                         Else
-                            pintareporte = False
+                            moneda_local = False
                         End If
                     End If
 
@@ -154,7 +154,7 @@ Partial Public Class Eventos
 
             Case "VTA"
                 '  "V", 1
-                If pintareporte = True Then
+                If moneda_local = True Then
                     oDataTable = OBJSCORE.GetCamposTabla("LIBRO_VENTAS", "COLUMN_NAME = 'TOTAL'")
                 Else
                     oDataTable = OBJSCORE.GetCamposTabla("LIBRO_VENTAS_SY", "COLUMN_NAME = 'TOTAL'")
@@ -165,15 +165,15 @@ Partial Public Class Eventos
                 End If
                 oDataTable.Clear()
 
-                If pintareporte = True Then
+                If moneda_local = True Then
                     oDataTable = OBJSCORE.GetCamposTabla("LIBRO_VENTAS", "COLUMN_NAME = 'TOTAL'")
                 Else
                     oDataTable = OBJSCORE.GetCamposTabla("LIBRO_VENTAS_SY", "COLUMN_NAME = 'TOTAL'")
                 End If
-                ' Decimals and print currency depend on pintareporte, and the currency is appended
+                ' Decimals and print currency depend on moneda_local, and the currency is appended
                 ' to the title.
-                decimales = OBJSCORE.Getdecimales(pintareporte)
-                cmp = OBJSCORE.MonedaImpresion(pintareporte)
+                decimales = OBJSCORE.Getdecimales(moneda_local)
+                cmp = OBJSCORE.MonedaImpresion(moneda_local)
 
                 sFiltro = ""
                 ' The configured column is excluded only when exclu is non-empty. HANA needs the
@@ -194,7 +194,7 @@ Partial Public Class Eventos
                     ProcessADOThread = New Thread(New ThreadStart(AddressOf ProcesaStatusParalelo))
                     ProcessADOThread.SetApartmentState(ApartmentState.STA)
                     ProcessADOThread.Start()
-                    oDataTable = OBJSCORE.GetVentas(FechaDesde, FechaHasta, boleta, BoletaRef, pintareporte, decimales, sFiltro)
+                    oDataTable = OBJSCORE.GetVentas(FechaDesde, FechaHasta, boleta, BoletaRef, moneda_local, decimales, sFiltro)
                     bProcessADOActive = False
                     Try
                         ProcessADOThread.Abort()
@@ -209,7 +209,7 @@ Partial Public Class Eventos
             Case "COM"
                 '  com, 2
                 BoletaRef = DetdeTipo.Selected.Value
-                If pintareporte = True Then
+                If moneda_local = True Then
                     oDataTable = OBJSCORE.GetCamposTabla("LIBRO_COMPRAS", "COLUMN_NAME = 'TOTAL'")
                 Else
                     oDataTable = OBJSCORE.GetCamposTabla("LIBRO_COMPRAS_SY", "COLUMN_NAME = 'TOTAL'")
@@ -219,7 +219,7 @@ Partial Public Class Eventos
                     Exit Function
                 End If
                 oDataTable.Clear()
-                decimales = OBJSCORE.Getdecimales(pintareporte)
+                decimales = OBJSCORE.Getdecimales(moneda_local)
                 sFiltro = ""
                 If exclu <> "" Then
                     Select Case Motor
@@ -229,7 +229,7 @@ Partial Public Class Eventos
                             sFiltro = " AND " & Chr(34) & "COLUMN_NAME" & Chr(34) & " <>  '" & exclu & "' "
                     End Select
                 End If
-                cmp = OBJSCORE.MonedaImpresion(pintareporte)
+                cmp = OBJSCORE.MonedaImpresion(moneda_local)
                 Titulo = " L I B R O   D E   C O M P R A S    " & cmp
                 Try
                     threadADO_FormUID = FormUID
@@ -237,7 +237,7 @@ Partial Public Class Eventos
                     ProcessADOThread = New Thread(New ThreadStart(AddressOf ProcesaStatusParalelo))
                     ProcessADOThread.SetApartmentState(ApartmentState.STA)
                     ProcessADOThread.Start()
-                    oDataTable = OBJSCORE.GetCompras(FechaDesde, FechaHasta, BoletaRef, pintareporte, decimales, sFiltro)
+                    oDataTable = OBJSCORE.GetCompras(FechaDesde, FechaHasta, BoletaRef, moneda_local, decimales, sFiltro)
                     bProcessADOActive = False
                     Try
                         ProcessADOThread.Abort()
@@ -264,7 +264,7 @@ Partial Public Class Eventos
                 ' told and the function returns 0.
                 sZCLA = Verifica_ZCLA()
                 If sZCLA = True Then
-                    If pintareporte = True Then
+                    If moneda_local = True Then
                         ' sCmp names the view that was checked, and the fetch reads that same
                         ' view.
                         sCmp = "LIBRO_COMPRAS"
@@ -288,8 +288,8 @@ Partial Public Class Eventos
                                 sFiltro = " AND " & Chr(34) & "COLUMN_NAME" & Chr(34) & " <>  '" & exclu & "' "
                         End Select
                     End If
-                    decimales = OBJSCORE.Getdecimales(pintareporte)
-                    cmp = OBJSCORE.MonedaImpresion(pintareporte)
+                    decimales = OBJSCORE.Getdecimales(moneda_local)
+                    cmp = OBJSCORE.MonedaImpresion(moneda_local)
                     Titulo = " L I B R O   D E   C O M P R A S    " & cmp
                     Try
                         threadADO_FormUID = FormUID
@@ -315,7 +315,7 @@ Partial Public Class Eventos
 
             Case "H62"
                 '  h62, 6
-                decimales = OBJSCORE.Getdecimales(pintareporte)
+                decimales = OBJSCORE.Getdecimales(moneda_local)
                 ' tipofecha comes from txtpor. "D" is labelled as document date in the subtitle,
                 ' and any other value as accounting date.
                 tipofecha = tipDetalle.Selected.Value
@@ -323,7 +323,7 @@ Partial Public Class Eventos
                 Titulo = "L I B R O   D E   H O N O R A R I O S"
                 sZCLA = Verifica_ZCLA()
                 If sZCLA = True Then
-                    If pintareporte = True Then
+                    If moneda_local = True Then
                         sCmp = "LIBRO_HONORARIOS"
                         oDataTable = OBJSCORE.GetCamposTabla("LIBRO_HONORARIOS", "COLUMN_NAME = 'TOTAL'")
                     Else
@@ -336,7 +336,7 @@ Partial Public Class Eventos
                     End If
                     oDataTable.Clear()
 
-                    cmp = OBJSCORE.MonedaImpresion(pintareporte)
+                    cmp = OBJSCORE.MonedaImpresion(moneda_local)
                     Titulo = "L I B R O   D E   H O N O R A R I O S   " & cmp
                     Try
                         threadADO_FormUID = FormUID
@@ -361,12 +361,12 @@ Partial Public Class Eventos
                 End If
                 '  hon, 3
             Case "HON"
-                decimales = OBJSCORE.Getdecimales(pintareporte)
+                decimales = OBJSCORE.Getdecimales(moneda_local)
                 tipofecha = tipDetalle.Selected.Value
 
                 Titulo = " L I B R O   D E   H O N O R A R I O S "
 
-                If pintareporte = True Then
+                If moneda_local = True Then
                     sCmp = "LIBRO_HONORARIOS"
                     oDataTable = OBJSCORE.GetCamposTabla("LIBRO_HONORARIOS", "COLUMN_NAME = 'TOTAL'")
                 Else
@@ -379,12 +379,12 @@ Partial Public Class Eventos
                 End If
                 oDataTable.Clear()
 
-                ' With pintareporte True the HON title gets no currency suffix, unlike the other
+                ' With moneda_local True the HON title gets no currency suffix, unlike the other
                 ' books.
-                If pintareporte = True Then
+                If moneda_local = True Then
                     cmp = ""
                 Else
-                    cmp = OBJSCORE.MonedaImpresion(pintareporte)
+                    cmp = OBJSCORE.MonedaImpresion(moneda_local)
                 End If
 
                 Titulo = "L I B R O   D E   H O N O R A R I O S    " & cmp
@@ -408,8 +408,8 @@ Partial Public Class Eventos
 
             Case "DIA"
                 '  dia, 7
-                decimales = OBJSCORE.Getdecimales(pintareporte)
-                cmp = OBJSCORE.MonedaImpresion(pintareporte)
+                decimales = OBJSCORE.Getdecimales(moneda_local)
+                cmp = OBJSCORE.MonedaImpresion(moneda_local)
                 Titulo = " L I B R O   D I A R I O     " & cmp
                 Try
                     threadADO_FormUID = FormUID
@@ -420,9 +420,9 @@ Partial Public Class Eventos
                     ' gral_Diario = "Y" selects the typed journal query; any other value uses the
                     ' plain one.
                     If gral_Diario = "Y" Then
-                        oDataTable = OBJSCORE.GetComprobantes_DIARIO_TIPO(tip, FechaDesde, FechaHasta, fechaContable, pintareporte, decimales)
+                        oDataTable = OBJSCORE.GetComprobantes_DIARIO_TIPO(tip, FechaDesde, FechaHasta, fechaContable, moneda_local, decimales)
                     Else
-                        oDataTable = OBJSCORE.GetComprobantes_DIARIO(tip, FechaDesde, FechaHasta, fechaContable, pintareporte, decimales)
+                        oDataTable = OBJSCORE.GetComprobantes_DIARIO(tip, FechaDesde, FechaHasta, fechaContable, moneda_local, decimales)
                     End If
                     bProcessADOActive = False
                     Try
@@ -462,7 +462,7 @@ Partial Public Class Eventos
                 End Try
         End Select
 
-        por = "(Desde el : " & sFechaConta & "  Hasta el : " & sFechaDoc & ")"
+        por = "(Desde el : " & sDesde & "  Hasta el : " & sHasta & ")"
         ' The selection-date note appears only for HON and H62 with borrador "Y"; tipofecha is set
         ' only for those two books.
         If UCase(ltipo) = "HON" Or UCase(ltipo) = "H62" Then
