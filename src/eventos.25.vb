@@ -13,7 +13,7 @@ Partial Public Class Eventos
 
         ' Only the customer movement queries receive this decimals flag; supplier and
         ' general-ledger queries are called without it.
-        Dim Sgldecimales As Boolean = OBJSCORE.Imprime_decimales
+        Dim decimales As Boolean = OBJSCORE.Imprime_decimales
         Dim dession As String
         Dim dtitullib As String
         Dim lfecha_hora As String
@@ -21,9 +21,9 @@ Partial Public Class Eventos
         Dim lhistorico As String
         Dim lnumerodesde As String
         Dim lnumerohasta As String
-        Dim lcuenta As String
         Dim lcodigo As String
-        Dim lporque As String
+        Dim lcuenta As String
+        Dim titulo1 As String
         Dim lTituloLib As String
         Dim xhis As String
         Dim xopc As String
@@ -42,7 +42,7 @@ Partial Public Class Eventos
         Dim lhasta As String
         Dim lcuenta2 As String
         Dim lcodigo2 As String
-        Dim sheet As SAPbouiCOM.Form
+        Dim oForm As SAPbouiCOM.Form
         Dim chk_Hist As SAPbouiCOM.CheckBox
         Dim chk_Excel As SAPbouiCOM.CheckBox
         Dim txt_desde As SAPbouiCOM.EditText
@@ -56,20 +56,20 @@ Partial Public Class Eventos
         Dim Svencido As Boolean
 
         ' The form is looked up by pVal.FormUID, not by the FormUID parameter.
-        sheet = App.Forms.Item(pVal.FormUID)
-        chk_Hist = sheet.Items.Item("chkhis").Specific
-        chk_Excel = sheet.Items.Item("chkexcel").Specific
-        txt_desde = sheet.Items.Item("txtdesde").Specific
-        txt_hasta = sheet.Items.Item("txthasta").Specific
-        txt_Cuen = sheet.Items.Item("txtcta").Specific
-        txt_Codi = sheet.Items.Item("txtcod").Specific
+        oForm = App.Forms.Item(pVal.FormUID)
+        chk_Hist = oForm.Items.Item("chkhis").Specific
+        chk_Excel = oForm.Items.Item("chkexcel").Specific
+        txt_desde = oForm.Items.Item("txtdesde").Specific
+        txt_hasta = oForm.Items.Item("txthasta").Specific
+        txt_Cuen = oForm.Items.Item("txtcta").Specific
+        txt_Codi = oForm.Items.Item("txtcod").Specific
 
         ldesde = txt_desde.String
         lhasta = txt_hasta.String
         lcuenta2 = txt_Cuen.String
         lcodigo2 = txt_Codi.String
 
-        oComboBo = sheet.Items.Item("txtpor").Specific
+        oComboBo = oForm.Items.Item("txtpor").Specific
 
         App.StatusBar.SetText("Generando Información XML...", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Warning)
 
@@ -97,34 +97,34 @@ Partial Public Class Eventos
         Select Case ltipo
             Case "CXC", "PXC"
                 If ltipo = "CXC" Then
-                    lporque = "AUXILIAR CLIENTES POR CUENTA-CLIENTE"
+                    titulo1 = "AUXILIAR CLIENTES POR CUENTA-CLIENTE"
                 Else
-                    lporque = "AUXILIAR PROVEEDORES POR CUENTA-PROVEEDOR"
+                    titulo1 = "AUXILIAR PROVEEDORES POR CUENTA-PROVEEDOR"
                 End If
                 If lcuenta2 = "Todas" Or Trim(lcuenta2) = "" Then
-                    lcodigo = ""
+                    lcuenta = ""
                 Else
-                    lcodigo = Trim(lcuenta2)
+                    lcuenta = Trim(lcuenta2)
                 End If
 
                 If lcodigo2 = "Todos" Or Trim(lcodigo2) = "" Then
-                    lcuenta = ""
+                    lcodigo = ""
                 Else
-                    lcuenta = Trim(lcodigo2)
+                    lcodigo = Trim(lcodigo2)
                 End If
 
                 lparams = "Parámetros : Desde el " & ldesde & " al " & lhasta & " -  Cuenta : "
 
-                If lcodigo = "" Then
+                If lcuenta = "" Then
                     lparams += "Todas - Código : "
                 Else
-                    lparams += lcodigo & " - Código : "
+                    lparams += lcuenta & " - Código : "
                 End If
 
-                If lcuenta = "" Then
+                If lcodigo = "" Then
                     lparams += "Todos"
                 Else
-                    lparams += lcuenta
+                    lparams += lcodigo
                 End If
 
                 If Shis = "Y" Then
@@ -148,28 +148,28 @@ Partial Public Class Eventos
                     Case "CXC"
                         ' Only the customer balance call passes lhasnull. Its value is not read
                         ' again here.
-                        dttSALDO = OBJSCORE.GetSaldoAROPNFIL(xtipotexto, "AR", lcodigo, lcuenta, lnumerodesde, "", lhasnull)
+                        dttSALDO = OBJSCORE.GetSaldoAROPNFIL(xtipotexto, "AR", lcuenta, lcodigo, lnumerodesde, "", lhasnull)
                         If Shis = "Y" Then
-                            dttAuxiliar = OBJSCORE.GetAROPNFIL(xtipotexto, "AR", lcodigo, lcuenta, lnumerodesde, lnumerohasta, "", Sgldecimales)
+                            dttAuxiliar = OBJSCORE.GetAROPNFIL(xtipotexto, "AR", lcuenta, lcodigo, lnumerodesde, lnumerohasta, "", decimales)
                         Else
                             ' Split by Doctotal sign: positive rows go to Pos and negative rows to
                             ' Neg. Zero-total rows go into dttAuxiliar and become the third table
                             ' given to AnalizaPagosC.
-                            dttAuxiliarPos = OBJSCORE.GetAROPNFIL(xtipotexto, "AR", lcodigo, lcuenta, lnumerodesde, lnumerohasta, " Doctotal > 0 ", Sgldecimales)
-                            dttAuxiliarNeg = OBJSCORE.GetAROPNFIL(xtipotexto, "AR", lcodigo, lcuenta, lnumerodesde, lnumerohasta, " Doctotal < 0 ", Sgldecimales)
-                            dttAuxiliar = OBJSCORE.GetAROPNFIL(xtipotexto, "AR", lcodigo, lcuenta, lnumerodesde, lnumerohasta, " Doctotal = 0 ", Sgldecimales)
+                            dttAuxiliarPos = OBJSCORE.GetAROPNFIL(xtipotexto, "AR", lcuenta, lcodigo, lnumerodesde, lnumerohasta, " Doctotal > 0 ", decimales)
+                            dttAuxiliarNeg = OBJSCORE.GetAROPNFIL(xtipotexto, "AR", lcuenta, lcodigo, lnumerodesde, lnumerohasta, " Doctotal < 0 ", decimales)
+                            dttAuxiliar = OBJSCORE.GetAROPNFIL(xtipotexto, "AR", lcuenta, lcodigo, lnumerodesde, lnumerohasta, " Doctotal = 0 ", decimales)
 
                         End If
                     Case "PXC"
-                        dttSALDO = OBJSCORE.GetSaldoAPOPNFIL(xtipotexto, "AR", lcodigo, lcuenta, lnumerodesde, "")
+                        dttSALDO = OBJSCORE.GetSaldoAPOPNFIL(xtipotexto, "AR", lcuenta, lcodigo, lnumerodesde, "")
                         If Shis = "Y" Then
-                            dttAuxiliar = OBJSCORE.GetAPOPNFIL(xtipotexto, "AR", lcodigo, lcuenta, lnumerodesde, lnumerohasta, "")
+                            dttAuxiliar = OBJSCORE.GetAPOPNFIL(xtipotexto, "AR", lcuenta, lcodigo, lnumerodesde, lnumerohasta, "")
                         Else
                             ' The supplier split uses the opposite signs from CXC: Pos receives
                             ' Doctotal < 0 and Neg receives Doctotal > 0.
-                            dttAuxiliarPos = OBJSCORE.GetAPOPNFIL(xtipotexto, "AR", lcodigo, lcuenta, lnumerodesde, lnumerohasta, " Doctotal < 0 ")
-                            dttAuxiliarNeg = OBJSCORE.GetAPOPNFIL(xtipotexto, "AR", lcodigo, lcuenta, lnumerodesde, lnumerohasta, " Doctotal > 0 ")
-                            dttAuxiliar = OBJSCORE.GetAPOPNFIL(xtipotexto, "AR", lcodigo, lcuenta, lnumerodesde, lnumerohasta, " Doctotal = 0 ")
+                            dttAuxiliarPos = OBJSCORE.GetAPOPNFIL(xtipotexto, "AR", lcuenta, lcodigo, lnumerodesde, lnumerohasta, " Doctotal < 0 ")
+                            dttAuxiliarNeg = OBJSCORE.GetAPOPNFIL(xtipotexto, "AR", lcuenta, lcodigo, lnumerodesde, lnumerohasta, " Doctotal > 0 ")
+                            dttAuxiliar = OBJSCORE.GetAPOPNFIL(xtipotexto, "AR", lcuenta, lcodigo, lnumerodesde, lnumerohasta, " Doctotal = 0 ")
                         End If
                 End Select
 
@@ -188,24 +188,24 @@ Partial Public Class Eventos
             Case "CXR", "PXR"
 
                 If ltipo = "CXR" Then
-                    lporque = "AUXILIAR CLIENTES POR RUT-CUENTA"
+                    titulo1 = "AUXILIAR CLIENTES POR RUT-CUENTA"
                 Else
-                    lporque = "AUXILIAR PROVEEDORES POR RUT-CUENTA"
+                    titulo1 = "AUXILIAR PROVEEDORES POR RUT-CUENTA"
                 End If
 
                 ' This mode filters only by the tax ID field; the account field is not read.
                 If lcodigo2 = "Todos" Or Trim(lcodigo2) = "" Then
-                    lcuenta = ""
+                    lcodigo = ""
                 Else
-                    lcuenta = Trim(lcodigo2)
+                    lcodigo = Trim(lcodigo2)
                 End If
 
                 lparams = "Parámetros : Desde el " & ldesde & " al " & lhasta & " -  RUT : "
 
-                If lcuenta = "" Then
+                If lcodigo = "" Then
                     lparams += "Todos"
                 Else
-                    lparams += lcuenta
+                    lparams += lcodigo
                 End If
 
                 If Shis = "Y" Then
@@ -221,29 +221,29 @@ Partial Public Class Eventos
 
                         ' Balances and historical movements use the "ARR1" variant, while the
                         ' analytic split below uses "ARR2".
-                        dttSALDO = OBJSCORE.GetSaldoAROPNFIL(xtipotexto, "ARR1", lcodigo, lcuenta, lnumerodesde, "", lhasnull)
+                        dttSALDO = OBJSCORE.GetSaldoAROPNFIL(xtipotexto, "ARR1", lcuenta, lcodigo, lnumerodesde, "", lhasnull)
 
                         If Shis = "Y" Then
                             ' The filter string also carries the ORDER BY, so rows come back
                             ' sorted by tax ID, account, date, internal match, type and
                             ' transaction. Any extra condition has to go before "order by".
-                            dttAuxiliar = OBJSCORE.GetAROPNFIL(xtipotexto, "ARR1", lcodigo, lcuenta, lnumerodesde, lnumerohasta, " order by Lictradnum,FormatCode,Refdate,IntrnMatch, tipo, TransID", Sgldecimales)
+                            dttAuxiliar = OBJSCORE.GetAROPNFIL(xtipotexto, "ARR1", lcuenta, lcodigo, lnumerodesde, lnumerohasta, " order by Lictradnum,FormatCode,Refdate,IntrnMatch, tipo, TransID", decimales)
                         Else
-                            dttAuxiliarPos = OBJSCORE.GetAROPNFIL(xtipotexto, "ARR2", lcodigo, lcuenta, lnumerodesde, lnumerohasta, " Doctotal > 0 order by Lictradnum,FormatCode,Refdate,IntrnMatch, tipo, TransID", Sgldecimales)
-                            dttAuxiliarNeg = OBJSCORE.GetAROPNFIL(xtipotexto, "ARR2", lcodigo, lcuenta, lnumerodesde, lnumerohasta, " Doctotal < 0 order by Lictradnum,FormatCode,Refdate,IntrnMatch, tipo, TransID", Sgldecimales)
-                            dttAuxiliar = OBJSCORE.GetAROPNFIL(xtipotexto, "ARR2", lcodigo, lcuenta, lnumerodesde, lnumerohasta, " Doctotal = 0 order by Lictradnum,FormatCode,Refdate,IntrnMatch, tipo, TransID", Sgldecimales)
+                            dttAuxiliarPos = OBJSCORE.GetAROPNFIL(xtipotexto, "ARR2", lcuenta, lcodigo, lnumerodesde, lnumerohasta, " Doctotal > 0 order by Lictradnum,FormatCode,Refdate,IntrnMatch, tipo, TransID", decimales)
+                            dttAuxiliarNeg = OBJSCORE.GetAROPNFIL(xtipotexto, "ARR2", lcuenta, lcodigo, lnumerodesde, lnumerohasta, " Doctotal < 0 order by Lictradnum,FormatCode,Refdate,IntrnMatch, tipo, TransID", decimales)
+                            dttAuxiliar = OBJSCORE.GetAROPNFIL(xtipotexto, "ARR2", lcuenta, lcodigo, lnumerodesde, lnumerohasta, " Doctotal = 0 order by Lictradnum,FormatCode,Refdate,IntrnMatch, tipo, TransID", decimales)
 
                         End If
                     Case "PXR"
-                        dttSALDO = OBJSCORE.GetSaldoAPOPNFIL(xtipotexto, "ARR1", lcodigo, lcuenta, lnumerodesde, "")
+                        dttSALDO = OBJSCORE.GetSaldoAPOPNFIL(xtipotexto, "ARR1", lcuenta, lcodigo, lnumerodesde, "")
                         If Shis = "Y" Then
-                            dttAuxiliar = OBJSCORE.GetAPOPNFIL(xtipotexto, "ARR1", lcodigo, lcuenta, lnumerodesde, lnumerohasta, " order by Lictradnum,FormatCode,Refdate,IntrnMatch, tipo, TransID")
+                            dttAuxiliar = OBJSCORE.GetAPOPNFIL(xtipotexto, "ARR1", lcuenta, lcodigo, lnumerodesde, lnumerohasta, " order by Lictradnum,FormatCode,Refdate,IntrnMatch, tipo, TransID")
                         Else
                             ' As in PXC, the supplier signs are the reverse of the customer
                             ' branch.
-                            dttAuxiliarPos = OBJSCORE.GetAPOPNFIL(xtipotexto, "ARR2", lcodigo, lcuenta, lnumerodesde, lnumerohasta, " Doctotal < 0 order by Lictradnum,FormatCode,Refdate,IntrnMatch, tipo, TransID")
-                            dttAuxiliarNeg = OBJSCORE.GetAPOPNFIL(xtipotexto, "ARR2", lcodigo, lcuenta, lnumerodesde, lnumerohasta, " Doctotal > 0 order by Lictradnum,FormatCode,Refdate,IntrnMatch, tipo, TransID")
-                            dttAuxiliar = OBJSCORE.GetAPOPNFIL(xtipotexto, "ARR2", lcodigo, lcuenta, lnumerodesde, lnumerohasta, " Doctotal = 0 order by Lictradnum,FormatCode,Refdate,IntrnMatch, tipo, TransID")
+                            dttAuxiliarPos = OBJSCORE.GetAPOPNFIL(xtipotexto, "ARR2", lcuenta, lcodigo, lnumerodesde, lnumerohasta, " Doctotal < 0 order by Lictradnum,FormatCode,Refdate,IntrnMatch, tipo, TransID")
+                            dttAuxiliarNeg = OBJSCORE.GetAPOPNFIL(xtipotexto, "ARR2", lcuenta, lcodigo, lnumerodesde, lnumerohasta, " Doctotal > 0 order by Lictradnum,FormatCode,Refdate,IntrnMatch, tipo, TransID")
+                            dttAuxiliar = OBJSCORE.GetAPOPNFIL(xtipotexto, "ARR2", lcuenta, lcodigo, lnumerodesde, lnumerohasta, " Doctotal = 0 order by Lictradnum,FormatCode,Refdate,IntrnMatch, tipo, TransID")
 
                         End If
 
@@ -259,20 +259,20 @@ Partial Public Class Eventos
 
             Case "MXC"
 
-                lporque = "AUXILIAR ANALITICO DE CUENTAS"
+                titulo1 = "AUXILIAR ANALITICO DE CUENTAS"
 
                 If lcuenta2 = "Todas" Or Trim(lcuenta2) = "" Then
-                    lcodigo = ""
+                    lcuenta = ""
                 Else
-                    lcodigo = Trim(lcuenta2)
+                    lcuenta = Trim(lcuenta2)
                 End If
 
                 lparams = "Parámetros : Desde el " & ldesde & " al " & lhasta & " -  Cuenta : "
 
-                If lcodigo = "" Then
+                If lcuenta = "" Then
                     lparams += "Todas - "
                 Else
-                    lparams += lcodigo & " - "
+                    lparams += lcuenta & " - "
                 End If
 
                 If Shis = "Y" Then
@@ -284,16 +284,16 @@ Partial Public Class Eventos
                 lfecha_hora = "Fecha Emisión : " & Today.ToLongDateString
                 Select Case ltipo
                     Case "MXC"
-                        dttSALDO = OBJSCORE.GetSaldosGLANATRX(xtipotexto, "GL", lcodigo, lnumerodesde, "")
+                        dttSALDO = OBJSCORE.GetSaldosGLANATRX(xtipotexto, "GL", lcuenta, lnumerodesde, "")
 
                         If Shis = "Y" Then
-                            dttAuxiliar = OBJSCORE.GetGLANATRX(xtipotexto, "GL", lcodigo, lnumerodesde, lnumerohasta, "")
+                            dttAuxiliar = OBJSCORE.GetGLANATRX(xtipotexto, "GL", lcuenta, lnumerodesde, lnumerohasta, "")
                         Else
                             ' Same three-way split on Doctotal as for customers, with positive
                             ' rows in Pos.
-                            dttAuxiliarPos = OBJSCORE.GetGLANATRX(xtipotexto, "GL", lcodigo, lnumerodesde, lnumerohasta, " Doctotal > 0 ")
-                            dttAuxiliarNeg = OBJSCORE.GetGLANATRX(xtipotexto, "GL", lcodigo, lnumerodesde, lnumerohasta, " Doctotal < 0 ")
-                            dttAuxiliar = OBJSCORE.GetGLANATRX(xtipotexto, "GL", lcodigo, lnumerodesde, lnumerohasta, " Doctotal = 0 ")
+                            dttAuxiliarPos = OBJSCORE.GetGLANATRX(xtipotexto, "GL", lcuenta, lnumerodesde, lnumerohasta, " Doctotal > 0 ")
+                            dttAuxiliarNeg = OBJSCORE.GetGLANATRX(xtipotexto, "GL", lcuenta, lnumerodesde, lnumerohasta, " Doctotal < 0 ")
+                            dttAuxiliar = OBJSCORE.GetGLANATRX(xtipotexto, "GL", lcuenta, lnumerodesde, lnumerohasta, " Doctotal = 0 ")
                         End If
 
                     Case Else
@@ -319,7 +319,7 @@ Partial Public Class Eventos
             f.excelflag = lExcel
             f.Historico = Shis
             f.empresa = BranchNombre
-            f.titulo1 = lporque
+            f.titulo1 = titulo1
             f.titulo2 = lparams
             f.titulo3 = lfecha_hora
             f.Version_bd = "N"
