@@ -167,7 +167,7 @@ Partial Public Class Eventos
             App.MessageBox("Año no válido: " & ano)
             Exit Function
         End If
-        IPC = OBJSCORE.GetZIPC(CInt(ano), CStr(SepDecimalB1))
+        IPC = OBJSCORE.GetZIPC(CInt(ano), SepDecimalB1)
 
         ' Without price index factors for the year, the consolidated data is not queried at all.
         If IPC.Rows.Count = 0 Then
