@@ -101,8 +101,8 @@ Partial Public Class Eventos
         Dim Opant As CheckBox
         Dim ogen As CheckBox
         Dim tip As ComboBox
-        Dim oced As CheckBox
-        Dim oorep As CheckBox
+        Dim chkmone As CheckBox
+        Dim chkreceptor As CheckBox
         Dim dtt As New System.Data.DataTable
         Dim dttIPC As New System.Data.DataTable
 
@@ -137,15 +137,15 @@ Partial Public Class Eventos
                 gen = "N"
             End If
 
-            oced = DirectCast(oform.Items.Item("chkmone").Specific, CheckBox)
-            If oced.Checked = True Then
+            chkmone = DirectCast(oform.Items.Item("chkmone").Specific, CheckBox)
+            If chkmone.Checked = True Then
                 mon = "Y"
             Else
                 mon = "N"
             End If
 
-            oorep = DirectCast(oform.Items.Item("chkrec").Specific, CheckBox)
-            If oorep.Checked = True Then
+            chkreceptor = DirectCast(oform.Items.Item("chkrec").Specific, CheckBox)
+            If chkreceptor.Checked = True Then
                 rec = "Y"
             Else
                 rec = "N"
@@ -422,7 +422,7 @@ Partial Public Class Eventos
             oStatic = SA.Specific
             oStatic.Caption = "seleccione Impuesto Retencion"
             oStatic.Item.FontSize = 12
-            oStatic.Item.TextStyle = 1
+            oStatic.Item.TextStyle = BoTextStyle.ts_BOLD
 
 
         Catch ex As Exception
