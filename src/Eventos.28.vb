@@ -7,7 +7,7 @@ Partial Public Class Eventos
 
 
     Private Sub Carga_Foleador(ByVal tipoLibro As String)
-        Dim oFLag As SAPbouiCOM.Form
+        Dim oForm As SAPbouiCOM.Form
 
         Try
 
@@ -35,16 +35,16 @@ Partial Public Class Eventos
 
             ' The .srf must define the form with UID "frmlibfol". Both this method and the event
             ' handlers look the form up by that UID.
-            oFLag = App.Forms.Item("frmlibfol")
+            oForm = App.Forms.Item("frmlibfol")
 
             ' These user data sources must exist before the SetBound calls below, which refer to
             ' them by name.
-            oFLag.DataSources.UserDataSources.Add("chkpant", SAPbouiCOM.BoDataType.dt_SHORT_TEXT, 254)
-            oFLag.DataSources.UserDataSources.Add("txtdesde", SAPbouiCOM.BoDataType.dt_LONG_NUMBER, 254)
-            oFLag.DataSources.UserDataSources.Add("txthasta", SAPbouiCOM.BoDataType.dt_LONG_NUMBER, 254)
+            oForm.DataSources.UserDataSources.Add("chkpant", SAPbouiCOM.BoDataType.dt_SHORT_TEXT, 254)
+            oForm.DataSources.UserDataSources.Add("txtdesde", SAPbouiCOM.BoDataType.dt_LONG_NUMBER, 254)
+            oForm.DataSources.UserDataSources.Add("txthasta", SAPbouiCOM.BoDataType.dt_LONG_NUMBER, 254)
 
-            oEdit1 = oFLag.Items.Item("txtdesde").Specific
-            oEdit2 = oFLag.Items.Item("txthasta").Specific
+            oEdit1 = oForm.Items.Item("txtdesde").Specific
+            oEdit2 = oForm.Items.Item("txthasta").Specific
 
             oEdit1.DataBind.SetBound(True, "", "txtdesde")
             oEdit2.DataBind.SetBound(True, "", "txthasta")
@@ -55,35 +55,35 @@ Partial Public Class Eventos
             Dim cdesde As String = oEdit1.Value
             Dim chasta As String = oEdit2.Value
 
-            Dim ort As SAPbouiCOM.EditText = oFLag.Items.Item("txtrut").Specific
+            Dim ort As SAPbouiCOM.EditText = oForm.Items.Item("txtrut").Specific
             Dim rut As String = ort.String
 
-            Dim ona As SAPbouiCOM.EditText = oFLag.Items.Item("txtname").Specific
+            Dim ona As SAPbouiCOM.EditText = oForm.Items.Item("txtname").Specific
             Dim razonsoc As String = ona.String
 
-            Dim odi As SAPbouiCOM.EditText = oFLag.Items.Item("txtdir").Specific
+            Dim odi As SAPbouiCOM.EditText = oForm.Items.Item("txtdir").Specific
             Dim dir As String = odi.String
 
-            Dim oco As SAPbouiCOM.EditText = oFLag.Items.Item("txtcom").Specific
+            Dim oco As SAPbouiCOM.EditText = oForm.Items.Item("txtcom").Specific
             Dim com As String = oco.String
 
-            Dim ocu As SAPbouiCOM.EditText = oFLag.Items.Item("txtciu").Specific
+            Dim ocu As SAPbouiCOM.EditText = oForm.Items.Item("txtciu").Specific
             Dim ciudad As String = ocu.String
 
-            Dim ogi As SAPbouiCOM.EditText = oFLag.Items.Item("txtgiro").Specific
+            Dim ogi As SAPbouiCOM.EditText = oForm.Items.Item("txtgiro").Specific
             Dim giro As String = ogi.String
 
-            Dim otit As SAPbouiCOM.EditText = oFLag.Items.Item("txttit").Specific
+            Dim otit As SAPbouiCOM.EditText = oForm.Items.Item("txttit").Specific
             Dim tit As String = otit.String
 
-            Dim orep As SAPbouiCOM.EditText = oFLag.Items.Item("txtrep").Specific
+            Dim orep As SAPbouiCOM.EditText = oForm.Items.Item("txtrep").Specific
             Dim rep As String = orep.String
 
-            oFLag.Title = "Foleador Libros"
+            oForm.Title = "Foleador Libros"
 
 
             Dim ochkpant As SAPbouiCOM.CheckBox
-            ochkpant = oFLag.Items.Item("chkpant").Specific
+            ochkpant = oForm.Items.Item("chkpant").Specific
             ochkpant.DataBind.SetBound(True, "", "chkpant")
 
             ' ValOn and ValOff are set before Checked, so the bound "chkpant" source holds "Y"
@@ -112,13 +112,13 @@ Partial Public Class Eventos
         Catch ex As Exception
             App.MessageBox("No se pudo Cargar Formulario" & vbNewLine & vbNewLine & ex.Message, 1, "Ok", "", "")
             ' Closes the half-built form so a later attempt can load it again.
-            If oFLag IsNot Nothing Then oFLag.Close()
+            If oForm IsNot Nothing Then oForm.Close()
             Exit Sub
         End Try
 
         ' Puts the cursor in the start field before the form appears.
-        oFLag.Items.Item("txtdesde").Click(SAPbouiCOM.BoCellClickType.ct_Regular)
-        oFLag.Visible = True
+        oForm.Items.Item("txtdesde").Click(SAPbouiCOM.BoCellClickType.ct_Regular)
+        oForm.Visible = True
 
     End Sub
 
@@ -130,11 +130,8 @@ Partial Public Class Eventos
                 ' Before_Action = False means the handler runs after SAP has finished processing
                 ' the click on cmdOK.
                 If pVal.EventType = SAPbouiCOM.BoEventTypes.et_CLICK And pVal.ItemUID = "cmdOK" And pVal.Before_Action = False Then
-                    Dim desde As String
-
                     frm = App.Forms.Item("frmlibfol")
-                    desde = "FOL"
-                    Imprime_Foleador(desde, FormUID, pVal, BubbleEvent)
+                    Imprime_Foleador("FOL", FormUID, pVal, BubbleEvent)
                     Actualizo = True
                     Dim btn As SAPbouiCOM.Button
                     btn = frm.Items.Item("cmdOK").Specific
