@@ -234,9 +234,9 @@ Partial Public Class Eventos
                     If pVal.EventType = SAPbouiCOM.BoEventTypes.et_CLICK And pVal.ItemUID = "cmdOK" _
                         And pVal.Before_Action = False Then
 
-                        Dim combo3323 As SAPbouiCOM.CheckBox
+                        Dim chkgen As SAPbouiCOM.CheckBox
                         frm = App.Forms.Item("frmlib3323")
-                        combo3323 = frm.Items.Item("chkgenera").Specific
+                        chkgen = frm.Items.Item("chkgenera").Specific
 
                         Dim xCombo As SAPbouiCOM.ComboBox
 
@@ -269,13 +269,13 @@ Partial Public Class Eventos
                     If pVal.EventType = SAPbouiCOM.BoEventTypes.et_ITEM_PRESSED And pVal.ItemUID = "chkgenera" _
                         And pVal.Before_Action = False Then
                         frm = App.Forms.Item("frmlib3323")
-                        Dim combo3323 As SAPbouiCOM.CheckBox = frm.Items.Item("chkgenera").Specific
+                        Dim chkgen As SAPbouiCOM.CheckBox = frm.Items.Item("chkgenera").Specific
 
                         Dim cmbTipo As SAPbouiCOM.ComboBox = frm.Items.Item("cmbtipo").Specific
 
                         ' The export fields are enabled only when generation is on and the version
                         ' is not "5". cmbtipo itself stays enabled in both cases.
-                        If combo3323.Checked = True And cmbTipo.Selected.Value <> "5" Then
+                        If chkgen.Checked = True And cmbTipo.Selected.Value <> "5" Then
                             frm.Items.Item("txtarch").Enabled = True
                             frm.Items.Item("cmbtipo").Enabled = True
                             frm.Items.Item("txtrut").Enabled = True
@@ -301,11 +301,11 @@ Partial Public Class Eventos
                     If pVal.EventType = SAPbouiCOM.BoEventTypes.et_COMBO_SELECT And pVal.ItemUID = "cmbtipo" _
                 And pVal.Before_Action = False Then
                         frm = App.Forms.Item("frmlib3323")
-                        Dim combo3323 As SAPbouiCOM.CheckBox = frm.Items.Item("chkgenera").Specific
+                        Dim chkgen As SAPbouiCOM.CheckBox = frm.Items.Item("chkgenera").Specific
 
                         ' With generation unchecked, a version change leaves the export fields as
                         ' they are, which is disabled after the checkbox handler.
-                        If combo3323.Checked = True Then
+                        If chkgen.Checked = True Then
 
 
                             Dim tipos As SAPbouiCOM.ComboBox = frm.Items.Item("cmbtipo").Specific
