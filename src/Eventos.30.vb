@@ -82,7 +82,7 @@ Partial Public Class Eventos
         End If
 
         ' This value is the date-type choice, passed in the position after the four tax codes.
-        Dim ivadeb As String = cmbpor.Selected.Value
+        Dim tipofecha As String = cmbpor.Selected.Value
         Dim ivd As String = cmbivad.Selected.Value
         Dim rivd As String = cmbriva.Selected.Value
         Dim ivc As String = cmbiva.Selected.Value.ToString
@@ -224,12 +224,12 @@ Partial Public Class Eventos
                 ' Nothing, which compares unequal to each literal), uses the 2006 query, grouped
                 ' when F3323_Nuevo_proced is set.
                 If tipo = "1" Or tipo = "2" Or tipo = "3" Then
-                    tabla = OBJSCORE.GetResumenVentasCompras(Trim(ivd), Trim(rivd), Trim(ivc), Trim(rivc), ivadeb, fecha_i, fecha_f, "")
+                    tabla = OBJSCORE.GetResumenVentasCompras(Trim(ivd), Trim(rivd), Trim(ivc), Trim(rivc), tipofecha, fecha_i, fecha_f, "")
                 Else
                     If Not alt_ley20210 Then
-                        tabla = OBJSCORE.GetResumenVentasCompras2006(Trim(ivd), Trim(rivd), Trim(ivc), Trim(rivc), ivadeb, fecha_i, fecha_f, "", fecha_f)
+                        tabla = OBJSCORE.GetResumenVentasCompras2006(Trim(ivd), Trim(rivd), Trim(ivc), Trim(rivc), tipofecha, fecha_i, fecha_f, "", fecha_f)
                     Else
-                        tabla = OBJSCORE.GetResumenVentasCompras2006_agrupado(Trim(ivd), Trim(rivd), Trim(ivc), Trim(rivc), ivadeb, fecha_i, fecha_f, "", fecha_f)
+                        tabla = OBJSCORE.GetResumenVentasCompras2006_agrupado(Trim(ivd), Trim(rivd), Trim(ivc), Trim(rivc), tipofecha, fecha_i, fecha_f, "", fecha_f)
                     End If
                 End If
 
