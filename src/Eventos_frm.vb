@@ -8,13 +8,13 @@ Partial Public Class Eventos
 		' click.
 		If (pVal.EventType = SAPbouiCOM.BoEventTypes.et_CLICK) And (pVal.ItemUID = "cmdOK") And (pVal.Before_Action = False) Then
 			frm = App.Forms.Item("frmcorpt")
-			Dim k As SAPbouiCOM.ComboBox = frm.Items.Item("cmbranch").Specific
+			Dim cmbranch As SAPbouiCOM.ComboBox = frm.Items.Item("cmbranch").Specific
 			' The branch must be set before the correction starts.
-			SetSucursal(k.Selected.Value.ToString)
+			SetSucursal(cmbranch.Selected.Value.ToString)
 			Dim i As Integer = Inicia_correccion_Pt("COR", FormUID, pVal, BubbleEvent)
 			Actualizo = True
-			Dim o As SAPbouiCOM.Button = frm.Items.Item("cmdOK").Specific
-			o.Caption = "OK"
+			Dim oButton As SAPbouiCOM.Button = frm.Items.Item("cmdOK").Specific
+			oButton.Caption = "OK"
 			frm.Refresh()
 			App.MessageBox("Proceso Corrección Productos Terminados Finalizado", 1, "Ok")
 			App.Forms.Item("frmcorpt").Close()
