@@ -11,8 +11,8 @@ Partial Public Class Eventos
     ''' </summary>
     Private Function AnalizaPagosC(ltipo As String, dttF As DataTable, dttP As DataTable, dtt As DataTable) As DataTable
         Dim aa, bb As Integer
-        Dim l_decimales As Boolean
-        l_decimales = OBJSCORE.Imprime_decimales
+        Dim decimales As Boolean
+        decimales = OBJSCORE.Imprime_decimales
         Dim dtt01 As New DataTable
         If dtt.Rows.Count <> 0 Then
             dtt.Rows.Clear()
@@ -59,7 +59,7 @@ Partial Public Class Eventos
                     ' so the invoice keeps -400, the payment goes, and the scan goes on to the
                     ' next payment.
                     If ltipo = "PXC" Then
-                        If l_decimales Then
+                        If decimales Then
                             tDoctotal = dttF.Rows(aa)("Doctotal") + dttP.Rows(bb)("Doctotal")
                         Else
                             ' Each amount is rounded to whole units before adding. Math.Round
@@ -72,7 +72,7 @@ Partial Public Class Eventos
                                 dttP.Rows(bb).Delete()
                                 Exit For
                             Case Is > 0
-                                If l_decimales Then
+                                If decimales Then
                                     dttP.Rows(bb)("Doctotal") = dttF.Rows(aa)("Doctotal") + dttP.Rows(bb)("Doctotal")
                                 Else
                                     dttP.Rows(bb)("Doctotal") = Math.Round(dttF.Rows(aa)("Doctotal"), 0) + Math.Round(dttP.Rows(bb)("Doctotal"), 0)
@@ -80,7 +80,7 @@ Partial Public Class Eventos
                                 dttF.Rows(aa).Delete()
                                 Exit For
                             Case Is < 0
-                                If l_decimales Then
+                                If decimales Then
                                     dttF.Rows(aa)("Doctotal") = dttP.Rows(bb)("Doctotal") + dttF.Rows(aa)("Doctotal")
                                 Else
                                     dttF.Rows(aa)("Doctotal") = Math.Round(dttP.Rows(bb)("Doctotal"), 0) + Math.Round(dttF.Rows(aa)("Doctotal"), 0)
@@ -93,7 +93,7 @@ Partial Public Class Eventos
                     ' stays on the invoice while the scan goes on. A later -400 payment brings it
                     ' to 0 and removes both.
                     If ltipo = "CXC" Then
-                        If l_decimales Then
+                        If decimales Then
                             tDoctotal = dttF.Rows(aa)("Doctotal") + dttP.Rows(bb)("Doctotal")
                         Else
                             tDoctotal = Math.Round(dttF.Rows(aa)("Doctotal"), 0) + Math.Round(dttP.Rows(bb)("Doctotal"), 0)
@@ -105,14 +105,14 @@ Partial Public Class Eventos
                                 dttP.Rows(bb).Delete()
                                 Exit For
                             Case Is > 0
-                                If l_decimales Then
+                                If decimales Then
                                     dttF.Rows(aa)("Doctotal") = dttF.Rows(aa)("Doctotal") + dttP.Rows(bb)("Doctotal")
                                 Else
                                     dttF.Rows(aa)("Doctotal") = Math.Round(dttF.Rows(aa)("Doctotal"), 0) + Math.Round(dttP.Rows(bb)("Doctotal"), 0)
                                 End If
                                 dttP.Rows(bb).Delete()
                             Case Is < 0
-                                If l_decimales Then
+                                If decimales Then
                                     dttP.Rows(bb)("Doctotal") = dttP.Rows(bb)("Doctotal") + dttF.Rows(aa)("Doctotal")
                                 Else
                                     dttP.Rows(bb)("Doctotal") = Math.Round(dttP.Rows(bb)("Doctotal"), 0) + Math.Round(dttF.Rows(aa)("Doctotal"), 0)

@@ -16,7 +16,7 @@ Partial Public Class Eventos
         Dim dtv As DataView
         Dim j, i As Integer
         Pagos_NEO = New DataTable
-        Dim Imprime_decimales As Boolean = OBJSCORE.Imprime_decimales
+        Dim decimales As Boolean = OBJSCORE.Imprime_decimales
         If dtt.Rows.Count <> 0 Then
             dtt.Rows.Clear()
         End If
@@ -51,7 +51,7 @@ Partial Public Class Eventos
                     ' With any type other than PXR or CXR, nothing is netted and matched rows pass
                     ' through unchanged.
                     If ltipo = "PXR" Then
-                        If Imprime_decimales Then
+                        If decimales Then
                             Total = dttF.Rows(j)("Doctotal") + dttP.Rows(i)("Doctotal")
                         Else
                             ' Each amount is rounded before adding, so a pair can net to zero here
@@ -68,7 +68,7 @@ Partial Public Class Eventos
                                 dttP.Rows(i).Delete()
                                 Exit For
                             Case Is > 0 'total positivo 
-                                If Imprime_decimales Then
+                                If decimales Then
                                     dttP.Rows(i)("Doctotal") = dttF.Rows(j)("Doctotal") + dttP.Rows(i)("Doctotal")
                                 Else
                                     dttP.Rows(i).Item("Doctotal") = Math.Round(dttF.Rows(j)("Doctotal"), 0) + Math.Round(dttP.Rows(i)("Doctotal"), 0)
@@ -76,7 +76,7 @@ Partial Public Class Eventos
                                 dttF.Rows(j).Delete()
                                 Exit For
                             Case Is < 0
-                                If Imprime_decimales Then
+                                If decimales Then
                                     dttF.Rows(j)("Doctotal") = dttP.Rows(i)("Doctotal") + dttF.Rows(j)("Doctotal")
                                 Else
                                     dttF.Rows(j).Item("Doctotal") = Math.Round(dttP.Rows(i)("Doctotal"), 0) + Math.Round(dttF.Rows(j)("Doctotal"), 0)
@@ -86,7 +86,7 @@ Partial Public Class Eventos
                         End Select
                     End If
                     If ltipo = "CXR" Then
-                        If Imprime_decimales Then
+                        If decimales Then
                             Total = dttF.Rows(j)("Doctotal") + dttP.Rows(i)("Doctotal")
                         Else
                             Total = Math.Round(dttF.Rows(j)("Doctotal"), 0) + Math.Round(dttP.Rows(i)("Doctotal"), 0)
@@ -99,14 +99,14 @@ Partial Public Class Eventos
                                 dttP.Rows(i).Delete()
                                 Exit For
                             Case Is > 0 'total positivo 
-                                If Imprime_decimales Then
+                                If decimales Then
                                     dttF.Rows(j)("Doctotal") = dttF.Rows(j)("Doctotal") + dttP.Rows(i)("Doctotal")
                                 Else
                                     dttF.Rows(j).Item("Doctotal") = Math.Round(dttF.Rows(j)("Doctotal"), 0) + Math.Round(dttP.Rows(i)("Doctotal"), 0)
                                 End If
                                 dttP.Rows(i).Delete()
                             Case Is < 0
-                                If Imprime_decimales Then
+                                If decimales Then
                                     dttP.Rows(i)("Doctotal") = dttP.Rows(i)("Doctotal") + dttF.Rows(j)("Doctotal")
                                 Else
                                     dttP.Rows(i).Item("Doctotal") = Math.Round(dttP.Rows(i)("Doctotal"), 0) + Math.Round(dttF.Rows(j)("Doctotal"), 0)

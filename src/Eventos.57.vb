@@ -22,7 +22,7 @@ Partial Public Class Eventos
         Dim ii As Integer = 0
         Dim dttSalida As New DataTable
         Dim ldTotalCredit As Decimal
-        Dim bImprimeDec As Boolean = OBJSCORE.Imprime_decimales
+        Dim decimales As Boolean = OBJSCORE.Imprime_decimales
 
         If (dtt.Rows.Count) Then dtt.Rows.Clear()
 
@@ -59,7 +59,7 @@ Partial Public Class Eventos
         ' drop both rows.
         For i = 0 To dttMayor.Rows.Count - 1
             For ii = 0 To dttMenor.Rows.Count - 1
-                If bImprimeDec Then
+                If decimales Then
                     ldTotalCredit = dttMayor.Rows(i)("Doctotal") + dttMenor.Rows(ii)("Doctotal")
                 Else
                     ' Without decimals each total is rounded before adding, so 10.6 and -3.4 net
@@ -76,7 +76,7 @@ Partial Public Class Eventos
                         ' No Exit For here, because the Mayor row is still live and can absorb
                         ' further Menor rows.
                         Case Is > 0
-                            If bImprimeDec Then
+                            If decimales Then
                                 dttMayor.Rows(i)("Doctotal") = dttMayor.Rows(i)("Doctotal") + dttMenor.Rows(ii)("Doctotal")
                                 dttMayor.Rows(i)("Debit") = dttMayor.Rows(i)("Doctotal")
                             Else
@@ -86,7 +86,7 @@ Partial Public Class Eventos
 
                             dttMenor.Rows(ii).Delete()
                         Case Is < 0
-                            If bImprimeDec Then
+                            If decimales Then
                                 dttMenor.Rows(ii)("Doctotal") = dttMenor.Rows(ii)("Doctotal") + dttMayor.Rows(i)("Doctotal")
                                 dttMenor.Rows(ii)("Credit") = dttMenor.Rows(ii)("Doctotal") * (-1)
                             Else
