@@ -19,12 +19,12 @@ Partial Public Class Eventos
         Dim codemp As String
         Dim short_name As String
         Dim sSuperInt As String
-        Dim vori As String
+        Dim borrador As String
         Dim vexcel As String
         Dim titulo1 As String
         Dim titulo2 As String
         Dim titulo3 As String
-        Dim val As Integer
+        Dim decimales As Integer
         Dim desval As String
         Dim oForm As SAPbouiCOM.Form
         Dim strano As String
@@ -78,9 +78,9 @@ Partial Public Class Eventos
         End If
 
         If ochkbor.Checked Then
-            vori = "Y"
+            borrador = "Y"
         Else
-            vori = "N"
+            borrador = "N"
         End If
         If ochkexcel.Checked Then
             vexcel = "Y"
@@ -100,7 +100,7 @@ Partial Public Class Eventos
 
         ' Decimals and print currency follow the same local/system choice. The decimals go both to
         ' the query and to the report.
-        val = OBJSCORE.Getdecimales(blBaseLocal)
+        decimales = OBJSCORE.Getdecimales(blBaseLocal)
         lmoneda = OBJSCORE.MonedaImpresion(blBaseLocal)
 
         Dim fecha1, fecha2 As Integer
@@ -124,7 +124,7 @@ Partial Public Class Eventos
                 ProcessADOThread.Start()
                 ' CInt(strano) sits inside the Try, so a non-numeric year is handled just like
                 ' any failure of GetBalance8: the error is shown and no report is produced.
-                dtt = OBJSCORE.GetBalance8(stipolibro, CInt(strano), fecha1, fecha2, blBaseLocal, val)
+                dtt = OBJSCORE.GetBalance8(stipolibro, CInt(strano), fecha1, fecha2, blBaseLocal, decimales)
                 bProcessADOActive = False
             Catch ex As Exception
                 bProcessADOActive = False
@@ -141,7 +141,7 @@ Partial Public Class Eventos
                 ProcessADOThread = New Threading.Thread(AddressOf ProcesaStatusParalelo)
                 ProcessADOThread.SetApartmentState(System.Threading.ApartmentState.STA)
                 ProcessADOThread.Start()
-                dtt = OBJSCORE.GetBalance8(stipolibro, CInt(strano), fecha1, fecha2, blBaseLocal, val)
+                dtt = OBJSCORE.GetBalance8(stipolibro, CInt(strano), fecha1, fecha2, blBaseLocal, decimales)
                 bProcessADOActive = False
             Catch ex As Exception
                 bProcessADOActive = False
@@ -163,11 +163,11 @@ Partial Public Class Eventos
             r.ltipo = ltipo
             r.excelflag = vexcel
             r.empresa = BranchNombre
-            r.borrador = vori
+            r.borrador = borrador
             r.titulo1 = titulo1
             r.titulo2 = titulo2
             r.titulo3 = titulo3
-            r.nro_dec = val
+            r.nro_dec = decimales
             r.OpenReport()
         Else
             App.MessageBox("Nada en el rango especificado")
@@ -182,13 +182,13 @@ Partial Public Class Eventos
         Dim codemp As String
         Dim short_name As String
         Dim sSuperInt As String
-        Dim vori As String
+        Dim borrador As String
         Dim vexcel As String
         Dim titulo1 As String
         Dim titulo2 As String
 
         Dim titulo3 As String
-        Dim val As Integer
+        Dim decimales As Integer
         Dim desval As String
         Dim oForm As SAPbouiCOM.Form
         Dim strano As String
@@ -252,9 +252,9 @@ Partial Public Class Eventos
         End If
 
         If ochkbor.Checked Then
-            vori = "Y"
+            borrador = "Y"
         Else
-            vori = "N"
+            borrador = "N"
         End If
         If ochkexcel.Checked Then
             vexcel = "Y"
@@ -272,7 +272,7 @@ Partial Public Class Eventos
             Return 0
         End If
 
-        val = OBJSCORE.Getdecimales(blBaseLocal)
+        decimales = OBJSCORE.Getdecimales(blBaseLocal)
         lmoneda = OBJSCORE.MonedaImpresion(blBaseLocal)
 
         Dim fecha1, fecha2, fechatit As String
@@ -293,7 +293,7 @@ Partial Public Class Eventos
                 ProcessADOThread.SetApartmentState(System.Threading.ApartmentState.STA)
                 ProcessADOThread.Start()
 
-                dtt = OBJSCORE.GetBalance8_Tipo(stipolibro, CInt(strano), fecha1, fecha2, blBaseLocal, val)
+                dtt = OBJSCORE.GetBalance8_Tipo(stipolibro, CInt(strano), fecha1, fecha2, blBaseLocal, decimales)
                 bProcessADOActive = False
             Catch ex As Exception
                 bProcessADOActive = False
@@ -310,7 +310,7 @@ Partial Public Class Eventos
                 ProcessADOThread = New Threading.Thread(AddressOf ProcesaStatusParalelo)
                 ProcessADOThread.SetApartmentState(System.Threading.ApartmentState.STA)
                 ProcessADOThread.Start()
-                dtt = OBJSCORE.GetBalance8_Tipo(stipolibro, CInt(strano), fecha1, fecha2, blBaseLocal, val)
+                dtt = OBJSCORE.GetBalance8_Tipo(stipolibro, CInt(strano), fecha1, fecha2, blBaseLocal, decimales)
                 bProcessADOActive = False
             Catch ex As Exception
                 bProcessADOActive = False
@@ -331,11 +331,11 @@ Partial Public Class Eventos
             r.ltipo = ltipo
             r.excelflag = vexcel
             r.empresa = BranchNombre
-            r.borrador = vori
+            r.borrador = borrador
             r.titulo1 = titulo1
             r.titulo2 = titulo2
             r.titulo3 = titulo3
-            r.nro_dec = val
+            r.nro_dec = decimales
             r.OpenReport()
         Else
             App.MessageBox("Nada en el rango especificado")
