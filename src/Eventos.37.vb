@@ -17,7 +17,7 @@ Partial Public Class Eventos
         Dim oForm As SAPbouiCOM.Form
         ' The result is read only at the check further down (above 800000) that decides whether
         ' the local/system option buttons are set up.
-        Dim local As Integer = OBJSCORE.GetVersion_SQL("")
+        Dim iversion As Integer = OBJSCORE.GetVersion_SQL("")
 
         Try
             sXmlPath = System.Windows.Forms.Application.StartupPath & "\frmbalance.srf"
@@ -141,7 +141,7 @@ Partial Public Class Eventos
 
             ' Both option buttons bind to the one-character "OpBtnDS" source. GroupWith makes them
             ' mutually exclusive, and "local" is selected by default.
-            If local > 800000 Then
+            If iversion > 800000 Then
                 oForm.DataSources.UserDataSources.Add("OpBtnDS", BoDataType.dt_SHORT_NUMBER, 1)
                 oForm.DataSources.UserDataSources.Add("button_loc", BoDataType.dt_SHORT_TEXT, 254)
                 Dim optBtnLoc As SAPbouiCOM.OptionBtn
@@ -202,7 +202,7 @@ Partial Public Class Eventos
         Dim sXmlPath As String
         Dim oXmlDoc As New XmlDocument
         Dim oForm As SAPbouiCOM.Form
-        Dim local As Integer = OBJSCORE.GetVersion_SQL("")
+        Dim iversion As Integer = OBJSCORE.GetVersion_SQL("")
 
         Try
             sXmlPath = System.Windows.Forms.Application.StartupPath & "\frmbalancexx.srf"
@@ -289,7 +289,7 @@ Partial Public Class Eventos
             oBoton.Picture = System.Windows.Forms.Application.StartupPath & "\logoExcel.jpg"
 
 
-            If local > 800000 Then
+            If iversion > 800000 Then
                 oForm.DataSources.UserDataSources.Add("OpBtnDS", BoDataType.dt_SHORT_NUMBER, 1)
                 oForm.DataSources.UserDataSources.Add("button_loc", BoDataType.dt_SHORT_TEXT, 254)
                 Dim optBtnLoc As SAPbouiCOM.OptionBtn
