@@ -140,12 +140,12 @@ Partial Public Class Eventos
                 ' Only the after-action click is handled, so the button has already finished its
                 ' own processing.
                 If pVal.EventType = SAPbouiCOM.BoEventTypes.et_CLICK And pVal.ItemUID = "cmdOK" And pVal.Before_Action = False Then
-                    Dim blah As SAPbouiCOM.ComboBox
+                    Dim cmbBran As SAPbouiCOM.ComboBox
                     frm = App.Forms.Item("frmlibmay")
-                    blah = frm.Items.Item("cmbBran").Specific
+                    cmbBran = frm.Items.Item("cmbBran").Specific
 
                     ' The selected branch is passed to SetSucursal before Imprime_Mayor runs.
-                    SetSucursal(blah.Selected.Value.ToString)
+                    SetSucursal(cmbBran.Selected.Value.ToString)
                     Dim Resultado As Integer = Imprime_Mayor("MAY", FormUID, pVal, BubbleEvent)
                     Actualizo = True
                     Dim Btn As SAPbouiCOM.Button = frm.Items.Item("cmdOK").Specific
@@ -154,14 +154,14 @@ Partial Public Class Eventos
 
                 ElseIf pVal.EventType = SAPbouiCOM.BoEventTypes.et_CLICK And pVal.ItemUID = "cmddesde" And pVal.Before_Action = False Then
                     frm = App.Forms.Item("frmlibmay")
-                    Dim pt As SAPbouiCOM.EditText = frm.Items.Item("ctadesde").Specific
+                    Dim txtCtaDesde As SAPbouiCOM.EditText = frm.Items.Item("ctadesde").Specific
                     ' The account chosen in the search overwrites the "Inicio" default.
-                    pt.String = Busqueda(pVal.FormUID, "ctadesde", "ctahasta", "Crear", "CODCTA1", "", "")
+                    txtCtaDesde.String = Busqueda(pVal.FormUID, "ctadesde", "ctahasta", "Crear", "CODCTA1", "", "")
 
                 ElseIf pVal.EventType = SAPbouiCOM.BoEventTypes.et_CLICK And pVal.ItemUID = "cmdhasta" And pVal.Before_Action = False Then
                     frm = App.Forms.Item("frmlibmay")
-                    Dim ps As SAPbouiCOM.EditText = frm.Items.Item("ctahasta").Specific
-                    ps.String = Busqueda(pVal.FormUID, "ctahasta", "ctahasta", "Crear", "CODCTA1", "", "")
+                    Dim txtCtahasta As SAPbouiCOM.EditText = frm.Items.Item("ctahasta").Specific
+                    txtCtahasta.String = Busqueda(pVal.FormUID, "ctahasta", "ctahasta", "Crear", "CODCTA1", "", "")
                 Else
 
                 End If
