@@ -157,13 +157,13 @@ Partial Public Class Eventos
                     ' printed.
                     SetSucursal(Combo.Selected.Value.ToString)
 
-                    Dim aa As Integer
-                    aa = Imprime_Balances_Raltevio("BA8", CStr(FormUID), pVal, BubbleEvent)
+                    Dim Resultado As Integer
+                    Resultado = Imprime_Balances_Raltevio("BA8", CStr(FormUID), pVal, BubbleEvent)
 
                     Actualizo = True
-                    Dim oo As SAPbouiCOM.Button
-                    oo = frm.Items.Item("cmdOK").Specific
-                    oo.Caption = "OK"
+                    Dim oButton As SAPbouiCOM.Button
+                    oButton = frm.Items.Item("cmdOK").Specific
+                    oButton.Caption = "OK"
                     frm.Refresh()
                 End If
 
@@ -176,13 +176,13 @@ Partial Public Class Eventos
 
                     SetSucursal(Combo.Selected.Value.ToString)
 
-                    Dim aa As Integer
-                    aa = Imprime_Balances_Raltevio("BA4", CStr(FormUID), pVal, BubbleEvent)
+                    Dim Resultado As Integer
+                    Resultado = Imprime_Balances_Raltevio("BA4", CStr(FormUID), pVal, BubbleEvent)
 
                     Actualizo = True
-                    Dim oo As SAPbouiCOM.Button
-                    oo = frm.Items.Item("cmdOK").Specific
-                    oo.Caption = "OK"
+                    Dim oButton As SAPbouiCOM.Button
+                    oButton = frm.Items.Item("cmdOK").Specific
+                    oButton.Caption = "OK"
                     frm.Refresh()
                 End If
 
@@ -209,13 +209,13 @@ Partial Public Class Eventos
 
                     SetSucursal(Combo.Selected.Value.ToString)
 
-                    Dim aa As Integer
-                    aa = Imprime_Balances("BA8", CStr(FormUID), pVal, BubbleEvent)
+                    Dim Resultado As Integer
+                    Resultado = Imprime_Balances("BA8", CStr(FormUID), pVal, BubbleEvent)
 
                     Actualizo = True
-                    Dim oo As SAPbouiCOM.Button
-                    oo = frm.Items.Item("cmdOK").Specific
-                    oo.Caption = "OK"
+                    Dim oButton As SAPbouiCOM.Button
+                    oButton = frm.Items.Item("cmdOK").Specific
+                    oButton.Caption = "OK"
                     frm.Refresh()
                 End If
 
@@ -228,13 +228,13 @@ Partial Public Class Eventos
 
                     SetSucursal(Combo.Selected.Value.ToString)
 
-                    Dim aa As Integer
-                    aa = Imprime_Balances("BA4", CStr(FormUID), pVal, BubbleEvent)
+                    Dim Resultado As Integer
+                    Resultado = Imprime_Balances("BA4", CStr(FormUID), pVal, BubbleEvent)
 
                     Actualizo = True
-                    Dim oo As SAPbouiCOM.Button
-                    oo = frm.Items.Item("cmdOK").Specific
-                    oo.Caption = "OK"
+                    Dim oButton As SAPbouiCOM.Button
+                    oButton = frm.Items.Item("cmdOK").Specific
+                    oButton.Caption = "OK"
                     frm.Refresh()
                 End If
 
