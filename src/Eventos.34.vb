@@ -12,7 +12,7 @@ Partial Public Class Eventos
         Dim Company As String
         Dim Titulo1 As String = ""
         Dim Titulo2, Titulo3 As String
-        Dim borrador, libro_sin_mov, DESDE, HASTA, DESDEC, HASTAC, desde1, hasta1, confvar As String
+        Dim borrador, libro_sin_mov, DESDE, HASTA, DESDEC, HASTAC, desde1, hasta1, excelflag As String
         Dim linea As String
         Dim formsp_sn As Boolean
         Dim nro_decimal As Integer
@@ -66,9 +66,9 @@ Partial Public Class Eventos
             borrador = "N"
         End If
         If checkexcel.Checked = True Then
-            confvar = "Y"
+            excelflag = "Y"
         Else
-            confvar = "N"
+            excelflag = "N"
         End If
         If checkvacio.Checked = True Then
             libro_sin_mov = "Y"
@@ -165,7 +165,7 @@ Partial Public Class Eventos
             Dim Reportes As New Report
             Reportes.dtt = dtp1
             Reportes.ltipo = ltipo
-            Reportes.excelflag = confvar
+            Reportes.excelflag = excelflag
             Reportes.empresa = BranchNombre
             Reportes.borrador = borrador
             Reportes.titulo1 = Titulo1
