@@ -35,7 +35,7 @@ Partial Public Class Eventos
         Dim MontoOtros2, MontoOtros2SinCredito As Double
         Dim col17, col18, col19, col20, col21, col22, col23 As Double
         Dim col24, col34, col26 As String
-        Dim TotalVentas As Double
+        Dim MontoTotal As Double
         Dim rutaxml As String
         Dim Dias, A As Integer
         Dim mTasa As Double
@@ -47,7 +47,7 @@ Partial Public Class Eventos
 
         razoncontra = "" : col4 = "" : nFecha = "" : col33 = "" : NoAfecto = 0 : Neto = 0 : MontoOtros = 0 : CodOtros = "" : MontoOtrosSinCredito = 0 : TasaOtros = 0
         oTasaOtros = "" : TasaOtros2 = "" : MontoOtros2 = 0 : MontoOtros2SinCredito = 0
-        col17 = 0 : col18 = 0 : col19 = 0 : col20 = 0 : col21 = 0 : col22 = 0 : col23 = 0 : col24 = "" : col34 = "" : col26 = "" : TotalVentas = 0
+        col17 = 0 : col18 = 0 : col19 = 0 : col20 = 0 : col21 = 0 : col22 = 0 : col23 = 0 : col24 = "" : col34 = "" : col26 = "" : MontoTotal = 0
         rutaxml = "" : Dias = 0 : A = 0 : mTasa = 0 : oTasa = "" : OtrosImpuestosConCredito = ""
 
         Try
@@ -96,7 +96,7 @@ Partial Public Class Eventos
             ' order: TipoDoc, nFolio, rutcontra, TasaIva, razoncontra, col4, nFecha, col33,
             ' NoAfecto, Neto, MontoOtros, CodOtros, MontoOtrosSinCredito, TasaOtros, oTasaOtros,
             ' TasaOtros2, MontoOtros2, MontoOtros2SinCredito, col17 through col24, col34, col26,
-            ' TotalVentas.
+            ' MontoTotal.
             linea_archivo = "Tipo Doc;Folio;Rut Contraparte;Tasa Impuesto;Razón Social Contraparte;Tipo Impuesto[1=IVA:2=LEY 18211];Fecha Emisión;Anulado[A];Monto Exento;Monto Neto;Monto IVA (Recuperable);Cod IVA no Rec;Monto IVA no Rec;IVA Uso Común;Cod Otro Imp (Con Crédito);Tasa Otro Imp (Con Crédito);Monto Otro Imp (Con Crédito);Monto Otro Imp Sin Crédito;Monto Activo Fijo;Monto IVA Activo Fijo;IVA No Retenido;Tabacos - Puros;Tabacos - Cigarrillos;Tabacos - Elaborados;Impuesto a Vehiculos Automóviles;Codigo sucursal SII;Numero Interno;Emisor/Receptor;Monto Total"
             oFile.WriteLine(linea_archivo)
 
@@ -112,7 +112,7 @@ Partial Public Class Eventos
                 col1 = "" : TipoDoc = "" : nFolio = "" : rutcontra = "" : razoncontra = "" : col4 = "" : nFecha = "" : col33 = ""
                 NoAfecto = 0 : Neto = 0 : MontoOtros = 0 : CodOtros = "" : MontoOtrosSinCredito = 0 : TasaOtros = 0
                 oTasaOtros = "" : TasaOtros2 = "" : MontoOtros2 = 0 : MontoOtros2SinCredito = 0
-                col17 = 0 : col18 = 0 : col19 = 0 : col20 = 0 : col21 = 0 : col22 = 0 : col23 = 0 : col24 = "" : col34 = "" : col26 = "" : TotalVentas = 0
+                col17 = 0 : col18 = 0 : col19 = 0 : col20 = 0 : col21 = 0 : col22 = 0 : col23 = 0 : col24 = "" : col34 = "" : col26 = "" : MontoTotal = 0
 
                 ' col1 is "0" when dias exceeds 90, and "1" for 90 or less. With "0", VAT goes to
                 ' the non-recoverable code 2 and other taxes go to the no-credit amount. A null or
@@ -293,9 +293,9 @@ Partial Public Class Eventos
                 ' The total is the sum of all amount fields. Example: exempt 200, net 800,
                 ' recoverable VAT 152 and other tax 50 give 1202.
                 If col1 = "0" And Not MontoOtros2 = 0.0 Then
-                    TotalVentas = Abs(NoAfecto) + Abs(MontoOtrosSinCredito) + Abs(Neto) + Abs(MontoOtros) + (MontoOtros2 * -1) + Abs(MontoOtros2SinCredito)
+                    MontoTotal = Abs(NoAfecto) + Abs(MontoOtrosSinCredito) + Abs(Neto) + Abs(MontoOtros) + (MontoOtros2 * -1) + Abs(MontoOtros2SinCredito)
                 Else
-                    TotalVentas = Abs(NoAfecto) + Abs(MontoOtrosSinCredito) + Abs(Neto) + Abs(MontoOtros) + Abs(MontoOtros2) + Abs(MontoOtros2SinCredito)
+                    MontoTotal = Abs(NoAfecto) + Abs(MontoOtrosSinCredito) + Abs(Neto) + Abs(MontoOtros) + Abs(MontoOtros2) + Abs(MontoOtros2SinCredito)
                 End If
 
                 'Creando Linea Archivo ------------------------------------------------------------------------
@@ -421,7 +421,7 @@ Partial Public Class Eventos
                     linea_archivo = linea_archivo & ";"
                 End If
 
-                linea_archivo = linea_archivo & ";" & TotalVentas
+                linea_archivo = linea_archivo & ";" & MontoTotal
 
                 'GRABA primer linea del archivo 
                 oFile.WriteLine(linea_archivo)
@@ -446,7 +446,7 @@ Partial Public Class Eventos
                                 col1 = "" : TipoDoc = "" : nFolio = "" : rutcontra = "" : razoncontra = "" : col4 = "" : nFecha = "" : col33 = ""
                                 NoAfecto = 0 : Neto = 0 : MontoOtros = 0 : CodOtros = "" : MontoOtrosSinCredito = 0 : TasaOtros = 0
                                 oTasaOtros = "" : TasaOtros2 = "" : MontoOtros2 = 0 : MontoOtros2SinCredito = 0
-                                col17 = 0 : col18 = 0 : col19 = 0 : col20 = 0 : col21 = 0 : col22 = 0 : col23 = 0 : col24 = "" : col34 = "" : col26 = "" : TotalVentas = 0
+                                col17 = 0 : col18 = 0 : col19 = 0 : col20 = 0 : col21 = 0 : col22 = 0 : col23 = 0 : col24 = "" : col34 = "" : col26 = "" : MontoTotal = 0
 
                                 Dias = CInt(dttCompras.Rows(cont).Item("dias"))
 
@@ -565,9 +565,9 @@ Partial Public Class Eventos
                                 col26 = ""
 
                                 If col1 = "0" And Not MontoOtros2 = 0.0 Then
-                                    TotalVentas = Abs(NoAfecto) + Abs(MontoOtrosSinCredito) + Abs(Neto) + Abs(MontoOtros) + (MontoOtros2 * -1) + Abs(MontoOtros2SinCredito)
+                                    MontoTotal = Abs(NoAfecto) + Abs(MontoOtrosSinCredito) + Abs(Neto) + Abs(MontoOtros) + (MontoOtros2 * -1) + Abs(MontoOtros2SinCredito)
                                 Else
-                                    TotalVentas = Abs(NoAfecto) + Abs(MontoOtrosSinCredito) + Abs(Neto) + Abs(MontoOtros) + Abs(MontoOtros2) + Abs(MontoOtros2SinCredito)
+                                    MontoTotal = Abs(NoAfecto) + Abs(MontoOtrosSinCredito) + Abs(Neto) + Abs(MontoOtros) + Abs(MontoOtros2) + Abs(MontoOtros2SinCredito)
                                 End If
 
                                 'Creando Linea Archivo ------------------------------------------------------------------------
@@ -682,7 +682,7 @@ Partial Public Class Eventos
                                     linea_archivo = linea_archivo & ";"
                                 End If
 
-                                linea_archivo = linea_archivo & ";" & TotalVentas
+                                linea_archivo = linea_archivo & ";" & MontoTotal
 
                                 'Escribiendo Linea del Archivo 
                                 If Not TipoDoc = "914" Then
@@ -690,12 +690,12 @@ Partial Public Class Eventos
                                 Else
                                     'Proceso 914
                                     Neto = System.Math.Round((MontoOtros * 100) / TasaIva, 0)
-                                    TotalVentas = Neto + MontoOtros
+                                    MontoTotal = Neto + MontoOtros
 
                                     linea_archivo = ""
                                     linea_archivo = TipoDoc & ";" & nFolio & ";" & rutcontra & ";" & TasaIva & ";"
                                     linea_archivo = linea_archivo & razoncontra & ";" & col4 & ";" & nFecha & ";;;"
-                                    linea_archivo = linea_archivo & Neto & ";" & MontoOtros & ";;;;;;;;;;;;;;;;;;;" & TotalVentas
+                                    linea_archivo = linea_archivo & Neto & ";" & MontoOtros & ";;;;;;;;;;;;;;;;;;;" & MontoTotal
                                     oFile.WriteLine(linea_archivo)
                                 End If
                             End If
@@ -712,7 +712,7 @@ Partial Public Class Eventos
                             col1 = "" : TipoDoc = "" : nFolio = "" : rutcontra = "" : razoncontra = "" : col4 = "" : nFecha = "" : col33 = ""
                             NoAfecto = 0 : Neto = 0 : MontoOtros = 0 : CodOtros = "" : MontoOtrosSinCredito = 0 : TasaOtros = 0
                             oTasaOtros = "" : TasaOtros2 = "" : MontoOtros2 = 0 : MontoOtros2SinCredito = 0
-                            col17 = 0 : col18 = 0 : col19 = 0 : col20 = 0 : col21 = 0 : col22 = 0 : col23 = 0 : col24 = "" : col34 = "" : col26 = "" : TotalVentas = 0
+                            col17 = 0 : col18 = 0 : col19 = 0 : col20 = 0 : col21 = 0 : col22 = 0 : col23 = 0 : col24 = "" : col34 = "" : col26 = "" : MontoTotal = 0
 
                             Dias = CInt(dttCompras.Rows(cont).Item("dias"))
 
@@ -799,9 +799,9 @@ Partial Public Class Eventos
                             col26 = ""
 
                             If col1 = "0" And Not MontoOtros2 = 0.0 Then
-                                TotalVentas = Abs(NoAfecto) + Abs(MontoOtrosSinCredito) + Abs(Neto) + Abs(MontoOtros) + (MontoOtros2 * -1) + Abs(MontoOtros2SinCredito)
+                                MontoTotal = Abs(NoAfecto) + Abs(MontoOtrosSinCredito) + Abs(Neto) + Abs(MontoOtros) + (MontoOtros2 * -1) + Abs(MontoOtros2SinCredito)
                             Else
-                                TotalVentas = Abs(NoAfecto) + Abs(MontoOtrosSinCredito) + Abs(Neto) + Abs(MontoOtros) + Abs(MontoOtros2) + Abs(MontoOtros2SinCredito)
+                                MontoTotal = Abs(NoAfecto) + Abs(MontoOtrosSinCredito) + Abs(Neto) + Abs(MontoOtros) + Abs(MontoOtros2) + Abs(MontoOtros2SinCredito)
                             End If
 
                             'Creando Linea Archivo ------------------------------------------------------------------------
@@ -916,7 +916,7 @@ Partial Public Class Eventos
                                 linea_archivo = linea_archivo & ";"
                             End If
 
-                            linea_archivo = linea_archivo & ";" & TotalVentas
+                            linea_archivo = linea_archivo & ";" & MontoTotal
 
                             'Escribiendo Linea del Archivo 
                             If Not TipoDoc = "914" Then
@@ -927,12 +927,12 @@ Partial Public Class Eventos
                                 ' For type 914 the extra line puts 0 in the net column and the tax
                                 ' amount in the VAT column, or with code 2 in the non-recoverable
                                 ' VAT column when dias exceeds 90, and its total equals that amount.
-                                TotalVentas = MontoOtros + MontoOtrosSinCredito
+                                MontoTotal = MontoOtros + MontoOtrosSinCredito
 
                                 linea_archivo = ""
                                 linea_archivo = TipoDoc & ";" & nFolio & ";" & rutcontra & ";" & TasaIva & ";"
                                 linea_archivo = linea_archivo & razoncontra & ";" & col4 & ";" & nFecha & ";;;"
-                                linea_archivo = linea_archivo & Neto & ";" & MontoOtros & ";" & CodOtros & ";" & IIf(MontoOtrosSinCredito = 0, "", MontoOtrosSinCredito) & ";;;;;;;;;;;;;;;;" & TotalVentas
+                                linea_archivo = linea_archivo & Neto & ";" & MontoOtros & ";" & CodOtros & ";" & IIf(MontoOtrosSinCredito = 0, "", MontoOtrosSinCredito) & ";;;;;;;;;;;;;;;;" & MontoTotal
                                 oFile.WriteLine(linea_archivo)
                             End If
                         End If
