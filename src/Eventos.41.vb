@@ -18,13 +18,13 @@ Partial Public Class Eventos
         Dim sPathArchivo As String
 
         Dim i As Integer = 0
-        Dim BO_Aux0 As String = ""
-        Dim BO_Aux1 As String = ""
-        Dim BO_Aux2 As String = ""
-        Dim BO_Aux3 As String = ""
+        Dim linea_archivo As String = ""
+        Dim TipoDoc As String = ""
+        Dim nFolio As String = ""
+        Dim rutcontra As String = ""
 
-        Dim Total As Double = OBJSCORE.GetTasa(CodIva)
-        Dim TasaIva As Double = Total
+        Dim TasaImpuesto As Double = OBJSCORE.GetTasa(CodIva)
+        Dim TasaIva As Double = TasaImpuesto
 
         Dim RazonSoc As String = ""
         Dim FechaEmision As String = ""
@@ -99,14 +99,14 @@ Partial Public Class Eventos
             '***************************************************************************************************************
             'SE CONFORMA EL ENCABEZADO PARA LAS FACTURAS EXENTAS Y PERIODO ACTUAL 
 
-            Dim dots As System.Data.DataTable
+            Dim dttOtrosImpuestos As System.Data.DataTable
 
-            ' sTipoMoneda must be "1" or "2". For any other value dots stays Nothing, the first
-            ' data row throws on dots.Rows, and the outer Catch returns False.
+            ' sTipoMoneda must be "1" or "2". For any other value dttOtrosImpuestos stays Nothing,
+            ' the first data row throws on dttOtrosImpuestos.Rows, and the outer Catch returns False.
             If sTipoMoneda = "1" Then
-                dots = OBJSCORE.ExisteOtrosImpuestos3328(dttVentas, CodIva, CodIvaExe)
+                dttOtrosImpuestos = OBJSCORE.ExisteOtrosImpuestos3328(dttVentas, CodIva, CodIvaExe)
             ElseIf sTipoMoneda = "2" Then
-                dots = OBJSCORE.ExisteOtrosImpuestos3328_SY(dttVentas, CodIva, CodIvaExe)
+                dttOtrosImpuestos = OBJSCORE.ExisteOtrosImpuestos3328_SY(dttVentas, CodIva, CodIvaExe)
             End If
 
             ' DoEvents lets the form handle pending messages so the status text shows before the
@@ -116,13 +116,13 @@ Partial Public Class Eventos
             Dim Existe As String = ""
 
             'Modificacion Articulo 14 F y CAMBIOS PARA SOPORTAR DESCUENTO SOBRE NETO Y VENTA PAS
-            BO_Aux0 = "Tipo Doc;Folio;Rut Contraparte;Tasa Impuesto;Razón Social Contraparte;Fecha Emisión;Anulado[A];Monto Exento;Monto Neto;Monto IVA (Recuperable);IVA Fuera Plazo (Nota Credito);Cod Otro Imp (Con Crédito);Tasa Otro Imp (Con Crédito);Monto Otro Imp (Con Crédito);Monto IVA Propio;Monto IVA Terceros;IVA Retenido Total;IVA Retenido Parcial;IVA No Retenido;Ley 18211;Credito Constructoras;Tipo Doc Referencia;Folio Documento Referencia;Depósito por Envase;Monto No Facturable;Monto Periodo;Venta Pasaje Nacional;Venta Pasaje Internacional;Numero Id Receptor Extranjero;Nacionalidad;Indicador de Servicio;Indicador sin Costo;Rut Liquidador;Valor Neto Comisiones;Valor Comisiones Exentos;Valor IVA Comisiones;Codigo sucursal SII;Numero Interno;Emisor/Receptor;Monto Total"
-            objStream.WriteLine(BO_Aux0)
+            linea_archivo = "Tipo Doc;Folio;Rut Contraparte;Tasa Impuesto;Razón Social Contraparte;Fecha Emisión;Anulado[A];Monto Exento;Monto Neto;Monto IVA (Recuperable);IVA Fuera Plazo (Nota Credito);Cod Otro Imp (Con Crédito);Tasa Otro Imp (Con Crédito);Monto Otro Imp (Con Crédito);Monto IVA Propio;Monto IVA Terceros;IVA Retenido Total;IVA Retenido Parcial;IVA No Retenido;Ley 18211;Credito Constructoras;Tipo Doc Referencia;Folio Documento Referencia;Depósito por Envase;Monto No Facturable;Monto Periodo;Venta Pasaje Nacional;Venta Pasaje Internacional;Numero Id Receptor Extranjero;Nacionalidad;Indicador de Servicio;Indicador sin Costo;Rut Liquidador;Valor Neto Comisiones;Valor Comisiones Exentos;Valor IVA Comisiones;Codigo sucursal SII;Numero Interno;Emisor/Receptor;Monto Total"
+            objStream.WriteLine(linea_archivo)
 
             For i = 0 To dttVentas.Rows.Count - 1
-                BO_Aux1 = ""
-                BO_Aux2 = ""
-                BO_Aux3 = ""
+                TipoDoc = ""
+                nFolio = ""
+                rutcontra = ""
 
                 ' Every field is reset for each row so values from the previous document never
                 ' carry into this line.
@@ -135,14 +135,14 @@ Partial Public Class Eventos
                 TotalValorNetos = 0 : TotalValorExentos = 0 : TotaValorIva = 0
                 CodigoSucursalSII = "" : contraparte = "" : gencontraparte = ""
                 MontoTotal = 0
-                Total = TasaIva
+                TasaImpuesto = TasaIva
                 'Modificacion Articulo 14 F
 
-                BO_Aux1 = dttVentas.Rows(i)("CodSII").ToString()
-                BO_Aux2 = dttVentas.Rows(i)("numero").ToString()
+                TipoDoc = dttVentas.Rows(i)("CodSII").ToString()
+                nFolio = dttVentas.Rows(i)("numero").ToString()
                 contraparte = dttVentas.Rows(i)("docum").ToString()
                 ' Dots are removed and the value trimmed, so "12.345.678-9" becomes "12345678-9".
-                BO_Aux3 = RTrim(LTrim(Trim(dttVentas.Rows(i)("rut").ToString().Replace(".", ""))))
+                rutcontra = RTrim(LTrim(Trim(dttVentas.Rows(i)("rut").ToString().Replace(".", ""))))
 
                 'MODIFICACION ARTICULO 14 A Y CAMBIOS PARA SOPORTAR DESCUENTO SOBRE NETO 
                 RazonSoc = dttVentas.Rows(i)("descripcion").ToString()
@@ -165,12 +165,12 @@ Partial Public Class Eventos
                 End If
 
                 ' For TIPO 6 and 7 the folio, internal number, date and void mark are blanked, so
-                ' these rows never take the voided-line form. Total is set to 0, so the rate
+                ' these rows never take the voided-line form. TasaImpuesto is set to 0, so the rate
                 ' column is written empty.
                 If dttVentas.Rows(i)("TIPO").ToString = "6" Or dttVentas.Rows(i)("TIPO").ToString = "7" Then
-                    BO_Aux2 = ""
+                    nFolio = ""
                     contraparte = ""
-                    Total = 0
+                    TasaImpuesto = 0
                     FechaEmision = ""
                     Anuladas = ""
                 End If
@@ -193,7 +193,7 @@ Partial Public Class Eventos
                 ' For types 60 and 61 older than 90 days, the VAT moves to the IVA Fuera Plazo
                 ' column but still counts in Monto Total. Example: net 10000, VAT 1900 and 120
                 ' days give Monto IVA 0, Fuera Plazo 1900 and total 11900.
-                If (BO_Aux1 = "60" Or BO_Aux1 = "61") And dttVentas.Rows(i)("dias") > 90 Then
+                If (TipoDoc = "60" Or TipoDoc = "61") And dttVentas.Rows(i)("dias") > 90 Then
                     IvaNoRe = MontoIva
                     MontoIva = "0"
 
@@ -205,7 +205,7 @@ Partial Public Class Eventos
                 End If
 
                 'MODIFICACION ARTICULO 14 A Y CAMBIOS PARA SOPORTAR DESCUENTO SOBRE NETO  
-                If dots.Rows.Count >= 1 Then
+                If dttOtrosImpuestos.Rows.Count >= 1 Then
                     CodOtroIm = ""
                     TasaOtroIm = 0#
                     MontoOIm = 0
@@ -238,196 +238,197 @@ Partial Public Class Eventos
 
                 'MODIFICACION ARTICULO 14 A Y CAMBIOS PARA SOPORTAR DESCUENTO SOBRE NETO Y VENTA PAS
 
-                BO_Aux0 = BO_Aux1 & ";" & BO_Aux2 & ";" & BO_Aux3
+                linea_archivo = TipoDoc & ";" & nFolio & ";" & rutcontra
                 ' A zero rate is written as an empty field rather than 0.
-                If Total <> 0 Then
-                    BO_Aux0 = BO_Aux0 & ";" & Total
+                If TasaImpuesto <> 0 Then
+                    linea_archivo = linea_archivo & ";" & TasaImpuesto
                 Else
-                    BO_Aux0 = BO_Aux0 & ";"
+                    linea_archivo = linea_archivo & ";"
                 End If
 
-                BO_Aux0 = BO_Aux0 & ";" & RazonSoc & ";" & FechaEmision & ";" & Anuladas
+                linea_archivo = linea_archivo & ";" & RazonSoc & ";" & FechaEmision & ";" & Anuladas
                 If MontoExe <> 0 Then
-                    BO_Aux0 = BO_Aux0 & ";" & MontoExe
+                    linea_archivo = linea_archivo & ";" & MontoExe
                 Else
-                    BO_Aux0 = BO_Aux0 & ";"
+                    linea_archivo = linea_archivo & ";"
                 End If
 
                 ' Net and VAT are always written, showing 0 when empty, while the optional columns
                 ' stay blank at 0.
-                BO_Aux0 = BO_Aux0 & ";" & MontoAfe & ";" & MontoIva
+                linea_archivo = linea_archivo & ";" & MontoAfe & ";" & MontoIva
 
                 If IvaNoRe <> 0 Then
-                    BO_Aux0 = BO_Aux0 & ";" & IvaNoRe
+                    linea_archivo = linea_archivo & ";" & IvaNoRe
                 Else
-                    BO_Aux0 = BO_Aux0 & ";"
+                    linea_archivo = linea_archivo & ";"
                 End If
 
                 ' The three other-tax columns always go together: code, rate and amount, or three
                 ' empty fields.
                 If CodOtroIm <> "" Then
-                    BO_Aux0 = BO_Aux0 & ";" & CodOtroIm & ";" & TasaOtroIm & ";" & MontoOIm
+                    linea_archivo = linea_archivo & ";" & CodOtroIm & ";" & TasaOtroIm & ";" & MontoOIm
                 Else
-                    BO_Aux0 = BO_Aux0 & ";;;"
+                    linea_archivo = linea_archivo & ";;;"
                 End If
 
                 If MontoIvaPropio <> 0 Then
-                    BO_Aux0 = BO_Aux0 & ";" & MontoIvaPropio
+                    linea_archivo = linea_archivo & ";" & MontoIvaPropio
                 Else
-                    BO_Aux0 = BO_Aux0 & ";"
+                    linea_archivo = linea_archivo & ";"
                 End If
                 If MontoIvaTerceros <> 0 Then
-                    BO_Aux0 = BO_Aux0 & ";" & MontoIvaTerceros
+                    linea_archivo = linea_archivo & ";" & MontoIvaTerceros
                 Else
-                    BO_Aux0 = BO_Aux0 & ";"
+                    linea_archivo = linea_archivo & ";"
                 End If
                 If IvaRetenidoTotal <> 0 Then
-                    BO_Aux0 = BO_Aux0 & ";" & IvaRetenidoTotal
+                    linea_archivo = linea_archivo & ";" & IvaRetenidoTotal
                 Else
-                    BO_Aux0 = BO_Aux0 & ";"
+                    linea_archivo = linea_archivo & ";"
                 End If
                 If IvaRetenidoParcial <> 0 Then
-                    BO_Aux0 = BO_Aux0 & ";" & IvaRetenidoParcial
+                    linea_archivo = linea_archivo & ";" & IvaRetenidoParcial
                 Else
-                    BO_Aux0 = BO_Aux0 & ";"
+                    linea_archivo = linea_archivo & ";"
                 End If
                 If IvaNoRetenido <> 0 Then
-                    BO_Aux0 = BO_Aux0 & ";" & IvaNoRetenido
+                    linea_archivo = linea_archivo & ";" & IvaNoRetenido
                 Else
-                    BO_Aux0 = BO_Aux0 & ";"
+                    linea_archivo = linea_archivo & ";"
                 End If
                 If MontoLey18211 <> 0 Then
-                    BO_Aux0 = BO_Aux0 & ";" & MontoLey18211
+                    linea_archivo = linea_archivo & ";" & MontoLey18211
                 Else
-                    BO_Aux0 = BO_Aux0 & ";"
+                    linea_archivo = linea_archivo & ";"
                 End If
                 If CreditoConstructoras <> 0 Then
-                    BO_Aux0 = BO_Aux0 & ";" & CreditoConstructoras
+                    linea_archivo = linea_archivo & ";" & CreditoConstructoras
                 Else
-                    BO_Aux0 = BO_Aux0 & ";"
+                    linea_archivo = linea_archivo & ";"
                 End If
                 If TipoDocReferencia <> "" Then
-                    BO_Aux0 = BO_Aux0 & ";" & TipoDocReferencia
+                    linea_archivo = linea_archivo & ";" & TipoDocReferencia
                 Else
-                    BO_Aux0 = BO_Aux0 & ";"
+                    linea_archivo = linea_archivo & ";"
                 End If
                 If FolioDocReferencia <> "" Then
-                    BO_Aux0 = BO_Aux0 & ";" & FolioDocReferencia
+                    linea_archivo = linea_archivo & ";" & FolioDocReferencia
                 Else
-                    BO_Aux0 = BO_Aux0 & ";"
+                    linea_archivo = linea_archivo & ";"
                 End If
                 If DepositoEnvase <> 0 Then
-                    BO_Aux0 = BO_Aux0 & ";" & DepositoEnvase
+                    linea_archivo = linea_archivo & ";" & DepositoEnvase
                 Else
-                    BO_Aux0 = BO_Aux0 & ";"
+                    linea_archivo = linea_archivo & ";"
                 End If
                 If MontoNoFacturable <> 0 Then
-                    BO_Aux0 = BO_Aux0 & ";" & MontoNoFacturable
+                    linea_archivo = linea_archivo & ";" & MontoNoFacturable
                 Else
-                    BO_Aux0 = BO_Aux0 & ";"
+                    linea_archivo = linea_archivo & ";"
                 End If
                 If MontoPeriodo <> 0 Then
-                    BO_Aux0 = BO_Aux0 & ";" & MontoPeriodo
+                    linea_archivo = linea_archivo & ";" & MontoPeriodo
                 Else
-                    BO_Aux0 = BO_Aux0 & ";"
+                    linea_archivo = linea_archivo & ";"
                 End If
                 If dblVentaPasajeNa <> 0 Then
-                    BO_Aux0 = BO_Aux0 & ";" & dblVentaPasajeNa
+                    linea_archivo = linea_archivo & ";" & dblVentaPasajeNa
                 Else
-                    BO_Aux0 = BO_Aux0 & ";"
+                    linea_archivo = linea_archivo & ";"
                 End If
                 If dblVentaPasajeInter <> 0 Then
-                    BO_Aux0 = BO_Aux0 & ";" & dblVentaPasajeInter
+                    linea_archivo = linea_archivo & ";" & dblVentaPasajeInter
                 Else
-                    BO_Aux0 = BO_Aux0 & ";"
+                    linea_archivo = linea_archivo & ";"
                 End If
                 If NumeroIdReceptor <> "" Then
-                    BO_Aux0 = BO_Aux0 & ";" & NumeroIdReceptor
+                    linea_archivo = linea_archivo & ";" & NumeroIdReceptor
                 Else
-                    BO_Aux0 = BO_Aux0 & ";"
+                    linea_archivo = linea_archivo & ";"
                 End If
                 If Nacionalidad <> "" Then
-                    BO_Aux0 = BO_Aux0 & ";" & Nacionalidad
+                    linea_archivo = linea_archivo & ";" & Nacionalidad
                 Else
-                    BO_Aux0 = BO_Aux0 & ";"
+                    linea_archivo = linea_archivo & ";"
                 End If
                 If IndicadorServicio <> "" Then
-                    BO_Aux0 = BO_Aux0 & ";" & IndicadorServicio
+                    linea_archivo = linea_archivo & ";" & IndicadorServicio
                 Else
-                    BO_Aux0 = BO_Aux0 & ";"
+                    linea_archivo = linea_archivo & ";"
                 End If
                 If IndicadorSinCosto <> "" Then
-                    BO_Aux0 = BO_Aux0 & ";" & IndicadorSinCosto
+                    linea_archivo = linea_archivo & ";" & IndicadorSinCosto
                 Else
-                    BO_Aux0 = BO_Aux0 & ";"
+                    linea_archivo = linea_archivo & ";"
                 End If
                 If rutliquidador <> "" Then
-                    BO_Aux0 = BO_Aux0 & ";" & rutliquidador
+                    linea_archivo = linea_archivo & ";" & rutliquidador
                 Else
-                    BO_Aux0 = BO_Aux0 & ";"
+                    linea_archivo = linea_archivo & ";"
                 End If
                 If TotalValorNetos <> 0 Then
-                    BO_Aux0 = BO_Aux0 & ";" & TotalValorNetos
+                    linea_archivo = linea_archivo & ";" & TotalValorNetos
                 Else
-                    BO_Aux0 = BO_Aux0 & ";"
+                    linea_archivo = linea_archivo & ";"
                 End If
                 If TotalValorExentos <> 0 Then
-                    BO_Aux0 = BO_Aux0 & ";" & TotalValorExentos
+                    linea_archivo = linea_archivo & ";" & TotalValorExentos
                 Else
-                    BO_Aux0 = BO_Aux0 & ";"
+                    linea_archivo = linea_archivo & ";"
                 End If
                 If TotaValorIva <> 0 Then
-                    BO_Aux0 = BO_Aux0 & ";" & TotaValorIva
+                    linea_archivo = linea_archivo & ";" & TotaValorIva
                 Else
-                    BO_Aux0 = BO_Aux0 & ";"
+                    linea_archivo = linea_archivo & ";"
                 End If
                 If CodigoSucursalSII <> "" Then
-                    BO_Aux0 = BO_Aux0 & ";" & CodigoSucursalSII
+                    linea_archivo = linea_archivo & ";" & CodigoSucursalSII
                 Else
-                    BO_Aux0 = BO_Aux0 & ";"
+                    linea_archivo = linea_archivo & ";"
                 End If
                 If contraparte <> "" Then
-                    BO_Aux0 = BO_Aux0 & ";" & contraparte
+                    linea_archivo = linea_archivo & ";" & contraparte
                 Else
-                    BO_Aux0 = BO_Aux0 & ";"
+                    linea_archivo = linea_archivo & ";"
                 End If
                 If gencontraparte <> "" Then
-                    BO_Aux0 = BO_Aux0 & ";" & gencontraparte
+                    linea_archivo = linea_archivo & ";" & gencontraparte
                 Else
-                    BO_Aux0 = BO_Aux0 & ";"
+                    linea_archivo = linea_archivo & ";"
                 End If
 
                 ' Monto Total is always written, even when it is 0.
-                BO_Aux0 = BO_Aux0 & ";" & MontoTotal
+                linea_archivo = linea_archivo & ";" & MontoTotal
 
                 ''''''''''''''''Archivo''''''''''
                 If Anuladas = "A" Then 'Se imprimen facturas anuladadas
-                    BO_Aux0 = ""
-                    BO_Aux1 = dttVentas.Rows(i)("CodSII").ToString()
-                    BO_Aux2 = dttVentas.Rows(i)("numero").ToString()
-                    BO_Aux0 = BO_Aux1 & ";" & BO_Aux2 & ";;;;;A;;;;;;;;;;;;;;;;;;;;;;;;;;;;;;;;;"
+                    linea_archivo = ""
+                    TipoDoc = dttVentas.Rows(i)("CodSII").ToString()
+                    nFolio = dttVentas.Rows(i)("numero").ToString()
+                    linea_archivo = TipoDoc & ";" & nFolio & ";;;;;A;;;;;;;;;;;;;;;;;;;;;;;;;;;;;;;;;"
                 End If
 
-                objStream.WriteLine(BO_Aux0)
+                objStream.WriteLine(linea_archivo)
 
                 ' Extra lines are written only when more than one other tax exists and the scan
                 ' above stopped on a tax column. After a scan that finds nothing, s ends at
                 ' Columns.Count - 6 and this test fails. Each extra line repeats the document with
                 ' one further tax.
-                If dots.Rows.Count > 1 And s < dttVentas.Columns.Count - 6 Then
+                If dttOtrosImpuestos.Rows.Count > 1 And s < dttVentas.Columns.Count - 6 Then
                     Dim j As Integer = 0
-                    For j = 0 To dots.Rows.Count - 1
+                    For j = 0 To dttOtrosImpuestos.Rows.Count - 1
                         ' The tax already written on the main line is skipped by comparing column
-                        ' names. Column 0 of each dots row holds the name of a dttVentas column.
-                        If dots.Rows(j)(0) <> dttVentas.Columns(s).ColumnName Then
+                        ' names. Column 0 of each dttOtrosImpuestos row holds the name of a dttVentas
+                        ' column.
+                        If dttOtrosImpuestos.Rows(j)(0) <> dttVentas.Columns(s).ColumnName Then
 
 
                             ' Only taxes with a nonzero amount on this document produce an extra
                             ' line.
-                            If Math.Abs(dttVentas.Rows(i).Item(dots.Rows(j).Item(0))) > 0 Then
-                                BO_Aux1 = ""
-                                BO_Aux2 = ""
-                                BO_Aux3 = ""
+                            If Math.Abs(dttVentas.Rows(i).Item(dttOtrosImpuestos.Rows(j).Item(0))) > 0 Then
+                                TipoDoc = ""
+                                nFolio = ""
+                                rutcontra = ""
 
                                 ' This reset is needed here too because the main line's values for
                                 ' the same document are still set.
@@ -442,10 +443,10 @@ Partial Public Class Eventos
                                 MontoTotal = 0
 
 
-                                BO_Aux1 = dttVentas.Rows(i)("CodSII").ToString()
-                                BO_Aux2 = dttVentas.Rows(i)("numero").ToString()
+                                TipoDoc = dttVentas.Rows(i)("CodSII").ToString()
+                                nFolio = dttVentas.Rows(i)("numero").ToString()
                                 contraparte = dttVentas.Rows(i)("DOCUM").ToString() 'SY
-                                BO_Aux3 = RTrim(LTrim(Trim(dttVentas.Rows(i)("rut").ToString().Replace(".", ""))))
+                                rutcontra = RTrim(LTrim(Trim(dttVentas.Rows(i)("rut").ToString().Replace(".", ""))))
 
                                 RazonSoc = dttVentas.Rows(i)("descripcion").ToString()
                                 'Para cortar el nombre de Empresas mayores de 50 
@@ -462,7 +463,7 @@ Partial Public Class Eventos
                                 End If
 
                                 If dttVentas.Rows(i)("TIPO").ToString = "6" Or dttVentas.Rows(i)("TIPO").ToString = "7" Then
-                                    BO_Aux2 = ""
+                                    nFolio = ""
                                     contraparte = ""
                                     FechaEmision = ""
                                     Anuladas = ""
@@ -481,7 +482,7 @@ Partial Public Class Eventos
                                     MontoIva = Math.Abs(dttVentas.Rows(i)(CodIva.Trim))
                                 End If
 
-                                If (BO_Aux1 = "60" Or BO_Aux1 = "61") And dttVentas.Rows(i)("dias") > 90 Then
+                                If (TipoDoc = "60" Or TipoDoc = "61") And dttVentas.Rows(i)("dias") > 90 Then
                                     IvaNoRe = MontoIva
                                     MontoIva = "0"
                                     MontoTotal = Math.Abs(MontoExe) + Math.Abs(MontoAfe) + Math.Abs(IvaNoRe)
@@ -489,16 +490,16 @@ Partial Public Class Eventos
                                     MontoTotal = Math.Abs(MontoExe) + Math.Abs(MontoAfe) + Math.Abs(MontoIva)
                                 End If
 
-                                If dots.Rows.Count >= 1 Then
-                                    If Math.Abs(dttVentas.Rows(i)(dots.Rows(j).Item(0))) > 0 Then
+                                If dttOtrosImpuestos.Rows.Count >= 1 Then
+                                    If Math.Abs(dttVentas.Rows(i)(dttOtrosImpuestos.Rows(j).Item(0))) > 0 Then
                                         Dim c As Integer = 0
                                         Dim sb As String = ""
-                                        OBJSCORE.CodigoTasaOtrosImpuestos3328(dots.Rows(j).Item(0), c, sb)
+                                        OBJSCORE.CodigoTasaOtrosImpuestos3328(dttOtrosImpuestos.Rows(j).Item(0), c, sb)
                                         CodOtroIm = sb
                                         TasaOtroIm = c.ToString
                                         ' The same half-to-even rounding and Integer range limit
                                         ' apply to each extra tax amount.
-                                        MontoOIm = CInt(dttVentas.Rows(i).Item(dots.Rows(j).Item(0)))
+                                        MontoOIm = CInt(dttVentas.Rows(i).Item(dttOtrosImpuestos.Rows(j).Item(0)))
                                         MontoOIm = Math.Abs(MontoOIm)
                                         ' On the extra lines the other tax amount is included in
                                         ' Monto Total.
@@ -510,171 +511,171 @@ Partial Public Class Eventos
                                     MontoOIm = 0
                                 End If
 
-                                BO_Aux0 = BO_Aux1 & ";" & BO_Aux2 & ";" & BO_Aux3
-                                If Total <> 0 Then
-                                    BO_Aux0 = BO_Aux0 & ";" & Total
+                                linea_archivo = TipoDoc & ";" & nFolio & ";" & rutcontra
+                                If TasaImpuesto <> 0 Then
+                                    linea_archivo = linea_archivo & ";" & TasaImpuesto
                                 Else
-                                    BO_Aux0 = BO_Aux0 & ";"
+                                    linea_archivo = linea_archivo & ";"
                                 End If
 
-                                BO_Aux0 = BO_Aux0 & ";" & RazonSoc & ";" & FechaEmision & ";" & Anuladas
+                                linea_archivo = linea_archivo & ";" & RazonSoc & ";" & FechaEmision & ";" & Anuladas
                                 If MontoExe <> 0 Then
-                                    BO_Aux0 = BO_Aux0 & ";" & MontoExe
+                                    linea_archivo = linea_archivo & ";" & MontoExe
                                 Else
-                                    BO_Aux0 = BO_Aux0 & ";"
+                                    linea_archivo = linea_archivo & ";"
                                 End If
 
-                                BO_Aux0 = BO_Aux0 & ";" & MontoAfe & ";" & MontoIva
+                                linea_archivo = linea_archivo & ";" & MontoAfe & ";" & MontoIva
 
                                 If IvaNoRe <> 0 Then
-                                    BO_Aux0 = BO_Aux0 & ";" & IvaNoRe
+                                    linea_archivo = linea_archivo & ";" & IvaNoRe
                                 Else
-                                    BO_Aux0 = BO_Aux0 & ";"
+                                    linea_archivo = linea_archivo & ";"
                                 End If
 
                                 If CodOtroIm <> "" Then
-                                    BO_Aux0 = BO_Aux0 & ";" & CodOtroIm & ";" & TasaOtroIm & ";" & MontoOIm
+                                    linea_archivo = linea_archivo & ";" & CodOtroIm & ";" & TasaOtroIm & ";" & MontoOIm
                                 Else
-                                    BO_Aux0 = BO_Aux0 & ";;;"
+                                    linea_archivo = linea_archivo & ";;;"
                                 End If
 
                                 If MontoIvaPropio <> 0 Then
-                                    BO_Aux0 = BO_Aux0 & ";" & MontoIvaPropio
+                                    linea_archivo = linea_archivo & ";" & MontoIvaPropio
                                 Else
-                                    BO_Aux0 = BO_Aux0 & ";"
+                                    linea_archivo = linea_archivo & ";"
                                 End If
                                 If MontoIvaTerceros <> 0 Then
-                                    BO_Aux0 = BO_Aux0 & ";" & MontoIvaTerceros
+                                    linea_archivo = linea_archivo & ";" & MontoIvaTerceros
                                 Else
-                                    BO_Aux0 = BO_Aux0 & ";"
+                                    linea_archivo = linea_archivo & ";"
                                 End If
                                 If IvaRetenidoTotal <> 0 Then
-                                    BO_Aux0 = BO_Aux0 & ";" & IvaRetenidoTotal
+                                    linea_archivo = linea_archivo & ";" & IvaRetenidoTotal
                                 Else
-                                    BO_Aux0 = BO_Aux0 & ";"
+                                    linea_archivo = linea_archivo & ";"
                                 End If
                                 If IvaRetenidoParcial <> 0 Then
-                                    BO_Aux0 = BO_Aux0 & ";" & IvaRetenidoParcial
+                                    linea_archivo = linea_archivo & ";" & IvaRetenidoParcial
                                 Else
-                                    BO_Aux0 = BO_Aux0 & ";"
+                                    linea_archivo = linea_archivo & ";"
                                 End If
                                 If IvaNoRetenido <> 0 Then
-                                    BO_Aux0 = BO_Aux0 & ";" & IvaNoRetenido
+                                    linea_archivo = linea_archivo & ";" & IvaNoRetenido
                                 Else
-                                    BO_Aux0 = BO_Aux0 & ";"
+                                    linea_archivo = linea_archivo & ";"
                                 End If
                                 If MontoLey18211 <> 0 Then
-                                    BO_Aux0 = BO_Aux0 & ";" & MontoLey18211
+                                    linea_archivo = linea_archivo & ";" & MontoLey18211
                                 Else
-                                    BO_Aux0 = BO_Aux0 & ";"
+                                    linea_archivo = linea_archivo & ";"
                                 End If
                                 If CreditoConstructoras <> 0 Then
-                                    BO_Aux0 = BO_Aux0 & ";" & CreditoConstructoras
+                                    linea_archivo = linea_archivo & ";" & CreditoConstructoras
                                 Else
-                                    BO_Aux0 = BO_Aux0 & ";"
+                                    linea_archivo = linea_archivo & ";"
                                 End If
                                 If TipoDocReferencia <> "" Then
-                                    BO_Aux0 = BO_Aux0 & ";" & TipoDocReferencia
+                                    linea_archivo = linea_archivo & ";" & TipoDocReferencia
                                 Else
-                                    BO_Aux0 = BO_Aux0 & ";"
+                                    linea_archivo = linea_archivo & ";"
                                 End If
                                 If FolioDocReferencia <> "" Then
-                                    BO_Aux0 = BO_Aux0 & ";" & FolioDocReferencia
+                                    linea_archivo = linea_archivo & ";" & FolioDocReferencia
                                 Else
-                                    BO_Aux0 = BO_Aux0 & ";"
+                                    linea_archivo = linea_archivo & ";"
                                 End If
                                 If DepositoEnvase <> 0 Then
-                                    BO_Aux0 = BO_Aux0 & ";" & DepositoEnvase
+                                    linea_archivo = linea_archivo & ";" & DepositoEnvase
                                 Else
-                                    BO_Aux0 = BO_Aux0 & ";"
+                                    linea_archivo = linea_archivo & ";"
                                 End If
                                 If MontoNoFacturable <> 0 Then
-                                    BO_Aux0 = BO_Aux0 & ";" & MontoNoFacturable
+                                    linea_archivo = linea_archivo & ";" & MontoNoFacturable
                                 Else
-                                    BO_Aux0 = BO_Aux0 & ";"
+                                    linea_archivo = linea_archivo & ";"
                                 End If
                                 If MontoPeriodo <> 0 Then
-                                    BO_Aux0 = BO_Aux0 & ";" & MontoPeriodo
+                                    linea_archivo = linea_archivo & ";" & MontoPeriodo
                                 Else
-                                    BO_Aux0 = BO_Aux0 & ";"
+                                    linea_archivo = linea_archivo & ";"
                                 End If
                                 If dblVentaPasajeNa <> 0 Then
-                                    BO_Aux0 = BO_Aux0 & ";" & dblVentaPasajeNa
+                                    linea_archivo = linea_archivo & ";" & dblVentaPasajeNa
                                 Else
-                                    BO_Aux0 = BO_Aux0 & ";"
+                                    linea_archivo = linea_archivo & ";"
                                 End If
                                 If dblVentaPasajeInter <> 0 Then
-                                    BO_Aux0 = BO_Aux0 & ";" & dblVentaPasajeInter
+                                    linea_archivo = linea_archivo & ";" & dblVentaPasajeInter
                                 Else
-                                    BO_Aux0 = BO_Aux0 & ";"
+                                    linea_archivo = linea_archivo & ";"
                                 End If
                                 If NumeroIdReceptor <> "" Then
-                                    BO_Aux0 = BO_Aux0 & ";" & NumeroIdReceptor
+                                    linea_archivo = linea_archivo & ";" & NumeroIdReceptor
                                 Else
-                                    BO_Aux0 = BO_Aux0 & ";"
+                                    linea_archivo = linea_archivo & ";"
                                 End If
                                 If Nacionalidad <> "" Then
-                                    BO_Aux0 = BO_Aux0 & ";" & Nacionalidad
+                                    linea_archivo = linea_archivo & ";" & Nacionalidad
                                 Else
-                                    BO_Aux0 = BO_Aux0 & ";"
+                                    linea_archivo = linea_archivo & ";"
                                 End If
                                 If IndicadorServicio <> "" Then
-                                    BO_Aux0 = BO_Aux0 & ";" & IndicadorServicio
+                                    linea_archivo = linea_archivo & ";" & IndicadorServicio
                                 Else
-                                    BO_Aux0 = BO_Aux0 & ";"
+                                    linea_archivo = linea_archivo & ";"
                                 End If
                                 If IndicadorSinCosto <> "" Then
-                                    BO_Aux0 = BO_Aux0 & ";" & IndicadorSinCosto
+                                    linea_archivo = linea_archivo & ";" & IndicadorSinCosto
                                 Else
-                                    BO_Aux0 = BO_Aux0 & ";"
+                                    linea_archivo = linea_archivo & ";"
                                 End If
                                 If rutliquidador <> "" Then
-                                    BO_Aux0 = BO_Aux0 & ";" & rutliquidador
+                                    linea_archivo = linea_archivo & ";" & rutliquidador
                                 Else
-                                    BO_Aux0 = BO_Aux0 & ";"
+                                    linea_archivo = linea_archivo & ";"
                                 End If
                                 If TotalValorNetos <> 0 Then
-                                    BO_Aux0 = BO_Aux0 & ";" & TotalValorNetos
+                                    linea_archivo = linea_archivo & ";" & TotalValorNetos
                                 Else
-                                    BO_Aux0 = BO_Aux0 & ";"
+                                    linea_archivo = linea_archivo & ";"
                                 End If
                                 If TotalValorExentos <> 0 Then
-                                    BO_Aux0 = BO_Aux0 & ";" & TotalValorExentos
+                                    linea_archivo = linea_archivo & ";" & TotalValorExentos
                                 Else
-                                    BO_Aux0 = BO_Aux0 & ";"
+                                    linea_archivo = linea_archivo & ";"
                                 End If
                                 If TotaValorIva <> 0 Then
-                                    BO_Aux0 = BO_Aux0 & ";" & TotaValorIva
+                                    linea_archivo = linea_archivo & ";" & TotaValorIva
                                 Else
-                                    BO_Aux0 = BO_Aux0 & ";"
+                                    linea_archivo = linea_archivo & ";"
                                 End If
                                 If CodigoSucursalSII <> "" Then
-                                    BO_Aux0 = BO_Aux0 & ";" & CodigoSucursalSII
+                                    linea_archivo = linea_archivo & ";" & CodigoSucursalSII
                                 Else
-                                    BO_Aux0 = BO_Aux0 & ";"
+                                    linea_archivo = linea_archivo & ";"
                                 End If
                                 If contraparte <> "" Then
-                                    BO_Aux0 = BO_Aux0 & ";" & contraparte
+                                    linea_archivo = linea_archivo & ";" & contraparte
                                 Else
-                                    BO_Aux0 = BO_Aux0 & ";"
+                                    linea_archivo = linea_archivo & ";"
                                 End If
                                 If gencontraparte <> "" Then
-                                    BO_Aux0 = BO_Aux0 & ";" & gencontraparte
+                                    linea_archivo = linea_archivo & ";" & gencontraparte
                                 Else
-                                    BO_Aux0 = BO_Aux0 & ";"
+                                    linea_archivo = linea_archivo & ";"
                                 End If
 
-                                BO_Aux0 = BO_Aux0 & ";" & MontoTotal
+                                linea_archivo = linea_archivo & ";" & MontoTotal
 
                                 ''''''''''''''''Archivo''''''''''
                                 If Anuladas = "A" Then 'Se imprimen facturas anuladadas
-                                    BO_Aux0 = ""
-                                    BO_Aux1 = dttVentas.Rows(i)("CodSII").ToString()
-                                    BO_Aux2 = dttVentas.Rows(i)("numero").ToString()
-                                    BO_Aux0 = BO_Aux1 & ";" & BO_Aux2 & ";;;;;A;;;;;;;;;;;;;;;;;;;;;;;;;;;;;;;;;"
+                                    linea_archivo = ""
+                                    TipoDoc = dttVentas.Rows(i)("CodSII").ToString()
+                                    nFolio = dttVentas.Rows(i)("numero").ToString()
+                                    linea_archivo = TipoDoc & ";" & nFolio & ";;;;;A;;;;;;;;;;;;;;;;;;;;;;;;;;;;;;;;;"
                                 End If
 
-                                objStream.WriteLine(BO_Aux0)
+                                objStream.WriteLine(linea_archivo)
                             End If
                         End If
                     Next
