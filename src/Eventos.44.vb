@@ -108,12 +108,12 @@ Partial Public Class Eventos
 
         ElseIf Actualizo = False And pVal.EventType = SAPbouiCOM.BoEventTypes.et_ITEM_PRESSED And pVal.ItemUID = "cmdOK" And pVal.Before_Action = False Then
             frm = App.Forms.Item("frmdsfmnt")
-            Dim fol As Integer
+            Dim resultado As Integer
 
-            fol = Actualizar_Sin_Folios(FormUID, pVal, BubbleEvent)
+            resultado = Actualizar_Sin_Folios(FormUID, pVal, BubbleEvent)
 
             ' For example, 3 updated documents show "(3) Registro(s) Actualizado(s)".
-            App.StatusBar.SetText("(" & fol & ") Registro(s) Actualizado(s)", 5, SAPbouiCOM.BoStatusBarMessageType.smt_Success)
+            App.StatusBar.SetText("(" & resultado & ") Registro(s) Actualizado(s)", 5, SAPbouiCOM.BoStatusBarMessageType.smt_Success)
             frm.Items.Item("txtdesde").Click(SAPbouiCOM.BoCellClickType.ct_Regular)
 
             Actualizo = True
