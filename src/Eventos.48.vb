@@ -22,7 +22,7 @@ Partial Public Class Eventos
         Dim sCode As String
         Dim sCant As String
         Dim sNombre As String
-        Dim sTipo As String
+        Dim sql As String
         Dim SQLWhs As String
         Dim sIndLib As String
         Dim oCompany As SAPbobsCOM.Company = diCnn
@@ -76,12 +76,12 @@ Partial Public Class Eventos
             Case "SQL"
                 ' SQL Server takes the bracketed table name. HANA needs quoted identifiers and the
                 ' schema from Generales.BaseHANA.
-                sTipo = " select U_Ind_BRV FROM [@ZCON1]"
+                sql = " select U_Ind_BRV FROM [@ZCON1]"
             Case "HANA"
-                sTipo = " Select ""U_Ind_BRV"" FROM """ & Generales.BaseHANA & """.""@ZCON1"""
+                sql = " Select ""U_Ind_BRV"" FROM """ & Generales.BaseHANA & """.""@ZCON1"""
         End Select
 
-        oRecordSet1.DoQuery(sTipo)
+        oRecordSet1.DoQuery(sql)
         ' EoF and BoF are both true only when the query returned no rows.
         If oRecordSet1.EoF And oRecordSet1.BoF Then
             App.MessageBox("Configuracion local no ingresada", 1, "Ok", "", "")
@@ -161,7 +161,7 @@ Partial Public Class Eventos
         Dim sTip As String
         Dim sLibro As String
         Dim i As Integer
-        Dim Flag As Integer
+        Dim cant As Integer
 
         oColm1 = oMatrix.Columns.Item("col1")
         oColm2 = oMatrix.Columns.Item("col2")
@@ -186,14 +186,14 @@ Partial Public Class Eventos
             sTip = oCombo2.Selected.Value
 
             Try
-                Flag = Flag + OBJSCORE.UpdateZCLA(sCode, sLibro, CInt(sTip))
+                cant = cant + OBJSCORE.UpdateZCLA(sCode, sLibro, CInt(sTip))
             Catch ex As Exception
-                Return Flag
+                Return cant
             End Try
 
         Next
 
-        Return Flag
+        Return cant
 
     End Function
 
@@ -211,15 +211,15 @@ Partial Public Class Eventos
                 frm.Close()
             Else
                 If Actualizo = False Then
-                    Dim Flag As Integer
+                    Dim resultado As Integer
 
-                    Flag = Actualiza_Folios(FormUID, pVal, BubbleEvent)
+                    resultado = Actualiza_Folios(FormUID, pVal, BubbleEvent)
                     'Este mensaje se adapta a la accion de habia ejecutado
                     Select Case modo
                         Case "A"
-                            App.StatusBar.SetText("(" & Flag & ") Registro(s) Insertado(s)", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Success)
+                            App.StatusBar.SetText("(" & resultado & ") Registro(s) Insertado(s)", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Success)
                         Case "M"
-                            App.StatusBar.SetText("(" & Flag & ") Registro(s) Actualizado(s)", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Success)
+                            App.StatusBar.SetText("(" & resultado & ") Registro(s) Actualizado(s)", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Success)
                     End Select
                     Actualizo = True
 
