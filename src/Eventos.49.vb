@@ -17,7 +17,7 @@ Partial Public Class Eventos
     ''' </summary>
     Private Function Actualiza_Folios(ByVal FormUID As String, ByRef pVal As SAPbouiCOM.ItemEvent, ByRef BubbleEvent As Boolean) As Integer
         Dim i As Integer
-        Dim frmwhs As SAPbouiCOM.Form
+        Dim oForm As SAPbouiCOM.Form
         Dim mtx As SAPbouiCOM.Matrix
         Dim col_Ser As SAPbouiCOM.Column
         Dim col_Name As SAPbouiCOM.Column
@@ -33,8 +33,8 @@ Partial Public Class Eventos
         Dim oEditSug As SAPbouiCOM.EditText
 
         Dim Series, Name, Init, Fin, Tipo, Sug As String
-        frmwhs = App.Forms.Item("frmfolmnt")
-        mtx = frmwhs.Items.Item("mtx").Specific
+        oForm = App.Forms.Item("frmfolmnt")
+        mtx = oForm.Items.Item("mtx").Specific
 
 
         col_Ser = mtx.Columns.Item("col1")
