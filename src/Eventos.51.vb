@@ -107,23 +107,23 @@ Partial Public Class Eventos
                         Exit Sub
                     Else
                         If Actualizo = False Then
-                            Dim int As Integer
-                            int = Actualiza_Configuracion(FormUID, pVal, BubbleEvent)
+                            Dim resultado As Integer
+                            resultado = Actualiza_Configuracion(FormUID, pVal, BubbleEvent)
                             ' A result of -1 leaves the caption as "Actualizar", so another click
                             ' tries the save again.
-                            If int = -1 Then
+                            If resultado = -1 Then
                                 Exit Sub
                             End If
                             ' Any modo other than "A" or "M" shows no message and keeps the
                             ' "Actualizar" caption.
                             Select Case modo
                                 Case "A"
-                                    App.StatusBar.SetText("(" & int & ") Registro(s) Insertado(s)", SAPbouiCOM.BoMessageTime.bmt_Medium, SAPbouiCOM.BoStatusBarMessageType.smt_Success)
+                                    App.StatusBar.SetText("(" & resultado & ") Registro(s) Insertado(s)", SAPbouiCOM.BoMessageTime.bmt_Medium, SAPbouiCOM.BoStatusBarMessageType.smt_Success)
                                     Actualizo = True
                                     Dim btn1 As SAPbouiCOM.Button = frm.Items.Item("cmdOK").Specific
                                     btn1.Caption = "OK"
                                 Case "M"
-                                    App.StatusBar.SetText("(" & int & ") Registro(s) Actualizado(s)", SAPbouiCOM.BoMessageTime.bmt_Medium, SAPbouiCOM.BoStatusBarMessageType.smt_Success)
+                                    App.StatusBar.SetText("(" & resultado & ") Registro(s) Actualizado(s)", SAPbouiCOM.BoMessageTime.bmt_Medium, SAPbouiCOM.BoStatusBarMessageType.smt_Success)
                                     Actualizo = True
                                     Dim btn1 As SAPbouiCOM.Button = frm.Items.Item("cmdOK").Specific
                                     btn1.Caption = "OK"
