@@ -28,13 +28,13 @@ Partial Public Class Eventos
         Dim cmborigen As SAPbouiCOM.ComboBox
         Dim cmbBran As SAPbouiCOM.ComboBox
         cmborigen = aForm.Items.Item("cmborigen").Specific
-        Dim oding As String = cmborigen.Selected.Value
+        Dim origen As String = cmborigen.Selected.Value
         cmbBran = aForm.Items.Item("cmbBran").Specific
         Dim branch As String = cmbBran.Selected.Value
 
         ' The indicator combo and its label are shown only for purchase-origin records ("C") or
         ' when Fg_indicador is set, which matches when Actualiza_Nulos reads the indicator.
-        If Fg_indicador = True Or oding = "C" Then
+        If Fg_indicador = True Or origen = "C" Then
             aForm.Items.Item("cmbindic").Visible = True
             aForm.Items.Item("lblind").Visible = True
         Else
@@ -44,7 +44,7 @@ Partial Public Class Eventos
 
         ' Looks up a voided record by type, number, origin and branch. With no rows it is a new
         ' entry, so delete stays hidden and the form mode is "A". Otherwise it is "M".
-        dttemp = OBJSCORE.GetNulos(codtipo, 0, CInt(numero), "", "", "", oding, branch)
+        dttemp = OBJSCORE.GetNulos(codtipo, 0, CInt(numero), "", "", "", origen, branch)
         If dttemp.Rows.Count = 0 Then
             aForm.Items.Item("cmdElim").Enabled = False
             aForm.Items.Item("cmdElim").Visible = False
@@ -128,7 +128,7 @@ Partial Public Class Eventos
         Dim cmbprefijo As SAPbouiCOM.ComboBox
         Dim cmbindic As SAPbouiCOM.ComboBox
         Dim cmborigen As SAPbouiCOM.ComboBox
-        Dim cmborigen1 As SAPbouiCOM.ComboBox
+        Dim cmbBran As SAPbouiCOM.ComboBox
 
         Dim indicador As String
         Dim codtipo As String
@@ -137,7 +137,7 @@ Partial Public Class Eventos
         Dim observ As String
         Dim prefijo As String
         Dim pre As Array
-        Dim oflag As String
+        Dim origen As String
         Dim branch As String
 
         cmbtipo = aForm.Items.Item("cmbtipo").Specific
@@ -147,7 +147,7 @@ Partial Public Class Eventos
         cmbprefijo = aForm.Items.Item("cmbprefijo").Specific
         cmbindic = aForm.Items.Item("cmbindic").Specific
         cmborigen = aForm.Items.Item("cmborigen").Specific
-        cmborigen1 = aForm.Items.Item("cmbBran").Specific
+        cmbBran = aForm.Items.Item("cmbBran").Specific
 
         ' A combo with nothing selected fails here and is reported as missing data.
         Try
@@ -165,8 +165,8 @@ Partial Public Class Eventos
             fecha = txtfecha.String
             observ = txtobserv.String
             prefijo = cmbprefijo.Selected.Value.ToString
-            oflag = cmborigen.Selected.Value.ToString
-            branch = cmborigen1.Selected.Value.ToString
+            origen = cmborigen.Selected.Value.ToString
+            branch = cmbBran.Selected.Value.ToString
             ' The prefix splits into type and folio, e.g. "1-100" gives pre(0) "1" and pre(1)
             ' "100". The type part must match the chosen document type.
             pre = Split(prefijo, "-", -1, CompareMethod.Text)
@@ -181,19 +181,19 @@ Partial Public Class Eventos
         End Try
 
         ' Purchase origin accepts only document type "1".
-        If oflag = "C" And codtipo <> "1" Then
+        If origen = "C" And codtipo <> "1" Then
             App.MessageBox("Si el Origen es Compras, Solo puede Ingresar Facturas." & vbNewLine & "Verifique ...", 1, "Ok")
             Return -1
         End If
 
         If modo = "M" Then
-            numvalida = OBJSCORE.UpdateNulos(codtipo, 0, CInt(numero), OBJSCORE.Getfecha(fecha), " ", observ, pre(1), indicador, oflag, branch)
+            numvalida = OBJSCORE.UpdateNulos(codtipo, 0, CInt(numero), OBJSCORE.Getfecha(fecha), " ", observ, pre(1), indicador, origen, branch)
 
         ElseIf modo = "E" Then
             ' Delete needs only the key fields, so date, prefix and indicator are not passed.
-            numvalida = OBJSCORE.DeleteNulos(codtipo, 0, CInt(numero), oflag, branch)
+            numvalida = OBJSCORE.DeleteNulos(codtipo, 0, CInt(numero), origen, branch)
         Else
-            numvalida = OBJSCORE.InsertNulos(codtipo, 0, CInt(numero.ToString), OBJSCORE.Getfecha(fecha.ToString), " ", observ, pre(1), indicador.ToString, oflag.ToString, branch.ToString)
+            numvalida = OBJSCORE.InsertNulos(codtipo, 0, CInt(numero.ToString), OBJSCORE.Getfecha(fecha.ToString), " ", observ, pre(1), indicador.ToString, origen.ToString, branch.ToString)
         End If
         Return numvalida
 
