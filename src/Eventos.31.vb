@@ -39,10 +39,10 @@ Partial Public Class Eventos
         Dim ometodo As SAPbouiCOM.ComboBox
         Dim tipo_fecha As String
         Dim cedula As String
-        Dim rent_debito As SAPbouiCOM.ComboBox
-        Dim rent_credito As SAPbouiCOM.ComboBox
-        Dim devadi As SAPbouiCOM.ComboBox
-        Dim devext As SAPbouiCOM.ComboBox
+        Dim cmbivac As SAPbouiCOM.ComboBox
+        Dim cmbrivac As SAPbouiCOM.ComboBox
+        Dim cmbivad As SAPbouiCOM.ComboBox
+        Dim cmbrivad As SAPbouiCOM.ComboBox
         Dim fecha_desde As String
         Dim fecha_hasta As String
         Dim fecha_inicial_periodo As String
@@ -78,10 +78,10 @@ Partial Public Class Eventos
         ometodo = oForm.Items.Item("cmbpor").Specific
         vconvalor = oForm.Items.Item("chkgenera").Specific
         vcc = vconvalor.Checked
-        devadi = oForm.Items.Item("ivad").Specific
-        devext = oForm.Items.Item("rivad").Specific
-        rent_debito = oForm.Items.Item("ivac").Specific
-        rent_credito = oForm.Items.Item("rivac").Specific
+        cmbivad = oForm.Items.Item("ivad").Specific
+        cmbrivad = oForm.Items.Item("rivad").Specific
+        cmbivac = oForm.Items.Item("ivac").Specific
+        cmbrivac = oForm.Items.Item("rivac").Specific
 #End Region
 
 
@@ -91,22 +91,22 @@ Partial Public Class Eventos
             Return 0
         End If
 
-        If devadi.Selected Is Nothing Then
+        If cmbivad.Selected Is Nothing Then
             Call App.MessageBox("Debe Seleccionar Impuesto Débito")
             Return 0
         End If
 
-        If rent_debito.Selected Is Nothing Then
+        If cmbivac.Selected Is Nothing Then
             Call App.MessageBox("Debe Seleccionar Impuesto Crédito")
             Return 0
         End If
 
-        If devext.Selected Is Nothing Then
+        If cmbrivad.Selected Is Nothing Then
             Call App.MessageBox("Debe Seleccionar Retencion Débito")
             Return 0
         End If
 
-        If rent_credito.Selected Is Nothing Then
+        If cmbrivac.Selected Is Nothing Then
             Call App.MessageBox("Debe Seleccionar Retención Crédito")
             Return 0
         End If
@@ -126,13 +126,13 @@ Partial Public Class Eventos
         sTipoMoneda = cmbmoneda.Selected.Value
         tipo_fecha = ometodo.Selected.Value
 
-        codigo_iva_debito = devadi.Selected.Value
-        codigo_retencion_debito = devext.Selected.Value
+        codigo_iva_debito = cmbivad.Selected.Value
+        codigo_retencion_debito = cmbrivad.Selected.Value
 
         ' The "ivac" combo supplies the credit tax code and the "rivac" combo supplies
         ' codigo_impuesto_exe. Keep this mapping in step with the query arguments below.
-        vec_impuesto_credito = rent_debito.Selected.Value.ToString
-        codigo_impuesto_exe = rent_credito.Selected.Value.ToString
+        vec_impuesto_credito = cmbivac.Selected.Value.ToString
+        codigo_impuesto_exe = cmbrivac.Selected.Value.ToString
 
         ' A selected entry whose value is blank is still rejected. Selected being set does not
         ' guarantee a code.
