@@ -12,12 +12,12 @@ Partial Public Class Eventos
 
         Dim Objeto As SAPbouiCOM.Item
         Dim codigo As Integer
-        Dim NP1, NP2, NP4, PP1, PP2, PP3, NP3, NP5, NPI As String
+        Dim IndNulo, IndNdeb, IndNCE, UbcBol, Ind_Factcom, StrDi, IndNDE, IndBRV, str_LibExx As String
         Dim Msg As String = "Registros Actualizados"
         Dim Iva_Exe, I_iva As String
         Dim lCodigo As Integer
         Dim decimales As String
-        Dim DateI As String
+        Dim showind As String
 
         Dim oform As SAPbouiCOM.Form = App.Forms.Item(FormUID)
 
@@ -51,7 +51,7 @@ Partial Public Class Eventos
             App.MessageBox("Debe Asignar Indicador Nulo. Verifique ...", , "Ok")
             Return -1
         Else
-            NP1 = oform.DataSources.UserDataSources.Item("cmbnulo").Value
+            IndNulo = oform.DataSources.UserDataSources.Item("cmbnulo").Value
         End If
 
         Dim cmbnotdeb As SAPbouiCOM.ComboBox = oform.Items.Item("cmbndeb").Specific
@@ -60,7 +60,7 @@ Partial Public Class Eventos
             App.MessageBox("Debe Asignar Indicador Nota Débito Compra. Verifique ...", , "Ok")
             Return -1
         Else
-            NP2 = oform.DataSources.UserDataSources.Item("cmbndeb").Value
+            IndNdeb = oform.DataSources.UserDataSources.Item("cmbndeb").Value
         End If
 
         Dim cmbnotdebe As SAPbouiCOM.ComboBox = oform.Items.Item("cmbndex").Specific
@@ -69,7 +69,7 @@ Partial Public Class Eventos
             App.MessageBox("Debe Asignar Indicador Nota Débito Export. Verifique ...", , "Ok")
             Return -1
         Else
-            NP3 = oform.DataSources.UserDataSources.Item("cmbndex").Value
+            IndNDE = oform.DataSources.UserDataSources.Item("cmbndex").Value
         End If
 
         Dim cmbnotcre As SAPbouiCOM.ComboBox = oform.Items.Item("cmbncex").Specific
@@ -78,7 +78,7 @@ Partial Public Class Eventos
             App.MessageBox("Debe Asignar Indicador Nota Crédito Export. Verifique ...", , "Ok")
             Return -1
         Else
-            NP4 = oform.DataSources.UserDataSources.Item("cmbncex").Value
+            IndNCE = oform.DataSources.UserDataSources.Item("cmbncex").Value
         End If
 
         Dim cmbbolres As SAPbouiCOM.ComboBox = oform.Items.Item("cmbbolres").Specific
@@ -87,7 +87,7 @@ Partial Public Class Eventos
             App.MessageBox("Debe Asignar Indicador Boleta Reservada. Verifique ...", , "Ok")
             Return -1
         Else
-            NP5 = oform.DataSources.UserDataSources.Item("cmbbolres").Value
+            IndBRV = oform.DataSources.UserDataSources.Item("cmbbolres").Value
         End If
 
         Dim cmbubcbol As SAPbouiCOM.ComboBox = oform.Items.Item("cmbubcbol").Specific
@@ -96,7 +96,7 @@ Partial Public Class Eventos
             App.MessageBox("Debe Asignar Ubicación Rango Boletas. Verifique ...", , "Ok")
             Return -1
         Else
-            PP1 = oform.DataSources.UserDataSources.Item("cmbubcbol").Value
+            UbcBol = oform.DataSources.UserDataSources.Item("cmbubcbol").Value
         End If
 
         Dim cmbfactcom As SAPbouiCOM.ComboBox = oform.Items.Item("cmbfactcom").Specific
@@ -105,7 +105,7 @@ Partial Public Class Eventos
             App.MessageBox("Debe Asignar Indicador Factura de Compra 3os. Verifique ...", , "Ok")
             Return -1
         Else
-            PP2 = oform.DataSources.UserDataSources.Item("cmbfactcom").Value
+            Ind_Factcom = oform.DataSources.UserDataSources.Item("cmbfactcom").Value
         End If
 
         Dim cmbfactimp As SAPbouiCOM.ComboBox = oform.Items.Item("cmbDi").Specific
@@ -114,7 +114,7 @@ Partial Public Class Eventos
             App.MessageBox("Debe Asignar Indicador Fact. Importacion, Verifique ...", , "Ok")
             Return -1
         Else
-            PP3 = oform.DataSources.UserDataSources.Item("cmbDi").Value
+            StrDi = oform.DataSources.UserDataSources.Item("cmbDi").Value
         End If
 
         Dim chkDecimales As SAPbouiCOM.CheckBox = oform.Items.Item("chkdecim").Specific
@@ -127,14 +127,14 @@ Partial Public Class Eventos
             decimales = "N"
         End If
         If chkMostrar.Checked = True Then
-            DateI = "Y"
+            showind = "Y"
         Else
-            DateI = "N"
+            showind = "N"
         End If
         If chkDecimales_Totales.Checked = True Then
-            NPI = "Y"
+            str_LibExx = "Y"
         Else
-            NPI = "N"
+            str_LibExx = "N"
         End If
         Dim cmbKardex As SAPbouiCOM.ComboBox = oform.Items.Item("cmbKardex").Specific
         Dim TipoKardex_IFRS As String = oform.DataSources.UserDataSources.Item("cmbKardex").Value
@@ -155,18 +155,18 @@ Partial Public Class Eventos
         End If
 
 
-        If codigo.ToString = "" Or NP1.ToString = "" Or NP2.ToString = "" Or NP3.ToString = "" Or NP4.ToString = "" Or NP5.ToString = "" _
-            Or PP1.ToString = "" Then
+        If codigo.ToString = "" Or IndNulo.ToString = "" Or IndNdeb.ToString = "" Or IndNDE.ToString = "" Or IndNCE.ToString = "" Or IndBRV.ToString = "" _
+            Or UbcBol.ToString = "" Then
             App.MessageBox("Faltan Valores por Asignar. Verifique ....", , "Ok")
             Return -1
         End If
 
 
         If modo = "M" Then
-            lCodigo = OBJSCORE.UpdateConfig("1", "R", codigo, NP1, NP2, decimales, DateI, NP3, NP4, NP5, PP1, PP2, Iva_Exe, I_iva, TipoKardex_IFRS, PP3, NPI)
+            lCodigo = OBJSCORE.UpdateConfig("1", "R", codigo, IndNulo, IndNdeb, decimales, showind, IndNDE, IndNCE, IndBRV, UbcBol, Ind_Factcom, Iva_Exe, I_iva, TipoKardex_IFRS, StrDi, str_LibExx)
             Actualizo = True
         Else
-            lCodigo = OBJSCORE.InsertConfig("1", "R", codigo, NP1, NP2, decimales, DateI, NP3, NP4, NP5, PP1, PP2, Iva_Exe, I_iva, TipoKardex_IFRS, PP3, NPI)
+            lCodigo = OBJSCORE.InsertConfig("1", "R", codigo, IndNulo, IndNdeb, decimales, showind, IndNDE, IndNCE, IndBRV, UbcBol, Ind_Factcom, Iva_Exe, I_iva, TipoKardex_IFRS, StrDi, str_LibExx)
             modo = "M"
             Actualizo = True
         End If
