@@ -722,7 +722,7 @@ Partial Public Class Eventos
         oMenuItem = App.Menus.Item("43520")
         XML_Menus = App.Menus.GetAsXML()
         ' Only the submenus of 43520 are serialized, and these include the whole tree built above.
-        XML_Menus = DirectCast(oMenuItem.SubMenus, SAPbouiCOM.Menus).GetAsXML()
+        XML_Menus = oMenuItem.SubMenus.GetAsXML()
         Dim oXmlDoc As XmlDocument
         oXmlDoc = New XmlDocument
         ' LoadXml throws on text that is not well-formed XML. On Error sends that to Error_Menu,
