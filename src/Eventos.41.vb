@@ -215,12 +215,12 @@ Partial Public Class Eventos
                     ' scan stops, leaving s on that column for the extra-line check below.
                     For s = 8 To dttVentas.Columns.Count - 7
                         If Math.Abs(dttVentas.Rows(i)(s)) > 0 And dttVentas.Columns(s).ColumnName <> CodIva Then
-                            Dim c As Integer = 0
-                            Dim sb As String = ""
-                            ' The other-tax code comes back in sb and its rate in c.
-                            OBJSCORE.CodigoTasaOtrosImpuestos3328(dttVentas.Columns(s).ColumnName, c, sb)
-                            CodOtroIm = sb
-                            TasaOtroIm = c.ToString
+                            Dim Tasa As Integer = 0
+                            Dim CodigoSII As String = ""
+                            ' The other-tax code comes back in CodigoSII and its rate in Tasa.
+                            OBJSCORE.CodigoTasaOtrosImpuestos3328(dttVentas.Columns(s).ColumnName, Tasa, CodigoSII)
+                            CodOtroIm = CodigoSII
+                            TasaOtroIm = Tasa.ToString
                             ' CInt rounds to a whole number with half-to-even, so 2.5 becomes 2
                             ' and 3.5 becomes 4. An amount outside the Integer range throws and
                             ' ends the whole run with False.
@@ -492,11 +492,11 @@ Partial Public Class Eventos
 
                                 If dttOtrosImpuestos.Rows.Count >= 1 Then
                                     If Math.Abs(dttVentas.Rows(i)(dttOtrosImpuestos.Rows(j).Item(0))) > 0 Then
-                                        Dim c As Integer = 0
-                                        Dim sb As String = ""
-                                        OBJSCORE.CodigoTasaOtrosImpuestos3328(dttOtrosImpuestos.Rows(j).Item(0), c, sb)
-                                        CodOtroIm = sb
-                                        TasaOtroIm = c.ToString
+                                        Dim Tasa As Integer = 0
+                                        Dim CodigoSII As String = ""
+                                        OBJSCORE.CodigoTasaOtrosImpuestos3328(dttOtrosImpuestos.Rows(j).Item(0), Tasa, CodigoSII)
+                                        CodOtroIm = CodigoSII
+                                        TasaOtroIm = Tasa.ToString
                                         ' The same half-to-even rounding and Integer range limit
                                         ' apply to each extra tax amount.
                                         MontoOIm = CInt(dttVentas.Rows(i).Item(dttOtrosImpuestos.Rows(j).Item(0)))
