@@ -279,7 +279,7 @@ Partial Public Class OBJSCORE_HANA
 
         Dim DT_0 As New DataTable
         Dim DT_Ventas As DataTable = GetTaxCodes("""U_Lv_fg"" = 'Y'")
-        Dim PT36 As Boolean = Imprime_decimales()
+        Dim decimales As Boolean = Imprime_decimales()
         Dim Ind_Clasif As Boolean = Imprime_Indicador()
 
         Dim DT_1 As New DataTable
@@ -294,7 +294,7 @@ Partial Public Class OBJSCORE_HANA
                 SQL_0 = SQL_0 & """" & DT_1.Rows(i)(0).ToString & """"
             Else
                 If i > 5 And Not DT_1.Rows(i)(0).ToString.Trim = "FOLIO" Then
-                    If PT36 = False Then
+                    If decimales = False Then
                         SQL_0 = SQL_0 & ",ROUND(""" & DT_1.Rows(i)(0) & """, 0) AS """ & DT_1.Rows(i)(0).ToString & """ "
                     Else
                         SQL_0 = SQL_0 & ",ROUND(""" & DT_1.Rows(i)(0) & """, 2) AS """ & DT_1.Rows(i)(0).ToString & """ "
@@ -327,7 +327,7 @@ Partial Public Class OBJSCORE_HANA
     End Function
     Function GetVentas(desde As String, hasta As String, bol As String, tipo_informe As Integer, Moneda_lv_local As Boolean, nro_dec As Integer, twhere As String) As DataTable
         Dim SQL_0 As String
-        Dim PT36 As Boolean = Imprime_decimales()
+        Dim decimales As Boolean = Imprime_decimales()
         Dim Ind_Clasif As Boolean = Imprime_Indicador()
         Dim Ind_Nulo = GetINdicadorNulo()
         Dim DT_0 As New DataTable
@@ -351,7 +351,7 @@ Partial Public Class OBJSCORE_HANA
                     SQL_0 = SQL_0 & """" & DT_1.Rows(i)(0).ToString & """"
                 Else
                     If i > 5 Then
-                        If PT36 = False Then
+                        If decimales = False Then
                             SQL_0 = SQL_0 & ", ROUND(""" & DT_1.Rows(i)(0) & """, 0) AS """ & DT_1.Rows(i)(0).ToString & """ "
                         Else
                             SQL_0 = SQL_0 & ", ROUND(""" & DT_1.Rows(i)(0) & """, '" & nro_dec & "') AS """ & DT_1.Rows(i)(0).ToString & """ "

@@ -12,7 +12,7 @@ Partial Public Class OBJSCORE_HANA
 
         Dim str_sql As String
         Dim str_where As String = Nothing
-        Dim dec_value As Boolean = Imprime_decimales()
+        Dim decimales As Boolean = Imprime_decimales()
         Dim folio_value As Boolean = Imprime_Indicador()
         Dim IndNULO As String
 
@@ -63,7 +63,7 @@ Partial Public Class OBJSCORE_HANA
                                     ColImpsql = ColImpsql & ", """ & dt_ColExcluidas.Rows(b).Item(0).ToString() & """ "
                                 End If
                             Else
-                                If dec_value = False Then
+                                If decimales = False Then
                                     ColImpsql = ColImpsql & ", ROUND(""" & dt_ColExcluidas.Rows(b).Item(0) & """, 0) AS """ & dt_ColExcluidas.Rows(b).Item(0).ToString() & """ "
                                 Else ' Si es TRUE
                                     ColImpsql = ColImpsql & ", ROUND(""" & dt_ColExcluidas.Rows(b).Item(0) & """, 2) AS """ & dt_ColExcluidas.Rows(b).Item(0).ToString() & """ "

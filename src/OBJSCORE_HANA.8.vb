@@ -7,7 +7,7 @@ Partial Public Class OBJSCORE_HANA
         Dim sQuery, str_tipos_ventas As String
         Dim vw As String
 
-        Dim bCargaManual As Boolean = Imprime_decimales()
+        Dim decimales As Boolean = Imprime_decimales()
         Dim bNuloIndicador As Boolean = Imprime_Indicador()
         ' Generar los tipos de documentos a elegir
         For i As Integer = 0 To lv.Items.Count - 1
@@ -54,7 +54,7 @@ Partial Public Class OBJSCORE_HANA
                             End If
 
                         Else
-                            If Not bCargaManual Then
+                            If Not decimales Then
                                 select_columns = select_columns & ", ROUND(""" & DtTable.Rows(col)(0) & """, 0) AS """ & DtTable.Rows(col)(0).ToString & """ "
                             Else
                                 select_columns = select_columns & ", ROUND(""" & DtTable.Rows(col)(0) & """, 2) AS """ & DtTable.Rows(col)(0).ToString & """ "
@@ -189,7 +189,7 @@ Partial Public Class OBJSCORE_HANA
     Public Function GetCompras(ByVal desde As String, ByVal hasta As String, ByVal tipo As String, ByVal Moneda_lv_local As Boolean, ByVal nro_dec As Integer, ByVal twhere As String) As DataTable
         GetCompras = New DataTable
 
-        Dim bCargaManual As Boolean = Imprime_decimales()
+        Dim decimales As Boolean = Imprime_decimales()
         Dim bNuloIndicador As Boolean = Imprime_Indicador()
 
         Dim sQuery As String
@@ -228,7 +228,7 @@ Partial Public Class OBJSCORE_HANA
                 Else
 
                     If col > 5 Then
-                        If Not bCargaManual Then
+                        If Not decimales Then
                             sQuery = sQuery & ",ROUND(IFNULL(""" & dtTaxCode.Rows(col)(0) & """, 0),0) AS """ & dtTaxCode.Rows(col)(0) & """ "
                         Else
                             sQuery = sQuery & ",ROUND(IFNULL(""" & dtTaxCode.Rows(col)(0) & """, 0)," & nro_dec & ") AS """ & dtTaxCode.Rows(col)(0) & """ "
