@@ -8,7 +8,7 @@ Partial Public Class OBJSCORE_HANA
         Dim sqlins, sqlins2, sqlinsN, sqlinsBolNula, sqlsel As String
         Dim cmd As New OdbcCommand
         Dim cmd2 As New OdbcCommand
-        Dim printdec As Boolean = Imprime_Indicador()
+        Dim Imprimir_Indicador As Boolean = Imprime_Indicador()
         Dim decimales As Boolean = Imprime_decimales()
         Dim indnulo As String = GetINdicadorNulo()
 

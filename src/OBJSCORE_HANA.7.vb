@@ -13,7 +13,7 @@ Partial Public Class OBJSCORE_HANA
         Dim str_sql As String
         Dim str_where As String = Nothing
         Dim decimales As Boolean = Imprime_decimales()
-        Dim folio_value As Boolean = Imprime_Indicador()
+        Dim Imprimir_Indicador As Boolean = Imprime_Indicador()
         Dim IndNULO As String
 
         Dim count As Int32
@@ -57,7 +57,7 @@ Partial Public Class OBJSCORE_HANA
 
                         If dt_ColExcluidas.Rows(b).Item(0).ToString().Trim() <> "CLASIF" Then
                             If dt_ColExcluidas.Rows(b).Item(0).ToString().Trim() = "FOLIO" Then
-                                If folio_value = True Then ' Si indicador es TRUE
+                                If Imprimir_Indicador = True Then ' Si indicador es TRUE
                                     ColImpsql = ColImpsql & ", IFNULL(""CLASIF"",' ') AS ""CLASIF"", """ & dt_ColExcluidas.Rows(b).Item(0).ToString() & """ "
                                 Else
                                     ColImpsql = ColImpsql & ", """ & dt_ColExcluidas.Rows(b).Item(0).ToString() & """ "

@@ -8,7 +8,7 @@ Partial Public Class OBJSCORE_HANA
         Dim vw As String
 
         Dim decimales As Boolean = Imprime_decimales()
-        Dim bNuloIndicador As Boolean = Imprime_Indicador()
+        Dim Imprimir_Indicador As Boolean = Imprime_Indicador()
         ' Generar los tipos de documentos a elegir
         For i As Integer = 0 To lv.Items.Count - 1
             If lv.Items(i).Checked Then
@@ -47,7 +47,7 @@ Partial Public Class OBJSCORE_HANA
                         If DtTable.Rows(col)(0).ToString.Trim = "CLASIF" Then
                             'nada
                         ElseIf DtTable.Rows(col)(0).ToString.Trim = "FOLIO" Then
-                            If bNuloIndicador Then
+                            If Imprimir_Indicador Then
                                 select_columns = select_columns & ", IFNULL(""" & "CLASIF" & """," & "' ') AS """ & "CLASIF" & """, """ & DtTable.Rows(col)(0).ToString & """ "
                             Else
                                 select_columns = select_columns & ", """ & DtTable.Rows(col)(0).ToString & """ "
@@ -190,7 +190,7 @@ Partial Public Class OBJSCORE_HANA
         GetCompras = New DataTable
 
         Dim decimales As Boolean = Imprime_decimales()
-        Dim bNuloIndicador As Boolean = Imprime_Indicador()
+        Dim Imprimir_Indicador As Boolean = Imprime_Indicador()
 
         Dim sQuery As String
 
@@ -241,7 +241,7 @@ Partial Public Class OBJSCORE_HANA
                     End If
                 End If
             Next
-            If bNuloIndicador Then
+            If Imprimir_Indicador Then
                 sQuery = sQuery & ",IFNULL(""" & "CLASIF" & """," & "' ') AS """ & "CLASIF" & """ "
             End If
 
