@@ -198,7 +198,7 @@ Partial Public Class OBJSCORE_HANA
             [cstr] = "CALL SP_PROCEDIMIENTO_HANA ('" & [cstr] & "')"
             oRss.DoQuery([cstr])
             LiberarObjetos(oRss)
-        Catch exOuterOptList As Exception
+        Catch ex As Exception
             LiberarObjetos(oRss)
         End Try
 
@@ -209,7 +209,7 @@ Partial Public Class OBJSCORE_HANA
             [cstr] = "CALL SP_PROCEDIMIENTO_HANA ('" & [cstr] & "')"
             oRss.DoQuery([cstr])
             LiberarObjetos(oRss)
-        Catch exOuterOptList As Exception
+        Catch ex As Exception
             LiberarObjetos(oRss)
         End Try
 
@@ -220,7 +220,7 @@ Partial Public Class OBJSCORE_HANA
             [cstr] = "CALL SP_PROCEDIMIENTO_HANA ('" & [cstr] & "')"
             oRss.DoQuery([cstr])
             LiberarObjetos(oRss)
-        Catch exOuterOptList As Exception
+        Catch ex As Exception
             LiberarObjetos(oRss)
         End Try
 
@@ -264,7 +264,7 @@ Partial Public Class OBJSCORE_HANA
                 [cstr] = "CALL SP_PROCEDIMIENTO_HANA ('" & [cstr] & "')"
                 oRss.DoQuery([cstr])
                 LiberarObjetos(oRss)
-            Catch exOuterOptList As Exception
+            Catch ex As Exception
                 LiberarObjetos(oRss)
             End Try
 
@@ -275,7 +275,7 @@ Partial Public Class OBJSCORE_HANA
                 [cstr] = "CALL SP_PROCEDIMIENTO_HANA ('" & [cstr] & "')"
                 oRss.DoQuery([cstr])
                 LiberarObjetos(oRss)
-            Catch exOuterOptList As Exception
+            Catch ex As Exception
                 LiberarObjetos(oRss)
             End Try
 
@@ -286,7 +286,7 @@ Partial Public Class OBJSCORE_HANA
                 [cstr] = "CALL SP_PROCEDIMIENTO_HANA ('" & [cstr] & "')"
                 oRss.DoQuery([cstr])
                 LiberarObjetos(oRss)
-            Catch exOuterOptList As Exception
+            Catch ex As Exception
                 LiberarObjetos(oRss)
             End Try
 
