@@ -133,9 +133,9 @@ Partial Public Class OBJSCORE_HANA
             vw = Replace(vw, "'", "''")
             Dim nombreVista As String = "LVBOD_" & Format(System.DateTime.Now, "yyyyMMdd_HHmmss")
 
-            Dim sWK As String = "CREATE VIEW """ & Generales.BaseHANA & """.""" & nombreVista & """  As " & vw
+            Dim vConsulta As String = "CREATE VIEW """ & Generales.BaseHANA & """.""" & nombreVista & """  As " & vw
 
-            sQuery = "CALL SP_PROCEDIMIENTO_HANA ('" & sWK & "')"
+            sQuery = "CALL SP_PROCEDIMIENTO_HANA ('" & vConsulta & "')"
             oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             Try
                 oRss.DoQuery(sQuery)
@@ -163,10 +163,10 @@ Partial Public Class OBJSCORE_HANA
             Try
                 Consultas.LiberarObjetos(oRss)
                 oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-                sWK = "DROP VIEW  """ & Generales.BaseHANA & """.""" & nombreVista & ""
+                vConsulta = "DROP VIEW  """ & Generales.BaseHANA & """.""" & nombreVista & ""
 
 
-                sQuery = "CALL SP_PROCEDIMIENTO_SQL '" & sWK & "'"
+                sQuery = "CALL SP_PROCEDIMIENTO_SQL '" & vConsulta & "'"
                 oRss.DoQuery(sQuery)
                 oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             Catch ex As Exception
@@ -198,7 +198,7 @@ Partial Public Class OBJSCORE_HANA
         Dim select_columns As String
         Dim sTipoNulo As String = GetINdicadorNulo()
 
-        Dim dtTaxCode As New DataTable
+        Dim DtTable As New DataTable
         Dim Nomtable As String
         If Moneda_lv_local = True Then
             Nomtable = "LIBRO_COMPRAS"
@@ -210,13 +210,13 @@ Partial Public Class OBJSCORE_HANA
         sQuery = "SELECT ""COLUMN_NAME"" FROM ""SYS"".""VIEW_COLUMNS"" WHERE ""SCHEMA_NAME"" = '" & Generales.BaseHANA & "' AND ""VIEW_NAME"" = '" & Nomtable & "'" & twhere & " AND ""COLUMN_NAME"" NOT IN ('DocEntry') ORDER BY ""POSITION"" "
 
 
-        dtTaxCode = DoQueryResultDT(sQuery)
+        DtTable = DoQueryResultDT(sQuery)
 
         Try
 
             sQuery = "SELECT "
 
-            For col = 0 To dtTaxCode.Rows.Count - 4
+            For col = 0 To DtTable.Rows.Count - 4
                 If col = 0 Then
                     If tipo = "1" Then ' Detallado
                         sQuery = sQuery & "CASE WHEN ""TIPO"" = '6' THEN '1' ELSE CASE WHEN ""FECHA"" < " & desde & " AND ""TIPO"" = '1' THEN 0 ELSE ""TIPO"" END END AS ""TIPO"""
@@ -229,14 +229,14 @@ Partial Public Class OBJSCORE_HANA
 
                     If col > 5 Then
                         If Not decimales Then
-                            sQuery = sQuery & ",ROUND(IFNULL(""" & dtTaxCode.Rows(col)(0) & """, 0),0) AS """ & dtTaxCode.Rows(col)(0) & """ "
+                            sQuery = sQuery & ",ROUND(IFNULL(""" & DtTable.Rows(col)(0) & """, 0),0) AS """ & DtTable.Rows(col)(0) & """ "
                         Else
-                            sQuery = sQuery & ",ROUND(IFNULL(""" & dtTaxCode.Rows(col)(0) & """, 0)," & nro_dec & ") AS """ & dtTaxCode.Rows(col)(0) & """ "
+                            sQuery = sQuery & ",ROUND(IFNULL(""" & DtTable.Rows(col)(0) & """, 0)," & nro_dec & ") AS """ & DtTable.Rows(col)(0) & """ "
                         End If
 
                     Else
 
-                        sQuery = sQuery & ",""" & dtTaxCode.Rows(col)(0).ToString & """ "
+                        sQuery = sQuery & ",""" & DtTable.Rows(col)(0).ToString & """ "
 
                     End If
                 End If
@@ -249,7 +249,7 @@ Partial Public Class OBJSCORE_HANA
 
             If tipo = "1" Then sQuery = sQuery & " ORDER BY ""TIPO"", ""FECHA"", LENGTH(""NUMERO""), ""NUMERO"" "
 
-            dtTaxCode = Nothing
+            DtTable = Nothing
 
         Catch exc As Odbc.OdbcException
             MessageBox.Show(exc.Message)
