@@ -237,7 +237,7 @@ Partial Public Class OBJSCORE_HANA
 
     Public Function GetFormatoFechaSAP(ByVal separador As Boolean) As String
         Dim sSQL As String
-        Dim Moneda As String
+        Dim Formato As String
 
         If separador = True Then
             sSQL = "SELECT ""DateSep"" AS ""FORMATO"" FROM """ & Generales.BaseHANA & """.""OADM"" "
@@ -247,11 +247,11 @@ Partial Public Class OBJSCORE_HANA
 
         oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
         oRss.DoQuery(sSQL)
-        Moneda = CStr(oRss.Fields.Item("FORMATO").Value)
+        Formato = CStr(oRss.Fields.Item("FORMATO").Value)
         LiberarObjetos(oRss)
 
         ' Trimmed and uppercased so Getfecha can match the codes "0" to "6".
-        GetFormatoFechaSAP = Trim(UCase(Moneda))
+        GetFormatoFechaSAP = Trim(UCase(Formato))
     End Function
     ''' <summary>
     ''' Accepts full Spanish or English month names, trimmed and in any case. Any other text returns
@@ -294,14 +294,14 @@ Partial Public Class OBJSCORE_HANA
     ''' format code.
     ''' </summary>
     Public Function Getfecha(ByVal fecha As String) As String
-        Dim ssSQL As String
+        Dim regionName As String
         Dim PaisConfigurado As String
         Dim FormatoConfigurado As System.Globalization.DateTimeFormatInfo
         Dim dateValue As Date
         Dim FormatoSeparador As String
         Dim formato_fecha As String
 
-        ssSQL = System.Globalization.RegionInfo.CurrentRegion.DisplayName
+        regionName = System.Globalization.RegionInfo.CurrentRegion.DisplayName
         FormatoConfigurado = System.Globalization.DateTimeFormatInfo.CurrentInfo
 
         formato_fecha = Me.GetFormatoFechaSAP(False)
@@ -328,7 +328,7 @@ Partial Public Class OBJSCORE_HANA
                 ' know gives month 0, which DateSerial turns into December of the year before.
                 Case "5"
                     'd-M-Y
-                    dateValue = DateSerial(CInt(fecha.Substring(fecha.Length - 4, 4)), MesPalabraToInteger(CStr(fecha.Substring(3, fecha.Length - 4 - 4)) _
+                    dateValue = DateSerial(CInt(fecha.Substring(fecha.Length - 4, 4)), MesPalabraToInteger(fecha.Substring(3, fecha.Length - 4 - 4) _
                     ), CInt(fecha.Substring(0, 2)))
                 Case "6"
                     'Y-M-d
