@@ -3,44 +3,43 @@ Imports System.Data.sqlclient
 Partial Public Class OBJSCORE_HANA
 
     Public Function Getfecha_1(fecha As String) As String
-        Dim strdate As Date
+        Dim dateValue As Date
         Dim regionName As String
         Dim dateInfo As System.Globalization.DateTimeFormatInfo
 
         regionName = System.Globalization.RegionInfo.CurrentRegion.DisplayName
         dateInfo = System.Globalization.DateTimeFormatInfo.CurrentInfo
 
-        Dim DateSeparator As String = GetFormatoFechaSAP(False)
-        Dim DateSeparatorLong As String = GetFormatoFechaSAP(True)
+        Dim formato_fecha As String = GetFormatoFechaSAP(False)
+        Dim FormatoSeparador As String = GetFormatoFechaSAP(True)
 
         Try
-            Select Case DateSeparator
+            Select Case formato_fecha
                 Case "0"
-                    strdate = DateSerial(CInt(fecha.Substring(6, 2)), CInt(fecha.Substring(3, 2)), CInt(fecha.Substring(0, 2)))
+                    dateValue = DateSerial(CInt(fecha.Substring(6, 2)), CInt(fecha.Substring(3, 2)), CInt(fecha.Substring(0, 2)))
                 Case "1"
-                    strdate = DateSerial(CInt(fecha.Substring(6, 4)), CInt(fecha.Substring(3, 2)), CInt(fecha.Substring(0, 2)))
+                    dateValue = DateSerial(CInt(fecha.Substring(6, 4)), CInt(fecha.Substring(3, 2)), CInt(fecha.Substring(0, 2)))
                 Case "2"
-                    strdate = DateSerial(CInt(fecha.Substring(6, 2)), CInt(fecha.Substring(0, 2)), CInt(fecha.Substring(3, 2)))
+                    dateValue = DateSerial(CInt(fecha.Substring(6, 2)), CInt(fecha.Substring(0, 2)), CInt(fecha.Substring(3, 2)))
                 Case "3"
-                    strdate = DateSerial(CInt(fecha.Substring(6, 4)), CInt(fecha.Substring(0, 2)), CInt(fecha.Substring(3, 2)))
+                    dateValue = DateSerial(CInt(fecha.Substring(6, 4)), CInt(fecha.Substring(0, 2)), CInt(fecha.Substring(3, 2)))
                 Case "4"
-                    strdate = DateSerial(CInt(fecha.Substring(0, 4)), CInt(fecha.Substring(5, 2)), CInt(fecha.Substring(8, 2)))
+                    dateValue = DateSerial(CInt(fecha.Substring(0, 4)), CInt(fecha.Substring(5, 2)), CInt(fecha.Substring(8, 2)))
                 Case "5"
-                    strdate = DateSerial(CInt(fecha.Substring(fecha.Length - 4, 4)), MesPalabraToInteger(fecha.Substring(3, fecha.Length - 4 - 4)), CInt(fecha.Substring(0, 2)))
+                    dateValue = DateSerial(CInt(fecha.Substring(fecha.Length - 4, 4)), MesPalabraToInteger(fecha.Substring(3, fecha.Length - 4 - 4)), CInt(fecha.Substring(0, 2)))
                 Case "6"
-                    strdate = DateSerial(CInt(fecha.Substring(0, 2)), CInt(fecha.Substring(3, 2)), CInt(fecha.Substring(6, 2)))
+                    dateValue = DateSerial(CInt(fecha.Substring(0, 2)), CInt(fecha.Substring(3, 2)), CInt(fecha.Substring(6, 2)))
                 Case Else
-                    strdate = DateSerial(CInt(fecha.Substring(6, 4)), CInt(fecha.Substring(3, 2)), CInt(fecha.Substring(0, 2)))
+                    dateValue = DateSerial(CInt(fecha.Substring(6, 4)), CInt(fecha.Substring(3, 2)), CInt(fecha.Substring(0, 2)))
             End Select
-            strdate = strdate.AddDays(-1)
+            dateValue = dateValue.AddDays(-1)
         Catch ex As Exception
             App.MessageBox("Problemas con la configuración Regional..puede causar problemas en proceso en ejecución", 1, "Ok")
         End Try
-        Dim ano As String = Right("00" & strdate.Year, 4)
-        Dim mes As String = Right("00" & strdate.Month, 2)
-        Dim dia As String = Right("00" & strdate.Day, 2)
-        Dim applicationFecha_Hana As String = "{d'" & ano & "-" & mes & "-" & dia & "'}"
-        Return applicationFecha_Hana
+        Dim ano As String = Right("00" & dateValue.Year, 4)
+        Dim mes As String = Right("00" & dateValue.Month, 2)
+        Dim dia As String = Right("00" & dateValue.Day, 2)
+        Return "{d'" & ano & "-" & mes & "-" & dia & "'}"
     End Function
     Public Function GetCamposTabla(tabla As String, condicion As String) As DataTable
         Dim str_Otabla As String
@@ -193,17 +192,13 @@ Partial Public Class OBJSCORE_HANA
         'Versión SQL instalada.
         '900000.0000
         '800000.0000
-        Dim strversion As Integer = 900000
-        Return strversion
+        Return 900000
     End Function
     Public Function GetVersion_SQL_2000(condicion As String) As String
         'Versión SQL instalada.
         '900000.0000
         '800000.0000
-        Dim strversion As String = "10.00"
-
-
-        Return strversion
+        Return "10.00"
 
     End Function
     Public Function GetLargo_serie(condicion As String) As Integer
