@@ -105,9 +105,9 @@ Partial Public Class OBJSCORE_HANA
     Public Function GetIVAComprasAñoAnterior(ByVal ICF As String, ByVal desde As String, ByVal hasta As String, ByVal FECHA As String) As Decimal
         Dim CValue As String
         Dim oRecordset1 As New DataTable
-        Dim ciertocomo As String
+        Dim sql As String
         Dim IVA As Decimal
-        Dim deci As Long
+        Dim aux As Long
         Dim indicadornulo As String = GetINdicadorNulo()
 
         If ICF <> "" Then
@@ -123,29 +123,29 @@ Partial Public Class OBJSCORE_HANA
             CValue = ""
         End If
 
-        ciertocomo = "SELECT SUM(" & CValue & ") AS ""IVA""" _
+        sql = "SELECT SUM(" & CValue & ") AS ""IVA""" _
             & " FROM """ & BaseHANA & """.""LIBRO_COMPRAS""" _
             & " WHERE ""FECHACON"" BETWEEN " & desde & " AND " & hasta _
             & " AND ""FECHA"" < " & FECHA &
             " AND (""CLASIF"" <> '" & indicadornulo & "' OR ""CLASIF"" IS NULL) "
         oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
         Try
-            oRss.DoQuery(ciertocomo)
+            oRss.DoQuery(sql)
             IVA = oRss.Fields.Item("IVA").Value
-            deci = Val(IVA)
+            aux = Val(IVA)
         Catch ex As Exception
             MessageBox.Show(ex.Message & " GetIVAComprasAñoAnterior")
         End Try
         LiberarObjetos(oRss)
-        Return deci
+        Return aux
     End Function
 
     Public Function GetIVAComprasAñoPosterior(ByVal ICF As String, ByVal desde As String, ByVal hasta As String, ByVal FECHA As String) As Decimal
         Dim CValue As String
         Dim oRecordset1 As New DataTable
-        Dim ciertocomo As String
+        Dim sql As String
         Dim IVA As Decimal
-        Dim deci As Long
+        Dim aux As Long
         Dim indicadornulo As String = GetINdicadorNulo()
 
         If ICF <> "" Then
@@ -161,21 +161,21 @@ Partial Public Class OBJSCORE_HANA
             CValue = ""
         End If
 
-        ciertocomo = "SELECT SUM(" & CValue & ") AS ""IVA""" _
+        sql = "SELECT SUM(" & CValue & ") AS ""IVA""" _
             & " FROM """ & BaseHANA & """.""LIBRO_COMPRAS""" _
             & " WHERE ""FECHA"" BETWEEN " & desde & " AND " & hasta _
             & " AND ""FECHACON"" > " & FECHA &
             " AND (""CLASIF"" <> '" & indicadornulo & "' OR ""CLASIF"" IS NULL)"
         oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
         Try
-            oRss.DoQuery(ciertocomo)
+            oRss.DoQuery(sql)
             IVA = oRss.Fields.Item("IVA").Value
-            deci = Val(IVA)
+            aux = Val(IVA)
         Catch ex As Exception
             MessageBox.Show(ex.Message & " update_status_i")
         End Try
         LiberarObjetos(oRss)
-        Return deci
+        Return aux
     End Function
 
     Function GetSaldosGLANATRX(ByVal criterio As String, ByVal Informe As String, ByVal Cuenta As String, ByVal al As String, ByVal condicion As String) As DataTable
