@@ -241,7 +241,7 @@ Partial Public Class OBJSCORE_HANA
         Dim strIn As String
         Dim strIndicador As String = GetINdicadorNulo()
         Dim campo As String
-        Dim gbyh As String
+        Dim groupby As String
 
         sSql = "SELECT ""COLUMN_NAME"" FROM ""SYS"".""VIEW_COLUMNS"" WHERE ""SCHEMA_NAME"" = '" & BaseHANA & "' AND "
         sSql += """VIEW_NAME"" = '" & Libro & "' AND ""COLUMN_NAME"" NOT IN ('DocEntry') ORDER BY ""POSITION"" "
@@ -253,14 +253,14 @@ Partial Public Class OBJSCORE_HANA
             For i = 0 To cods.Rows.Count - 4
                 If i = 0 Then
                     sSql = If(sSql Is Nothing, "", sSql)
-                    gbyh = " GROUP BY "
+                    groupby = " GROUP BY "
                 Else
                     campo = ", "
                     sSql &= ","
                 End If
                 If i < 6 Then
                     sSql &= """" & cods.Rows(i).Item(0).ToString & """"
-                    gbyh &= campo & """" & cods.Rows(i).Item(0).ToString & """"
+                    groupby &= campo & """" & cods.Rows(i).Item(0).ToString & """"
                 Else
                     If Not (cods.Rows(i).Item(0).ToString = "TOTAL" Or cods.Rows(i).Item(0).ToString = "BRUTO") Then
                         sSql &= "SUM(""" & cods.Rows(i).Item(0).ToString & """) As """ _
@@ -274,7 +274,7 @@ Partial Public Class OBJSCORE_HANA
             sSql &= " from """ & Libro & """ " & _
                     "where  (""CLASIF"" <> '" & strIndicador & "' or ""CLASIF"" IS NULL) "
 
-            sSql &= gbyh
+            sSql &= groupby
 
             If criterio = "C" Then
                 sSql = Replace(sSql, "FECHA", "FECHACON")
