@@ -15,14 +15,14 @@ Partial Public Class OBJSCORE_HANA
         Dim dtTemp As New System.Data.DataTable
         Dim i As Integer
 
-        Dim total As String = ""
+        Dim cadena As String = ""
         Dim Query As String
 
         Dim dtPV As New System.Data.DataTable
         Dim IVA_Existe As Boolean = False
         Dim ValorNulo As String
         ValorNulo = GetINdicadorNulo()
-        Dim SIN_DATO As String = " "
+        Dim groupby As String = " "
 
         Query = "SELECT ""COLUMN_NAME"" FROM ""SYS"".""VIEW_COLUMNS"" WHERE ""SCHEMA_NAME"" = '" & BaseHANA & "' AND " &
                """VIEW_NAME"" = '" & libro & "' AND ""COLUMN_NAME"" NOT IN ('DocEntry') " &
@@ -39,17 +39,17 @@ Partial Public Class OBJSCORE_HANA
             For i = 0 To dtTemp.Rows.Count - 4
                 If i = 0 Then
                     Query = Query & ""
-                    SIN_DATO = " GROUP BY "
+                    groupby = " GROUP BY "
 
                 Else
-                    total = ", "
+                    cadena = ", "
                     Query = Query & ","
 
                 End If
 
                 If i < 6 Then
                     Query = Query + """" & dtTemp.Rows(i)(0).ToString() & """ "
-                    SIN_DATO = SIN_DATO + total + """" & dtTemp.Rows(i)(0).ToString() & """ "
+                    groupby = groupby + cadena + """" & dtTemp.Rows(i)(0).ToString() & """ "
                 Else
                     If dtTemp.Rows(i)(0).ToString() = "TOTAL" Or dtTemp.Rows(i)(0).ToString() = "BRUTO" Then
                         Query = Query & "MAX(""" & dtTemp.Rows(i)(0).ToString() & """) AS """ & dtTemp.Rows(i)(0).ToString & """"
@@ -70,11 +70,11 @@ Partial Public Class OBJSCORE_HANA
             Select Case criterio
                 Case "D"
                     Query = Query & " FROM """ + BaseHANA + """.""" + libro + """ WHERE """ & "FECHA" & """ BETWEEN " & desde & " AND " & hasta & " AND (""CLASIF"" <> '" & ValorNulo & "' OR ""CLASIF"" IS NULL) "
-                    Query = Query + SIN_DATO
+                    Query = Query + groupby
 
                 Case "C"
                     Query = Query & " FROM """ + BaseHANA + """.""" + libro + """ WHERE """ & "FECHACON" & """ BETWEEN " & desde & " AND " & hasta & " AND (""CLASIF"" <> '" & ValorNulo & "' OR ""CLASIF"" IS NULL) "
-                    Query = Query + SIN_DATO
+                    Query = Query + groupby
 
 
             End Select
