@@ -141,11 +141,11 @@ Partial Public Class OBJSCORE_HANA
         ACTUALIZAR_TABLA_BRANCH()
         hasta1 = Replace(hasta1, "/", "-")
 
-        Dim Sucursales As String = "'01TR','02CM','03IF'"
-        Dim str As String = " CALL """ & Generales.BaseHANA & """.""SBO_SP_AROPNFIL_ANALITICO"" ('C'," & minicta & "," & maxicta & "," & hasta1 & "," & hasta & "," & mincta & "," & cedula & "," & MenorVend & "," & MenorVendSup & "," & Sucursales & ")"
+        Dim tipo_cuenta_Aplicar As String = "'01TR','02CM','03IF'"
+        Dim str As String = " CALL """ & Generales.BaseHANA & """.""SBO_SP_AROPNFIL_ANALITICO"" ('C'," & minicta & "," & maxicta & "," & hasta1 & "," & hasta & "," & mincta & "," & cedula & "," & MenorVend & "," & MenorVendSup & "," & tipo_cuenta_Aplicar & ")"
         If Eventos.flag_consol_rut = "Y" Then
             If Eventos.Tipo = "CXR" Or Eventos.Tipo = "PXR" Then
-                str = " CALL """ & Generales.BaseHANA & """.""SBO_SP_AROPNFIL_ANALITICO_RUT"" ('C'," & minicta & "," & maxicta & "," & hasta1 & "," & hasta & "," & mincta & "," & cedula & "," & MenorVend & "," & MenorVendSup & "," & Sucursales & ",'S')"
+                str = " CALL """ & Generales.BaseHANA & """.""SBO_SP_AROPNFIL_ANALITICO_RUT"" ('C'," & minicta & "," & maxicta & "," & hasta1 & "," & hasta & "," & mincta & "," & cedula & "," & MenorVend & "," & MenorVendSup & "," & tipo_cuenta_Aplicar & ",'S')"
 
             End If
         End If
