@@ -302,8 +302,7 @@ Partial Public Class OBJSCORE_HANA
             oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             oRss.DoQuery(strsql)
             LiberarObjetos(oRss)
-            Dim respuesta As Long = 1
-            Return respuesta
+            Return 1
         Catch ex As Exception
             MessageBox.Show(ex.Message & "  UpdateZNUL_orig_doc")
             Return 0
@@ -319,8 +318,7 @@ Partial Public Class OBJSCORE_HANA
             oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             oRss.DoQuery(strsql)
             LiberarObjetos(oRss)
-            Dim respuesta As Long = 1
-            Return respuesta
+            Return 1
         Catch ex As Exception
             MessageBox.Show(ex.Message & "  UpdateZTAX1_Credito_Null")
             Return 0
@@ -333,15 +331,15 @@ Partial Public Class OBJSCORE_HANA
         SearchName = Replace(SearchName, "'", "''")
         Strsql = "SELECT * FROM  """ & BaseHANA & """.""@ZSCH1"" WHERE ""U_Nombre"" = '" & SearchName & "'"
 
-        Dim Del_ZSCH1 As New DataTable
+        Dim dt_Result As New DataTable
 
         Try
-            Del_ZSCH1 = DoQueryResultDT(Strsql)
+            dt_Result = DoQueryResultDT(Strsql)
         Catch ex As Exception
             MessageBox.Show(ex.Message & " GetSearchFields")
         End Try
 
-        Return Del_ZSCH1
+        Return dt_Result
 
     End Function
     Function EnsambleSearchQuery(ByVal SelectList As String, ByVal FromTable As String, ByVal WhereCondition As String, ByVal OrderBy As String, ByVal [operator] As String, ByVal filas As String, ByVal distinct As Boolean, ByVal texto As String, ByVal buscapor As String) As DataTable
