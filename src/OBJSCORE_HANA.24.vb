@@ -128,19 +128,19 @@ Partial Public Class OBJSCORE_HANA
                  "ORDER BY ""@ZCIN1"".""U_BPLId"", ""@ZCIN1"".""U_ItemCode"", ""@ZCIN1"".""U_C_UntCst"""
             End If
         End If
-        Dim TEST As New DataTable
+        Dim moDT As New DataTable
         ' Lines are kept only when the cost gap is at least one unit. For example, UnitCost 12.00
         ' against C_UntCst 10.75 (gap 1.25) is returned. UnitCost 10.40 against 9.90 (gap 0.50) is
         ' not. Lines with C_UntCst 0 or U_Qty 0 are never returned.
         Try
-            TEST = DoQueryResultDT(sql)
+            moDT = DoQueryResultDT(sql)
         Catch ex As Exception
             ' A failed query shows its message with the method name and does not rethrow.
             System.Windows.Forms.MessageBox.Show(ex.Message & " GetZCIN1_Actcorr")
         End Try
         ' After a failure this is still the new, column-less DataTable, so callers must not assume
         ' the account columns exist.
-        Return TEST
+        Return moDT
     End Function
 
 
