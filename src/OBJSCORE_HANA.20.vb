@@ -55,8 +55,7 @@ Partial Public Class OBJSCORE_HANA
         Catch ex As Exception
             MessageBox.Show(ex.Message & " getprovOcrd")
         End Try
-        Dim dtlista1 As DataTable = New DataTable
-        Return dtlista1
+        Return New DataTable
     End Function
     Public Function Getfactores(COndicion As String) As DataTable
         Dim strsQLOCRD As String = "SELECT * FROM """ & BaseHANA & """.""@ZFAC1"" WHERE " & COndicion
@@ -67,8 +66,7 @@ Partial Public Class OBJSCORE_HANA
         Catch ex As Exception
             MessageBox.Show(ex.Message & " Getfactores")
         End Try
-        Dim dtlista1 As DataTable = New DataTable
-        Return dtlista1
+        Return New DataTable
     End Function
 
     Public Function GetSdoInvCM_Bloqueado_por_fecha(costoporbodega As Boolean, fecha_hasta As String) As DataTable
@@ -93,8 +91,7 @@ Partial Public Class OBJSCORE_HANA
         Catch ex As Exception
             MessageBox.Show(ex.Message & " GetSdoInvCM_Bloqueado_por_fecha")
         End Try
-        Dim dtdata1 As DataTable = New DataTable
-        Return dtdata1
+        Return New DataTable
     End Function
     Public Function GetSdoInvCM_Bloqueado(costoporbodega As Boolean) As DataTable
         Dim sql As String
@@ -116,8 +113,7 @@ Partial Public Class OBJSCORE_HANA
         Catch ex As Exception
             MessageBox.Show(ex.Message & " GetSdoInvCM_Bloqueado")
         End Try
-        Dim dtdata1 As DataTable = New DataTable
-        Return dtdata1
+        Return New DataTable
     End Function
     ' Funcion para traer factor **
     Public Function Getfactores(ano As Integer, moneda As String, situac As Integer, sep As String) As DataTable
@@ -131,8 +127,7 @@ Partial Public Class OBJSCORE_HANA
         Catch ex As Exception
             MessageBox.Show(ex.Message & " Getfactores")
         End Try
-        Dim dtlista1 As DataTable = New DataTable
-        Return dtlista1
+        Return New DataTable
     End Function
     Public Function GetdetProd(docum As Integer, ano As Integer) As DataTable
         Dim sql As String
@@ -221,8 +216,7 @@ Partial Public Class OBJSCORE_HANA
         Catch ex As Exception
             MessageBox.Show(ex.Message & " GetdetProd")
         End Try
-        Dim DTDETODR1 As DataTable = New DataTable
-        Return DTDETODR1
+        Return New DataTable
 
     End Function
     Public Function getordwor1(docentry As Integer)
@@ -239,8 +233,7 @@ Partial Public Class OBJSCORE_HANA
         Catch ex As Exception
             MessageBox.Show(ex.Message & " getordwor1")
         End Try
-        Dim dtdata1 As DataTable = New DataTable
-        Return dtdata1
+        Return New DataTable
     End Function
     Public Function GetOrdProd(ano As Integer, def_select As Integer, item_p As String) As DataTable
         item_p = Replace(item_p, "'", "''")
@@ -283,8 +276,7 @@ Partial Public Class OBJSCORE_HANA
         Catch ex As Exception
             MessageBox.Show(ex.Message & " GetOrdProd")
         End Try
-        Dim DTORD1 As DataTable = New DataTable
-        Return DTORD1
+        Return New DataTable
     End Function
     Public Function GetListOrd(Code_item As String, Ord_Prod As Int64) As DataTable
         Dim strsQLOCRD As String = "SELECT ""WOR1"".* FROM """ & BaseHANA & """.""WOR1"" WHERE (""DocEntry"" = " & Ord_Prod & ")"
@@ -295,8 +287,7 @@ Partial Public Class OBJSCORE_HANA
         Catch ex As Exception
             MessageBox.Show(ex.Message & " GetListOrd")
         End Try
-        Dim dtlista1 As DataTable = New DataTable
-        Return dtlista1
+        Return New DataTable
     End Function
     Public Function Getfactor_ext(ano As Integer) As DataTable
         Dim sql = "SELECT a.""U_Year"", a.""U_F_Currcy"", a.""U_F_Situac"" FROM """ & BaseHANA & """.""@ZCIN1"" a LEFT JOIN " & _
@@ -310,8 +301,7 @@ Partial Public Class OBJSCORE_HANA
         Catch ex As Exception
             MessageBox.Show(ex.Message & " Getfactor_ext")
         End Try
-        Dim dtlista1 As DataTable = New DataTable
-        Return dtlista1
+        Return New DataTable
     End Function
     Public Function GetGrupoBodega(grupo As String) As DataTable
         Dim sql = "SELECT ""U_GrpCorr"" AS Grupo, MIN(DISTINCT ""Name"") AS ""Name"", ""U_KardexFg"" AS ""U_KardexFg"" FROM """ & BaseHANA & """.""@ZWHS1"" " & _
@@ -323,8 +313,7 @@ Partial Public Class OBJSCORE_HANA
         Catch ex As Exception
             MessageBox.Show(ex.Message & " GetGrupoBodega")
         End Try
-        Dim dtlista1 As DataTable = New DataTable
-        Return dtlista1
+        Return New DataTable
     End Function
     Public Function InsertZFAC1(ano As Integer, moneda As String, situac As Integer, factor As String) As Integer
         moneda = Replace(moneda, "'", "''")
