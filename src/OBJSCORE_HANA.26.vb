@@ -91,7 +91,7 @@ Partial Public Class OBJSCORE_HANA
 
 
         Dim Qfechacomparar As String
-        Qfechacomparar = "{d'" + CStr(Mid(Replace(fecha_contabilizacion, "-", ""), 1, 4)) + "-" + CStr(Mid(Replace(fecha_contabilizacion, "-", ""), 5, 2)) + "-" + CStr(Mid(Replace(fecha_contabilizacion, "-", ""), 7, 2)) + "'}"
+        Qfechacomparar = "{d'" + Mid(Replace(fecha_contabilizacion, "-", ""), 1, 4) + "-" + Mid(Replace(fecha_contabilizacion, "-", ""), 5, 2) + "-" + Mid(Replace(fecha_contabilizacion, "-", ""), 7, 2) + "'}"
 
         Dim Qupdate As String
         Qupdate = "call """ & Generales.BaseHANA & """.SBO_ActualizaCostos_CM_IFRS(" & año_proceso.ToString & ", '" & IIf(CostoPorBodega, "Y", "N") & "'," & Qfechacomparar & " )"
