@@ -14,7 +14,7 @@ Partial Public Class OBJSCORE_HANA
         Dim str_tax_c1_ret, str_tax_c2_ret, str_tax_c3_ret, str_tax_c4_ret, str_tax_c5_ret, str_tax_c6_ret As String
         Dim rs As New DataTable 'Recordset que almacenará los diferentes recordset que irán llegando
         Dim str_tax_vacio As String 'variable que busca si todos los tax vienen vacios
-        Dim cus As New OdbcCommand 'Conector con ODBC
+        Dim cmd As New OdbcCommand 'Conector con ODBC
         Dim indicador_bool As Boolean = Imprime_Indicador()
         Dim decimales_bool As Boolean = Imprime_decimales()
         Dim strIndicadorNulo = GetINdicadorNulo()
@@ -517,7 +517,7 @@ Partial Public Class OBJSCORE_HANA
 
         s_resumen = s_resumen & " GROUP BY ""RUT"" HAVING SUM(IVA_Ventas) <> 0 OR SUM(IVA_Compras) <> 0 OR SUM(CreditoVentas) <> 0 OR SUM(CreditoCompras) <> 0"
         s_resumen = s_resumen & " ORDER BY ""RUT"""
-        Dim e As String = " DROP TABLE #T1 "
+        Dim str_drop As String = " DROP TABLE #T1 "
         Try
 
             oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
@@ -540,8 +540,8 @@ Partial Public Class OBJSCORE_HANA
             Dim ds As DataTable = New DataTable
             ds = DoQueryResultDT(s_resumen)
             oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-            e = "CALL SP_PROCEDIMIENTO_HANA ('" & e & "')"
-            oRss.DoQuery(e)
+            str_drop = "CALL SP_PROCEDIMIENTO_HANA ('" & str_drop & "')"
+            oRss.DoQuery(str_drop)
             LiberarObjetos(oRss)
             Return ds
 
@@ -628,9 +628,7 @@ Partial Public Class OBJSCORE_HANA
     End Function
 
     Function Carga_ZLIB1() As String
-        Dim s As String
-        s = "select CASE (select count(*) AS ""Numero"" FROM """ & BaseHANA & """.""@ZLIB1"") WHEN 0 then 0 else max(TO_INTEGER(ifnull(""Code"",'0'))) END as ""numero"" from """ & BaseHANA & """.""@ZLIB1"""
-        Return s
+        Return "select CASE (select count(*) AS ""Numero"" FROM """ & BaseHANA & """.""@ZLIB1"") WHEN 0 then 0 else max(TO_INTEGER(ifnull(""Code"",'0'))) END as ""numero"" from """ & BaseHANA & """.""@ZLIB1"""
     End Function
 
     Public Function GetFactorCompra(ByVal Itemcode As String) As Double
