@@ -518,9 +518,9 @@ Partial Public Class OBJSCORE_HANA
         sqlstr = "SELECT COUNT(*) as ""T"" FROM """ + BaseHANA + """.""UKD1"" WHERE ""TableName"" = '" + Replace(tabla, "'", "''") + "'"
         oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
         oRss.DoQuery(sqlstr)
-        Dim ses As Integer = oRss.Fields.Item("T").Value
+        Dim Cantidad As Integer = oRss.Fields.Item("T").Value
         LiberarObjetos(oRss)
-        Return ses
+        Return Cantidad
 
     End Function
 
@@ -530,9 +530,9 @@ Partial Public Class OBJSCORE_HANA
         strsql = "SELECT IFNULL(MAX(""FieldID""), 0) AS ""SEQ"" FROM """ + BaseHANA + """.""CUFD"" WHERE ""TableID"" = '" + Replace(tabla, "'", "''") + "'"
         oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
         oRss.DoQuery(strsql)
-        Dim ses As Integer = oRss.Fields.Item("SEQ").Value
+        Dim SEQ As Integer = oRss.Fields.Item("SEQ").Value
         LiberarObjetos(oRss)
-        Return ses
+        Return SEQ
     End Function
 
 #End Region
