@@ -53,13 +53,13 @@ Partial Public Class OBJSCORE_HANA
         ' A Branch of "-1" means no branch filter. Any other value is appended unquoted, so it has
         ' to be numeric text.
         If Eventos.Branch <> "-1" Then consulta = consulta & " AND """ & "U_BPLId" & Chr(34) & " = " & Eventos.Branch
-        Dim oRss As New DataTable
+        Dim oRs As New DataTable
         Try
-            oRss = DoQueryResultDT(consulta)
+            oRs = DoQueryResultDT(consulta)
         Catch ex As Exception
             MessageBox.Show(ex.Message & " Getzcin1_MP")
         End Try
-        Return oRss
+        Return oRs
     End Function
 
     Function Getzcin1_MP_costo_menor_a_1(ByVal ItemCode As String, ByVal ano As Integer) As DataTable
@@ -74,13 +74,13 @@ Partial Public Class OBJSCORE_HANA
                                  " (a." & Chr(34) & "U_Origin" & Chr(34) & " <> 'L')) AND " & _
                                  """U_Year"" = " & ano & " " & _
                                  " AND ((a.""U_UnitCost"" - a.""U_C_UntCst"") > -1 AND (a.""U_UnitCost"" - a.""U_C_UntCst"") < 1 AND (a.""U_UnitCost"" - a.""U_C_UntCst"") <> 0)"
-        Dim oRss As New DataTable
+        Dim oRs As New DataTable
         Try
-            oRss = DoQueryResultDT(consulta)
+            oRs = DoQueryResultDT(consulta)
         Catch ex As Exception
             MessageBox.Show(ex.Message & " Getzcin1_MP_costo_menor_a_1")
         End Try
-        Return oRss
+        Return oRs
     End Function
 
     Function Getzcin1_record(ByVal ItemCode As String, ByVal bodega As String, ByVal ano As Integer) As DataTable
@@ -98,13 +98,13 @@ Partial Public Class OBJSCORE_HANA
                        "WHERE ""U_ItemCode"" = '" & Replace(ItemCode, "'", "''") & "' AND ""U_Wh"" = '" & Replace(bodega, "'", "''") & "' AND ""U_Year"" = " & ano & ""
         End If
         If Eventos.Branch <> "-1" Then consulta = consulta & " AND """ & "U_BPLId" & Chr(34) & " = " & Eventos.Branch
-        Dim oRss As New DataTable
+        Dim oRs As New DataTable
         Try
-            oRss = DoQueryResultDT(consulta)
+            oRs = DoQueryResultDT(consulta)
         Catch ex As Exception
             MessageBox.Show(ex.Message & " Getzcin1_record")
         End Try
-        Return oRss
+        Return oRs
     End Function
 
     Function GetOITW_valida_Bloqueo() As DataTable
@@ -116,13 +116,13 @@ Partial Public Class OBJSCORE_HANA
                                   "WHERE (""OITW"".""U_Lock_fg"" = 1)AND (""OITM"".""InvntItem"" = 'Y') "
         ' The branch is matched on the warehouse's BPLid here, not on a U_BPLId column.
         If Eventos.Branch <> "-1" Then consulta = consulta & " AND  ""OWHS"".""BPLid"" = " & Eventos.Branch
-        Dim oRss As New DataTable
+        Dim oRs As New DataTable
         Try
-            oRss = DoQueryResultDT(consulta)
+            oRs = DoQueryResultDT(consulta)
         Catch ex As Exception
             MessageBox.Show(ex.Message & " GetOITW_valida_Bloqueo")
         End Try
-        Return oRss
+        Return oRs
 
     End Function
 
@@ -133,13 +133,13 @@ Partial Public Class OBJSCORE_HANA
                                  "WHERE """ & "@ZCIN1" & Chr(34) & "." & Chr(34) & "U_Status" & Chr(34) & " = 'P' AND " & _
                                  """U_Year"" = " & ano & " "
         If Eventos.Branch <> "-1" Then consulta = consulta & " AND """ & "U_BPLId" & Chr(34) & " = " & Eventos.Branch
-        Dim oRss As New DataTable
+        Dim oRs As New DataTable
         Try
-            oRss = DoQueryResultDT(consulta)
+            oRs = DoQueryResultDT(consulta)
         Catch ex As Exception
             MessageBox.Show(ex.Message & " GetZCIN1_valida_cierre")
         End Try
-        Return oRss
+        Return oRs
     End Function
 
     Function GetCuenta_ACCTCODE(ByVal AcctCode As String) As String
@@ -172,14 +172,14 @@ Partial Public Class OBJSCORE_HANA
                                  "ON ""OITW"".""WhsCode"" = ""OWHS"".""WhsCode"" " & _
                                  " WHERE ""OITM"".""InvntItem"" = 'Y' AND ""OWHS"".""U_InRev_fg"" = 'Y' "
 
-        Dim oRss As New DataTable
+        Dim oRs As New DataTable
         Try
-            oRss = DoQueryResultDT(consulta)
-            Return oRss
+            oRs = DoQueryResultDT(consulta)
+            Return oRs
         Catch ex As Exception
             MessageBox.Show(ex.Message & " GetOitw")
         End Try
-        Return oRss
+        Return oRs
 
     End Function
 
@@ -188,14 +188,14 @@ Partial Public Class OBJSCORE_HANA
         Dim consulta As String = " SELECT ""OITM"".* FROM """ & Generales.BaseHANA & """.""OITM"" " & _
                                  "WHERE ""OITM"".""InvntItem"" = 'Y' "
 
-        Dim oRss As New DataTable
+        Dim oRs As New DataTable
         Try
-            oRss = DoQueryResultDT(consulta)
-            Return oRss
+            oRs = DoQueryResultDT(consulta)
+            Return oRs
         Catch ex As Exception
             MessageBox.Show(ex.Message & " GetOitm")
         End Try
-        Return oRss
+        Return oRs
 
     End Function
 
@@ -209,14 +209,14 @@ Partial Public Class OBJSCORE_HANA
         ' ORDER BY must be appended after the optional branch condition, or the condition would
         ' land after ORDER BY and the statement would fail.
         consulta = consulta & " ORDER BY ""U_ItemCode"" "
-        Dim oRss As New DataTable
+        Dim oRs As New DataTable
         Try
-            oRss = DoQueryResultDT(consulta)
-            Return oRss
+            oRs = DoQueryResultDT(consulta)
+            Return oRs
         Catch ex As Exception
             MessageBox.Show(ex.Message & " Getcompras")
         End Try
-        Return oRss
+        Return oRs
 
     End Function
 
@@ -304,13 +304,13 @@ Partial Public Class OBJSCORE_HANA
                       "N.""TransSeq"" DESC "
         End If
 
-        Dim oRss As New DataTable
+        Dim oRs As New DataTable
         Try
-            oRss = DoQueryResultDT(consulta)
+            oRs = DoQueryResultDT(consulta)
         Catch ex As Exception
             MessageBox.Show(ex.Message & " Getoinm")
         End Try
-        Return oRss
+        Return oRs
 
     End Function
 
@@ -342,13 +342,13 @@ Partial Public Class OBJSCORE_HANA
                                  "(N.""TransType"" = 69 AND N.""ItemCode"" = '" & Replace(Item_Code, "'", "''") & "' ) " & _
                                  "ORDER BY N.""TransType"" DESC, " & Chr(34) & "TransSeq" & Chr(34) & " DESC, N.""DocDate"" DESC "
 
-        Dim oRss As New DataTable
+        Dim oRs As New DataTable
         Try
-            oRss = DoQueryResultDT(consulta)
+            oRs = DoQueryResultDT(consulta)
         Catch ex As Exception
             MessageBox.Show(ex.Message & " Getoinm_69")
         End Try
-        Return oRss
+        Return oRs
 
     End Function
 
@@ -380,13 +380,13 @@ Partial Public Class OBJSCORE_HANA
                                  "(N.""TransType"" = 18 OR N.""TransType"" = 20 OR N.""TransType"" = 69 ) AND N.""ItemCode"" = '" & Replace(Item_Code, "'", "''") & "'  " & _
                                  "ORDER BY MAX(N.""DocDate"") DESC "
 
-        Dim oRss As New DataTable
+        Dim oRs As New DataTable
         Try
-            oRss = DoQueryResultDT(consulta)
+            oRs = DoQueryResultDT(consulta)
         Catch ex As Exception
             MessageBox.Show(ex.Message & " Getoinm_Fecha_max_nac")
         End Try
-        Return oRss
+        Return oRs
 
     End Function
 
