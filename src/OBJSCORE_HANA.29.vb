@@ -2,11 +2,11 @@ Partial Public Class OBJSCORE_HANA
 
     Public Function GetAnosZCIN1() As DataTable
         ' A null year is listed as 0. Years come newest first, one row per year.
-        Dim choStrQuery As String = " SELECT IFNULL(""U_Year"",0) ""U_Year"" FROM """ & BaseHANA & """.""@ZCIN1"" GROUP BY ""U_Year"" ORDER BY ""U_Year"" DESC "
+        Dim sSql As String = " SELECT IFNULL(""U_Year"",0) ""U_Year"" FROM """ & BaseHANA & """.""@ZCIN1"" GROUP BY ""U_Year"" ORDER BY ""U_Year"" DESC "
         Dim oDt As New DataTable
 
         Try
-            oDt = DoQueryResultDT(choStrQuery)
+            oDt = DoQueryResultDT(sSql)
             GetAnosZCIN1 = oDt
             Exit Function
         Catch ex As Exception
@@ -19,11 +19,11 @@ Partial Public Class OBJSCORE_HANA
     Public Function GetPriceSys() As DataTable
         ' A null PriceSys is read as 'N'. On error the table has no rows, so callers should check
         ' Rows.Count before reading row 0.
-        Dim choStrQuery As String = " SELECT TOP 1 IFNULL(""PriceSys"", 'N') ""PriceSys"" FROM """ & BaseHANA & """.""OADM"" "
+        Dim sSql As String = " SELECT TOP 1 IFNULL(""PriceSys"", 'N') ""PriceSys"" FROM """ & BaseHANA & """.""OADM"" "
         Dim oDt As New DataTable
 
         Try
-            oDt = DoQueryResultDT(choStrQuery)
+            oDt = DoQueryResultDT(sSql)
         Catch ex As Exception
             MessageBox.Show(ex.Message & " GetPriceSys")
         End Try
@@ -32,20 +32,20 @@ Partial Public Class OBJSCORE_HANA
     End Function
 
     Public Function GetItemSinBodg(ano As Integer, pricesys As String) As DataTable
-        Dim choStrQuery As String
+        Dim sSql As String
 
         ' With PriceSys 'Y', an item is reported when its default warehouse does not match any
         ' OWHS code. Otherwise, only items valued per warehouse (GLMethod 'W') with a null or
         ' blank default warehouse are reported.
         If pricesys = "Y" Then
-            choStrQuery = " SELECT a.""ItemCode"" , a.""ItemName"" " _
+            sSql = " SELECT a.""ItemCode"" , a.""ItemName"" " _
                          & "FROM """ & BaseHANA & """.""@ZCIN1"" c , """ & BaseHANA & """.""OITM"" a  " _
                          & "WHERE c.""U_Qty"" > 0 AND c.""U_Year"" = " & ano _
                          & " AND c.""U_ItemCode"" = a.""ItemCode"" AND a.""InvntItem"" = 'Y' " _
                          & " AND NOT EXISTS( SELECT b.""WhsCode"" FROM """ & BaseHANA & """.""OWHS"" b WHERE b.""WhsCode"" = IFNULL(a.""DfltWH"",'')) " _
                          & " GROUP BY a.""ItemCode"" , a.""ItemName"" "
         Else
-            choStrQuery = " SELECT a.""ItemCode"" , a.""ItemName"" " _
+            sSql = " SELECT a.""ItemCode"" , a.""ItemName"" " _
                     & "FROM """ & BaseHANA & """.""@ZCIN1"" c , """ & BaseHANA & """.""OITM"" a  " _
                     & "WHERE c.""U_Qty"" > 0 AND c.""U_Year"" = " & ano _
                     & " AND c.""U_ItemCode"" = a.""ItemCode"" AND a.""InvntItem"" = 'Y' " _
@@ -56,7 +56,7 @@ Partial Public Class OBJSCORE_HANA
         Dim oDt As New DataTable
 
         Try
-            oDt = DoQueryResultDT(choStrQuery)
+            oDt = DoQueryResultDT(sSql)
         Catch ex As Exception
             MessageBox.Show(ex.Message & " GetItemSinBodg")
             ' On a failed query this returns Nothing rather than an empty table, so callers must
@@ -68,7 +68,7 @@ Partial Public Class OBJSCORE_HANA
     End Function
 
     Public Function GetItemSinOrigen(ano As Integer) As DataTable
-        Dim choStrQuery As String = " SELECT b.""ItemCode"" , b.""ItemName"" " _
+        Dim sSql As String = " SELECT b.""ItemCode"" , b.""ItemName"" " _
                                     & "FROM """ & BaseHANA & """.""@ZCIN1"" a, """ & BaseHANA & """.""OITM"" b  " _
                                     & "WHERE a.""U_Qty"" > 0 AND a.""U_Year"" = " & ano _
                                     & " AND a.""U_ItemCode"" = b.""ItemCode"" " _
@@ -79,7 +79,7 @@ Partial Public Class OBJSCORE_HANA
         Dim oDt As New DataTable
 
         Try
-            oDt = DoQueryResultDT(choStrQuery)
+            oDt = DoQueryResultDT(sSql)
         Catch ex As Exception
             MessageBox.Show(ex.Message & "  GetItemSinOrigen")
         End Try
@@ -92,7 +92,7 @@ Partial Public Class OBJSCORE_HANA
     ''' Lists stocked items whose U_Currency has no matching OCRN code.
     ''' </summary>
     Public Function GetItemSinMoneda(ano As Integer) As DataTable
-        Dim choStrQuery As String = " SELECT a.""ItemCode"" , a.""ItemName"" " _
+        Dim sSql As String = " SELECT a.""ItemCode"" , a.""ItemName"" " _
                                     & "FROM """ & BaseHANA & """.""@ZCIN1"" c , """ & BaseHANA & """.""OITM"" a  " _
                                     & "WHERE c.""U_Qty"" > 0 AND c.""U_Year"" = " & ano _
                                     & " AND c.""U_ItemCode"" = a.""ItemCode"" " _
@@ -104,7 +104,7 @@ Partial Public Class OBJSCORE_HANA
         Dim oDt As New DataTable
 
         Try
-            oDt = DoQueryResultDT(choStrQuery)
+            oDt = DoQueryResultDT(sSql)
         Catch ex As Exception
             MessageBox.Show(ex.Message & " GetItemSinMoneda")
         End Try
@@ -116,11 +116,11 @@ Partial Public Class OBJSCORE_HANA
     ''' Lists stocked items that are frozen but still have quantity on hand.
     ''' </summary>
     Public Function GetItemBloqueados() As DataTable
-        Dim choStrQuery As String = " SELECT ""ItemCode"", ""ItemName"" FROM """ & BaseHANA & """.""OITM"" WHERE ""InvntItem"" = 'Y' AND ""frozenFor"" = 'Y' AND ""OnHand"" > 0 "
+        Dim sSql As String = " SELECT ""ItemCode"", ""ItemName"" FROM """ & BaseHANA & """.""OITM"" WHERE ""InvntItem"" = 'Y' AND ""frozenFor"" = 'Y' AND ""OnHand"" > 0 "
         Dim oDt As New DataTable
 
         Try
-            oDt = DoQueryResultDT(choStrQuery)
+            oDt = DoQueryResultDT(sSql)
         Catch ex As Exception
             MessageBox.Show(ex.Message & "  GetItemBloqueados")
         End Try
@@ -130,11 +130,11 @@ Partial Public Class OBJSCORE_HANA
 
     Public Function GetBodegasSinFlag() As DataTable
         ' Only 'N' or 'Y' count as set. A null flag is reported.
-        Dim choStrQuery As String = " SELECT ""WhsCode"", ""WhsName"" FROM """ & BaseHANA & """.""OWHS"" WHERE IFNULL(""U_InRev_fg"", '') not in('N', 'Y') "
+        Dim sSql As String = " SELECT ""WhsCode"", ""WhsName"" FROM """ & BaseHANA & """.""OWHS"" WHERE IFNULL(""U_InRev_fg"", '') not in('N', 'Y') "
         Dim oDt As New DataTable
 
         Try
-            oDt = DoQueryResultDT(choStrQuery)
+            oDt = DoQueryResultDT(sSql)
             GetBodegasSinFlag = oDt
             Exit Function
         Catch ex As Exception
@@ -149,7 +149,7 @@ Partial Public Class OBJSCORE_HANA
     ''' the given calendar year.
     ''' </summary>
     Public Function GetBodegasFlagNconMov(ano As Integer) As DataTable
-        Dim choStrQuery As String = " SELECT a.""WhsCode"", a.""WhsName""" _
+        Dim sSql As String = " SELECT a.""WhsCode"", a.""WhsName""" _
                     & " FROM """ & BaseHANA & """.""OWHS"" a" _
                     & " WHERE a.""U_InRev_fg"" = 'N' AND  EXISTS (" _
                     & " SELECT b.""Warehouse""" _
@@ -160,7 +160,7 @@ Partial Public Class OBJSCORE_HANA
         Dim oDt As New DataTable
 
         Try
-            oDt = DoQueryResultDT(choStrQuery)
+            oDt = DoQueryResultDT(sSql)
         Catch ex As Exception
             MessageBox.Show(ex.Message & " GetBodegasFlagNconMov")
         End Try
@@ -170,12 +170,12 @@ Partial Public Class OBJSCORE_HANA
 
     Public Function GetProveedoresSinTipo() As DataTable
         ' Only supplier cards (CardType 'S') are checked, and U_Tipo must be 'N' or 'E'.
-        Dim choStrQuery As String = " SELECT ""CardCode"" , ""CardName""" _
+        Dim sSql As String = " SELECT ""CardCode"" , ""CardName""" _
                                     & " FROM """ & BaseHANA & """.""OCRD"" WHERE ""CardType"" = 'S' AND IFNULL(""U_Tipo"", '') NOT IN ('N', 'E') "
         Dim oDt As New DataTable
 
         Try
-            oDt = DoQueryResultDT(choStrQuery)
+            oDt = DoQueryResultDT(sSql)
         Catch ex As Exception
             MessageBox.Show(ex.Message & " GetProveedoresSinTipo")
         End Try
@@ -238,7 +238,7 @@ Partial Public Class OBJSCORE_HANA
                                 & " SELECT a.""ItemCode"" FROM """ & BaseHANA & """.""#T1"" a, """ & BaseHANA & """.""#T2"" b" _
                                 & " WHERE a.""ItemCode"" = b.""ItemCode"" " _
                                 & " AND a.""OnHand"" <> b.""sumonhand"" ) "
-        Dim choStrQuery As String = " SELECT a.""ItemCode"", b.""ItemName"" FROM """ & BaseHANA & """.""#T3"" a, """ & BaseHANA & """.""OITM"" b" _
+        Dim sSql As String = " SELECT a.""ItemCode"", b.""ItemName"" FROM """ & BaseHANA & """.""#T3"" a, """ & BaseHANA & """.""OITM"" b" _
                                     & " WHERE a.""ItemCode"" = b.""ItemCode"" "
 
         Try
@@ -252,7 +252,7 @@ Partial Public Class OBJSCORE_HANA
             oRss.DoQuery(cstr3)
             LiberarObjetos(oRss)
             oRss = DirectCast(diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset), SAPbobsCOM.Recordset)
-            oDt = DoQueryResultDT(choStrQuery)
+            oDt = DoQueryResultDT(sSql)
             LiberarObjetos(oRss)
 
             ' The temporary tables are dropped again once the result is read, so a later call
@@ -301,11 +301,11 @@ Partial Public Class OBJSCORE_HANA
 
     Public Function GetItemCancelados() As DataTable
         ' Lists stocked items marked cancelled that still have quantity on hand.
-        Dim choStrQuery As String = " SELECT ""ItemCode"", ""ItemName"" FROM """ & BaseHANA & """.""OITM"" WHERE ""InvntItem"" = 'Y' AND ""OnHand"" > 0 AND ""Canceled"" = 'Y' "
+        Dim sSql As String = " SELECT ""ItemCode"", ""ItemName"" FROM """ & BaseHANA & """.""OITM"" WHERE ""InvntItem"" = 'Y' AND ""OnHand"" > 0 AND ""Canceled"" = 'Y' "
         Dim oDt As New DataTable
 
         Try
-            oDt = DoQueryResultDT(choStrQuery)
+            oDt = DoQueryResultDT(sSql)
         Catch ex As Exception
             MessageBox.Show(ex.Message & " GetItemCancelados")
         End Try
@@ -315,12 +315,12 @@ Partial Public Class OBJSCORE_HANA
 
     Public Function Getoinm(ano As Integer) As DataTable
         ' Returns one row per distinct BaseCurr among the year's movements of types 18, 20 and 69.
-        Dim choStrQuery As String = " SELECT ""BaseCurr"" FROM """ & BaseHANA & """.""OINM_EXX"" WHERE YEAR(""DocDate"") = " & ano & " AND ""TransType"" in (18,20,69) " _
+        Dim sSql As String = " SELECT ""BaseCurr"" FROM """ & BaseHANA & """.""OINM_EXX"" WHERE YEAR(""DocDate"") = " & ano & " AND ""TransType"" in (18,20,69) " _
                                         & " GROUP BY ""BaseCurr"" "
         Dim oDt As New DataTable
 
         Try
-            oDt = DoQueryResultDT(choStrQuery)
+            oDt = DoQueryResultDT(sSql)
         Catch ex As Exception
             MessageBox.Show(ex.Message & " GetOINM")
         End Try
@@ -332,12 +332,12 @@ Partial Public Class OBJSCORE_HANA
         ' Single quotes in moneda are doubled so the code stays a literal. ano and tipo are
         ' Integers and cannot carry SQL text. A row comes back only when the entry exists, so
         ' callers test Rows.Count.
-        Dim choStrQuery As String = " SELECT ""U_moneda"" FROM """ & BaseHANA & """.""@ZFAC1""" _
+        Dim sSql As String = " SELECT ""U_moneda"" FROM """ & BaseHANA & """.""@ZFAC1""" _
                                         & " WHERE ""U_ano"" = " & ano & " AND ""U_moneda"" = '" & Replace(moneda, "'", "''") & "' AND ""U_situac"" = " & tipo
         Dim oDt As New DataTable
 
         Try
-            oDt = DoQueryResultDT(choStrQuery)
+            oDt = DoQueryResultDT(sSql)
         Catch ex As Exception
             MessageBox.Show(ex.Message & " GetZFAC1")
         End Try
@@ -349,7 +349,7 @@ Partial Public Class OBJSCORE_HANA
         ' Returns each currency used by items moved in the year that has no @ZFAC1 row for that
         ' year. A null U_Currency never equals U_moneda, so it always comes back as one null row
         ' when such items moved.
-        Dim choStrQuery As String = " SELECT B.""U_Currency"" FROM """ & BaseHANA & """.""OINM"" A, """ & BaseHANA & """.""OITM"" B " _
+        Dim sSql As String = " SELECT B.""U_Currency"" FROM """ & BaseHANA & """.""OINM"" A, """ & BaseHANA & """.""OITM"" B " _
                                         & " WHERE YEAR(A.""DocDate"") = " & ano & " AND A.""TransType"" IN (18,20,69) " _
                                         & " AND A.""ItemCode"" = B.""ItemCode"" AND NOT EXISTS ( SELECT C.""U_moneda"" " _
                                         & " FROM """ & BaseHANA & """.""@ZFAC1"" C WHERE ""U_ano"" = " & ano & " AND C.""U_moneda"" = B.""U_Currency"" " _
@@ -357,7 +357,7 @@ Partial Public Class OBJSCORE_HANA
         Dim oDt As New DataTable
 
         Try
-            oDt = DoQueryResultDT(choStrQuery)
+            oDt = DoQueryResultDT(sSql)
         Catch ex As Exception
             MessageBox.Show(ex.Message & " GetVALIDAZFAC1")
         End Try
@@ -368,7 +368,7 @@ Partial Public Class OBJSCORE_HANA
     Public Function GetNivelGrupos(ano As Integer) As DataTable
         ' Only items valued with GLMethod 'C' are checked. A group is listed once if any of
         ' StockAct, StockRvAct or StkRvOfAc is null or blank.
-        Dim choStrQuery = "SELECT c.""ItmsGrpCod"" FROM """ & BaseHANA & """.""@ZCIN1"" A, """ & BaseHANA & """.""OITM"" B, """ & BaseHANA & """.""OITB"" c " _
+        Dim sSql = "SELECT c.""ItmsGrpCod"" FROM """ & BaseHANA & """.""@ZCIN1"" A, """ & BaseHANA & """.""OITM"" B, """ & BaseHANA & """.""OITB"" c " _
             & " WHERE ( A.""U_Year"" = " & ano & " AND a.""U_Qty"" > 0  AND A.""U_ItemCode"" = B.""ItemCode"" AND b.""InvntItem"" = 'Y'  " _
             & " And A.""U_ItemCode"" = B.""ItemCode""   " _
             & " And b.""InvntItem"" = 'Y'   " _
@@ -378,7 +378,7 @@ Partial Public Class OBJSCORE_HANA
         Dim oDt As New DataTable
 
         Try
-            oDt = DoQueryResultDT(choStrQuery)
+            oDt = DoQueryResultDT(sSql)
         Catch ex As Exception
             MessageBox.Show(ex.Message & " GetNivelGrupos")
         End Try
