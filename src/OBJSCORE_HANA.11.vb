@@ -12,8 +12,8 @@ Partial Public Class OBJSCORE_HANA
     Public Function GetComprobantes_DIARIO_TIPO(ByVal TipoLibro As String, ByVal desde As String, ByVal hasta As String, ByVal hasta_1 As String, ByVal Moneda_Diario_local As Boolean, ByVal nro_dec As Integer) As DataTable
         Dim sq As String
         Dim sqlString As String
-        Dim Compro as String =""
-        Dim ico As String = ""
+        Dim loScript as String =""
+        Dim loScript2 As String = ""
         Dim tabl1 As New DataTable
         Dim where_periodo As String
         Dim acct1 As String = ""
@@ -23,8 +23,8 @@ Partial Public Class OBJSCORE_HANA
         Select Case TipoLibro
             ' Any other TipoLibro leaves both codes empty, and they are passed to the procedure
             ' that way.
-            Case "IF" : Compro = "02CM" : ico = "03IF"
-            Case "TR" : Compro = "01TR" : ico = "02CM"
+            Case "IF" : loScript = "02CM" : loScript2 = "03IF"
+            Case "TR" : loScript = "01TR" : loScript2 = "02CM"
         End Select
         ' Single quotes are doubled so the account codes stay valid inside the SQL string
         ' literals. The procedure receives the ctamenor account first, then ctamayor.
@@ -32,9 +32,9 @@ Partial Public Class OBJSCORE_HANA
         acct2 = "'" & Replace(GetCuenta_libromayor("ctamenor"), "'", "''") & "'"
 
         If Moneda_Diario_local = True Then
-            sqlString = " CALL """ & Generales.BaseHANA & """.""SBO_SP_LIBRO_DIARIO"" (" & acct2 & "," & acct1 & "," & desde & "," & hasta & "," & nro_dec & ",'" & Compro & "','" & ico & "')"
+            sqlString = " CALL """ & Generales.BaseHANA & """.""SBO_SP_LIBRO_DIARIO"" (" & acct2 & "," & acct1 & "," & desde & "," & hasta & "," & nro_dec & ",'" & loScript & "','" & loScript2 & "')"
         Else
-            sqlString = " CALL """ & Generales.BaseHANA & """.""SBO_SP_LIBRO_DIARIO"" (" & acct2 & "," & acct1 & "," & desde & "," & hasta & "," & nro_dec & ",'" & Compro & "','" & ico & "')"
+            sqlString = " CALL """ & Generales.BaseHANA & """.""SBO_SP_LIBRO_DIARIO"" (" & acct2 & "," & acct1 & "," & desde & "," & hasta & "," & nro_dec & ",'" & loScript & "','" & loScript2 & "')"
         End If
 
 
