@@ -26,7 +26,7 @@ Partial Public Class OBJSCORE_HANA
         Dim Fecha_hasta_anterior1 As String = GetFecha(CStr(fecha_saldo_inicial))
         Dim Fecha_Hasta_anterior As String = GetFecha(CStr(fecha_anterior_saldo_inicial))
         Dim rango_fecha As String
-        Dim filtro_periodo As String
+        Dim Compro_IF As String
         rango_fecha = " ((""RefDate"" >= " + desde + " AND ""RefDate"" <= " + fecha_saldos_cta_queda + ")"
         rango_fecha &= " OR ( ""RefDate"" = " + hasta + " AND ""TransType"" <> -3))"
         Dim cta_menor As String
@@ -61,25 +61,25 @@ Partial Public Class OBJSCORE_HANA
         CuentaDesde = "'" + Replace(CuentaDesde, "'", "''") + "'"
         CuentaHasta = "'" + Replace(CuentaHasta, "'", "''") + "'"
 
-        Dim filtro_cuenta As String
-        filtro_periodo = ""
-        filtro_cuenta = ""
+        Dim Compro_TR As String
+        Compro_IF = ""
+        Compro_TR = ""
         Select Case TipoLibro
             Case "IF"
-                filtro_periodo = "02CM"
-                filtro_cuenta = "03IF"
+                Compro_IF = "02CM"
+                Compro_TR = "03IF"
             Case "TR"
-                filtro_periodo = "01TR"
-                filtro_cuenta = "02CM"
+                Compro_IF = "01TR"
+                Compro_TR = "02CM"
 
         End Select
 
         Dim consulta_s As String
 
         If moneda_mayor_local = True Then
-            consulta_s = " CALL """ & BaseHANA & """.""SBO_SP_LIBROMAYOR_LOCAL"" " & "(" & CuentaDesde & "," & CuentaHasta & "," & desde & "," & hasta & "," & Fecha_Hasta_anterior & "," & CStr(nro_dec) & "," & ano_apertura & ",'" & filtro_periodo & "','" & filtro_cuenta & "')"
+            consulta_s = " CALL """ & BaseHANA & """.""SBO_SP_LIBROMAYOR_LOCAL"" " & "(" & CuentaDesde & "," & CuentaHasta & "," & desde & "," & hasta & "," & Fecha_Hasta_anterior & "," & CStr(nro_dec) & "," & ano_apertura & ",'" & Compro_IF & "','" & Compro_TR & "')"
         Else
-            consulta_s = " CALL """ & BaseHANA & """.""SBO_SP_LIBROMAYOR_SISTEMA"" " & "(" & CuentaDesde & "," & CuentaHasta & "," & desde & "," & hasta & "," & Fecha_Hasta_anterior & "," & CStr(nro_dec) & "," & ano_apertura & ",'" & filtro_periodo & "','" & filtro_cuenta & "')"
+            consulta_s = " CALL """ & BaseHANA & """.""SBO_SP_LIBROMAYOR_SISTEMA"" " & "(" & CuentaDesde & "," & CuentaHasta & "," & desde & "," & hasta & "," & Fecha_Hasta_anterior & "," & CStr(nro_dec) & "," & ano_apertura & ",'" & Compro_IF & "','" & Compro_TR & "')"
         End If
 
 
