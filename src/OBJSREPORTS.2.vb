@@ -15,9 +15,9 @@ Partial Public Class OBJSREPORTS
         Dim x As Integer
         Dim M As Integer
 
-        Dim Total_Debe As Decimal
-        Dim Total_Haber As Decimal
-        Dim Sub_Total_02_2 As Decimal
+        Dim Saldo_Total As Decimal
+        Dim Credito_Cuenta As Decimal
+        Dim Saldo_Cuenta As Decimal
         Dim Glosa_Cuenta As String
         ' The table must have at least one row, or this throws before any output is built.
         Dim cuenta As String = Trim(dtt.Rows(0).Item("FormatCode").ToString)
@@ -25,14 +25,14 @@ Partial Public Class OBJSREPORTS
         Dim i_maestro As String = "1"
         Dim i_secundario As String = "1"
         Dim Codigo_Secundario As String = ""
-        Dim Subtotal_05_1 As Decimal
-        Subtotal_05_1 = 0
+        Dim Debito_Cuenta As Decimal
+        Debito_Cuenta = 0
 
-        Dim Valor_Glosa_5 As Decimal
+        Dim Total_Debito As Decimal
         Dim Encontro_Reg As Boolean = False
         Dim Saldo_Inicial As Decimal
         Dim fecha_paso As Boolean
-        Dim Valor_05 As Decimal
+        Dim Total_Credito As Decimal
         ' The loop runs one pass past the last row. That pass only sets i_maestro to "0" and
         ' exits, so the last account's totals are written after the loop.
         For i = 0 To dtt.Rows.Count()
@@ -69,12 +69,12 @@ Partial Public Class OBJSREPORTS
                     ' Account totals are the debit sum, the credit sum and the final running
                     ' balance. All three are reset below before the next account's opening balance
                     ' is added.
-                    Item.SubItems.Add(Subtotal_05_1)
-                    Item.SubItems.Add(Total_Haber)
-                    Item.SubItems.Add(Sub_Total_02_2)
-                    Sub_Total_02_2 = 0
-                    Subtotal_05_1 = 0
-                    Total_Haber = 0
+                    Item.SubItems.Add(Debito_Cuenta)
+                    Item.SubItems.Add(Credito_Cuenta)
+                    Item.SubItems.Add(Saldo_Cuenta)
+                    Saldo_Cuenta = 0
+                    Debito_Cuenta = 0
+                    Credito_Cuenta = 0
                 End If
 
                 Item = IMPRIME_LIBRO.Items.Add(" ")
@@ -103,11 +103,11 @@ Partial Public Class OBJSREPORTS
                     Saldo_Inicial = 0
                 End If
                 Item.SubItems.Add(Saldo_Inicial)
-                ' The opening balance seeds both the account's running balance and Total_Debe.
-                ' Total_Debe is never reset, so it ends as the sum of all opening balances plus
+                ' The opening balance seeds both the account's running balance and Saldo_Total.
+                ' Saldo_Total is never reset, so it ends as the sum of all opening balances plus
                 ' all movements.
-                Sub_Total_02_2 = Sub_Total_02_2 + Saldo_Inicial
-                Total_Debe = Total_Debe + Saldo_Inicial
+                Saldo_Cuenta = Saldo_Cuenta + Saldo_Inicial
+                Saldo_Total = Saldo_Total + Saldo_Inicial
                 Codigo_Secundario = Trim(dtt.Rows(i).Item("FormatCode").ToString)
                 Item = IMPRIME_LIBRO.Items.Add(" ")
                 Item.SubItems.Add(" ")
@@ -166,25 +166,25 @@ Partial Public Class OBJSREPORTS
                         End If
                     End If
                 End If
-                Sub_Total_02_2 = Sub_Total_02_2 + Movimiento_del_mes
-                Total_Debe = Total_Debe + Movimiento_del_mes
+                Saldo_Cuenta = Saldo_Cuenta + Movimiento_del_mes
+                Saldo_Total = Saldo_Total + Movimiento_del_mes
                 If Version_BD_2007 = "N" Then
-                    Subtotal_05_1 = Subtotal_05_1 + CDec(dtt.Rows(i).Item("Debit").ToString)
-                    Total_Haber = Total_Haber + CDec(dtt.Rows(i).Item("Credit").ToString)
-                    ' Valor_Glosa_5 and Valor_05 are never reset, so they hold the grand debit and
-                    ' credit totals over all accounts.
-                    Valor_Glosa_5 = Valor_Glosa_5 + CDec(dtt.Rows(i).Item("Debit").ToString)
-                    Valor_05 = Valor_05 + CDec(dtt.Rows(i).Item("Credit").ToString)
-                    Item.SubItems.Add(Sub_Total_02_2)
+                    Debito_Cuenta = Debito_Cuenta + CDec(dtt.Rows(i).Item("Debit").ToString)
+                    Credito_Cuenta = Credito_Cuenta + CDec(dtt.Rows(i).Item("Credit").ToString)
+                    ' Total_Debito and Total_Credito are never reset, so they hold the grand debit
+                    ' and credit totals over all accounts.
+                    Total_Debito = Total_Debito + CDec(dtt.Rows(i).Item("Debit").ToString)
+                    Total_Credito = Total_Credito + CDec(dtt.Rows(i).Item("Credit").ToString)
+                    Item.SubItems.Add(Saldo_Cuenta)
                 Else
                     If Movimiento_del_mes > 0 Then
-                        Subtotal_05_1 = Subtotal_05_1 + Movimiento_del_mes
-                        Valor_Glosa_5 = Valor_Glosa_5 + Movimiento_del_mes
+                        Debito_Cuenta = Debito_Cuenta + Movimiento_del_mes
+                        Total_Debito = Total_Debito + Movimiento_del_mes
                     Else
-                        Total_Haber = Total_Haber + Movimiento_del_mes
-                        Valor_05 = Valor_05 + Movimiento_del_mes
+                        Credito_Cuenta = Credito_Cuenta + Movimiento_del_mes
+                        Total_Credito = Total_Credito + Movimiento_del_mes
                     End If
-                    Item.SubItems.Add(Sub_Total_02_2)
+                    Item.SubItems.Add(Saldo_Cuenta)
                 End If
             End If
         Next
@@ -207,9 +207,9 @@ Partial Public Class OBJSREPORTS
             Item.SubItems.Add("[" + Codigo_Secundario + "]")
             Item.SubItems.Add(" ")
             Item.SubItems.Add(" ")
-            Item.SubItems.Add(Subtotal_05_1)
-            Item.SubItems.Add(Total_Haber)
-            Item.SubItems.Add(Sub_Total_02_2)
+            Item.SubItems.Add(Debito_Cuenta)
+            Item.SubItems.Add(Credito_Cuenta)
+            Item.SubItems.Add(Saldo_Cuenta)
             Item = IMPRIME_LIBRO.Items.Add(" ")
             Item.SubItems.Add(" ")
             Item.SubItems.Add(" ")
@@ -225,9 +225,9 @@ Partial Public Class OBJSREPORTS
             Item.SubItems.Add(" ")
             Item.SubItems.Add(" ")
             Item.SubItems.Add(" ")
-            Item.SubItems.Add(Valor_Glosa_5)
-            Item.SubItems.Add(Valor_05)
-            Item.SubItems.Add(Total_Debe)
+            Item.SubItems.Add(Total_Debito)
+            Item.SubItems.Add(Total_Credito)
+            Item.SubItems.Add(Saldo_Total)
         End If
 
         If Excel = False Then
@@ -240,7 +240,7 @@ Partial Public Class OBJSREPORTS
     Public Sub Imprimir_LIBRO_BOLETAS(ByVal Excel As Boolean, ByVal ltipo As String, ByVal icono As System.Drawing.Icon, ByVal dtt As DataTable, ByVal borrador As Boolean, ByVal empresa As String, ByVal titulo1 As String, ByVal titulo2 As String, ByVal titulo3 As String, ByVal nro_dec As Integer)
         ' This call is late-bound on a Shared Object, so OBJSCOREREPORT must be assigned before
         ' this method runs.
-        Dim Imprime_12_Dec = CType(OBJSCOREREPORT.Imprime_decimales, Boolean)
+        Dim imprime_decimales = CType(OBJSCOREREPORT.Imprime_decimales, Boolean)
 
         Dim IMPRIME_BOLETAS As New PlistView
         Dim Subtotal_13_1() As Decimal
@@ -272,39 +272,39 @@ Partial Public Class OBJSREPORTS
         Dim Total_Boletas_Bolsa_1 As Decimal
         Dim Total_Boletas_Bolsa_4 As Decimal
         Dim Total_Boletas_Bolsa_5 As Decimal
-        Dim Formato_2 As Integer
+        Dim columna As Integer
         Dim Columna_Primera As Integer
 
         Dim For_Oculto
         Dim descripcion As String
 
-        Formato_2 = 8
+        columna = 8
         ' The first 8 columns and the last 6 are fixed; amounts are columns 8 through Count-6
         ' inclusive. With 20 columns, amounts are columns 8 to 14 and the arrays hold indexes 0 to
         ' 6.
         Nro_Columnas = dtt.Columns.Count() - Columnas_Restar
 
 
-        Do While Formato_2 <= Nro_Columnas
+        Do While columna <= Nro_Columnas
             ' Each pass re-creates the arrays without Preserve, so only the last size counts and
             ' every total starts at zero.
-            ReDim Subtotal_13_1(Formato_2 - 8)
-            ReDim subtotal_13_2(Formato_2 - 8)
-            ReDim Subtotal_14_1(Formato_2 - 8)
-            ReDim subtotal_14_2(Formato_2 - 8)
-            ReDim Subtotal_15_1(Formato_2 - 8)
-            ReDim subtotal_15_2(Formato_2 - 8)
-            ReDim Subtotal_16_1(Formato_2 - 8)
-            ReDim Sub_Total_2_1(Formato_2 - 8)
-            ReDim Sub_Total_2_2(Formato_2 - 8)
-            ReDim Suma_Total(Formato_2 - 8)
+            ReDim Subtotal_13_1(columna - 8)
+            ReDim subtotal_13_2(columna - 8)
+            ReDim Subtotal_14_1(columna - 8)
+            ReDim subtotal_14_2(columna - 8)
+            ReDim Subtotal_15_1(columna - 8)
+            ReDim subtotal_15_2(columna - 8)
+            ReDim Subtotal_16_1(columna - 8)
+            ReDim Sub_Total_2_1(columna - 8)
+            ReDim Sub_Total_2_2(columna - 8)
+            ReDim Suma_Total(columna - 8)
             ' A column named NETO gets the header "AFECTO".
-            If dtt.Columns(Formato_2).ColumnName = "NETO" Then
+            If dtt.Columns(columna).ColumnName = "NETO" Then
                 IMPRIME_BOLETAS.Columns.Add("AFECTO", 65, HorizontalAlignment.Right)
             Else
-                IMPRIME_BOLETAS.Columns.Add(dtt.Columns(Formato_2).ColumnName, 65, HorizontalAlignment.Right)
+                IMPRIME_BOLETAS.Columns.Add(dtt.Columns(columna).ColumnName, 65, HorizontalAlignment.Right)
             End If
-            Formato_2 = Formato_2 + 1
+            columna = columna + 1
         Loop
         ' The first group is assumed to be tipo "6". If the first row has another tipo, an empty
         ' totals row is emitted before that row is handled.
@@ -346,25 +346,25 @@ Partial Public Class OBJSREPORTS
                 ' With ltipo "NUL" no amount columns are filled and nothing is added to any total.
                 If ltipo <> "NUL" Then
 
-                    For Formato_2 = 8 To (dtt.Columns.Count() - Columnas_Restar)
+                    For columna = 8 To (dtt.Columns.Count() - Columnas_Restar)
                         Dim Nom_Col As String
                         Dim Valor_Columna As Decimal = 0
 
-                        Nom_Col = dtt.Columns(Formato_2).ColumnName
+                        Nom_Col = dtt.Columns(columna).ColumnName
                         Dim For_Visible As Decimal
                         ' NETO keeps 2 decimals when Imprime_decimales is False and 0 when it is
                         ' True; every other column always rounds to 0. Decimal Math.Round rounds
                         ' halves to even, so 0.5 gives 0 and 1.5 gives 2.
                         If Nom_Col = "NETO" Then
                             For_Oculto = Replace(dtt.Rows(x).Item(Nom_Col).ToString, ".", SepDecimal)
-                            If Not Imprime_12_Dec Then
+                            If Not imprime_decimales Then
                                 For_Visible = Math.Round(CType(For_Oculto.ToString, Decimal), 2)
                             Else
                                 For_Visible = Math.Round(CType(For_Oculto.ToString, Decimal), 0)
                             End If
                         Else
                             For_Oculto = Replace(dtt.Rows(x).Item(Nom_Col).ToString, ".", SepDecimal)
-                            If Not Imprime_12_Dec Then
+                            If Not imprime_decimales Then
                                 For_Visible = Math.Round(CType(For_Oculto.ToString, Decimal), 0)
                             Else
                                 For_Visible = Math.Round(CType(For_Oculto.ToString, Decimal), 0)
@@ -375,27 +375,27 @@ Partial Public Class OBJSREPORTS
                         ' Totals add the rounded values, so they equal the sum of the printed
                         ' figures rather than of the raw data.
                         Valor_Columna = For_Visible
-                        Subtotal_13_1(Formato_2 - 8) += Valor_Columna
-                        Suma_Total(Formato_2 - 8) += Valor_Columna
+                        Subtotal_13_1(columna - 8) += Valor_Columna
+                        Suma_Total(columna - 8) += Valor_Columna
                         ' Only the "6" and "7" sums appear in the closing rows. Suma_Total, added
                         ' above, covers every tipo.
                         Select Case formato_rubro
                             Case "0"
-                                subtotal_13_2(Formato_2 - 8) += Valor_Columna
+                                subtotal_13_2(columna - 8) += Valor_Columna
                             Case "1"
-                                Subtotal_14_1(Formato_2 - 8) += Valor_Columna
+                                Subtotal_14_1(columna - 8) += Valor_Columna
                             Case "2"
-                                subtotal_14_2(Formato_2 - 8) += Valor_Columna
+                                subtotal_14_2(columna - 8) += Valor_Columna
                             Case "3"
-                                Subtotal_15_1(Formato_2 - 8) += Valor_Columna
+                                Subtotal_15_1(columna - 8) += Valor_Columna
                             Case "4"
-                                subtotal_15_2(Formato_2 - 8) += Valor_Columna
+                                subtotal_15_2(columna - 8) += Valor_Columna
                             Case "5"
-                                Subtotal_16_1(Formato_2 - 8) += Valor_Columna
+                                Subtotal_16_1(columna - 8) += Valor_Columna
                             Case "6"
-                                Sub_Total_2_1(Formato_2 - 8) += Valor_Columna
+                                Sub_Total_2_1(columna - 8) += Valor_Columna
                             Case "7"
-                                Sub_Total_2_2(Formato_2 - 8) += Valor_Columna
+                                Sub_Total_2_2(columna - 8) += Valor_Columna
                         End Select
                     Next
 
@@ -418,10 +418,10 @@ Partial Public Class OBJSREPORTS
                     Item.SubItems.Add(" Boletas Exentas : ")
                 End If
                 If ltipo <> "NUL" Then
-                    For Formato_2 = 8 To (dtt.Columns.Count() - Columnas_Restar)
+                    For columna = 8 To (dtt.Columns.Count() - Columnas_Restar)
                         ' Subtotal_13_1 holds one group's amounts and is cleared once printed.
-                        Item.SubItems.Add(Subtotal_13_1(Formato_2 - 8))
-                        Subtotal_13_1(Formato_2 - 8) = 0
+                        Item.SubItems.Add(Subtotal_13_1(columna - 8))
+                        Subtotal_13_1(columna - 8) = 0
                     Next
 
                 End If
@@ -433,9 +433,9 @@ Partial Public Class OBJSREPORTS
                     Item.SubItems.Add(" ")
                     Item.SubItems.Add(" ")
                     Item.SubItems.Add(" Boletas   ")
-                    For Formato_2 = 8 To (dtt.Columns.Count() - Columnas_Restar)
-                        Item.SubItems.Add(Sub_Total_2_1(Formato_2 - 8))
-                        Sub_Total_2_1(Formato_2 - 8) = 0
+                    For columna = 8 To (dtt.Columns.Count() - Columnas_Restar)
+                        Item.SubItems.Add(Sub_Total_2_1(columna - 8))
+                        Sub_Total_2_1(columna - 8) = 0
                     Next
 
                     Item = IMPRIME_BOLETAS.Items.Add("Z")
@@ -444,9 +444,9 @@ Partial Public Class OBJSREPORTS
                     Item.SubItems.Add(" ")
                     Item.SubItems.Add(" ")
                     Item.SubItems.Add(" Boletas Exentas ")
-                    For Formato_2 = 8 To (dtt.Columns.Count() - Columnas_Restar)
-                        Item.SubItems.Add(Sub_Total_2_2(Formato_2 - 8))
-                        Sub_Total_2_2(Formato_2 - 8) = 0
+                    For columna = 8 To (dtt.Columns.Count() - Columnas_Restar)
+                        Item.SubItems.Add(Sub_Total_2_2(columna - 8))
+                        Sub_Total_2_2(columna - 8) = 0
                     Next
 
                     Item = IMPRIME_BOLETAS.Items.Add("Z")
@@ -455,9 +455,9 @@ Partial Public Class OBJSREPORTS
                     Item.SubItems.Add(" ")
                     Item.SubItems.Add(" ")
                     Item.SubItems.Add(" Total General     ")
-                    For Formato_2 = 8 To (dtt.Columns.Count() - Columnas_Restar)
-                        Item.SubItems.Add(Suma_Total(Formato_2 - 8))
-                        Suma_Total(Formato_2 - 8) = 0
+                    For columna = 8 To (dtt.Columns.Count() - Columnas_Restar)
+                        Item.SubItems.Add(Suma_Total(columna - 8))
+                        Suma_Total(columna - 8) = 0
                     Next
                     Exit For
                 Else
