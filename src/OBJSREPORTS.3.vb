@@ -29,11 +29,11 @@ Partial Public Class OBJSREPORTS
         pac.Columns.Add(dtt.Columns(3).ColumnName, 54, HorizontalAlignment.Center)
         pac.Columns.Add(dtt.Columns(4).ColumnName, 58, HorizontalAlignment.Left)
         pac.Columns.Add(dtt.Columns(5).ColumnName, 150, HorizontalAlignment.Left)
-        Dim totd As String
+        Dim fecha As String
         Dim litem As ListViewItem
-        Dim tienda As String
+        Dim descripcion As String
         Dim tserv As String
-        Dim astring As String
+        Dim nombre_col As String
         If ltipo <> "NUL" Then
             ' ReDim without Preserve clears the arrays on every pass, so only the sizes from the
             ' last pass survive, with one zeroed slot per amount column at index y - 6. For NUL,
@@ -130,14 +130,14 @@ Partial Public Class OBJSREPORTS
                 litem = pac.Items.Add(dtt.Rows(i).Item("tipo").ToString)
                 litem.SubItems.Add(dtt.Rows(i).Item("Docum").ToString)
                 litem.SubItems.Add(dtt.Rows(i).Item("Numero").ToString)
-                totd = getfechaddmmaaa(dtt.Rows(i).Item("fecha").ToString)
-                litem.SubItems.Add(totd)
+                fecha = getfechaddmmaaa(dtt.Rows(i).Item("fecha").ToString)
+                litem.SubItems.Add(fecha)
                 litem.SubItems.Add(dtt.Rows(i).Item("RUT").ToString)
                 ' The print view shows at most 50 characters in proper case. The spreadsheet gets
                 ' the full trimmed text.
                 If Not Excel Then
-                    tienda = StrConv(Mid(dtt.Rows(i).Item("descripcion").ToString, 1, 50), vbProperCase)
-                    litem.SubItems.Add(tienda)
+                    descripcion = StrConv(Mid(dtt.Rows(i).Item("descripcion").ToString, 1, 50), vbProperCase)
+                    litem.SubItems.Add(descripcion)
                 Else
                     litem.SubItems.Add(dtt.Rows(i).Item("descripcion").ToString.Trim)
                 End If
@@ -146,11 +146,11 @@ Partial Public Class OBJSREPORTS
                 End If
                 If ltipo <> "NUL" Then
                     For y = 6 To dtt.Columns.Count - posi_inicado
-                        astring = dtt.Columns(y).ColumnName
+                        nombre_col = dtt.Columns(y).ColumnName
                         ' Detail rows find CLASIF by name, but subtotal rows blank the column by
                         ' position (Count - 2). CLASIF must be the last printed column, or the
                         ' subtotal columns will not line up with the detail columns.
-                        If (ltipo = "VTA" Or ltipo = "COM") And IND And astring = "CLASIF" Then
+                        If (ltipo = "VTA" Or ltipo = "COM") And IND And nombre_col = "CLASIF" Then
                             litem.SubItems.Add(Mid(dtt.Rows(i).Item("CLASIF").ToString, 1, 2))
                         Else
                             ' The cell text is expected to use "." as its decimal point. Swapping
@@ -158,26 +158,26 @@ Partial Public Class OBJSREPORTS
                             ' culture, read it. An empty or DBNull cell gives "", which CDec
                             ' cannot convert. Math.Round rounds half to even, so with no decimals
                             ' 2.5 becomes 2 and 3.5 becomes 4.
-                            Dim astring1 As String = Replace(dtt.Rows(i).Item(astring).ToString, ".", Eventos.SepDecimal)
+                            Dim texto_valor As String = Replace(dtt.Rows(i).Item(nombre_col).ToString, ".", Eventos.SepDecimal)
                             If dec Then
-                                valor = Math.Round(CDec(astring1.ToString), 2)
+                                valor = Math.Round(CDec(texto_valor.ToString), 2)
                             Else
-                                valor = Math.Round(CDec(astring1.ToString), 0)
+                                valor = Math.Round(CDec(texto_valor.ToString), 0)
                             End If
 
                             ' AFECTO is NETO minus NO_AFECTO, each rounded first. With no
                             ' decimals, NETO 1190.6 and NO_AFECTO 190.2 give 1191 - 190 = 1001. A
                             ' NETO of zero yields 0 without reading NO_AFECTO. These book types
                             ' need a NO_AFECTO column.
-                            If (ltipo = "COM" Or ltipo = "F29" Or ltipo = "VTA") And astring = "NETO" Then
+                            If (ltipo = "COM" Or ltipo = "F29" Or ltipo = "VTA") And nombre_col = "NETO" Then
                                 If dtt.Rows(i).Item("NETO") = 0 Then
                                     valor = 0
                                 Else
-                                    astring1 = Replace(dtt.Rows(i).Item(astring).ToString, ".", Eventos.SepDecimal)
+                                    texto_valor = Replace(dtt.Rows(i).Item(nombre_col).ToString, ".", Eventos.SepDecimal)
                                     If dec Then
-                                        valor = Math.Round(CDec(astring1.ToString), 2) - Math.Round(CDec(Replace(dtt.Rows(i).Item("NO_AFECTO").ToString, ".", Eventos.SepDecimal)), 2)
+                                        valor = Math.Round(CDec(texto_valor.ToString), 2) - Math.Round(CDec(Replace(dtt.Rows(i).Item("NO_AFECTO").ToString, ".", Eventos.SepDecimal)), 2)
                                     Else
-                                        valor = Math.Round(CDec(astring1.ToString), 0) - Math.Round(CDec(Replace(dtt.Rows(i).Item("NO_AFECTO").ToString, ".", Eventos.SepDecimal)), 0)
+                                        valor = Math.Round(CDec(texto_valor.ToString), 0) - Math.Round(CDec(Replace(dtt.Rows(i).Item("NO_AFECTO").ToString, ".", Eventos.SepDecimal)), 0)
                                     End If
                                 End If
                             End If
