@@ -16,7 +16,7 @@ Partial Public Class OBJSREPORTS
     ''' </summary>
     Sub Imprimir_Libro_VTA_COM(ByVal Excel As Boolean, ByVal ltipo As String, ByVal icono As Drawing.Icon, ByVal dtt As DataTable, ByVal borrador As Boolean, ByVal empresa As String, ByVal titulo1 As String, ByVal titulo2 As String, ByVal titulo3 As String, ByVal imprime_bol As Boolean, ByVal tipo_informe As Integer, ByVal nro_dec As Integer)
 
-        Dim suma_neto(), suma_rezago(), suma_liq(), suma_fact_liq() As Decimal
+        Dim suma_neto(), suma_rezago(), suma_fact(), suma_fact_liq() As Decimal
         Dim suma_nc(), suma_nd(), suma_exenta(), suma_exp() As Decimal
         Dim suma_boleta(), suma_boleta_ex(), suma_fact_anticipo() As Decimal
         Dim suma_nc_exp(), suma_nd_exp() As Decimal
@@ -26,15 +26,15 @@ Partial Public Class OBJSREPORTS
         Dim imprime_ind As Boolean = CBool(OBJSCOREREPORT.Imprime_Indicador)
         Dim objetoNew As New PlistView         '  creamos la clase de Listview para desarrollar el libro 
         Dim ii, i, h As Integer
-        Dim Nombre_libro As String
+        Dim anterior As String
         Dim listas As ListViewItem
         Dim fecha1 As String
         Dim suma_tot As Decimal = 0
         Dim montos As Decimal
-        Dim sCardCode As String
-        Dim tot_decimales As Decimal
-        Dim num_ini, num_neto As String
-        num_ini = "0"
+        Dim siguiente As String
+        Dim valor As Decimal
+        Dim num_no_afecto, num_neto As String
+        num_no_afecto = "0"
         num_neto = "0"
 
         objetoNew.Columns.Add(dtt.Columns(0).ColumnName, 18, HorizontalAlignment.Center)
@@ -53,7 +53,7 @@ Partial Public Class OBJSREPORTS
                 ' ends with one zeroed slot per amount column. For example, 10 table columns give
                 ' amount columns 6 to 8 and indices 0 to 2. For NUL the arrays are never created,
                 ' and every use below is guarded by ltipo <> "NUL".
-                ReDim suma_neto(i - 6) : ReDim suma_rezago(i - 6) : ReDim suma_liq(i - 6) : ReDim suma_fact_liq(i - 6)
+                ReDim suma_neto(i - 6) : ReDim suma_rezago(i - 6) : ReDim suma_fact(i - 6) : ReDim suma_fact_liq(i - 6)
                 ReDim suma_nc(i - 6) : ReDim suma_nd(i - 6) : ReDim suma_exenta(i - 6) : ReDim suma_exp(i - 6)
                 ReDim suma_boleta(i - 6) : ReDim suma_boleta_ex(i - 6) : ReDim suma_fact_anticipo(i - 6)
                 ReDim suma_nc_exp(i - 6) : ReDim suma_nd_exp(i - 6) : ReDim suma_col(i - 6)
@@ -78,24 +78,24 @@ Partial Public Class OBJSREPORTS
             End If
         End If
 
-        ' Nombre_libro holds the type of the group being filled. COM starts at "0", the late
+        ' anterior holds the type of the group being filled. COM starts at "0", the late
         ' invoices, and every other ledger starts at "1".
         If ltipo = "COM" Then
-            Nombre_libro = "0"
-            sCardCode = "0"
+            anterior = "0"
+            siguiente = "0"
         Else
-            Nombre_libro = "1"
-            sCardCode = "1"
+            anterior = "1"
+            siguiente = "1"
         End If
 
-        Dim numero2 As Decimal = 0
+        Dim cant_rezagadas As Decimal = 0
         Dim numero As Decimal = 0
-        Dim cot As Decimal = 0
-        Dim or_compra As Decimal = 0
+        Dim cant_facturas As Decimal = 0
+        Dim cant_liq_facturas As Decimal = 0
         Dim boleta As Decimal = 0
-        Dim fact_liq As Decimal = 0
-        Dim nota_credito As Decimal = 0
-        Dim nota_debito As Decimal = 0
+        Dim cant_notas_c As Decimal = 0
+        Dim cant_notas_d As Decimal = 0
+        Dim cant_exentas As Decimal = 0
         Dim Fact_exp As Decimal = 0
         Dim Boleta_ex As Decimal = 0
         Dim Fact_anticipo As Decimal = 0
@@ -110,16 +110,16 @@ Partial Public Class OBJSREPORTS
 
 
             If ii = dtt.Rows.Count Then
-                sCardCode = "FIN"
+                siguiente = "FIN"
             Else
-                sCardCode = dtt.Rows(ii).Item("tipo").ToString
+                siguiente = dtt.Rows(ii).Item("tipo").ToString
 
             End If
 
 
 
 
-            If ii = 0 And Nombre_libro <> sCardCode And ltipo = "COM" Then
+            If ii = 0 And anterior <> siguiente And ltipo = "COM" Then
                 listas = objetoNew.Items.Add("0")
                 listas.SubItems.Add(" ")
                 listas.SubItems.Add(" ")
@@ -138,15 +138,15 @@ Partial Public Class OBJSREPORTS
 
             ' For every other ledger, the first group takes its type from the first row, so no
             ' empty group is closed before it.
-            If ii = 0 And Nombre_libro <> sCardCode And ltipo <> "COM" Then
-                sCardCode = dtt.Rows(ii).Item("tipo").ToString
-                Nombre_libro = dtt.Rows(ii).Item("tipo").ToString
+            If ii = 0 And anterior <> siguiente And ltipo <> "COM" Then
+                siguiente = dtt.Rows(ii).Item("tipo").ToString
+                anterior = dtt.Rows(ii).Item("tipo").ToString
             End If
 
 
             ' A matching type adds a detail row. A different type, or the "FIN" sentinel, closes
             ' the current group with a total row instead.
-            If Nombre_libro = sCardCode Then            '********************* CREAMOS LA CABECERA DE NUEVO LIBRO ********************
+            If anterior = siguiente Then            '********************* CREAMOS LA CABECERA DE NUEVO LIBRO ********************
 
                 numero = numero + 1
                 listas = objetoNew.Items.Add(dtt.Rows(ii).Item("tipo").ToString)
@@ -190,11 +190,11 @@ Partial Public Class OBJSREPORTS
                                 ' Math.Round on Decimal rounds midpoints to the even digit. With
                                 ' no decimals, 2.5 becomes 2 and 3.5 becomes 4. Rows and all
                                 ' totals add up these rounded values, not the raw amounts.
-                                tot_decimales = Math.Round(CDec(dtt.Rows(ii).Item(cadena).ToString), nro_dec)
-                                tot_decimales = Math.Round(CDec(cadena3), nro_dec)
+                                valor = Math.Round(CDec(dtt.Rows(ii).Item(cadena).ToString), nro_dec)
+                                valor = Math.Round(CDec(cadena3), nro_dec)
                             Else
-                                tot_decimales = Math.Round(CDec(dtt.Rows(ii).Item(cadena).ToString), 0)
-                                tot_decimales = Math.Round(CDec(cadena3), 0)
+                                valor = Math.Round(CDec(dtt.Rows(ii).Item(cadena).ToString), 0)
+                                valor = Math.Round(CDec(cadena3), 0)
 
                             End If
 
@@ -205,11 +205,11 @@ Partial Public Class OBJSREPORTS
                                 ' not.
                                 If dtt.Rows(ii).Item("NETO") = 0 Then
 
-                                    tot_decimales = 0
+                                    valor = 0
                                 Else
 
                                     num_neto = Replace(dtt.Rows(ii).Item("NETO").ToString, ".", Eventos.SepDecimal)
-                                    num_ini = Replace(dtt.Rows(ii).Item("NO_AFECTO").ToString, ".", Eventos.SepDecimal)
+                                    num_no_afecto = Replace(dtt.Rows(ii).Item("NO_AFECTO").ToString, ".", Eventos.SepDecimal)
 
 
                                     If imprime_decimal = True Then
@@ -218,12 +218,12 @@ Partial Public Class OBJSREPORTS
                                         ' can differ from the rounded difference. Example with
                                         ' whole units: NETO 1000.6 and NO_AFECTO 200.4 give 1001 -
                                         ' 200 = 801, not the 800 that rounding 800.2 would give.
-                                        tot_decimales = Math.Round(CDec(dtt.Rows(ii).Item("NETO").ToString), nro_dec) - Math.Round(CDec(dtt.Rows(ii).Item("NO_AFECTO").ToString), nro_dec)
-                                        tot_decimales = Math.Round(CDec(num_neto.ToString), nro_dec) - Math.Round(CDec(num_ini.ToString), nro_dec)
+                                        valor = Math.Round(CDec(dtt.Rows(ii).Item("NETO").ToString), nro_dec) - Math.Round(CDec(dtt.Rows(ii).Item("NO_AFECTO").ToString), nro_dec)
+                                        valor = Math.Round(CDec(num_neto.ToString), nro_dec) - Math.Round(CDec(num_no_afecto.ToString), nro_dec)
 
                                     Else
-                                        tot_decimales = Math.Round(CDec(dtt.Rows(ii).Item("NETO").ToString), 0) - Math.Round(CDec(dtt.Rows(ii).Item("NO_AFECTO").ToString), 0)
-                                        tot_decimales = Math.Round(CDec(num_neto.ToString), 0) - Math.Round(CDec(num_ini.ToString), 0)
+                                        valor = Math.Round(CDec(dtt.Rows(ii).Item("NETO").ToString), 0) - Math.Round(CDec(dtt.Rows(ii).Item("NO_AFECTO").ToString), 0)
+                                        valor = Math.Round(CDec(num_neto.ToString), 0) - Math.Round(CDec(num_no_afecto.ToString), 0)
                                     End If
                                 End If
 
@@ -232,39 +232,39 @@ Partial Public Class OBJSREPORTS
 
                             ' The cell receives the rounded value that is also added to the
                             ' totals, so rows and totals agree.
-                            listas.SubItems.Add(tot_decimales)
+                            listas.SubItems.Add(valor)
                             ' suma_neto holds the running total of the current group and is
                             ' cleared when that group's total row is written. suma_col is never
                             ' cleared before the grand total, so it covers every row.
-                            suma_neto(i - 6) = suma_neto(i - 6) + tot_decimales
-                            suma_col(i - 6) = suma_col(i - 6) + tot_decimales
+                            suma_neto(i - 6) = suma_neto(i - 6) + valor
+                            suma_col(i - 6) = suma_col(i - 6) + valor
                             ' Type codes not listed here still count toward the group and grand
                             ' totals, but appear in no per-class summary row.
-                            Select Case sCardCode
+                            Select Case siguiente
                                 Case "0"
-                                    suma_rezago(i - 6) = suma_rezago(i - 6) + tot_decimales
+                                    suma_rezago(i - 6) = suma_rezago(i - 6) + valor
                                 Case "1"
-                                    suma_liq(i - 6) = suma_liq(i - 6) + tot_decimales
+                                    suma_fact(i - 6) = suma_fact(i - 6) + valor
                                 Case "11"
-                                    suma_fact_liq(i - 6) = suma_fact_liq(i - 6) + tot_decimales
+                                    suma_fact_liq(i - 6) = suma_fact_liq(i - 6) + valor
                                 Case "2"
-                                    suma_nc(i - 6) = suma_nc(i - 6) + tot_decimales
+                                    suma_nc(i - 6) = suma_nc(i - 6) + valor
                                 Case "3"
-                                    suma_nd(i - 6) = suma_nd(i - 6) + tot_decimales
+                                    suma_nd(i - 6) = suma_nd(i - 6) + valor
                                 Case "4"
-                                    suma_exenta(i - 6) = suma_exenta(i - 6) + tot_decimales
+                                    suma_exenta(i - 6) = suma_exenta(i - 6) + valor
                                 Case "5"
-                                    suma_exp(i - 6) = suma_exp(i - 6) + tot_decimales
+                                    suma_exp(i - 6) = suma_exp(i - 6) + valor
                                 Case "6"
-                                    suma_boleta(i - 6) = suma_boleta(i - 6) + tot_decimales
+                                    suma_boleta(i - 6) = suma_boleta(i - 6) + valor
                                 Case "7"
-                                    suma_boleta_ex(i - 6) = suma_boleta_ex(i - 6) + tot_decimales
+                                    suma_boleta_ex(i - 6) = suma_boleta_ex(i - 6) + valor
                                 Case "8"
-                                    suma_fact_anticipo(i - 6) = suma_fact_anticipo(i - 6) + tot_decimales
+                                    suma_fact_anticipo(i - 6) = suma_fact_anticipo(i - 6) + valor
                                 Case "9"
-                                    suma_nd_exp(i - 6) = suma_nd_exp(i - 6) + tot_decimales
+                                    suma_nd_exp(i - 6) = suma_nd_exp(i - 6) + valor
                                 Case "A"
-                                    suma_nc_exp(i - 6) = suma_nc_exp(i - 6) + tot_decimales
+                                    suma_nc_exp(i - 6) = suma_nc_exp(i - 6) + valor
                             End Select
 
                         End If
@@ -282,17 +282,17 @@ Partial Public Class OBJSREPORTS
                 ' row.
                 suma_tot = suma_tot + numero
                 ' The document count of the closing group is kept per type for the summary. Type
-                ' "2" goes into fact_liq, "3" into nota_credito and "4" into nota_debito. Type
-                ' "11" goes into or_compra and "6" into boleta. The summary rows read them back
-                ' under these same names.
-                Select Case Nombre_libro
+                ' "2" goes into cant_notas_c, "3" into cant_notas_d and "4" into cant_exentas. Type
+                ' "11" goes into cant_liq_facturas and "6" into boleta. The summary rows read them
+                ' back under these same names.
+                Select Case anterior
                     Case "0"
-                        numero2 = numero
+                        cant_rezagadas = numero
                         If ltipo = "COM" Then
                             listas.SubItems.Add(" Facturas Rezagadas : ")
                         End If
                     Case "1"
-                        cot = numero
+                        cant_facturas = numero
                         If ltipo = "COM" Or ltipo = "VTA" Or ltipo = "NUL" Then
                             listas.SubItems.Add(" Facturas : ")
                         End If
@@ -300,18 +300,18 @@ Partial Public Class OBJSREPORTS
                             listas.SubItems.Add(" Boletas Honorarios : ")
                         End If
                     Case "11"
-                        or_compra = numero
+                        cant_liq_facturas = numero
                         If ltipo = "COM" Or ltipo = "VTA" Or ltipo = "NUL" Then
                             listas.SubItems.Add(" Liq. Facturas : ")
                         End If
                     Case "2"
-                        fact_liq = numero
+                        cant_notas_c = numero
                         listas.SubItems.Add(" Notas de Credito : ")
                     Case "3"
-                        nota_credito = numero
+                        cant_notas_d = numero
                         listas.SubItems.Add(" Notas de Debito : ")
                     Case "4"
-                        nota_debito = numero
+                        cant_exentas = numero
                         listas.SubItems.Add(" Facturas Exentas : ")
                     Case "5"
                         If ltipo = "COM" Then
@@ -360,16 +360,16 @@ Partial Public Class OBJSREPORTS
                         listas.SubItems.Add(" ")
                     End If
                 End If
-                Nombre_libro = sCardCode
+                anterior = siguiente
                 ' After the last group total, one summary row per document class follows, then the
                 ' grand total. Summary rows carry "Z" in the first column, while group total rows
                 ' carry a blank.
-                If sCardCode = "FIN" Then
+                If siguiente = "FIN" Then
                     If ltipo = "COM" Then
                         listas = objetoNew.Items.Add("Z")
                         listas.SubItems.Add(" ")
                         listas.SubItems.Add("Total : ")
-                        listas.SubItems.Add("[" & Format(numero2, "#,##0") & "]")
+                        listas.SubItems.Add("[" & Format(cant_rezagadas, "#,##0") & "]")
                         listas.SubItems.Add(" Documentos")
                         listas.SubItems.Add(" Facturas Rezagadas  ")
                         For i = 6 To dtt.Columns.Count - 2
@@ -385,7 +385,7 @@ Partial Public Class OBJSREPORTS
                     listas = objetoNew.Items.Add("Z")
                     listas.SubItems.Add(" ")
                     listas.SubItems.Add("Total : ")
-                    listas.SubItems.Add("[" & Format(cot, "#,##0") & "]")
+                    listas.SubItems.Add("[" & Format(cant_facturas, "#,##0") & "]")
                     listas.SubItems.Add(" Documentos")
                     If ltipo = "COM" Or ltipo = "VTA" Or ltipo = "NUL" Then
                         listas.SubItems.Add(" Facturas          ")
@@ -398,8 +398,8 @@ Partial Public Class OBJSREPORTS
                             If (ltipo = "VTA" Or ltipo = "COM") And imprime_ind = True And i = dtt.Columns.Count - 2 Then
                                 listas.SubItems.Add(" ")
                             Else
-                                listas.SubItems.Add(suma_liq(i - 6))
-                                suma_liq(i - 6) = 0
+                                listas.SubItems.Add(suma_fact(i - 6))
+                                suma_fact(i - 6) = 0
                             End If
                         Next
                     Else
@@ -412,7 +412,7 @@ Partial Public Class OBJSREPORTS
                         listas = objetoNew.Items.Add("Z")
                         listas.SubItems.Add(" ")
                         listas.SubItems.Add("Total : ")
-                        listas.SubItems.Add("[" & Format(or_compra, "#,##0") & "]")
+                        listas.SubItems.Add("[" & Format(cant_liq_facturas, "#,##0") & "]")
                         listas.SubItems.Add(" Documentos")
                         listas.SubItems.Add(" Fact. Liquidación  ")
                         If ltipo <> "NUL" Then
@@ -435,7 +435,7 @@ Partial Public Class OBJSREPORTS
                         listas = objetoNew.Items.Add("Z")
                         listas.SubItems.Add(" ")
                         listas.SubItems.Add("Total : ")
-                        listas.SubItems.Add("[" & Format(fact_liq, "#,##0") & "]")
+                        listas.SubItems.Add("[" & Format(cant_notas_c, "#,##0") & "]")
                         listas.SubItems.Add(" Documentos")
                         listas.SubItems.Add(" Notas de Credito  ")
                         If ltipo <> "NUL" Then
@@ -458,7 +458,7 @@ Partial Public Class OBJSREPORTS
                         listas = objetoNew.Items.Add("Z")
                         listas.SubItems.Add(" ")
                         listas.SubItems.Add("Total : ")
-                        listas.SubItems.Add("[" & Format(nota_credito, "#,##0") & "]")
+                        listas.SubItems.Add("[" & Format(cant_notas_d, "#,##0") & "]")
                         listas.SubItems.Add(" Documentos")
                         listas.SubItems.Add(" Notas de Debito   ")
                         If ltipo <> "NUL" Then
@@ -481,7 +481,7 @@ Partial Public Class OBJSREPORTS
                         listas = objetoNew.Items.Add("Z")
                         listas.SubItems.Add(" ")
                         listas.SubItems.Add("Total : ")
-                        listas.SubItems.Add("[" & Format(nota_debito, "#,##0") & "]")
+                        listas.SubItems.Add("[" & Format(cant_exentas, "#,##0") & "]")
                         listas.SubItems.Add(" Documentos")
                         listas.SubItems.Add(" Facturas Exentas")
                         If ltipo <> "NUL" Then
@@ -717,13 +717,13 @@ Partial Public Class OBJSREPORTS
                     End If
 
                     ' Leaving the loop here is required. Otherwise the rewind below would step
-                    ' back and reprocess the sentinel. By then Nombre_libro equals "FIN", so the
+                    ' back and reprocess the sentinel. By then anterior equals "FIN", so the
                     ' detail branch would read dtt.Rows(dtt.Rows.Count), which does not exist.
                     Exit For
                 End If
 
                 ' Steps back one row so the row that changed the type is read again on the next
-                ' pass. Because Nombre_libro now matches it, that row becomes the first detail
+                ' pass. Because anterior now matches it, that row becomes the first detail
                 ' line of the new group. numero restarts the document count for that group.
                 ii = ii - 1
                 numero = 0
