@@ -10,7 +10,6 @@ Partial Public Class OBJSREPORTS
     ''' </summary>
     Private Function getfechaddmmaaa(ByVal fecha1 As String) As String
         Dim lfecha As Date
-        Dim lfecha1 As String
         Dim dia As String
         Dim mes As String
         Dim ano As String
@@ -26,8 +25,7 @@ Partial Public Class OBJSREPORTS
         mes = Right("00" & mes, 2)
         dia = lfecha.Day
         dia = Right("00" & dia, 2)
-        lfecha1 = dia & "-" & mes & "-" & ano
-        Return lfecha1
+        Return dia & "-" & mes & "-" & ano
     End Function
     ''' <summary>
     ''' Lists each row of dtt under its classification and adds a subtotal line whenever the
@@ -42,7 +40,7 @@ Partial Public Class OBJSREPORTS
         Dim i As Int32, k As Int32, j As Int32, l As Int32
 
         Dim dval As Double, dval2 As Double
-        Dim svalor As String, svalor1 As String, svalor0 As String
+        Dim nombre_col As String, fecha As String, svalor0 As String
         Dim valor As Decimal
         Dim Imprime_decimales As Boolean
         ' OBJSCOREREPORT must be set before this runs, since this member is read late-bound.
@@ -51,7 +49,7 @@ Partial Public Class OBJSREPORTS
         Dim dt As New DataTable
         Dim dc As New DataColumn
         Dim dw As DataRow
-        Dim svalor4, svalor3 As String
+        Dim descripcion, svalor3 As String
         Dim valor3 As Decimal
         valor3 = 0
         Dim neto As String = 0
@@ -148,26 +146,26 @@ Partial Public Class OBJSREPORTS
                 If Not Excel Then
                     ' For printing, the description is cut to 28 characters in proper case to fit
                     ' the column. The spreadsheet keeps the full trimmed text.
-                    svalor4 = StrConv(Mid(dtt.Rows(k)("descripcion").ToString, 1, 28), vbProperCase)
+                    descripcion = StrConv(Mid(dtt.Rows(k)("descripcion").ToString, 1, 28), vbProperCase)
                 Else
-                    svalor4 = dtt.Rows(k)("descripcion").ToString.Trim
+                    descripcion = dtt.Rows(k)("descripcion").ToString.Trim
                 End If
                 lvs = lv.Items.Add(dtt.Rows(k)("PCLASIF").ToString)
                 lvs.SubItems.Add(dtt.Rows(k)("TIPO").ToString)
                 lvs.SubItems.Add(dtt.Rows(k)("DOCUM").ToString)
                 lvs.SubItems.Add(dtt.Rows(k)("NUMERO").ToString)
-                svalor1 = getfechaddmmaaa(dtt.Rows(k)("FECHA").ToString)
-                lvs.SubItems.Add(svalor1)
+                fecha = getfechaddmmaaa(dtt.Rows(k)("FECHA").ToString)
+                lvs.SubItems.Add(fecha)
                 lvs.SubItems.Add(dtt.Rows(k)("RUT").ToString)
-                lvs.SubItems.Add(svalor4)
+                lvs.SubItems.Add(descripcion)
                 Select Case ltipo
                     Case "F29"
 
                         For j = 7 To dtt.Columns.Count - 7
-                            svalor = dtt.Columns(j).ColumnName
+                            nombre_col = dtt.Columns(j).ColumnName
                             ' The "." is swapped for the local decimal separator so that CDec,
                             ' which reads by the current culture, parses the amount.
-                            svalor3 = Replace(dtt.Rows(k)(svalor).ToString, ".", Eventos.SepDecimal)
+                            svalor3 = Replace(dtt.Rows(k)(nombre_col).ToString, ".", Eventos.SepDecimal)
                             If Not Imprime_decimales Then
                                 ' Math.Round rounds half to even, so 2.5 becomes 2. Subtotals add
                                 ' the rounded values, so they match the printed lines.
@@ -175,7 +173,7 @@ Partial Public Class OBJSREPORTS
                             Else
                                 valor3 = System.Math.Round(CDec(svalor3.ToString), nro_dec)
                             End If
-                            If (ltipo = "COM" Or ltipo = "F29") And (svalor = "NETO") Then
+                            If (ltipo = "COM" Or ltipo = "F29") And (nombre_col = "NETO") Then
                                 svalor3 = Replace(dtt.Rows(k)("NETO").ToString, ".", Eventos.SepDecimal)
                                 no_afecto = Replace(dtt.Rows(k)("NO_AFECTO").ToString, ".", Eventos.SepDecimal)
                                 ' Each part is rounded before subtracting. NETO 1000.6 and
@@ -194,13 +192,13 @@ Partial Public Class OBJSREPORTS
                                 End If
                             End If
                             lvs.SubItems.Add(CStr(valor3))
-                            dt.Rows(kk)(svalor) = dt.Rows(kk)(svalor) + valor3
+                            dt.Rows(kk)(nombre_col) = dt.Rows(kk)(nombre_col) + valor3
                         Next
 
                     Case "H62"
                         For j = 7 To dtt.Columns.Count - 5
-                            svalor = dtt.Columns(j).ColumnName
-                            svalor3 = Replace(dtt.Rows(k)(svalor).ToString, ".", Eventos.SepDecimal)
+                            nombre_col = dtt.Columns(j).ColumnName
+                            svalor3 = Replace(dtt.Rows(k)(nombre_col).ToString, ".", Eventos.SepDecimal)
                             If Not Imprime_decimales Then
                                 valor3 = System.Math.Round(CDec(svalor3.ToString), 0)
                             Else
@@ -208,7 +206,7 @@ Partial Public Class OBJSREPORTS
                             End If
 
                             lvs.SubItems.Add(CStr(valor3))
-                            dt.Rows(kk)(svalor) = dt.Rows(kk)(svalor) + valor3
+                            dt.Rows(kk)(nombre_col) = dt.Rows(kk)(nombre_col) + valor3
                         Next
 
                 End Select
