@@ -10,9 +10,9 @@ Partial Public Class OBJSREPORTS
         Dim dtt2 As New DataTable
         Dim dcc As New DataColumn
         Dim drr As DataRow
-        Dim dr As String
+        Dim descripcion As String
         Dim fecha As String
-        Dim dbl As Integer
+        Dim fila_grupo As Integer
         Dim col_ini As Integer
         Dim col_fin As Integer
 
@@ -66,14 +66,14 @@ Partial Public Class OBJSREPORTS
 
         Dim vclasif1, vclasif2 As Integer
         Dim vname1, vname2 As String
-        Dim suma_imp As Decimal
-        Dim suma_imp1 As String
+        Dim totaldoc As Decimal
+        Dim valor As String
         ' dtt must have at least one row; Rows(0) throws on an empty table.
         vclasif1 = dtt.Rows(0)("CLASIF")
         vclasif2 = dtt.Rows(0)("CLASIF")
         vname1 = dtt.Rows(0)("NAME").ToString
         vname2 = 0
-        suma_imp1 = 0
+        valor = 0
 
         '---comienza con su vuelta
 
@@ -101,21 +101,21 @@ Partial Public Class OBJSREPORTS
                 vclasif2 = 99
             Else
                 vclasif2 = dtt.Rows(x)("CLASIF")
-                ' dbl is set only for real rows. On the end pass it still points at the last
-                ' group.
-                dbl = dtt2.Rows.Count - 1
+                ' fila_grupo is set only for real rows. On the end pass it still points at the
+                ' last group.
+                fila_grupo = dtt2.Rows.Count - 1
             End If
 
             If vclasif1 = vclasif2 Then
-                dtt2.Rows(dbl)("Docums") += 1
-                suma_imp = suma_imp + 1
+                dtt2.Rows(fila_grupo)("Docums") += 1
+                totaldoc = totaldoc + 1
 
                 If Excel = False Then
                     ' Printed descriptions are cut to 28 characters and put in proper case. The
                     ' Excel export keeps the full trimmed text.
-                    dr = StrConv(Mid(dtt.Rows(x)("descripcion").ToString, 1, 28), VbStrConv.ProperCase)
+                    descripcion = StrConv(Mid(dtt.Rows(x)("descripcion").ToString, 1, 28), VbStrConv.ProperCase)
                 Else
-                    dr = dtt.Rows(x)("descripcion").ToString.Trim
+                    descripcion = dtt.Rows(x)("descripcion").ToString.Trim
                 End If
 
                 Dim lst1 As ListViewItem
@@ -126,7 +126,7 @@ Partial Public Class OBJSREPORTS
                 fecha = getfechaddmmaaa(dtt.Rows(x)("fecha").ToString())
                 lst1.SubItems.Add(fecha)
                 lst1.SubItems.Add(dtt.Rows(x)("RUT").ToString)
-                lst1.SubItems.Add(dr)
+                lst1.SubItems.Add(descripcion)
 
                 Select Case ltipo
 
@@ -139,18 +139,18 @@ Partial Public Class OBJSREPORTS
                             ' Swaps "." for SepDecimal before CType parses the text, so the value
                             ' reads correctly under the current culture. For example, "1234.56"
                             ' becomes "1234,56" when SepDecimal is ",".
-                            suma_imp1 = Replace(dtt.Rows(x)(columa).ToString, ".", SepDecimal)
+                            valor = Replace(dtt.Rows(x)(columa).ToString, ".", SepDecimal)
 
                             ' Group sums add the rounded values, so a subtotal always matches the
                             ' amounts printed above it. Math.Round on Decimal rounds halves to
                             ' even: with 0 decimals 2.5 becomes 2 and 3.5 becomes 4; with nro_dec
                             ' = 2, 1234.567 becomes 1234.57.
                             If imprime_decimales = False Then
-                                lst1.SubItems.Add(Math.Round(CType((suma_imp1.ToString), Decimal), 0))
-                                dtt2.Rows(dbl)(columa) += Math.Round(CType((suma_imp1.ToString), Decimal), 0)
+                                lst1.SubItems.Add(Math.Round(CType((valor.ToString), Decimal), 0))
+                                dtt2.Rows(fila_grupo)(columa) += Math.Round(CType((valor.ToString), Decimal), 0)
                             Else
-                                lst1.SubItems.Add(Math.Round(CType((suma_imp1.ToString), Decimal), nro_dec))
-                                dtt2.Rows(dbl)(columa) += Math.Round(CType((suma_imp1.ToString), Decimal), nro_dec)
+                                lst1.SubItems.Add(Math.Round(CType((valor.ToString), Decimal), nro_dec))
+                                dtt2.Rows(fila_grupo)(columa) += Math.Round(CType((valor.ToString), Decimal), nro_dec)
                             End If
 
                         Next
@@ -167,18 +167,19 @@ Partial Public Class OBJSREPORTS
                     Next
                     dtt2.Rows.Add(drr)
 
-                    dbl = dtt2.Rows.Count - 1
+                    fila_grupo = dtt2.Rows.Count - 1
 
                     Dim lst1 As ListViewItem
                     lst1 = lst.Items.Add(" ")
                     lst1.SubItems.Add(" ")
                     lst1.SubItems.Add(" ")
                     lst1.SubItems.Add("Total : ")
-                    ' A new group row was just appended, so dbl - 1 is the group that just closed.
-                    lst1.SubItems.Add("[" & dtt2.Rows(dbl - 1)("docums") & "]")
+                    ' A new group row was just appended, so fila_grupo - 1 is the group that just
+                    ' closed.
+                    lst1.SubItems.Add("[" & dtt2.Rows(fila_grupo - 1)("docums") & "]")
 
                     ' Classifications above 50 are flagged as late items.
-                    If dtt2.Rows(dbl - 1)("Clasif") > 50 Then
+                    If dtt2.Rows(fila_grupo - 1)("Clasif") > 50 Then
                         lst1.SubItems.Add("REZAGADOS")
                     Else
                         lst1.SubItems.Add(" Documentos")
@@ -187,7 +188,7 @@ Partial Public Class OBJSREPORTS
 
 
                     For y As Integer = 3 To dtt2.Columns.Count - 1
-                        lst1.SubItems.Add(dtt2.Rows(dbl - 1)(y))
+                        lst1.SubItems.Add(dtt2.Rows(fila_grupo - 1)(y))
                     Next
 
                 End If
@@ -204,9 +205,9 @@ Partial Public Class OBJSREPORTS
                     lst1.SubItems.Add(" ")
                     lst1.SubItems.Add(" ")
                     lst1.SubItems.Add("Total : ")
-                    lst1.SubItems.Add("[" & dtt2.Rows(dbl)("docums") & "]")
+                    lst1.SubItems.Add("[" & dtt2.Rows(fila_grupo)("docums") & "]")
 
-                    If dtt2.Rows(dbl)("Clasif") > 50 Then
+                    If dtt2.Rows(fila_grupo)("Clasif") > 50 Then
                         lst1.SubItems.Add("REZAGADOS")
                     Else
                         lst1.SubItems.Add(" Documentos")
@@ -215,7 +216,7 @@ Partial Public Class OBJSREPORTS
 
 
                     For y As Integer = 3 To dtt2.Columns.Count - 1
-                        lst1.SubItems.Add(dtt2.Rows(dbl)(y))
+                        lst1.SubItems.Add(dtt2.Rows(fila_grupo)(y))
                     Next
 
                     Dim ultimo_Reg As Integer
