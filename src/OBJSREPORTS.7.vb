@@ -51,7 +51,7 @@ Partial Public Class OBJSREPORTS
         Dim pat As Integer
         Dim con_tur As Integer
         Dim clea() As Decimal
-        Dim c2x As Array
+        Dim rango As Array
         Dim en_tur As Integer
         Dim wnumero2 As String
         Dim tinicio As Integer
@@ -87,7 +87,7 @@ Partial Public Class OBJSREPORTS
 
         Dim pti_fin As Integer
         Dim topcion As String
-        Dim pti2 As Windows.Forms.ListViewItem
+        Dim lvi As Windows.Forms.ListViewItem
         Dim tipo_enc As String
         Dim subf_ter As String
         Dim subf_ter_bod As String
@@ -190,12 +190,12 @@ Partial Public Class OBJSREPORTS
         Dim contf As Decimal = 0
         Dim contnc As Decimal = 0
         Dim contndi As Decimal = 0
-        Dim contex As Decimal = 0
-        Dim contfe As Decimal = 0
-        Dim contexp As Decimal = 0
+        Dim contbol As Decimal = 0
+        Dim contbolex As Decimal = 0
+        Dim contfa As Decimal = 0
+        Dim contndexp As Decimal = 0
         Dim contncexp As Decimal = 0
-        Dim contntfa As Decimal = 0
-        Dim contna As Decimal = 0
+        Dim contfexe As Decimal = 0
         Dim contfex As Decimal = 0
         Dim conttotal As Decimal = 0
 
@@ -204,18 +204,18 @@ Partial Public Class OBJSREPORTS
         Dim contfg As Decimal = 0
         Dim contncg As Decimal = 0
         Dim contndig As Decimal = 0
-        Dim contexg As Decimal = 0
-        Dim contfeg As Decimal = 0
-        Dim contexpg As Decimal = 0
+        Dim contbolg As Decimal = 0
+        Dim contbolexg As Decimal = 0
+        Dim contfag As Decimal = 0
+        Dim contndexg As Decimal = 0
         Dim contncexg As Decimal = 0
-        Dim contntfag As Decimal = 0
-        Dim contnag As Decimal = 0
+        Dim contfexeg As Decimal = 0
         Dim contfexg As Decimal = 0
         Dim conttotalg As Decimal = 0
 
-        Dim subfolio As String
+        Dim descripcion As String
 
-        Dim wnumero_sub As String
+        Dim fecha As String
         ' Runs one pass past the last row. On that extra pass subf_ter becomes "FIN", which never
         ' equals a real type code. That forces the last type group and the last warehouse to close
         ' and print their totals before the general summary.
@@ -228,9 +228,9 @@ Partial Public Class OBJSREPORTS
                 subf_ter = dtt.Rows(pat).Item("tipo").ToString
                 subf_ter_bod = dtt.Rows(pat).Item("BODEGA").ToString
                 If Excel Then
-                    subfolio = dtt.Rows(pat).Item("descripcion").ToString
+                    descripcion = dtt.Rows(pat).Item("descripcion").ToString
                 Else
-                    subfolio = StrConv(Mid(dtt.Rows(pat).Item("descripcion").ToString, 1, 30), VbStrConv.ProperCase)
+                    descripcion = StrConv(Mid(dtt.Rows(pat).Item("descripcion").ToString, 1, 30), VbStrConv.ProperCase)
                 End If
 
 
@@ -240,51 +240,51 @@ Partial Public Class OBJSREPORTS
             ' with code and description, and another blank row. Their amount cells hold zeros.
             ' Later warehouses get the same three rows in the warehouse-change branch.
             If pat = 0 Then
-                pti2 = olv.Items.Add(subf_ter)
-                pti2.SubItems.Add(" ")
-                pti2.SubItems.Add(" ")
-                pti2.SubItems.Add(" ")
-                pti2.SubItems.Add(" ")
-                pti2.SubItems.Add(" ")
+                lvi = olv.Items.Add(subf_ter)
+                lvi.SubItems.Add(" ")
+                lvi.SubItems.Add(" ")
+                lvi.SubItems.Add(" ")
+                lvi.SubItems.Add(" ")
+                lvi.SubItems.Add(" ")
                 For pti = tinicio To dtt.Columns.Count - pti_fin
 
                     ' When indicators are printed on the sales book, the cell at the TOTAL
                     ' position is left blank in every non-detail row, instead of showing a zero or
                     ' a sum.
                     If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                        pti2.SubItems.Add(" ")
+                        lvi.SubItems.Add(" ")
                     Else
-                        pti2.SubItems.Add(0)
+                        lvi.SubItems.Add(0)
                     End If
                 Next
 
-                pti2 = olv.Items.Add(subf_ter)
-                pti2.SubItems.Add(" ")
-                pti2.SubItems.Add(" ")
-                pti2.SubItems.Add("Bodega :")
-                pti2.SubItems.Add("(" & subf_ter_bod & ")")
-                pti2.SubItems.Add(OBJSCOREREPORT.GetDescBodega(dtt.Rows(pat).Item("BODEGA").ToString))
+                lvi = olv.Items.Add(subf_ter)
+                lvi.SubItems.Add(" ")
+                lvi.SubItems.Add(" ")
+                lvi.SubItems.Add("Bodega :")
+                lvi.SubItems.Add("(" & subf_ter_bod & ")")
+                lvi.SubItems.Add(OBJSCOREREPORT.GetDescBodega(dtt.Rows(pat).Item("BODEGA").ToString))
                 For pti = tinicio To dtt.Columns.Count - pti_fin
 
                     If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                        pti2.SubItems.Add(" ")
+                        lvi.SubItems.Add(" ")
                     Else
-                        pti2.SubItems.Add(0)
+                        lvi.SubItems.Add(0)
                     End If
                 Next
 
-                pti2 = olv.Items.Add(subf_ter)
-                pti2.SubItems.Add(" ")
-                pti2.SubItems.Add(" ")
-                pti2.SubItems.Add(" ")
-                pti2.SubItems.Add(" ")
-                pti2.SubItems.Add(" ")
+                lvi = olv.Items.Add(subf_ter)
+                lvi.SubItems.Add(" ")
+                lvi.SubItems.Add(" ")
+                lvi.SubItems.Add(" ")
+                lvi.SubItems.Add(" ")
+                lvi.SubItems.Add(" ")
                 For pti = tinicio To dtt.Columns.Count - pti_fin
 
                     If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                        pti2.SubItems.Add(" ")
+                        lvi.SubItems.Add(" ")
                     Else
-                        pti2.SubItems.Add(0)
+                        lvi.SubItems.Add(0)
                     End If
                 Next
 
@@ -304,24 +304,24 @@ Partial Public Class OBJSREPORTS
                     ' characters and changes it to proper case, so "COMERCIAL NORTE LTDA" prints
                     ' as "Comercial Norte Ltda".
                     If Excel Then
-                        subfolio = dtt.Rows(pat).Item("descripcion").ToString
+                        descripcion = dtt.Rows(pat).Item("descripcion").ToString
                     Else
-                        subfolio = StrConv(Mid(dtt.Rows(pat).Item("descripcion").ToString, 1, 30), VbStrConv.ProperCase)
+                        descripcion = StrConv(Mid(dtt.Rows(pat).Item("descripcion").ToString, 1, 30), VbStrConv.ProperCase)
                     End If
                     If ltipo = "VTA" Then
-                        pti2 = olv.Items.Add(dtt.Rows(pat).Item("tipo").ToString)
-                        pti2.SubItems.Add(dtt.Rows(pat).Item("Docum").ToString)
-                        pti2.SubItems.Add(dtt.Rows(pat).Item("Numero").ToString)
-                        wnumero_sub = getfechaddmmaaa(dtt.Rows(pat).Item("fecha").ToString)
-                        pti2.SubItems.Add(wnumero_sub)
-                        pti2.SubItems.Add(dtt.Rows(pat).Item("RUT").ToString)
-                        pti2.SubItems.Add(subfolio)
+                        lvi = olv.Items.Add(dtt.Rows(pat).Item("tipo").ToString)
+                        lvi.SubItems.Add(dtt.Rows(pat).Item("Docum").ToString)
+                        lvi.SubItems.Add(dtt.Rows(pat).Item("Numero").ToString)
+                        fecha = getfechaddmmaaa(dtt.Rows(pat).Item("fecha").ToString)
+                        lvi.SubItems.Add(fecha)
+                        lvi.SubItems.Add(dtt.Rows(pat).Item("RUT").ToString)
+                        lvi.SubItems.Add(descripcion)
 
                     Else
 
-                        pti2 = olv.Items.Add(dtt.Rows(pat).Item("tipo").ToString)
-                        wnumero_sub = getfechaddmmaaa(dtt.Rows(pat).Item("fecha").ToString)
-                        pti2.SubItems.Add(wnumero_sub)
+                        lvi = olv.Items.Add(dtt.Rows(pat).Item("tipo").ToString)
+                        fecha = getfechaddmmaaa(dtt.Rows(pat).Item("fecha").ToString)
+                        lvi.SubItems.Add(fecha)
 
                         ' Rango holds the document range as start-dash-end. An empty or dash-free
                         ' value splits into a single part, so both DESDE and HASTA show Numero.
@@ -329,46 +329,46 @@ Partial Public Class OBJSREPORTS
                         ' "15-230" gives 00000015 and 00000230. Right keeps only the last eight
                         ' characters of a longer number, and any part after the second dash is
                         ' ignored.
-                        c2x = Split(Trim(dtt.Rows(pat).Item("Rango").ToString), "-", -1, CompareMethod.Text)
+                        rango = Split(Trim(dtt.Rows(pat).Item("Rango").ToString), "-", -1, CompareMethod.Text)
 
-                        If c2x.Length < 2 Then
-                            pti2.SubItems.Add(dtt.Rows(pat).Item("Numero").ToString)
-                            pti2.SubItems.Add(dtt.Rows(pat).Item("Numero").ToString)
+                        If rango.Length < 2 Then
+                            lvi.SubItems.Add(dtt.Rows(pat).Item("Numero").ToString)
+                            lvi.SubItems.Add(dtt.Rows(pat).Item("Numero").ToString)
                         Else
-                            wnumero2 = Right("00000000" & c2x(0), 8)
-                            pti2.SubItems.Add(wnumero2)
-                            wnumero2 = Right("00000000" & c2x(1), 8)
-                            pti2.SubItems.Add(wnumero2)
+                            wnumero2 = Right("00000000" & rango(0), 8)
+                            lvi.SubItems.Add(wnumero2)
+                            wnumero2 = Right("00000000" & rango(1), 8)
+                            lvi.SubItems.Add(wnumero2)
                         End If
 
-                        pti2.SubItems.Add(dtt.Rows(pat).Item("Folio").ToString)
-                        pti2.SubItems.Add(subfolio)
+                        lvi.SubItems.Add(dtt.Rows(pat).Item("Folio").ToString)
+                        lvi.SubItems.Add(descripcion)
 
                     End If
 
                     For pti = tinicio To dtt.Columns.Count - pti_fin
 
-                        Dim c1x As String = dtt.Columns.Item(pti).ColumnName
+                        Dim nombre_col As String = dtt.Columns.Item(pti).ColumnName
 
                         ' In the sales book a FOLIO amount column gets a blank cell in detail rows
                         ' and adds to no total.
-                        If ltipo = "VTA" And c1x = "FOLIO" Then
-                            pti2.SubItems.Add(" ")
+                        If ltipo = "VTA" And nombre_col = "FOLIO" Then
+                            lvi.SubItems.Add(" ")
                             Continue For
                         End If
 
 
                         ' The indicator cell keeps only the first two characters of CLASIF and is
                         ' not summed.
-                        If ltipo = "VTA" And Imprime_Indic And c1x = "CLASIF" Then
-                            pti2.SubItems.Add(Mid(dtt.Rows(pat).Item("CLASIF").ToString, 1, 2))
+                        If ltipo = "VTA" And Imprime_Indic And nombre_col = "CLASIF" Then
+                            lvi.SubItems.Add(Mid(dtt.Rows(pat).Item("CLASIF").ToString, 1, 2))
                         Else
 
                             ' Each amount is rounded before it is printed and summed. Subtotals
                             ' and totals therefore equal the sum of the printed cells. Math.Round
                             ' on Decimal rounds half to even: with no decimals, 1250.5 gives 1250
                             ' and 1251.5 gives 1252; with two decimals, 10.125 gives 10.12.
-                            Dim subimpi As Decimal
+                            Dim valor As Decimal
                             If imprime_deci = False Then
                                 ' The cell text is expected to use "." as its decimal mark.
                                 ' Swapping it for Eventos.SepDecimal lets the culture-aware String
@@ -376,12 +376,12 @@ Partial Public Class OBJSREPORTS
                                 ' becomes "1234,56". A DBNull cell turns into an empty string,
                                 ' which fails conversion, so every amount column needs a value in
                                 ' every row.
-                                subimpi = Replace(dtt.Rows(pat).Item(c1x).ToString, ".", Eventos.SepDecimal, 1, -1)
-                                subimpi = Math.Round(subimpi, 0)
+                                valor = Replace(dtt.Rows(pat).Item(nombre_col).ToString, ".", Eventos.SepDecimal, 1, -1)
+                                valor = Math.Round(valor, 0)
                             Else
-                                subimpi = Replace(dtt.Rows(pat).Item(c1x).ToString, ".", Eventos.SepDecimal, 1, -1)
+                                valor = Replace(dtt.Rows(pat).Item(nombre_col).ToString, ".", Eventos.SepDecimal, 1, -1)
 
-                                subimpi = Math.Round(subimpi, 2)
+                                valor = Math.Round(valor, 2)
 
                             End If
 
@@ -390,7 +390,7 @@ Partial Public Class OBJSREPORTS
                             ' NO_AFECTO 200.6 give 1000 - 201 = 799. A zero NETO prints 0 whatever
                             ' NO_AFECTO holds. Any other NETO needs a NO_AFECTO column in the
                             ' table.
-                            If c1x = "NETO" Then
+                            If nombre_col = "NETO" Then
 
                                 'Modificación para que Excento se reste al Neto cuando es Bajada
 
@@ -400,99 +400,99 @@ Partial Public Class OBJSREPORTS
                                 sub_tot_ngen = CDec(Replace(dtt.Rows(pat).Item("NETO").ToString, ".", Eventos.SepDecimal, 1, -1))
 
                                 If sub_tot_ngen = 0 Then
-                                    subimpi = 0
+                                    valor = 0
                                 Else
 
                                     sub_tot_ngen = CDec(Replace(dtt.Rows(pat).Item("NETO").ToString, ".", Eventos.SepDecimal, 1, -1))
                                     sub_tot_exe_ngen = CDec(Replace(dtt.Rows(pat).Item("NO_AFECTO").ToString, ".", Eventos.SepDecimal, 1, -1))
 
                                     If imprime_deci = False Then
-                                        subimpi = Math.Round(CDec(dtt.Rows(pat).Item("NETO").ToString), 0) - Math.Round(CDec(dtt.Rows(pat).Item("NO_AFECTO").ToString), 0)
-                                        subimpi = Math.Round(sub_tot_ngen, 0) - Math.Round(sub_tot_exe_ngen, 0)
+                                        valor = Math.Round(CDec(dtt.Rows(pat).Item("NETO").ToString), 0) - Math.Round(CDec(dtt.Rows(pat).Item("NO_AFECTO").ToString), 0)
+                                        valor = Math.Round(sub_tot_ngen, 0) - Math.Round(sub_tot_exe_ngen, 0)
 
                                     Else
 
-                                        subimpi = Math.Round(CDec(dtt.Rows(pat).Item("NETO").ToString), 2) - Math.Round(CDec(dtt.Rows(pat).Item("NO_AFECTO").ToString), 2)
-                                        subimpi = Math.Round(sub_tot_ngen, 2) - Math.Round(sub_tot_exe_ngen, 2)
+                                        valor = Math.Round(CDec(dtt.Rows(pat).Item("NETO").ToString), 2) - Math.Round(CDec(dtt.Rows(pat).Item("NO_AFECTO").ToString), 2)
+                                        valor = Math.Round(sub_tot_ngen, 2) - Math.Round(sub_tot_exe_ngen, 2)
 
                                     End If
 
                                 End If
                             End If
-                            pti2.SubItems.Add(subimpi)
+                            lvi.SubItems.Add(valor)
 
                             ' Every amount goes to three totals regardless of type: the open type
                             ' group, the warehouse and the whole report. The Select below adds it
                             ' again to a per-type total for the warehouse and another for the
                             ' report. Codes outside "0" to "A" reach only the three general
                             ' totals.
-                            exe_tot_args(pti - tinicio) += subimpi
+                            exe_tot_args(pti - tinicio) += valor
 
-                            exe_tot_bodega(pti - tinicio) += subimpi
+                            exe_tot_bodega(pti - tinicio) += valor
 
-                            gen_tot_args(pti - tinicio) += subimpi
+                            gen_tot_args(pti - tinicio) += valor
 
                             Select Case subf_ter
 
                                 Case "0"
 
-                                    exe_tot_boleta(pti - tinicio) += subimpi
+                                    exe_tot_boleta(pti - tinicio) += valor
 
-                                    gen_tot_boleta(pti - tinicio) += subimpi
+                                    gen_tot_boleta(pti - tinicio) += valor
 
                                 Case "1"
 
-                                    exe_tot_fact(pti - tinicio) += subimpi
+                                    exe_tot_fact(pti - tinicio) += valor
 
-                                    gen_tot_fact(pti - tinicio) += subimpi
+                                    gen_tot_fact(pti - tinicio) += valor
 
                                 Case "2"
 
-                                    exe_tot_ncred(pti - tinicio) += subimpi
+                                    exe_tot_ncred(pti - tinicio) += valor
 
-                                    gen_tot_ncred(pti - tinicio) += subimpi
+                                    gen_tot_ncred(pti - tinicio) += valor
 
                                 Case "3"
 
-                                    exe_tot_ndeb(pti - tinicio) += subimpi
+                                    exe_tot_ndeb(pti - tinicio) += valor
 
-                                    gen_tot_ndeb(pti - tinicio) += subimpi
+                                    gen_tot_ndeb(pti - tinicio) += valor
 
                                 Case "4"
-                                    exe_tot_fact_ex(pti - tinicio) += subimpi
+                                    exe_tot_fact_ex(pti - tinicio) += valor
 
-                                    gen_tot_fact_ex(pti - tinicio) += subimpi
+                                    gen_tot_fact_ex(pti - tinicio) += valor
 
                                 Case "5"
-                                    exe_tot_fact_exp(pti - tinicio) += subimpi
+                                    exe_tot_fact_exp(pti - tinicio) += valor
 
-                                    gen_tot_fact_exp(pti - tinicio) += subimpi
+                                    gen_tot_fact_exp(pti - tinicio) += valor
 
                                 Case "6"
 
-                                    exe_tot_bol(pti - tinicio) += subimpi
+                                    exe_tot_bol(pti - tinicio) += valor
 
-                                    gen_tot_bol(pti - tinicio) += subimpi
+                                    gen_tot_bol(pti - tinicio) += valor
 
                                 Case "7"
-                                    exe_tot_bol_ex(pti - tinicio) += subimpi
+                                    exe_tot_bol_ex(pti - tinicio) += valor
 
-                                    gen_tot_bol_ex(pti - tinicio) += subimpi
+                                    gen_tot_bol_ex(pti - tinicio) += valor
 
                                 Case "8"
 
-                                    exe_tot_fact_anti(pti - tinicio) += subimpi
-                                    gen_tot_fact_anti(pti - tinicio) += subimpi
+                                    exe_tot_fact_anti(pti - tinicio) += valor
+                                    gen_tot_fact_anti(pti - tinicio) += valor
 
                                 Case "9"
-                                    exe_tot_nd_exp(pti - tinicio) += subimpi
+                                    exe_tot_nd_exp(pti - tinicio) += valor
 
-                                    gen_tot_nd_exp(pti - tinicio) += subimpi
+                                    gen_tot_nd_exp(pti - tinicio) += valor
 
                                 Case "A"
-                                    exe_tot_nc_exp(pti - tinicio) += subimpi
+                                    exe_tot_nc_exp(pti - tinicio) += valor
 
-                                    gen_tot_nc_exp(pti - tinicio) += subimpi
+                                    gen_tot_nc_exp(pti - tinicio) += valor
 
                             End Select
 
@@ -503,26 +503,26 @@ Partial Public Class OBJSREPORTS
 
                 Else
 
-                    pti2 = olv.Items.Add(" ")
-                    pti2.SubItems.Add(" ")
-                    pti2.SubItems.Add("Total : ")
+                    lvi = olv.Items.Add(" ")
+                    lvi.SubItems.Add(" ")
+                    lvi.SubItems.Add("Total : ")
 
 
                     ' Document counts appear only in the sales book, and only there are they added
                     ' to the warehouse count conttotal.
                     If ltipo = "VTA" Then
-                        pti2.SubItems.Add("[" & Format(contest, "#,##0") & "]")
-                        pti2.SubItems.Add(" Documentos")
+                        lvi.SubItems.Add("[" & Format(contest, "#,##0") & "]")
+                        lvi.SubItems.Add(" Documentos")
                         conttotal += contest
                     Else
-                        pti2.SubItems.Add(" ")
-                        pti2.SubItems.Add(" ")
+                        lvi.SubItems.Add(" ")
+                        lvi.SubItems.Add(" ")
                     End If
 
                     ' The counter for a type is overwritten, not added to. If one type appears in
                     ' two separate runs within the same warehouse, only the last run's count
-                    ' reaches the summary. Type 4 maps to contna, 5 to contfex, 6 to contex, 7 to
-                    ' contfe, 8 to contexp, 9 to contncexp and A to contntfa; the summary rows
+                    ' reaches the summary. Type 4 maps to contfexe, 5 to contfex, 6 to contbol, 7 to
+                    ' contbolex, 8 to contfa, 9 to contndexp and A to contncexp; the summary rows
                     ' read the counters with this same pairing.
                     Select Case tipo_enc
 
@@ -530,44 +530,44 @@ Partial Public Class OBJSREPORTS
                             contbo = contest
                         Case "1"
                             contf = contest
-                            pti2.SubItems.Add(" Facturas : ")
+                            lvi.SubItems.Add(" Facturas : ")
                         Case "2"
                             contnc = contest
-                            pti2.SubItems.Add(" Notas de Credito : ")
+                            lvi.SubItems.Add(" Notas de Credito : ")
                         Case "3"
                             contndi = contest
-                            pti2.SubItems.Add(" Notas de Debito : ")
+                            lvi.SubItems.Add(" Notas de Debito : ")
                         Case "4"
-                            contna = contest
-                            pti2.SubItems.Add(" Facturas Exentas : ")
+                            contfexe = contest
+                            lvi.SubItems.Add(" Facturas Exentas : ")
                         Case "5"
                             contfex = contest
-                            pti2.SubItems.Add(" Facturas Exportación : ")
+                            lvi.SubItems.Add(" Facturas Exportación : ")
                         Case "6"
-                            contex = contest
-                            pti2.SubItems.Add(" Boletas         : ")
+                            contbol = contest
+                            lvi.SubItems.Add(" Boletas         : ")
                         Case "7"
-                            contfe = contest
-                            pti2.SubItems.Add(" Boletas Exentas : ")
+                            contbolex = contest
+                            lvi.SubItems.Add(" Boletas Exentas : ")
                         Case "8"
-                            contexp = contest
-                            pti2.SubItems.Add(" Facturas Anticipadas : ")
+                            contfa = contest
+                            lvi.SubItems.Add(" Facturas Anticipadas : ")
                         Case "9"
-                            contncexp = contest
-                            pti2.SubItems.Add(" Nota Débito Export : ")
+                            contndexp = contest
+                            lvi.SubItems.Add(" Nota Débito Export : ")
                         Case "A"
-                            contntfa = contest
-                            pti2.SubItems.Add(" Nota Crédito Export : ")
+                            contncexp = contest
+                            lvi.SubItems.Add(" Nota Crédito Export : ")
 
                     End Select
 
                     For pti = tinicio To dtt.Columns.Count - pti_fin
 
                         If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                            pti2.SubItems.Add(" ")
+                            lvi.SubItems.Add(" ")
                         Else
 
-                            pti2.SubItems.Add(exe_tot_args(pti - tinicio))
+                            lvi.SubItems.Add(exe_tot_args(pti - tinicio))
                             exe_tot_args(pti - tinicio) = 0
                         End If
                     Next
@@ -581,19 +581,19 @@ Partial Public Class OBJSREPORTS
                     If subf_ter = "FIN" Then
 
 
-                        pti2 = olv.Items.Add("Z")
-                        pti2.SubItems.Add(" ")
-                        pti2.SubItems.Add("Resumen ")
-                        pti2.SubItems.Add("Bodega :")
-                        pti2.SubItems.Add("(" & subf_ini_bod & ")")
-                        pti2.SubItems.Add(OBJSCOREREPORT.GetDescBodega(subf_ini_bod))
+                        lvi = olv.Items.Add("Z")
+                        lvi.SubItems.Add(" ")
+                        lvi.SubItems.Add("Resumen ")
+                        lvi.SubItems.Add("Bodega :")
+                        lvi.SubItems.Add("(" & subf_ini_bod & ")")
+                        lvi.SubItems.Add(OBJSCOREREPORT.GetDescBodega(subf_ini_bod))
                         For pti = tinicio To dtt.Columns.Count - pti_fin
 
                             If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                                pti2.SubItems.Add(" ")
+                                lvi.SubItems.Add(" ")
                             Else
 
-                                pti2.SubItems.Add(0)
+                                lvi.SubItems.Add(0)
 
                             End If
                         Next
@@ -605,21 +605,21 @@ Partial Public Class OBJSREPORTS
                         ' rows.
                         If ltipo = "VTA" Then
 
-                            pti2 = olv.Items.Add("Z")
-                            pti2.SubItems.Add(" ")
-                            pti2.SubItems.Add("Total : ")
+                            lvi = olv.Items.Add("Z")
+                            lvi.SubItems.Add(" ")
+                            lvi.SubItems.Add("Total : ")
 
-                            pti2.SubItems.Add("[" & Format(contf, "#,##0") & "]")
-                            pti2.SubItems.Add(" Documentos")
-                            pti2.SubItems.Add(" Facturas          ")
+                            lvi.SubItems.Add("[" & Format(contf, "#,##0") & "]")
+                            lvi.SubItems.Add(" Documentos")
+                            lvi.SubItems.Add(" Facturas          ")
 
                             For pti = tinicio To dtt.Columns.Count - pti_fin
 
                                 If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                                    pti2.SubItems.Add(" ")
+                                    lvi.SubItems.Add(" ")
                                 Else
 
-                                    pti2.SubItems.Add(exe_tot_fact(pti - tinicio))
+                                    lvi.SubItems.Add(exe_tot_fact(pti - tinicio))
                                     ' Each per-type warehouse total is zeroed as soon as it is
                                     ' printed, so the next warehouse starts from zero.
                                     exe_tot_fact(pti - tinicio) = 0
@@ -628,80 +628,80 @@ Partial Public Class OBJSREPORTS
                             Next
 
 
-                            pti2 = olv.Items.Add("Z")
-                            pti2.SubItems.Add(" ")
-                            pti2.SubItems.Add("Total : ")
+                            lvi = olv.Items.Add("Z")
+                            lvi.SubItems.Add(" ")
+                            lvi.SubItems.Add("Total : ")
 
-                            pti2.SubItems.Add("[" & Format(contnc, "#,##0") & "]")
-                            pti2.SubItems.Add(" Documentos")
-                            pti2.SubItems.Add(" Notas de Credito  ")
+                            lvi.SubItems.Add("[" & Format(contnc, "#,##0") & "]")
+                            lvi.SubItems.Add(" Documentos")
+                            lvi.SubItems.Add(" Notas de Credito  ")
                             For pti = tinicio To dtt.Columns.Count - pti_fin
 
                                 If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                                    pti2.SubItems.Add(" ")
+                                    lvi.SubItems.Add(" ")
                                 Else
 
-                                    pti2.SubItems.Add(exe_tot_ncred(pti - tinicio))
+                                    lvi.SubItems.Add(exe_tot_ncred(pti - tinicio))
                                     exe_tot_ncred(pti - tinicio) = 0
 
                                 End If
                             Next
 
 
-                            pti2 = olv.Items.Add("Z")
-                            pti2.SubItems.Add(" ")
-                            pti2.SubItems.Add("Total : ")
+                            lvi = olv.Items.Add("Z")
+                            lvi.SubItems.Add(" ")
+                            lvi.SubItems.Add("Total : ")
 
-                            pti2.SubItems.Add("[" & Format(contndi, "#,##0") & "]")
-                            pti2.SubItems.Add(" Documentos")
-                            pti2.SubItems.Add(" Notas de Debito   ")
+                            lvi.SubItems.Add("[" & Format(contndi, "#,##0") & "]")
+                            lvi.SubItems.Add(" Documentos")
+                            lvi.SubItems.Add(" Notas de Debito   ")
                             For pti = tinicio To dtt.Columns.Count - pti_fin
 
                                 If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                                    pti2.SubItems.Add(" ")
+                                    lvi.SubItems.Add(" ")
                                 Else
 
-                                    pti2.SubItems.Add(exe_tot_ndeb(pti - tinicio))
+                                    lvi.SubItems.Add(exe_tot_ndeb(pti - tinicio))
                                     exe_tot_ndeb(pti - tinicio) = 0
 
                                 End If
                             Next
 
 
-                            pti2 = olv.Items.Add("Z")
-                            pti2.SubItems.Add(" ")
-                            pti2.SubItems.Add("Total : ")
+                            lvi = olv.Items.Add("Z")
+                            lvi.SubItems.Add(" ")
+                            lvi.SubItems.Add("Total : ")
 
-                            pti2.SubItems.Add("[" & Format(contna, "#,##0") & "]")
-                            pti2.SubItems.Add(" Documentos")
-                            pti2.SubItems.Add(" Facturas Exentas")
+                            lvi.SubItems.Add("[" & Format(contfexe, "#,##0") & "]")
+                            lvi.SubItems.Add(" Documentos")
+                            lvi.SubItems.Add(" Facturas Exentas")
                             For pti = tinicio To dtt.Columns.Count - pti_fin
 
                                 If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                                    pti2.SubItems.Add(" ")
+                                    lvi.SubItems.Add(" ")
                                 Else
 
-                                    pti2.SubItems.Add(exe_tot_fact_ex(pti - tinicio))
+                                    lvi.SubItems.Add(exe_tot_fact_ex(pti - tinicio))
                                     exe_tot_fact_ex(pti - tinicio) = 0
 
                                 End If
                             Next
 
 
-                            pti2 = olv.Items.Add("Z")
-                            pti2.SubItems.Add(" ")
-                            pti2.SubItems.Add("Total : ")
+                            lvi = olv.Items.Add("Z")
+                            lvi.SubItems.Add(" ")
+                            lvi.SubItems.Add("Total : ")
 
-                            pti2.SubItems.Add("[" & Format(contfex, "#,##0") & "]")
-                            pti2.SubItems.Add(" Documentos")
-                            pti2.SubItems.Add(" Facturas Exportación  ")
+                            lvi.SubItems.Add("[" & Format(contfex, "#,##0") & "]")
+                            lvi.SubItems.Add(" Documentos")
+                            lvi.SubItems.Add(" Facturas Exportación  ")
                             For pti = tinicio To dtt.Columns.Count - pti_fin
 
                                 If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                                    pti2.SubItems.Add(" ")
+                                    lvi.SubItems.Add(" ")
                                 Else
 
-                                    pti2.SubItems.Add(exe_tot_fact_exp(pti - tinicio))
+                                    lvi.SubItems.Add(exe_tot_fact_exp(pti - tinicio))
                                     exe_tot_fact_exp(pti - tinicio) = 0
 
                                 End If
@@ -714,56 +714,56 @@ Partial Public Class OBJSREPORTS
                         ' so the label stays in the same column.
                         If imprime_bol Then
 
-                            pti2 = olv.Items.Add("Z")
-                            pti2.SubItems.Add(" ")
-                            pti2.SubItems.Add("Total : ")
+                            lvi = olv.Items.Add("Z")
+                            lvi.SubItems.Add(" ")
+                            lvi.SubItems.Add("Total : ")
 
 
                             If ltipo = "VTA" Then
-                                pti2.SubItems.Add("[" & Format(contex, "#,##0") & "]")
-                                pti2.SubItems.Add(" Documentos")
+                                lvi.SubItems.Add("[" & Format(contbol, "#,##0") & "]")
+                                lvi.SubItems.Add(" Documentos")
                             Else
 
-                                pti2.SubItems.Add(" ")
-                                pti2.SubItems.Add(" ")
+                                lvi.SubItems.Add(" ")
+                                lvi.SubItems.Add(" ")
                             End If
 
-                            pti2.SubItems.Add(" Boletas   ")
+                            lvi.SubItems.Add(" Boletas   ")
                             For pti = tinicio To dtt.Columns.Count - pti_fin
 
                                 If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                                    pti2.SubItems.Add(" ")
+                                    lvi.SubItems.Add(" ")
                                 Else
 
 
-                                    pti2.SubItems.Add(exe_tot_bol(pti - tinicio))
+                                    lvi.SubItems.Add(exe_tot_bol(pti - tinicio))
                                     exe_tot_bol(pti - tinicio) = 0
                                 End If
                             Next
 
-                            pti2 = olv.Items.Add("Z")
-                            pti2.SubItems.Add(" ")
-                            pti2.SubItems.Add("Total : ")
+                            lvi = olv.Items.Add("Z")
+                            lvi.SubItems.Add(" ")
+                            lvi.SubItems.Add("Total : ")
 
                             If ltipo = "VTA" Then
 
-                                pti2.SubItems.Add("[" & Format(contfe, "#,##0") & "]")
-                                pti2.SubItems.Add(" Documentos")
+                                lvi.SubItems.Add("[" & Format(contbolex, "#,##0") & "]")
+                                lvi.SubItems.Add(" Documentos")
                             Else
 
-                                pti2.SubItems.Add(" ")
-                                pti2.SubItems.Add(" ")
+                                lvi.SubItems.Add(" ")
+                                lvi.SubItems.Add(" ")
                             End If
 
-                            pti2.SubItems.Add(" Boletas Exentas ")
+                            lvi.SubItems.Add(" Boletas Exentas ")
                             For pti = tinicio To dtt.Columns.Count - pti_fin
 
                                 If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                                    pti2.SubItems.Add(" ")
+                                    lvi.SubItems.Add(" ")
                                 Else
 
 
-                                    pti2.SubItems.Add(exe_tot_bol_ex(pti - tinicio))
+                                    lvi.SubItems.Add(exe_tot_bol_ex(pti - tinicio))
                                     exe_tot_bol_ex(pti - tinicio) = 0
 
                                 End If
@@ -774,28 +774,28 @@ Partial Public Class OBJSREPORTS
 
                         If tipo_informe <> 1 Then
 
-                            pti2 = olv.Items.Add("Z")
-                            pti2.SubItems.Add(" ")
-                            pti2.SubItems.Add("Total : ")
+                            lvi = olv.Items.Add("Z")
+                            lvi.SubItems.Add(" ")
+                            lvi.SubItems.Add("Total : ")
 
                             If ltipo = "VTA" Then
-                                pti2.SubItems.Add("[" & Format(contexp, "#,##0") & "]")
-                                pti2.SubItems.Add(" Documentos")
+                                lvi.SubItems.Add("[" & Format(contfa, "#,##0") & "]")
+                                lvi.SubItems.Add(" Documentos")
 
                             Else
-                                pti2.SubItems.Add(" ")
-                                pti2.SubItems.Add(" ")
+                                lvi.SubItems.Add(" ")
+                                lvi.SubItems.Add(" ")
                             End If
 
-                            pti2.SubItems.Add(" Facturas Anticipadas")
+                            lvi.SubItems.Add(" Facturas Anticipadas")
                             For pti = tinicio To dtt.Columns.Count - pti_fin
 
                                 If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                                    pti2.SubItems.Add(" ")
+                                    lvi.SubItems.Add(" ")
                                 Else
 
 
-                                    pti2.SubItems.Add(exe_tot_fact_anti(pti - tinicio))
+                                    lvi.SubItems.Add(exe_tot_fact_anti(pti - tinicio))
                                     exe_tot_fact_anti(pti - tinicio) = 0
 
                                 End If
@@ -805,19 +805,19 @@ Partial Public Class OBJSREPORTS
 
                         If ltipo = "VTA" Then
 
-                            pti2 = olv.Items.Add("Z")
-                            pti2.SubItems.Add(" ")
-                            pti2.SubItems.Add("Total : ")
+                            lvi = olv.Items.Add("Z")
+                            lvi.SubItems.Add(" ")
+                            lvi.SubItems.Add("Total : ")
 
-                            pti2.SubItems.Add("[" & Format(contncexp, "#,##0") & "]")
-                            pti2.SubItems.Add(" Documentos")
-                            pti2.SubItems.Add(" Nota Débito Export")
+                            lvi.SubItems.Add("[" & Format(contndexp, "#,##0") & "]")
+                            lvi.SubItems.Add(" Documentos")
+                            lvi.SubItems.Add(" Nota Débito Export")
                             For pti = tinicio To dtt.Columns.Count - pti_fin
 
                                 If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                                    pti2.SubItems.Add(" ")
+                                    lvi.SubItems.Add(" ")
                                 Else
-                                    pti2.SubItems.Add(exe_tot_nd_exp(pti - tinicio))
+                                    lvi.SubItems.Add(exe_tot_nd_exp(pti - tinicio))
                                     exe_tot_nd_exp(pti - tinicio) = 0
 
                                 End If
@@ -828,19 +828,19 @@ Partial Public Class OBJSREPORTS
 
                         If ltipo = "VTA" Then
 
-                            pti2 = olv.Items.Add("Z")
-                            pti2.SubItems.Add(" ")
-                            pti2.SubItems.Add("Total : ")
+                            lvi = olv.Items.Add("Z")
+                            lvi.SubItems.Add(" ")
+                            lvi.SubItems.Add("Total : ")
 
-                            pti2.SubItems.Add("[" & Format(contntfa, "#,##0") & "]")
-                            pti2.SubItems.Add(" Documentos")
-                            pti2.SubItems.Add(" Nota Crédito Export")
+                            lvi.SubItems.Add("[" & Format(contncexp, "#,##0") & "]")
+                            lvi.SubItems.Add(" Documentos")
+                            lvi.SubItems.Add(" Nota Crédito Export")
                             For pti = tinicio To dtt.Columns.Count - pti_fin
 
                                 If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                                    pti2.SubItems.Add(" ")
+                                    lvi.SubItems.Add(" ")
                                 Else
-                                    pti2.SubItems.Add(exe_tot_nc_exp(pti - tinicio))
+                                    lvi.SubItems.Add(exe_tot_nc_exp(pti - tinicio))
                                     exe_tot_nc_exp(pti - tinicio) = 0
 
                                 End If
@@ -849,27 +849,27 @@ Partial Public Class OBJSREPORTS
                         End If
 
 
-                        pti2 = olv.Items.Add("Z")
-                        pti2.SubItems.Add(" ")
-                        pti2.SubItems.Add("Total : ")
+                        lvi = olv.Items.Add("Z")
+                        lvi.SubItems.Add(" ")
+                        lvi.SubItems.Add("Total : ")
 
                         If ltipo = "VTA" Then
-                            pti2.SubItems.Add("[" & Format(conttotal, "#,##0") & "]")
-                            pti2.SubItems.Add(" Documentos")
+                            lvi.SubItems.Add("[" & Format(conttotal, "#,##0") & "]")
+                            lvi.SubItems.Add(" Documentos")
                         Else
-                            pti2.SubItems.Add(" ")
-                            pti2.SubItems.Add(" ")
+                            lvi.SubItems.Add(" ")
+                            lvi.SubItems.Add(" ")
                         End If
 
                         ' conttotal only grows on the sales book, from each closed type group's
                         ' count, so the purchase book leaves its count cells blank.
-                        pti2.SubItems.Add("Bodega (" & subf_ini_bod & ")")
+                        lvi.SubItems.Add("Bodega (" & subf_ini_bod & ")")
                         For pti = tinicio To dtt.Columns.Count - pti_fin
 
                             If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                                pti2.SubItems.Add(" ")
+                                lvi.SubItems.Add(" ")
                             Else
-                                pti2.SubItems.Add(exe_tot_bodega(pti - tinicio))
+                                lvi.SubItems.Add(exe_tot_bodega(pti - tinicio))
                                 exe_tot_bodega(pti - tinicio) = 0
 
                             End If
@@ -887,27 +887,27 @@ Partial Public Class OBJSREPORTS
                         contfg += contf
                         contncg += contnc
                         contndig += contndi
-                        contexg += contex
-                        contfeg += contfe
-                        contexpg += contexp
+                        contbolg += contbol
+                        contbolexg += contbolex
+                        contfag += contfa
+                        contndexg += contndexp
                         contncexg += contncexp
-                        contntfag += contntfa
-                        contnag += contna
+                        contfexeg += contfexe
                         contfexg += contfex
                         conttotalg += conttotal
 
-                        pti2 = olv.Items.Add("Z")
-                        pti2.SubItems.Add(" ")
-                        pti2.SubItems.Add("Resumen")
-                        pti2.SubItems.Add("General")
-                        pti2.SubItems.Add(" ")
-                        pti2.SubItems.Add(" ")
+                        lvi = olv.Items.Add("Z")
+                        lvi.SubItems.Add(" ")
+                        lvi.SubItems.Add("Resumen")
+                        lvi.SubItems.Add("General")
+                        lvi.SubItems.Add(" ")
+                        lvi.SubItems.Add(" ")
                         For pti = tinicio To dtt.Columns.Count - pti_fin
 
                             If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                                pti2.SubItems.Add(" ")
+                                lvi.SubItems.Add(" ")
                             Else
-                                pti2.SubItems.Add(0)
+                                lvi.SubItems.Add(0)
 
                             End If
                         Next
@@ -917,101 +917,101 @@ Partial Public Class OBJSREPORTS
                         ' warehouses, which is why the general summary prints them instead of the
                         ' warehouse arrays.
                         If ltipo = "VTA" Then
-                            pti2 = olv.Items.Add("Z")
-                            pti2.SubItems.Add(" ")
-                            pti2.SubItems.Add("Total : ")
+                            lvi = olv.Items.Add("Z")
+                            lvi.SubItems.Add(" ")
+                            lvi.SubItems.Add("Total : ")
 
-                            pti2.SubItems.Add("[" & Format(contfg, "#,##0") & "]")
-                            pti2.SubItems.Add(" Documentos")
-                            pti2.SubItems.Add(" Facturas          ")
+                            lvi.SubItems.Add("[" & Format(contfg, "#,##0") & "]")
+                            lvi.SubItems.Add(" Documentos")
+                            lvi.SubItems.Add(" Facturas          ")
                             For pti = tinicio To dtt.Columns.Count - pti_fin
 
 
                                 If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                                    pti2.SubItems.Add(" ")
+                                    lvi.SubItems.Add(" ")
                                 Else
-                                    pti2.SubItems.Add(gen_tot_fact(pti - tinicio))
+                                    lvi.SubItems.Add(gen_tot_fact(pti - tinicio))
                                     exe_tot_fact(pti - tinicio) = 0
 
                                 End If
                             Next
 
 
-                            pti2 = olv.Items.Add("Z")
-                            pti2.SubItems.Add(" ")
-                            pti2.SubItems.Add("Total : ")
+                            lvi = olv.Items.Add("Z")
+                            lvi.SubItems.Add(" ")
+                            lvi.SubItems.Add("Total : ")
 
-                            pti2.SubItems.Add("[" & Format(contncg, "#,##0") & "]")
-                            pti2.SubItems.Add(" Documentos")
-                            pti2.SubItems.Add(" Notas de Credito  ")
+                            lvi.SubItems.Add("[" & Format(contncg, "#,##0") & "]")
+                            lvi.SubItems.Add(" Documentos")
+                            lvi.SubItems.Add(" Notas de Credito  ")
 
                             For pti = tinicio To dtt.Columns.Count - pti_fin
 
 
                                 If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                                    pti2.SubItems.Add(" ")
+                                    lvi.SubItems.Add(" ")
                                 Else
-                                    pti2.SubItems.Add(gen_tot_ncred(pti - tinicio))
+                                    lvi.SubItems.Add(gen_tot_ncred(pti - tinicio))
                                     exe_tot_ncred(pti - tinicio) = 0
 
                                 End If
                             Next
 
 
-                            pti2 = olv.Items.Add("Z")
-                            pti2.SubItems.Add(" ")
-                            pti2.SubItems.Add("Total : ")
+                            lvi = olv.Items.Add("Z")
+                            lvi.SubItems.Add(" ")
+                            lvi.SubItems.Add("Total : ")
 
-                            pti2.SubItems.Add("[" & Format(contndig, "#,##0") & "]")
-                            pti2.SubItems.Add(" Documentos")
-                            pti2.SubItems.Add(" Notas de Debito   ")
+                            lvi.SubItems.Add("[" & Format(contndig, "#,##0") & "]")
+                            lvi.SubItems.Add(" Documentos")
+                            lvi.SubItems.Add(" Notas de Debito   ")
                             For pti = tinicio To dtt.Columns.Count - pti_fin
 
 
                                 If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                                    pti2.SubItems.Add(" ")
+                                    lvi.SubItems.Add(" ")
                                 Else
-                                    pti2.SubItems.Add(gen_tot_ndeb(pti - tinicio))
+                                    lvi.SubItems.Add(gen_tot_ndeb(pti - tinicio))
                                     exe_tot_ndeb(pti - tinicio) = 0
 
                                 End If
                             Next
 
 
-                            pti2 = olv.Items.Add("Z")
-                            pti2.SubItems.Add(" ")
-                            pti2.SubItems.Add("Total : ")
+                            lvi = olv.Items.Add("Z")
+                            lvi.SubItems.Add(" ")
+                            lvi.SubItems.Add("Total : ")
 
-                            pti2.SubItems.Add("[" & Format(contnag, "#,##0") & "]")
-                            pti2.SubItems.Add(" Documentos")
-                            pti2.SubItems.Add(" Facturas Exentas")
+                            lvi.SubItems.Add("[" & Format(contfexeg, "#,##0") & "]")
+                            lvi.SubItems.Add(" Documentos")
+                            lvi.SubItems.Add(" Facturas Exentas")
                             For pti = tinicio To dtt.Columns.Count - pti_fin
 
 
                                 If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                                    pti2.SubItems.Add(" ")
+                                    lvi.SubItems.Add(" ")
                                 Else
-                                    pti2.SubItems.Add(gen_tot_fact_ex(pti - tinicio))
+                                    lvi.SubItems.Add(gen_tot_fact_ex(pti - tinicio))
                                     exe_tot_fact_ex(pti - tinicio) = 0
 
                                 End If
                             Next
 
 
-                            pti2 = olv.Items.Add("Z")
-                            pti2.SubItems.Add(" ")
-                            pti2.SubItems.Add("Total : ")
+                            lvi = olv.Items.Add("Z")
+                            lvi.SubItems.Add(" ")
+                            lvi.SubItems.Add("Total : ")
 
-                            pti2.SubItems.Add("[" & Format(contfexg, "#,##0") & "]")
-                            pti2.SubItems.Add(" Documentos")
-                            pti2.SubItems.Add(" Facturas Exportación  ")
+                            lvi.SubItems.Add("[" & Format(contfexg, "#,##0") & "]")
+                            lvi.SubItems.Add(" Documentos")
+                            lvi.SubItems.Add(" Facturas Exportación  ")
                             For pti = tinicio To dtt.Columns.Count - pti_fin
 
 
                                 If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                                    pti2.SubItems.Add(" ")
+                                    lvi.SubItems.Add(" ")
                                 Else
-                                    pti2.SubItems.Add(gen_tot_fact_exp(pti - tinicio))
+                                    lvi.SubItems.Add(gen_tot_fact_exp(pti - tinicio))
                                     exe_tot_fact_exp(pti - tinicio) = 0
 
                                 End If
@@ -1021,55 +1021,55 @@ Partial Public Class OBJSREPORTS
 
                         If imprime_bol Then
 
-                            pti2 = olv.Items.Add("Z")
-                            pti2.SubItems.Add(" ")
-                            pti2.SubItems.Add("Total : ")
+                            lvi = olv.Items.Add("Z")
+                            lvi.SubItems.Add(" ")
+                            lvi.SubItems.Add("Total : ")
 
                             If ltipo = "VTA" Then
 
-                                pti2.SubItems.Add("[" & Format(contexg, "#,##0") & "]")
-                                pti2.SubItems.Add(" Documentos")
+                                lvi.SubItems.Add("[" & Format(contbolg, "#,##0") & "]")
+                                lvi.SubItems.Add(" Documentos")
                             Else
 
-                                pti2.SubItems.Add(" ")
-                                pti2.SubItems.Add(" ")
+                                lvi.SubItems.Add(" ")
+                                lvi.SubItems.Add(" ")
                             End If
 
-                            pti2.SubItems.Add(" Boletas   ")
+                            lvi.SubItems.Add(" Boletas   ")
                             For pti = tinicio To dtt.Columns.Count - pti_fin
 
 
                                 If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                                    pti2.SubItems.Add(" ")
+                                    lvi.SubItems.Add(" ")
                                 Else
-                                    pti2.SubItems.Add(gen_tot_bol(pti - tinicio))
+                                    lvi.SubItems.Add(gen_tot_bol(pti - tinicio))
                                     exe_tot_bol(pti - tinicio) = 0
 
                                 End If
                             Next
 
-                            pti2 = olv.Items.Add("Z")
-                            pti2.SubItems.Add(" ")
-                            pti2.SubItems.Add("Total : ")
+                            lvi = olv.Items.Add("Z")
+                            lvi.SubItems.Add(" ")
+                            lvi.SubItems.Add("Total : ")
 
                             If ltipo = "VTA" Then
 
-                                pti2.SubItems.Add("[" & Format(contfeg, "#,##0") & "]")
-                                pti2.SubItems.Add(" Documentos")
+                                lvi.SubItems.Add("[" & Format(contbolexg, "#,##0") & "]")
+                                lvi.SubItems.Add(" Documentos")
                             Else
 
-                                pti2.SubItems.Add(" ")
-                                pti2.SubItems.Add(" ")
+                                lvi.SubItems.Add(" ")
+                                lvi.SubItems.Add(" ")
                             End If
 
-                            pti2.SubItems.Add(" Boletas Exentas ")
+                            lvi.SubItems.Add(" Boletas Exentas ")
                             For pti = tinicio To dtt.Columns.Count - pti_fin
 
 
                                 If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                                    pti2.SubItems.Add(" ")
+                                    lvi.SubItems.Add(" ")
                                 Else
-                                    pti2.SubItems.Add(gen_tot_bol_ex(pti - tinicio))
+                                    lvi.SubItems.Add(gen_tot_bol_ex(pti - tinicio))
                                     exe_tot_bol_ex(pti - tinicio) = 0
 
                                 End If
@@ -1080,28 +1080,28 @@ Partial Public Class OBJSREPORTS
 
                         If tipo_informe <> 1 Then
 
-                            pti2 = olv.Items.Add("Z")
-                            pti2.SubItems.Add(" ")
-                            pti2.SubItems.Add("Total : ")
+                            lvi = olv.Items.Add("Z")
+                            lvi.SubItems.Add(" ")
+                            lvi.SubItems.Add("Total : ")
 
                             If ltipo = "VTA" Then
 
-                                pti2.SubItems.Add("[" & Format(contexpg, "#,##0") & "]")
-                                pti2.SubItems.Add(" Documentos")
+                                lvi.SubItems.Add("[" & Format(contfag, "#,##0") & "]")
+                                lvi.SubItems.Add(" Documentos")
                             Else
 
-                                pti2.SubItems.Add(" ")
-                                pti2.SubItems.Add(" ")
+                                lvi.SubItems.Add(" ")
+                                lvi.SubItems.Add(" ")
                             End If
 
-                            pti2.SubItems.Add(" Facturas Anticipadas ")
+                            lvi.SubItems.Add(" Facturas Anticipadas ")
                             For pti = tinicio To dtt.Columns.Count - pti_fin
 
 
                                 If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                                    pti2.SubItems.Add(" ")
+                                    lvi.SubItems.Add(" ")
                                 Else
-                                    pti2.SubItems.Add(gen_tot_fact_anti(pti - tinicio))
+                                    lvi.SubItems.Add(gen_tot_fact_anti(pti - tinicio))
                                     exe_tot_fact_anti(pti - tinicio) = 0
 
                                 End If
@@ -1111,28 +1111,28 @@ Partial Public Class OBJSREPORTS
 
                         If ltipo = "VTA" Then
 
-                            pti2 = olv.Items.Add("Z")
-                            pti2.SubItems.Add(" ")
-                            pti2.SubItems.Add("Total : ")
+                            lvi = olv.Items.Add("Z")
+                            lvi.SubItems.Add(" ")
+                            lvi.SubItems.Add("Total : ")
 
                             If ltipo = "VTA" Then
 
-                                pti2.SubItems.Add("[" & Format(contncexg, "#,##0") & "]")
-                                pti2.SubItems.Add(" Documentos")
+                                lvi.SubItems.Add("[" & Format(contndexg, "#,##0") & "]")
+                                lvi.SubItems.Add(" Documentos")
                             Else
 
-                                pti2.SubItems.Add(" ")
-                                pti2.SubItems.Add(" ")
+                                lvi.SubItems.Add(" ")
+                                lvi.SubItems.Add(" ")
                             End If
 
-                            pti2.SubItems.Add(" Nota Débito Export ")
+                            lvi.SubItems.Add(" Nota Débito Export ")
                             For pti = tinicio To dtt.Columns.Count - pti_fin
 
 
                                 If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                                    pti2.SubItems.Add(" ")
+                                    lvi.SubItems.Add(" ")
                                 Else
-                                    pti2.SubItems.Add(gen_tot_nd_exp(pti - tinicio))
+                                    lvi.SubItems.Add(gen_tot_nd_exp(pti - tinicio))
                                     exe_tot_nd_exp(pti - tinicio) = 0
 
                                 End If
@@ -1141,28 +1141,28 @@ Partial Public Class OBJSREPORTS
 
                         If ltipo = "VTA" Then
 
-                            pti2 = olv.Items.Add("Z")
-                            pti2.SubItems.Add(" ")
-                            pti2.SubItems.Add("Total : ")
+                            lvi = olv.Items.Add("Z")
+                            lvi.SubItems.Add(" ")
+                            lvi.SubItems.Add("Total : ")
 
                             If ltipo = "VTA" Then
 
-                                pti2.SubItems.Add("[" & Format(contntfag, "#,##0") & "]")
-                                pti2.SubItems.Add(" Documentos")
+                                lvi.SubItems.Add("[" & Format(contncexg, "#,##0") & "]")
+                                lvi.SubItems.Add(" Documentos")
                             Else
 
-                                pti2.SubItems.Add(" ")
-                                pti2.SubItems.Add(" ")
+                                lvi.SubItems.Add(" ")
+                                lvi.SubItems.Add(" ")
                             End If
 
-                            pti2.SubItems.Add(" Nota Crédito Export ")
+                            lvi.SubItems.Add(" Nota Crédito Export ")
                             For pti = tinicio To dtt.Columns.Count - pti_fin
 
 
                                 If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                                    pti2.SubItems.Add(" ")
+                                    lvi.SubItems.Add(" ")
                                 Else
-                                    pti2.SubItems.Add(gen_tot_nc_exp(pti - tinicio))
+                                    lvi.SubItems.Add(gen_tot_nc_exp(pti - tinicio))
                                     exe_tot_nc_exp(pti - tinicio) = 0
 
                                 End If
@@ -1170,31 +1170,31 @@ Partial Public Class OBJSREPORTS
 
                         End If
 
-                        pti2 = olv.Items.Add("Z")
-                        pti2.SubItems.Add(" ")
-                        pti2.SubItems.Add("Total : ")
+                        lvi = olv.Items.Add("Z")
+                        lvi.SubItems.Add(" ")
+                        lvi.SubItems.Add("Total : ")
 
                         If ltipo = "VTA" Then
 
-                            pti2.SubItems.Add("[" & Format(conttotalg, "#,##0") & "]")
-                            pti2.SubItems.Add(" Documentos")
+                            lvi.SubItems.Add("[" & Format(conttotalg, "#,##0") & "]")
+                            lvi.SubItems.Add(" Documentos")
                         Else
 
-                            pti2.SubItems.Add(" ")
-                            pti2.SubItems.Add(" ")
+                            lvi.SubItems.Add(" ")
+                            lvi.SubItems.Add(" ")
                         End If
 
-                        pti2.SubItems.Add(" Total General     ")
+                        lvi.SubItems.Add(" Total General     ")
                         For pti = tinicio To dtt.Columns.Count - pti_fin
 
 
                             If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                                pti2.SubItems.Add(" ")
+                                lvi.SubItems.Add(" ")
                             Else
                                 ' gen_tot_args holds every summed amount of every row, including
                                 ' type codes that have no line of their own, so it can exceed the
                                 ' sum of the type lines printed above it.
-                                pti2.SubItems.Add(gen_tot_args(pti - tinicio))
+                                lvi.SubItems.Add(gen_tot_args(pti - tinicio))
                                 exe_tot_bodega(pti - tinicio) = 0
 
                             End If
@@ -1215,18 +1215,18 @@ Partial Public Class OBJSREPORTS
                 End If
             Else
 
-                pti2 = olv.Items.Add(" ")
-                pti2.SubItems.Add(" ")
-                pti2.SubItems.Add("Total : ")
+                lvi = olv.Items.Add(" ")
+                lvi.SubItems.Add(" ")
+                lvi.SubItems.Add("Total : ")
 
                 If ltipo = "VTA" Then
-                    pti2.SubItems.Add("[" & Format(contest, "#,##0") & "]")
-                    pti2.SubItems.Add(" Documentos")
+                    lvi.SubItems.Add("[" & Format(contest, "#,##0") & "]")
+                    lvi.SubItems.Add(" Documentos")
                     conttotal += contest
                 Else
 
-                    pti2.SubItems.Add(" ")
-                    pti2.SubItems.Add(" ")
+                    lvi.SubItems.Add(" ")
+                    lvi.SubItems.Add(" ")
                 End If
 
                 ' Same counter pairing as the type break inside a warehouse. The pending type
@@ -1238,44 +1238,44 @@ Partial Public Class OBJSREPORTS
                         contbo = contest
                     Case "1"
                         contf = contest
-                        pti2.SubItems.Add(" Facturas : ")
+                        lvi.SubItems.Add(" Facturas : ")
                     Case "2"
                         contnc = contest
-                        pti2.SubItems.Add(" Notas de Credito : ")
+                        lvi.SubItems.Add(" Notas de Credito : ")
                     Case "3"
                         contndi = contest
-                        pti2.SubItems.Add(" Notas de Debito : ")
+                        lvi.SubItems.Add(" Notas de Debito : ")
                     Case "4"
-                        contna = contest
-                        pti2.SubItems.Add(" Facturas Exentas : ")
+                        contfexe = contest
+                        lvi.SubItems.Add(" Facturas Exentas : ")
                     Case "5"
                         contfex = contest
-                        pti2.SubItems.Add(" Facturas Exportación : ")
+                        lvi.SubItems.Add(" Facturas Exportación : ")
                     Case "6"
-                        contex = contest
-                        pti2.SubItems.Add(" Boletas         : ")
+                        contbol = contest
+                        lvi.SubItems.Add(" Boletas         : ")
                     Case "7"
-                        contfe = contest
-                        pti2.SubItems.Add(" Boletas Exentas : ")
+                        contbolex = contest
+                        lvi.SubItems.Add(" Boletas Exentas : ")
                     Case "8"
-                        contexp = contest
-                        pti2.SubItems.Add(" Facturas Anticipadas : ")
+                        contfa = contest
+                        lvi.SubItems.Add(" Facturas Anticipadas : ")
                     Case "9"
-                        contncexp = contest
-                        pti2.SubItems.Add(" Nota Débito Export : ")
+                        contndexp = contest
+                        lvi.SubItems.Add(" Nota Débito Export : ")
                     Case "A"
-                        contntfa = contest
-                        pti2.SubItems.Add(" Nota Crédito Export : ")
+                        contncexp = contest
+                        lvi.SubItems.Add(" Nota Crédito Export : ")
 
                 End Select
 
                 For pti = tinicio To dtt.Columns.Count - pti_fin
 
                     If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                        pti2.SubItems.Add(" ")
+                        lvi.SubItems.Add(" ")
                     Else
 
-                        pti2.SubItems.Add(exe_tot_args(pti - tinicio))
+                        lvi.SubItems.Add(exe_tot_args(pti - tinicio))
                         exe_tot_args(pti - tinicio) = 0
                     End If
                 Next
@@ -1283,119 +1283,119 @@ Partial Public Class OBJSREPORTS
                 ' The warehouse summary shown here is for the warehouse just finished,
                 ' subf_ini_bod. subf_ini_bod does not change until the lines after the new
                 ' warehouse's headings.
-                pti2 = olv.Items.Add("Z")
-                pti2.SubItems.Add(" ")
-                pti2.SubItems.Add("Resumen")
-                pti2.SubItems.Add("Bodega :")
-                pti2.SubItems.Add("(" & subf_ini_bod & ")")
-                pti2.SubItems.Add(OBJSCOREREPORT.GetDescBodega(subf_ini_bod))
+                lvi = olv.Items.Add("Z")
+                lvi.SubItems.Add(" ")
+                lvi.SubItems.Add("Resumen")
+                lvi.SubItems.Add("Bodega :")
+                lvi.SubItems.Add("(" & subf_ini_bod & ")")
+                lvi.SubItems.Add(OBJSCOREREPORT.GetDescBodega(subf_ini_bod))
                 For pti = tinicio To dtt.Columns.Count - pti_fin
 
                     If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                        pti2.SubItems.Add(" ")
+                        lvi.SubItems.Add(" ")
                     Else
 
-                        pti2.SubItems.Add(0)
+                        lvi.SubItems.Add(0)
 
                     End If
                 Next
 
                 If ltipo = "VTA" Then
 
-                    pti2 = olv.Items.Add("Z")
-                    pti2.SubItems.Add(" ")
-                    pti2.SubItems.Add("Total : ")
+                    lvi = olv.Items.Add("Z")
+                    lvi.SubItems.Add(" ")
+                    lvi.SubItems.Add("Total : ")
 
-                    pti2.SubItems.Add("[" & Format(contf, "#,##0") & "]")
-                    pti2.SubItems.Add(" Documentos")
-                    pti2.SubItems.Add(" Facturas          ")
+                    lvi.SubItems.Add("[" & Format(contf, "#,##0") & "]")
+                    lvi.SubItems.Add(" Documentos")
+                    lvi.SubItems.Add(" Facturas          ")
                     For pti = tinicio To dtt.Columns.Count - pti_fin
 
                         If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                            pti2.SubItems.Add(" ")
+                            lvi.SubItems.Add(" ")
                         Else
 
-                            pti2.SubItems.Add(exe_tot_fact(pti - tinicio))
+                            lvi.SubItems.Add(exe_tot_fact(pti - tinicio))
                             exe_tot_fact(pti - tinicio) = 0
 
                         End If
                     Next
 
 
-                    pti2 = olv.Items.Add("Z")
-                    pti2.SubItems.Add(" ")
-                    pti2.SubItems.Add("Total : ")
+                    lvi = olv.Items.Add("Z")
+                    lvi.SubItems.Add(" ")
+                    lvi.SubItems.Add("Total : ")
 
-                    pti2.SubItems.Add("[" & Format(contnc, "#,##0") & "]")
-                    pti2.SubItems.Add(" Documentos")
-                    pti2.SubItems.Add(" Notas de Credito  ")
+                    lvi.SubItems.Add("[" & Format(contnc, "#,##0") & "]")
+                    lvi.SubItems.Add(" Documentos")
+                    lvi.SubItems.Add(" Notas de Credito  ")
                     For pti = tinicio To dtt.Columns.Count - pti_fin
 
                         If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                            pti2.SubItems.Add(" ")
+                            lvi.SubItems.Add(" ")
                         Else
 
-                            pti2.SubItems.Add(exe_tot_ncred(pti - tinicio))
+                            lvi.SubItems.Add(exe_tot_ncred(pti - tinicio))
                             exe_tot_ncred(pti - tinicio) = 0
 
                         End If
                     Next
 
 
-                    pti2 = olv.Items.Add("Z")
-                    pti2.SubItems.Add(" ")
-                    pti2.SubItems.Add("Total : ")
+                    lvi = olv.Items.Add("Z")
+                    lvi.SubItems.Add(" ")
+                    lvi.SubItems.Add("Total : ")
 
-                    pti2.SubItems.Add("[" & Format(contndi, "#,##0") & "]")
-                    pti2.SubItems.Add(" Documentos")
-                    pti2.SubItems.Add(" Notas de Debito   ")
+                    lvi.SubItems.Add("[" & Format(contndi, "#,##0") & "]")
+                    lvi.SubItems.Add(" Documentos")
+                    lvi.SubItems.Add(" Notas de Debito   ")
                     For pti = tinicio To dtt.Columns.Count - pti_fin
 
                         If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                            pti2.SubItems.Add(" ")
+                            lvi.SubItems.Add(" ")
                         Else
 
-                            pti2.SubItems.Add(exe_tot_ndeb(pti - tinicio))
+                            lvi.SubItems.Add(exe_tot_ndeb(pti - tinicio))
                             exe_tot_ndeb(pti - tinicio) = 0
 
                         End If
                     Next
 
 
-                    pti2 = olv.Items.Add("Z")
-                    pti2.SubItems.Add(" ")
-                    pti2.SubItems.Add("Total : ")
+                    lvi = olv.Items.Add("Z")
+                    lvi.SubItems.Add(" ")
+                    lvi.SubItems.Add("Total : ")
 
-                    pti2.SubItems.Add("[" & Format(contna, "#,##0") & "]")
-                    pti2.SubItems.Add(" Documentos")
-                    pti2.SubItems.Add(" Facturas Exentas")
+                    lvi.SubItems.Add("[" & Format(contfexe, "#,##0") & "]")
+                    lvi.SubItems.Add(" Documentos")
+                    lvi.SubItems.Add(" Facturas Exentas")
                     For pti = tinicio To dtt.Columns.Count - pti_fin
 
                         If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                            pti2.SubItems.Add(" ")
+                            lvi.SubItems.Add(" ")
                         Else
 
-                            pti2.SubItems.Add(exe_tot_fact_ex(pti - tinicio))
+                            lvi.SubItems.Add(exe_tot_fact_ex(pti - tinicio))
                             exe_tot_fact_ex(pti - tinicio) = 0
 
                         End If
                     Next
 
 
-                    pti2 = olv.Items.Add("Z")
-                    pti2.SubItems.Add(" ")
-                    pti2.SubItems.Add("Total : ")
+                    lvi = olv.Items.Add("Z")
+                    lvi.SubItems.Add(" ")
+                    lvi.SubItems.Add("Total : ")
 
-                    pti2.SubItems.Add("[" & Format(contfex, "#,##0") & "]")
-                    pti2.SubItems.Add(" Documentos")
-                    pti2.SubItems.Add(" Facturas Exportación  ")
+                    lvi.SubItems.Add("[" & Format(contfex, "#,##0") & "]")
+                    lvi.SubItems.Add(" Documentos")
+                    lvi.SubItems.Add(" Facturas Exportación  ")
                     For pti = tinicio To dtt.Columns.Count - pti_fin
 
                         If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                            pti2.SubItems.Add(" ")
+                            lvi.SubItems.Add(" ")
                         Else
 
-                            pti2.SubItems.Add(exe_tot_fact_exp(pti - tinicio))
+                            lvi.SubItems.Add(exe_tot_fact_exp(pti - tinicio))
                             exe_tot_fact_exp(pti - tinicio) = 0
 
                         End If
@@ -1404,55 +1404,55 @@ Partial Public Class OBJSREPORTS
                 End If
 
                 If imprime_bol Then
-                    pti2 = olv.Items.Add("Z")
-                    pti2.SubItems.Add(" ")
-                    pti2.SubItems.Add("Total : ")
+                    lvi = olv.Items.Add("Z")
+                    lvi.SubItems.Add(" ")
+                    lvi.SubItems.Add("Total : ")
 
 
                     If ltipo = "VTA" Then
-                        pti2.SubItems.Add("[" & Format(contex, "#,##0") & "]")
-                        pti2.SubItems.Add(" Documentos")
+                        lvi.SubItems.Add("[" & Format(contbol, "#,##0") & "]")
+                        lvi.SubItems.Add(" Documentos")
                     Else
-                        pti2.SubItems.Add(" ")
-                        pti2.SubItems.Add(" ")
+                        lvi.SubItems.Add(" ")
+                        lvi.SubItems.Add(" ")
                     End If
 
-                    pti2.SubItems.Add(" Boletas   ")
+                    lvi.SubItems.Add(" Boletas   ")
                     For pti = tinicio To dtt.Columns.Count - pti_fin
 
                         If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                            pti2.SubItems.Add(" ")
+                            lvi.SubItems.Add(" ")
                         Else
 
 
-                            pti2.SubItems.Add(exe_tot_bol(pti - tinicio))
+                            lvi.SubItems.Add(exe_tot_bol(pti - tinicio))
                             exe_tot_bol(pti - tinicio) = 0
                         End If
                     Next
 
-                    pti2 = olv.Items.Add("Z")
-                    pti2.SubItems.Add(" ")
-                    pti2.SubItems.Add("Total : ")
+                    lvi = olv.Items.Add("Z")
+                    lvi.SubItems.Add(" ")
+                    lvi.SubItems.Add("Total : ")
 
                     If ltipo = "VTA" Then
 
-                        pti2.SubItems.Add("[" & Format(contfe, "#,##0") & "]")
-                        pti2.SubItems.Add(" Documentos")
+                        lvi.SubItems.Add("[" & Format(contbolex, "#,##0") & "]")
+                        lvi.SubItems.Add(" Documentos")
                     Else
 
-                        pti2.SubItems.Add(" ")
-                        pti2.SubItems.Add(" ")
+                        lvi.SubItems.Add(" ")
+                        lvi.SubItems.Add(" ")
                     End If
 
-                    pti2.SubItems.Add(" Boletas Exentas")
+                    lvi.SubItems.Add(" Boletas Exentas")
                     For pti = tinicio To dtt.Columns.Count - pti_fin
 
 
                         If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                            pti2.SubItems.Add(" ")
+                            lvi.SubItems.Add(" ")
                         Else
 
-                            pti2.SubItems.Add(exe_tot_bol_ex(pti - tinicio))
+                            lvi.SubItems.Add(exe_tot_bol_ex(pti - tinicio))
                             exe_tot_bol_ex(pti - tinicio) = 0
                         End If
                     Next
@@ -1461,28 +1461,28 @@ Partial Public Class OBJSREPORTS
                 End If
 
                 If tipo_informe <> 1 Then
-                    pti2 = olv.Items.Add("Z")
-                    pti2.SubItems.Add(" ")
-                    pti2.SubItems.Add("Total : ")
+                    lvi = olv.Items.Add("Z")
+                    lvi.SubItems.Add(" ")
+                    lvi.SubItems.Add("Total : ")
 
                     If ltipo = "VTA" Then
-                        pti2.SubItems.Add("[" & Format(contexp, "#,##0") & "]")
-                        pti2.SubItems.Add(" Documentos")
+                        lvi.SubItems.Add("[" & Format(contfa, "#,##0") & "]")
+                        lvi.SubItems.Add(" Documentos")
 
                     Else
-                        pti2.SubItems.Add(" ")
-                        pti2.SubItems.Add(" ")
+                        lvi.SubItems.Add(" ")
+                        lvi.SubItems.Add(" ")
                     End If
 
-                    pti2.SubItems.Add(" Facturas Anticipadas")
+                    lvi.SubItems.Add(" Facturas Anticipadas")
                     For pti = tinicio To dtt.Columns.Count - pti_fin
 
 
                         If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                            pti2.SubItems.Add(" ")
+                            lvi.SubItems.Add(" ")
                         Else
 
-                            pti2.SubItems.Add(exe_tot_fact_anti(pti - tinicio))
+                            lvi.SubItems.Add(exe_tot_fact_anti(pti - tinicio))
                             exe_tot_fact_anti(pti - tinicio) = 0
                         End If
                     Next
@@ -1490,28 +1490,28 @@ Partial Public Class OBJSREPORTS
 
                 If ltipo = "VTA" Then
 
-                    pti2 = olv.Items.Add("Z")
-                    pti2.SubItems.Add(" ")
-                    pti2.SubItems.Add("Total : ")
+                    lvi = olv.Items.Add("Z")
+                    lvi.SubItems.Add(" ")
+                    lvi.SubItems.Add("Total : ")
 
                     If ltipo = "VTA" Then
 
-                        pti2.SubItems.Add("[" & Format(contncexp, "#,##0") & "]")
-                        pti2.SubItems.Add(" Documentos")
+                        lvi.SubItems.Add("[" & Format(contndexp, "#,##0") & "]")
+                        lvi.SubItems.Add(" Documentos")
                     Else
 
-                        pti2.SubItems.Add(" ")
-                        pti2.SubItems.Add(" ")
+                        lvi.SubItems.Add(" ")
+                        lvi.SubItems.Add(" ")
                     End If
 
-                    pti2.SubItems.Add(" Nota Débito Export")
+                    lvi.SubItems.Add(" Nota Débito Export")
                     For pti = tinicio To dtt.Columns.Count - pti_fin
 
 
                         If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                            pti2.SubItems.Add(" ")
+                            lvi.SubItems.Add(" ")
                         Else
-                            pti2.SubItems.Add(exe_tot_nd_exp(pti - tinicio))
+                            lvi.SubItems.Add(exe_tot_nd_exp(pti - tinicio))
                             exe_tot_nd_exp(pti - tinicio) = 0
                         End If
                     Next
@@ -1520,28 +1520,28 @@ Partial Public Class OBJSREPORTS
 
                 If ltipo = "VTA" Then
 
-                    pti2 = olv.Items.Add("Z")
-                    pti2.SubItems.Add(" ")
-                    pti2.SubItems.Add("Total : ")
+                    lvi = olv.Items.Add("Z")
+                    lvi.SubItems.Add(" ")
+                    lvi.SubItems.Add("Total : ")
 
                     If ltipo = "VTA" Then
 
-                        pti2.SubItems.Add("[" & Format(contntfa, "#,##0") & "]")
-                        pti2.SubItems.Add(" Documentos")
+                        lvi.SubItems.Add("[" & Format(contncexp, "#,##0") & "]")
+                        lvi.SubItems.Add(" Documentos")
                     Else
 
-                        pti2.SubItems.Add(" ")
-                        pti2.SubItems.Add(" ")
+                        lvi.SubItems.Add(" ")
+                        lvi.SubItems.Add(" ")
                     End If
 
-                    pti2.SubItems.Add(" Nota Crédito Export")
+                    lvi.SubItems.Add(" Nota Crédito Export")
                     For pti = tinicio To dtt.Columns.Count - pti_fin
 
 
                         If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                            pti2.SubItems.Add(" ")
+                            lvi.SubItems.Add(" ")
                         Else
-                            pti2.SubItems.Add(exe_tot_nc_exp(pti - tinicio))
+                            lvi.SubItems.Add(exe_tot_nc_exp(pti - tinicio))
                             exe_tot_nc_exp(pti - tinicio) = 0
 
                         End If
@@ -1550,26 +1550,26 @@ Partial Public Class OBJSREPORTS
                 End If
 
 
-                pti2 = olv.Items.Add("Z")
-                pti2.SubItems.Add(" ")
-                pti2.SubItems.Add("Total : ")
+                lvi = olv.Items.Add("Z")
+                lvi.SubItems.Add(" ")
+                lvi.SubItems.Add("Total : ")
 
                 If ltipo = "VTA" Then
-                    pti2.SubItems.Add("[" & Format(conttotal, "#,##0") & "]")
-                    pti2.SubItems.Add(" Documentos")
+                    lvi.SubItems.Add("[" & Format(conttotal, "#,##0") & "]")
+                    lvi.SubItems.Add(" Documentos")
                 Else
-                    pti2.SubItems.Add(" ")
-                    pti2.SubItems.Add(" ")
+                    lvi.SubItems.Add(" ")
+                    lvi.SubItems.Add(" ")
                 End If
 
-                pti2.SubItems.Add(" Bodega  (" & subf_ini_bod & ")")
+                lvi.SubItems.Add(" Bodega  (" & subf_ini_bod & ")")
                 For pti = tinicio To dtt.Columns.Count - pti_fin
 
 
                     If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                        pti2.SubItems.Add(" ")
+                        lvi.SubItems.Add(" ")
                     Else
-                        pti2.SubItems.Add(exe_tot_bodega(pti - tinicio))
+                        lvi.SubItems.Add(exe_tot_bodega(pti - tinicio))
                         exe_tot_bodega(pti - tinicio) = 0
 
                     End If
@@ -1582,52 +1582,52 @@ Partial Public Class OBJSREPORTS
 
                 ' Heading rows for the new warehouse are added before its first detail row is read
                 ' again. They use the same three-row layout as the first warehouse.
-                pti2 = olv.Items.Add(subf_ter)
-                pti2.SubItems.Add(" ")
-                pti2.SubItems.Add(" ")
-                pti2.SubItems.Add(" ")
-                pti2.SubItems.Add(" ")
-                pti2.SubItems.Add(" ")
+                lvi = olv.Items.Add(subf_ter)
+                lvi.SubItems.Add(" ")
+                lvi.SubItems.Add(" ")
+                lvi.SubItems.Add(" ")
+                lvi.SubItems.Add(" ")
+                lvi.SubItems.Add(" ")
                 For pti = tinicio To dtt.Columns.Count - pti_fin
 
                     If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                        pti2.SubItems.Add(" ")
+                        lvi.SubItems.Add(" ")
                     Else
-                        pti2.SubItems.Add(0)
+                        lvi.SubItems.Add(0)
 
                     End If
                 Next
 
 
-                pti2 = olv.Items.Add(subf_ter)
-                pti2.SubItems.Add(" ")
-                pti2.SubItems.Add(" ")
-                pti2.SubItems.Add("Bodega :")
-                pti2.SubItems.Add("(" & subf_ter_bod & ")")
-                pti2.SubItems.Add(OBJSCOREREPORT.GetDescBodega(subf_ter_bod))
+                lvi = olv.Items.Add(subf_ter)
+                lvi.SubItems.Add(" ")
+                lvi.SubItems.Add(" ")
+                lvi.SubItems.Add("Bodega :")
+                lvi.SubItems.Add("(" & subf_ter_bod & ")")
+                lvi.SubItems.Add(OBJSCOREREPORT.GetDescBodega(subf_ter_bod))
                 For pti = tinicio To dtt.Columns.Count - pti_fin
 
                     If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                        pti2.SubItems.Add(" ")
+                        lvi.SubItems.Add(" ")
                     Else
 
-                        pti2.SubItems.Add(0)
+                        lvi.SubItems.Add(0)
                     End If
                 Next
 
-                pti2 = olv.Items.Add(subf_ter)
-                pti2.SubItems.Add(" ")
-                pti2.SubItems.Add(" ")
-                pti2.SubItems.Add(" ")
-                pti2.SubItems.Add(" ")
-                pti2.SubItems.Add(" ")
+                lvi = olv.Items.Add(subf_ter)
+                lvi.SubItems.Add(" ")
+                lvi.SubItems.Add(" ")
+                lvi.SubItems.Add(" ")
+                lvi.SubItems.Add(" ")
+                lvi.SubItems.Add(" ")
                 For pti = tinicio To dtt.Columns.Count - pti_fin
 
                     If ltipo = "VTA" And Imprime_Indic And pti = dtt.Columns.Count - pti_fin Then
-                        pti2.SubItems.Add(" ")
+                        lvi.SubItems.Add(" ")
                     Else
 
-                        pti2.SubItems.Add(0)
+                        lvi.SubItems.Add(0)
                     End If
                 Next
 
@@ -1646,12 +1646,12 @@ Partial Public Class OBJSREPORTS
                 contfg += contf
                 contncg += contnc
                 contndig += contndi
-                contexg += contex
-                contfeg += contfe
-                contexpg += contexp
+                contbolg += contbol
+                contbolexg += contbolex
+                contfag += contfa
+                contndexg += contndexp
                 contncexg += contncexp
-                contntfag += contntfa
-                contnag += contna
+                contfexeg += contfexe
                 contfexg += contfex
                 conttotalg += conttotal
 
@@ -1662,12 +1662,12 @@ Partial Public Class OBJSREPORTS
                 contf = 0
                 contnc = 0
                 contndi = 0
-                contex = 0
-                contfe = 0
-                contexp = 0
+                contbol = 0
+                contbolex = 0
+                contfa = 0
+                contndexp = 0
                 contncexp = 0
-                contntfa = 0
-                contna = 0
+                contfexe = 0
                 contfex = 0
                 conttotal = 0
 
