@@ -13,7 +13,7 @@ Partial Public Class OBJSREPORTS
                                , ByVal borrador As Boolean _
                                , ByVal empresa As String, ByVal titulo1 As String, ByVal titulo2 As String _
                                , ByVal titulo3 As String, ByVal nro_dec As Integer)
-        Dim ev_dec As Boolean = OBJSCOREREPORT.Imprime_decimales
+        Dim imprime_decimales As Boolean = OBJSCOREREPORT.Imprime_decimales
         Dim list As New PlistView
         list.Columns.Add("Tipo", 20, HorizontalAlignment.Center)
         ' Headers come from column positions 0 to 7, but values are read by name, so the table's
@@ -34,10 +34,10 @@ Partial Public Class OBJSREPORTS
         Dim fin As String = "1"
         Dim ftotal As Decimal = 0
         Dim ftotal1 As Decimal = 0
-        Dim cnumcompro As String
+        Dim glosa As String
         ' Row 0 is read before the loop, so the table must hold at least one row.
         Dim numcompro As Integer = dtt.Rows(0).Item("Comprobante")
-        Dim faux1, faux2 As System.Double
+        Dim debe, haber As System.Double
         Dim r As String
         For z = 0 To dtt.Rows.Count - 1
             If z = dtt.Rows.Count Then
@@ -46,8 +46,8 @@ Partial Public Class OBJSREPORTS
             ' Swapping the dot for the local decimal separator lets the implicit conversion to
             ' Double parse under the current culture, e.g. "12.50" becomes "12,50" where the
             ' separator is a comma.
-            faux1 = Replace(dtt.Rows(z).Item("Débito").ToString, ".", Eventos.SepDecimal)
-            faux2 = Replace(dtt.Rows(z).Item("Crédito").ToString, ".", Eventos.SepDecimal)
+            debe = Replace(dtt.Rows(z).Item("Débito").ToString, ".", Eventos.SepDecimal)
+            haber = Replace(dtt.Rows(z).Item("Crédito").ToString, ".", Eventos.SepDecimal)
             If fin <> "0" Then
                 ' A voucher closes only when the number changes from the previous row, so rows
                 ' must arrive sorted by voucher, or one voucher splits into several groups.
@@ -58,17 +58,17 @@ Partial Public Class OBJSREPORTS
                     li.SubItems.Add(dtt.Rows(z).Item("Nombre").ToString)
                     li.SubItems.Add(dtt.Rows(z).Item("Serie"))
                     li.SubItems.Add(dtt.Rows(z).Item("Comprobante"))
-                    cnumcompro = LTrim(RTrim(dtt.Rows(z).Item("Glosa").ToString))
-                    li.SubItems.Add(cnumcompro.Trim)
-                    li.SubItems.Add(faux1)
-                    li.SubItems.Add(faux2)
+                    glosa = LTrim(RTrim(dtt.Rows(z).Item("Glosa").ToString))
+                    li.SubItems.Add(glosa.Trim)
+                    li.SubItems.Add(debe)
+                    li.SubItems.Add(haber)
                     ' Voucher totals are reset at each change; grand totals never are.
-                    fintotalhabercomp = fintotalhabercomp + faux2
+                    fintotalhabercomp = fintotalhabercomp + haber
 
-                    fintotaldebecomp = fintotaldebecomp + faux1
-                    fintotalhaber = fintotalhaber + faux2
+                    fintotaldebecomp = fintotaldebecomp + debe
+                    fintotalhaber = fintotalhaber + haber
 
-                    fintotaldebe = fintotaldebe + faux1
+                    fintotaldebe = fintotaldebe + debe
 
                 Else
                     li = list.Items.Add("Z")
@@ -103,15 +103,15 @@ Partial Public Class OBJSREPORTS
                     li.SubItems.Add(dtt.Rows(z).Item("Serie"))
                     li.SubItems.Add(dtt.Rows(z).Item("Comprobante"))
                     li.SubItems.Add(dtt.Rows(z).Item("Glosa").ToString)
-                    li.SubItems.Add(faux1)
-                    li.SubItems.Add(faux2)
+                    li.SubItems.Add(debe)
+                    li.SubItems.Add(haber)
 
-                    fintotalhabercomp = fintotalhabercomp + faux2
+                    fintotalhabercomp = fintotalhabercomp + haber
 
-                    fintotaldebecomp = fintotaldebecomp + faux1
-                    fintotalhaber = fintotalhaber + faux2
+                    fintotaldebecomp = fintotaldebecomp + debe
+                    fintotalhaber = fintotalhaber + haber
 
-                    fintotaldebe = fintotaldebe + faux1
+                    fintotaldebe = fintotaldebe + debe
 
                 End If
             End If
