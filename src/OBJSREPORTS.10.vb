@@ -8,25 +8,25 @@ Partial Public Class OBJSREPORTS
     ''' </summary>
     Public Sub Imprimir_Mayor_tipo(ByVal Excel As Boolean, ByVal ltipo As String, ByVal icono As Icon, ByVal dtt As DataTable, ByVal borrador As Boolean, ByVal empresa As String, ByVal titulo1 As String, ByVal titulo2 As String, ByVal titulo3 As String, ByVal nro_dec As Integer)
 
-        Dim e As Object
-        Dim i As New PlistView
+        Dim fecha As Object
+        Dim lv As New PlistView
         ' The first column holds the row type: "S" is an account header or spacer, "M" is a
         ' movement and "Z" is a total or separator. Every row adds exactly 11 subitems so that it
         ' fills all 12 columns.
-        i.Columns.Add("Tip", 20, HorizontalAlignment.Center)
-        i.Columns.Add(dtt.Columns(0).ColumnName, 100, HorizontalAlignment.Center)
-        i.Columns.Add(dtt.Columns(1).ColumnName, 150, HorizontalAlignment.Left)
+        lv.Columns.Add("Tip", 20, HorizontalAlignment.Center)
+        lv.Columns.Add(dtt.Columns(0).ColumnName, 100, HorizontalAlignment.Center)
+        lv.Columns.Add(dtt.Columns(1).ColumnName, 150, HorizontalAlignment.Left)
         ' Source column 3 is placed before column 2 on purpose, so the view's column order differs
         ' from dtt.
-        i.Columns.Add(dtt.Columns(3).ColumnName, 120, HorizontalAlignment.Left)
-        i.Columns.Add(dtt.Columns(2).ColumnName, 50, HorizontalAlignment.Right)
-        i.Columns.Add(dtt.Columns(4).ColumnName, 70, HorizontalAlignment.Right)
-        i.Columns.Add(dtt.Columns(5).ColumnName, 80, HorizontalAlignment.Right)
-        i.Columns.Add(dtt.Columns(6).ColumnName, 80, HorizontalAlignment.Right)
-        i.Columns.Add("Saldo", 80, HorizontalAlignment.Right)
-        i.Columns.Add("     Rut", 80, HorizontalAlignment.Right)
-        i.Columns.Add("   Docum,", 80, HorizontalAlignment.Right)
-        i.Columns.Add("Tipo,", 80, HorizontalAlignment.Right)
+        lv.Columns.Add(dtt.Columns(3).ColumnName, 120, HorizontalAlignment.Left)
+        lv.Columns.Add(dtt.Columns(2).ColumnName, 50, HorizontalAlignment.Right)
+        lv.Columns.Add(dtt.Columns(4).ColumnName, 70, HorizontalAlignment.Right)
+        lv.Columns.Add(dtt.Columns(5).ColumnName, 80, HorizontalAlignment.Right)
+        lv.Columns.Add(dtt.Columns(6).ColumnName, 80, HorizontalAlignment.Right)
+        lv.Columns.Add("Saldo", 80, HorizontalAlignment.Right)
+        lv.Columns.Add("     Rut", 80, HorizontalAlignment.Right)
+        lv.Columns.Add("   Docum,", 80, HorizontalAlignment.Right)
+        lv.Columns.Add("Tipo,", 80, HorizontalAlignment.Right)
 
         Dim res As String = "1"
         Dim res2 As String = "1"
@@ -38,7 +38,7 @@ Partial Public Class OBJSREPORTS
         Dim cuenta As String = dtt.Rows(0).Item("Cuenta")
         Dim lvi As ListViewItem
         ' This blank leading row is a spacer and does not count towards any total.
-        lvi = i.Items.Add("S")
+        lvi = lv.Items.Add("S")
         lvi.SubItems.Add(" ")
         lvi.SubItems.Add(" ")
         lvi.SubItems.Add(" ")
@@ -71,7 +71,7 @@ Partial Public Class OBJSREPORTS
             ' is ",".
             cd = CDec(Replace(dtt.Rows(iJ).Item("Débito").ToString, ".", SepDecimal)) 'Toma el saldo de las primera linea de ese dataTable
             ch = CDec(Replace(dtt.Rows(iJ).Item("Crédito").ToString, ".", SepDecimal))
-            lvi = i.Items.Add("S")
+            lvi = lv.Items.Add("S")
             lvi.SubItems.Add("[" & dtt.Rows(iJ).Item("Cuenta").ToString & "]")
             lvi.SubItems.Add(dtt.Rows(iJ).Item("Nombre").ToString) ' Se agrega el nombre de la cuenta
             lvi.SubItems.Add("Saldo Anterior ")
@@ -100,7 +100,7 @@ Partial Public Class OBJSREPORTS
             ' included, for the final "Total General".
             hact = ch
             dact = cd
-            lvi = i.Items.Add("S")
+            lvi = lv.Items.Add("S")
             lvi.SubItems.Add(" ")
             lvi.SubItems.Add(" ")
             lvi.SubItems.Add(" ")
@@ -115,7 +115,7 @@ Partial Public Class OBJSREPORTS
         Else
             cd = CDec(Replace(dtt.Rows(iJ).Item("Débito").ToString, ".", SepDecimal)) 'Toma el saldo de las primera linea de ese dataTable
             ch = CDec(Replace(dtt.Rows(iJ).Item("Crédito").ToString, ".", SepDecimal))
-            lvi = i.Items.Add("S")
+            lvi = lv.Items.Add("S")
             lvi.SubItems.Add("[" & dtt.Rows(iJ).Item("Cuenta").ToString & "]")
             lvi.SubItems.Add(dtt.Rows(iJ).Item("Nombre").ToString) ' Se agrega el nombre de la cuenta
             lvi.SubItems.Add("Saldo Anterior ")
@@ -133,13 +133,13 @@ Partial Public Class OBJSREPORTS
             deber = 0
             haber = 0
 
-            lvi = i.Items.Add("M")
+            lvi = lv.Items.Add("M")
             lvi.SubItems.Add(" ")
             lvi.SubItems.Add(" ")
             lvi.SubItems.Add(dtt.Rows(iJ).Item("Glosa").ToString.Trim)
             lvi.SubItems.Add(dtt.Rows(iJ).Item("Comprob"))
-            e = getfechaddmmaaa(dtt.Rows(iJ).Item("fecha").ToString)
-            lvi.SubItems.Add(e)
+            fecha = getfechaddmmaaa(dtt.Rows(iJ).Item("fecha").ToString)
+            lvi.SubItems.Add(fecha)
 
             lvi.SubItems.Add(cd)
             lvi.SubItems.Add(ch)
@@ -162,13 +162,13 @@ Partial Public Class OBJSREPORTS
             ch = CDec(Replace(dtt.Rows(iJ).Item("Crédito").ToString, ".", SepDecimal))
 
             If cuenta = dtt.Rows(iJ).Item("Cuenta") Then
-                lvi = i.Items.Add("M")
+                lvi = lv.Items.Add("M")
                 lvi.SubItems.Add(" ")
                 lvi.SubItems.Add(" ")
                 lvi.SubItems.Add(dtt.Rows(iJ).Item("Glosa").ToString.Trim)
                 lvi.SubItems.Add(dtt.Rows(iJ).Item("Comprob"))
-                e = getfechaddmmaaa(dtt.Rows(iJ).Item("fecha").ToString)
-                lvi.SubItems.Add(e)
+                fecha = getfechaddmmaaa(dtt.Rows(iJ).Item("fecha").ToString)
+                lvi.SubItems.Add(fecha)
 
                 lvi.SubItems.Add(cd)
                 lvi.SubItems.Add(ch)
@@ -182,7 +182,7 @@ Partial Public Class OBJSREPORTS
 
                 'Insertar Saldo Período
 
-                lvi = i.Items.Add("Z")
+                lvi = lv.Items.Add("Z")
                 lvi.SubItems.Add(" ")
                 lvi.SubItems.Add(" ")
                 lvi.SubItems.Add("Saldo Periódo ")
@@ -201,7 +201,7 @@ Partial Public Class OBJSREPORTS
                 lvi.SubItems.Add(" ")
                 lvi.SubItems.Add(" ")
 
-                lvi = i.Items.Add("Z")
+                lvi = lv.Items.Add("Z")
                 lvi.SubItems.Add(" ")
                 lvi.SubItems.Add(" ")
                 lvi.SubItems.Add("Saldo Acumulado ")
@@ -222,7 +222,7 @@ Partial Public Class OBJSREPORTS
                 hperiodo = 0
 
                 ' A blank separator row between accounts.
-                lvi = i.Items.Add("Z")
+                lvi = lv.Items.Add("Z")
                 lvi.SubItems.Add(" ")
                 lvi.SubItems.Add(" ")
                 lvi.SubItems.Add(" ")
@@ -241,7 +241,7 @@ Partial Public Class OBJSREPORTS
                 If dtt.Rows(iJ).Item("Comprob") = 0 Then   'Se consulta si es saldo anterior o si es el saldo anterior consolidado
                     cd = CDec(Replace(dtt.Rows(iJ).Item("Débito").ToString, ".", SepDecimal))
                     ch = CDec(Replace(dtt.Rows(iJ).Item("Crédito").ToString, ".", SepDecimal))
-                    lvi = i.Items.Add("S")
+                    lvi = lv.Items.Add("S")
                     lvi.SubItems.Add("[" & dtt.Rows(iJ).Item("Cuenta").ToString & "]")
                     lvi.SubItems.Add(dtt.Rows(iJ).Item("Nombre").ToString) ' Se agrega el nombre de la cuenta
                     lvi.SubItems.Add("Saldo Anterior ")
@@ -263,7 +263,7 @@ Partial Public Class OBJSREPORTS
                     lvi.SubItems.Add(" ")
 
                 Else
-                    lvi = i.Items.Add("S")
+                    lvi = lv.Items.Add("S")
                     lvi.SubItems.Add("[" & dtt.Rows(iJ).Item("Cuenta").ToString & "]")
                     lvi.SubItems.Add(dtt.Rows(iJ).Item("Nombre").ToString) ' Se agrega el nombre de la cuenta
                     lvi.SubItems.Add("Saldo Anterior ")
@@ -281,13 +281,13 @@ Partial Public Class OBJSREPORTS
                     haber = 0
                     deber = 0
 
-                    lvi = i.Items.Add("M")
+                    lvi = lv.Items.Add("M")
                     lvi.SubItems.Add(" ")
                     lvi.SubItems.Add(" ")
                     lvi.SubItems.Add(dtt.Rows(iJ).Item("Glosa").ToString.Trim)
                     lvi.SubItems.Add(dtt.Rows(iJ).Item("Comprob"))
-                    e = getfechaddmmaaa(dtt.Rows(iJ).Item("fecha").ToString)
-                    lvi.SubItems.Add(e)
+                    fecha = getfechaddmmaaa(dtt.Rows(iJ).Item("fecha").ToString)
+                    lvi.SubItems.Add(fecha)
 
                     cd = CDec(Replace(dtt.Rows(iJ).Item("Débito").ToString, ".", SepDecimal))
                     ch = CDec(Replace(dtt.Rows(iJ).Item("Crédito").ToString, ".", SepDecimal))
@@ -316,7 +316,7 @@ Partial Public Class OBJSREPORTS
         cdx = cdx + dperiodo
         chx = chx + hperiodo
 
-        lvi = i.Items.Add("Z")
+        lvi = lv.Items.Add("Z")
         lvi.SubItems.Add(" ")
         lvi.SubItems.Add(" ")
         lvi.SubItems.Add("Saldo Periodo  ")
@@ -330,7 +330,7 @@ Partial Public Class OBJSREPORTS
         lvi.SubItems.Add(" ")
         lvi.SubItems.Add(" ")
 
-        lvi = i.Items.Add("Z")
+        lvi = lv.Items.Add("Z")
         lvi.SubItems.Add(" ")
         lvi.SubItems.Add(" ")
         lvi.SubItems.Add("Saldo Acumulado ")
@@ -347,7 +347,7 @@ Partial Public Class OBJSREPORTS
         dperiodo = 0
         hperiodo = 0
 
-        lvi = i.Items.Add("Z")
+        lvi = lv.Items.Add("Z")
         lvi.SubItems.Add(" ")
         lvi.SubItems.Add(" ")
         ' Covers period movements only. The next row also includes opening balances.
@@ -362,7 +362,7 @@ Partial Public Class OBJSREPORTS
         lvi.SubItems.Add(" ")
         lvi.SubItems.Add(" ")
 
-        lvi = i.Items.Add("Z")
+        lvi = lv.Items.Add("Z")
         lvi.SubItems.Add(" ")
         lvi.SubItems.Add(" ")
         lvi.SubItems.Add("Total General ")
@@ -380,9 +380,9 @@ Partial Public Class OBJSREPORTS
         ' Printing receives nro_dec for formatting. The export passes the view under the name "L"
         ' plus ltipo.
         If Excel = False Then
-            i.Print_Libro_Mayor(ltipo, icono, borrador, empresa, titulo1, titulo2, titulo3, nro_dec)
+            lv.Print_Libro_Mayor(ltipo, icono, borrador, empresa, titulo1, titulo2, titulo3, nro_dec)
         Else
-            Cargar_a_Excel("L" + ltipo, i)
+            Cargar_a_Excel("L" + ltipo, lv)
         End If
 
 
