@@ -39,7 +39,7 @@ Partial Public Class OBJSREPORTS
         lvwItem.SubItems.Add(" ") : lvwItem.SubItems.Add(" ") : lvwItem.SubItems.Add(" ")
         lvwItem.SubItems.Add(" ") : lvwItem.SubItems.Add(" ") : lvwItem.SubItems.Add(" ")
         i = 0
-        Dim SaldoIniDebe, SaldoIniHaber, saldo As Decimal
+        Dim debe, haber, saldo As Decimal
 
         ' Row 0 is handled before the loop. Without an opening row, the account gets a zero "Saldo
         ' Anterior" line and row 0 is listed as its first movement.
@@ -47,15 +47,15 @@ Partial Public Class OBJSREPORTS
 
             ' CDec parses with the current culture, so "." becomes SepDecimal first. With
             ' SepDecimal "," the text "1234.50" becomes "1234,50" and parses as 1234.5.
-            SaldoIniDebe = CDec(Replace(dtt.Rows(i)("Débito").ToString, ".", SepDecimal))
-            SaldoIniHaber = CDec(Replace(dtt.Rows(i)("Crédito").ToString, ".", SepDecimal))
+            debe = CDec(Replace(dtt.Rows(i)("Débito").ToString, ".", SepDecimal))
+            haber = CDec(Replace(dtt.Rows(i)("Crédito").ToString, ".", SepDecimal))
 
             lvwItem = Lista_Agrupado.Items.Add("S") : lvwItem.SubItems.Add("[" & dtt.Rows(i)("Cuenta").ToString & "]")
             lvwItem.SubItems.Add(dtt.Rows(i)("Nombre").ToString) : lvwItem.SubItems.Add("Saldo Anterior ")
             lvwItem.SubItems.Add(" ") : lvwItem.SubItems.Add(" ")
-            lvwItem.SubItems.Add(SaldoIniDebe)
-            lvwItem.SubItems.Add(SaldoIniHaber)
-            saldo = SaldoIniDebe - SaldoIniHaber
+            lvwItem.SubItems.Add(debe)
+            lvwItem.SubItems.Add(haber)
+            saldo = debe - haber
             If saldo >= 0 Then
                 SaldoInic_Debe = saldo
                 SaldoInic_Haber = 0
@@ -65,21 +65,21 @@ Partial Public Class OBJSREPORTS
             End If
 
 
-            SaldoInic_Debe = SaldoIniDebe
-            SaldoInic_Haber = SaldoIniHaber
+            SaldoInic_Debe = debe
+            SaldoInic_Haber = haber
 
             lvwItem.SubItems.Add(saldo)
 
             ' SaldoFin_* start from row 0 and then take every row, openings included.
-            SaldoFin_Haber = SaldoIniHaber
-            SaldoFin_Debe = SaldoIniDebe
+            SaldoFin_Haber = haber
+            SaldoFin_Debe = debe
 
             lvwItem = Lista_Agrupado.Items.Add("S") : lvwItem.SubItems.Add(" ") : lvwItem.SubItems.Add(" ")
             lvwItem.SubItems.Add(" ") : lvwItem.SubItems.Add(" ") : lvwItem.SubItems.Add(" ")
             lvwItem.SubItems.Add(" ") : lvwItem.SubItems.Add(" ") : lvwItem.SubItems.Add(" ")
         Else
-            SaldoIniDebe = CDec(Replace(dtt.Rows(i)("Débito").ToString, ".", SepDecimal))
-            SaldoIniHaber = CDec(Replace(dtt.Rows(i)("Crédito").ToString, ".", SepDecimal))
+            debe = CDec(Replace(dtt.Rows(i)("Débito").ToString, ".", SepDecimal))
+            haber = CDec(Replace(dtt.Rows(i)("Crédito").ToString, ".", SepDecimal))
 
             lvwItem = Lista_Agrupado.Items.Add("S") : lvwItem.SubItems.Add("[" & dtt.Rows(i)("Cuenta").ToString & "]")
             lvwItem.SubItems.Add(dtt.Rows(i)("Nombre").ToString) : lvwItem.SubItems.Add("Saldo Anterior ")
@@ -100,16 +100,16 @@ Partial Public Class OBJSREPORTS
             lvwItem = Lista_Agrupado.Items.Add("M") : lvwItem.SubItems.Add(" ") : lvwItem.SubItems.Add(" ")
             lvwItem.SubItems.Add(dtt.Rows(i)("Glosa").ToString.Trim) : lvwItem.SubItems.Add(dtt.Rows(i)("Comprob"))
             lvwItem.SubItems.Add(getfechaddmmaaa(dtt.Rows(i)("fecha").ToString))
-            lvwItem.SubItems.Add(SaldoIniDebe)
-            lvwItem.SubItems.Add(SaldoIniHaber)
+            lvwItem.SubItems.Add(debe)
+            lvwItem.SubItems.Add(haber)
             lvwItem.SubItems.Add(" ")
 
             ' Row 0 is a movement here, so it seeds the period totals for this account.
-            saldoP_Haber = SaldoIniHaber
-            saldoP_Debe = SaldoIniDebe
+            saldoP_Haber = haber
+            saldoP_Debe = debe
 
-            SaldoFin_Haber = SaldoIniHaber
-            SaldoFin_Debe = SaldoIniDebe
+            SaldoFin_Haber = haber
+            SaldoFin_Debe = debe
 
         End If
 
@@ -118,8 +118,8 @@ Partial Public Class OBJSREPORTS
 
             ' Parsed before the account check so both branches and the running final totals use
             ' the same amounts.
-            SaldoIniDebe = CDec(Replace(dtt.Rows(i)("Débito").ToString, ".", SepDecimal))
-            SaldoIniHaber = CDec(Replace(dtt.Rows(i)("Crédito").ToString, ".", SepDecimal))
+            debe = CDec(Replace(dtt.Rows(i)("Débito").ToString, ".", SepDecimal))
+            haber = CDec(Replace(dtt.Rows(i)("Crédito").ToString, ".", SepDecimal))
 
             ' VB names are case-insensitive, so SaldoP_* and saldoP_* are one accumulator. An
             ' account that reappears after another one opens a second section.
@@ -127,11 +127,11 @@ Partial Public Class OBJSREPORTS
                 lvwItem = Lista_Agrupado.Items.Add("M") : lvwItem.SubItems.Add(" ") : lvwItem.SubItems.Add(" ")
                 lvwItem.SubItems.Add(dtt.Rows(i)("Glosa").ToString.Trim) : lvwItem.SubItems.Add(dtt.Rows(i)("Comprob"))
                 lvwItem.SubItems.Add(getfechaddmmaaa(dtt.Rows(i)("fecha").ToString))
-                lvwItem.SubItems.Add(SaldoIniDebe)
-                lvwItem.SubItems.Add(SaldoIniHaber)
+                lvwItem.SubItems.Add(debe)
+                lvwItem.SubItems.Add(haber)
                 lvwItem.SubItems.Add(" ")
-                SaldoP_Haber += SaldoIniHaber
-                SaldoP_Debe += SaldoIniDebe
+                SaldoP_Haber += haber
+                SaldoP_Debe += debe
             Else
                 ' An account change closes the previous account. The period line is followed by
                 ' the accumulated line, which is opening plus period. Example: opening 500/200 and
@@ -171,9 +171,9 @@ Partial Public Class OBJSREPORTS
                     lvwItem = Lista_Agrupado.Items.Add("S") : lvwItem.SubItems.Add("[" & dtt.Rows(i)("Cuenta").ToString & "]")
                     lvwItem.SubItems.Add(dtt.Rows(i)("Nombre").ToString) : lvwItem.SubItems.Add("Saldo Anterior ")
                     lvwItem.SubItems.Add(" ") : lvwItem.SubItems.Add(" ")
-                    lvwItem.SubItems.Add(SaldoIniDebe)
-                    lvwItem.SubItems.Add(SaldoIniHaber)
-                    saldo = SaldoIniDebe - SaldoIniHaber
+                    lvwItem.SubItems.Add(debe)
+                    lvwItem.SubItems.Add(haber)
+                    saldo = debe - haber
                     If saldo >= 0 Then
                         SaldoInic_Debe = saldo
                         SaldoInic_Haber = 0
@@ -182,8 +182,8 @@ Partial Public Class OBJSREPORTS
                         SaldoInic_Haber = saldo * -1
                     End If
 
-                    SaldoInic_Debe = SaldoIniDebe
-                    SaldoInic_Haber = SaldoIniHaber
+                    SaldoInic_Debe = debe
+                    SaldoInic_Haber = haber
 
                     lvwItem.SubItems.Add(saldo)
                 Else
@@ -206,12 +206,12 @@ Partial Public Class OBJSREPORTS
                     lvwItem = Lista_Agrupado.Items.Add("M") : lvwItem.SubItems.Add(" ") : lvwItem.SubItems.Add(" ")
                     lvwItem.SubItems.Add(dtt.Rows(i)("Glosa").ToString.Trim) : lvwItem.SubItems.Add(dtt.Rows(i)("Comprob"))
                     lvwItem.SubItems.Add(getfechaddmmaaa(dtt.Rows(i)("fecha").ToString))
-                    lvwItem.SubItems.Add(SaldoIniDebe)
-                    lvwItem.SubItems.Add(SaldoIniHaber)
+                    lvwItem.SubItems.Add(debe)
+                    lvwItem.SubItems.Add(haber)
                     lvwItem.SubItems.Add(" ")
 
-                    saldoP_Haber += SaldoIniHaber
-                    saldoP_Debe += SaldoIniDebe
+                    saldoP_Haber += haber
+                    saldoP_Debe += debe
 
                 End If
 
@@ -221,8 +221,8 @@ Partial Public Class OBJSREPORTS
             End If
 
             ' Runs for every row, so "Total General" equals all openings plus all movements.
-            SaldoFin_Haber += SaldoIniHaber
-            SaldoFin_Debe += SaldoIniDebe
+            SaldoFin_Haber += haber
+            SaldoFin_Debe += debe
 
         Next
 
