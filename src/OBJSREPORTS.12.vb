@@ -96,7 +96,7 @@ Partial Public Class OBJSREPORTS
         Dim bodega, art, co As String
         Dim cant, mt_tran, punit, mt_al_prom As Decimal
 
-        Dim costo, pre As Double
+        Dim costo, cantidad As Double
         Dim tot_cant, tot_can, tot_mt_tran As Decimal
         Dim orden_fecha As String
         ' The first row seeds the current group key; an empty table fails here.
@@ -191,10 +191,10 @@ Partial Public Class OBJSREPORTS
                         rr.SubItems.Add(dtt.Rows(at).Item("Glosa").ToString)
                         rr.SubItems.Add(Replace(dtt.Rows(at).Item("Cantidad"), ".", SepDecimal))
                         costo = CDbl(Replace(dtt.Rows(at).Item("Costo").ToString, ".", SepDecimal))
-                        pre = CDbl(Replace(dtt.Rows(at).Item("Cantidad").ToString, ".", SepDecimal))
+                        cantidad = CDbl(Replace(dtt.Rows(at).Item("Cantidad").ToString, ".", SepDecimal))
                         ' For tipo "V" with zero cost and zero quantity, the Precio column is shown as
                         ' the unit cost so the line is not blank.
-                        If dtt.Rows(at).Item("tipo").ToString = "V" And costo = 0 And pre = 0 Then
+                        If dtt.Rows(at).Item("tipo").ToString = "V" And costo = 0 And cantidad = 0 Then
                             rr.SubItems.Add(Replace(dtt.Rows(at).Item("Precio"), ".", SepDecimal))
                         Else
                             rr.SubItems.Add(Replace(dtt.Rows(at).Item("Costo"), ".", SepDecimal))
@@ -309,8 +309,8 @@ Partial Public Class OBJSREPORTS
 
                         costo = CDbl(Replace(dtt.Rows(at).Item("Costo").ToString, ".", SepDecimal))
                         ' As above, Precio is shown only when both Costo and Cantidad are zero.
-                        pre = CDbl(Replace(dtt.Rows(at).Item("Cantidad").ToString, ".", SepDecimal))
-                        If dtt.Rows(at).Item("tipo").ToString = "V" And costo = 0 And pre = 0 Then
+                        cantidad = CDbl(Replace(dtt.Rows(at).Item("Cantidad").ToString, ".", SepDecimal))
+                        If dtt.Rows(at).Item("tipo").ToString = "V" And costo = 0 And cantidad = 0 Then
                             rr.SubItems.Add(Replace(dtt.Rows(at).Item("Precio"), ".", SepDecimal))
                         Else
                             rr.SubItems.Add(Replace(dtt.Rows(at).Item("Costo"), ".", SepDecimal))
