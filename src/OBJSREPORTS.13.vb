@@ -25,9 +25,9 @@ Partial Public Class OBJSREPORTS
         Dim PlistView As New PlistView
         Dim i, ubica, ubic1 As Integer
         Dim x1 As System.Windows.Forms.ListViewItem
-        Dim salida As Decimal, monto_acu As Decimal
+        Dim tot_can As Decimal, monto_acu As Decimal
         Dim valor_op As Long
-        Dim entra As Decimal
+        Dim cant As Decimal
         Dim BDonde = False
         If txtbodega = "" Or txtbodega = "Todas" Then
             BDonde = True
@@ -77,19 +77,19 @@ Partial Public Class OBJSREPORTS
             If valor_sf <> "0" Then
                 If sart = dtt.Rows(i).Item("Articulo") Then
                     ' An "SI" row is the opening balance. Its quantity seeds the running quantity
-                    ' (salida) and its value seeds the running amount (monto_acu). For example, 40
+                    ' (tot_can) and its value seeds the running amount (monto_acu). For example, 40
                     ' units worth 1000 give an average cost of 25.
                     If dtt.Rows(i).Item("tipo") = "SI" Then
                         ' The implicit string-to-Decimal conversion uses the current culture, so
                         ' "." is swapped for Eventos.SepDecimal before the value is read.
-                        entra = Replace(dtt.Rows(i).Item("Cantidad").ToString(), ".", Eventos.SepDecimal)
-                        salida = Replace(dtt.Rows(i).Item("Cantidad"), ".", Eventos.SepDecimal)
+                        cant = Replace(dtt.Rows(i).Item("Cantidad").ToString(), ".", Eventos.SepDecimal)
+                        tot_can = Replace(dtt.Rows(i).Item("Cantidad"), ".", Eventos.SepDecimal)
                         monto_acu = Replace(dtt.Rows(i).Item("TransValue"), ".", Eventos.SepDecimal)
                         costoprom = monto_acu
                         ' A zero or negative opening quantity shows an average of 0 instead of
                         ' dividing.
-                        If entra > 0 Then
-                            costoprom = costoprom / entra
+                        If cant > 0 Then
+                            costoprom = costoprom / cant
                         Else
                             costoprom = 0
                         End If
@@ -105,13 +105,13 @@ Partial Public Class OBJSREPORTS
                         x1.SubItems.Add(" ")
                         x1.SubItems.Add(" ")
                         x1.SubItems.Add(monto_acu)
-                        x1.SubItems.Add(entra)
+                        x1.SubItems.Add(cant)
                         x1.SubItems.Add(costoprom)
                     Else
                         ' When the first item has no "SI" row, a zero "Saldo Inicial" line is
                         ' shown. The row is then still printed as a movement below.
                         If i = 0 And dtt.Rows(i).Item("tipo") <> "SI" Then
-                            entra = 0 : salida = 0 : monto_acu = 0
+                            cant = 0 : tot_can = 0 : monto_acu = 0
                             costoprom = 0
                             x1 = PlistView.Items.Add("SI")
                             x1.SubItems.Add(" ")
@@ -131,7 +131,7 @@ Partial Public Class OBJSREPORTS
                         End If
                         ' The running quantity adds Cantidad exactly as it comes, so the row's
                         ' sign decides whether stock goes up or down.
-                        salida = salida + Replace(dtt.Rows(i).Item("Cantidad").ToString(), ".", Eventos.SepDecimal)
+                        tot_can = tot_can + Replace(dtt.Rows(i).Item("Cantidad").ToString(), ".", Eventos.SepDecimal)
                         x1 = PlistView.Items.Add("M")
                         x1.SubItems.Add(dtt.Rows(i).Item("Bodega").ToString())
                         x1.SubItems.Add(" ")
@@ -168,7 +168,7 @@ Partial Public Class OBJSREPORTS
                                 x1.SubItems.Add(Replace(dtt.Rows(i).Item("TransValue").ToString(), ".", Eventos.SepDecimal))
                         End Select
 
-                        x1.SubItems.Add(salida)
+                        x1.SubItems.Add(tot_can)
                         ' Only the whole-unit rounded value enters the running amount. Math.Round
                         ' on a Decimal rounds halves to even, so 12.5 adds 12 and 13.5 adds 14.
                         ' For example, 1000 plus a value of -250.4 gives 750, and with 30 units
@@ -177,8 +177,8 @@ Partial Public Class OBJSREPORTS
                         monto_acu += Math.Round(MCostoTran, 0)
                         ' The average is recomputed after every movement from the running amount
                         ' and running quantity. A zero or negative quantity shows 0.
-                        If salida > 0 Then
-                            costoprom = monto_acu / salida
+                        If tot_can > 0 Then
+                            costoprom = monto_acu / tot_can
                         Else
                             costoprom = 0
                         End If
@@ -199,9 +199,9 @@ Partial Public Class OBJSREPORTS
                     x1.SubItems.Add(" ")
                     x1.SubItems.Add(" ")
                     x1.SubItems.Add(monto_acu)
-                    x1.SubItems.Add(salida)
-                    If salida > 0 Then
-                        costoprom = monto_acu / salida
+                    x1.SubItems.Add(tot_can)
+                    If tot_can > 0 Then
+                        costoprom = monto_acu / tot_can
                         x1.SubItems.Add(costoprom)
                     Else
                         x1.SubItems.Add(0)
@@ -211,8 +211,8 @@ Partial Public Class OBJSREPORTS
                     ' reset for the next item.
                     Montofin = Montofin + monto_acu
                     If dtt.Rows(i).Item("tipo").ToString = "SI" Then
-                        entra = Replace(dtt.Rows(i).Item("Cantidad").ToString(), ".", Eventos.SepDecimal)
-                        salida = Replace(dtt.Rows(i).Item("Cantidad").ToString(), ".", Eventos.SepDecimal)
+                        cant = Replace(dtt.Rows(i).Item("Cantidad").ToString(), ".", Eventos.SepDecimal)
+                        tot_can = Replace(dtt.Rows(i).Item("Cantidad").ToString(), ".", Eventos.SepDecimal)
                         sart = dtt.Rows(i).Item("Articulo")
                         monto_acu = Replace(dtt.Rows(i).Item("TransValue").ToString(), ".", Eventos.SepDecimal)
                         x1 = PlistView.Items.Add("SI")
@@ -227,9 +227,9 @@ Partial Public Class OBJSREPORTS
                         x1.SubItems.Add(" ")
                         x1.SubItems.Add(" ")
                         x1.SubItems.Add(monto_acu)
-                        x1.SubItems.Add(entra)
-                        If entra > 0 Then
-                            costoprom = monto_acu / entra
+                        x1.SubItems.Add(cant)
+                        If cant > 0 Then
+                            costoprom = monto_acu / cant
                         Else
                             costoprom = 0
                         End If
@@ -240,7 +240,7 @@ Partial Public Class OBJSREPORTS
                         ' The new item has no "SI" row, so it opens at zero. The current row is
                         ' then shown as its first movement, and the running totals start from that
                         ' row.
-                        entra = 0 : salida = 0 : monto_acu = 0
+                        cant = 0 : tot_can = 0 : monto_acu = 0
                         x1 = PlistView.Items.Add("SI")
                         x1.SubItems.Add(" ")
                         x1.SubItems.Add(dtt.Rows(i).Item("Articulo").ToString())
@@ -253,16 +253,16 @@ Partial Public Class OBJSREPORTS
                         x1.SubItems.Add(" ")
                         x1.SubItems.Add(" ")
                         x1.SubItems.Add(monto_acu)
-                        x1.SubItems.Add(entra)
-                        If entra > 0 Then
-                            costoprom = monto_acu / entra
+                        x1.SubItems.Add(cant)
+                        If cant > 0 Then
+                            costoprom = monto_acu / cant
                         Else
                             costoprom = 0
                         End If
                         x1.SubItems.Add(costoprom)
                         sart = dtt.Rows(i).Item("Articulo")
                         sbod = dtt.Rows(i).Item("Bodega")
-                        salida = salida + dtt.Rows(i).Item("Cantidad")
+                        tot_can = tot_can + dtt.Rows(i).Item("Cantidad")
                         x1 = PlistView.Items.Add("M")
                         x1.SubItems.Add(dtt.Rows(i).Item("Bodega").ToString())
                         x1.SubItems.Add(" ")
@@ -297,12 +297,12 @@ Partial Public Class OBJSREPORTS
                                 x1.SubItems.Add(Replace(dtt.Rows(i).Item("TransValue").ToString(), ".", Eventos.SepDecimal))
                         End Select
 
-                        x1.SubItems.Add(salida)
+                        x1.SubItems.Add(tot_can)
                         MCostoTran = Replace(dtt.Rows(i).Item("TransValue").ToString(), ".", Eventos.SepDecimal)
                         monto_acu += Math.Round(MCostoTran, 0)
 
-                        If salida > 0 Then
-                            costoprom = monto_acu / salida
+                        If tot_can > 0 Then
+                            costoprom = monto_acu / tot_can
                         Else
                             costoprom = 0
                         End If
@@ -326,9 +326,9 @@ Partial Public Class OBJSREPORTS
         x1.SubItems.Add(" ")
         x1.SubItems.Add(" ")
         x1.SubItems.Add(monto_acu)
-        x1.SubItems.Add(salida)
-        If salida > 0 Then
-            x1.SubItems.Add(Math.Round(monto_acu / salida, 2))
+        x1.SubItems.Add(tot_can)
+        If tot_can > 0 Then
+            x1.SubItems.Add(Math.Round(monto_acu / tot_can, 2))
         Else
             x1.SubItems.Add(0)
         End If
