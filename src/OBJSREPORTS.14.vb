@@ -25,7 +25,7 @@ Partial Public Class OBJSREPORTS
                                   , ByVal Pantalla As Boolean, ByVal Empresa As String, RutEmpresa As String, Direccion As String _
                                   , ByVal Comuna As String, ByVal Ciudad As String, Giro As String, Fecha As String, Representante As String _
                                   , RutRep As String, ByVal nro_dec As Integer)
-        Dim i_D As Boolean = OBJSCOREREPORT.Imprime_decimales
+        Dim imprime_decimales As Boolean = OBJSCOREREPORT.Imprime_decimales
         Dim lista1 As New PlistView
         Dim dts_Config As DataTable
         Dim r As ListViewItem
@@ -194,9 +194,9 @@ Partial Public Class OBJSREPORTS
                 DIPC = CType(Replace(d_mes, ".", SepDecimal), Decimal)
                 ' DIPC is a percentage. Example: 3.2 gives a factor of 1.032.
                 r.SubItems.Add(1 + (DIPC / 100))
-                ' i_D selects between whole-unit output and four decimals for the adjusted
-                ' amounts.
-                If Not i_D Then
+                ' imprime_decimales selects between whole-unit output and four decimals for the
+                ' adjusted amounts.
+                If Not imprime_decimales Then
                     BtoIPC = Math.Round(((1 + (DIPC / 100)) * CType(l_bto, Int64)), 2)
                     If DIPC <> 0 Then
                         ' With whole amounts and a nonzero factor, adding 0.5 with the amount's sign
@@ -223,7 +223,7 @@ Partial Public Class OBJSREPORTS
                 ' The totals add each month's rounded value, not a rounding of the sum.
                 TotBtoIPC = TotBtoIPC + BtoIPC
                 r.SubItems.Add(BtoIPC)
-                If Not i_D Then
+                If Not imprime_decimales Then
                     RetIPC = Math.Round(((1 + (DIPC / 100)) * CType(l_ret, Int64)), 2)
                     If DIPC <> 0 Then
                         RetIPC = RetIPC + Math.Sign(RetIPC) * 0.5D
