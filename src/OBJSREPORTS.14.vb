@@ -197,7 +197,7 @@ Partial Public Class OBJSREPORTS
                 ' imprime_decimales selects between whole-unit output and four decimals for the
                 ' adjusted amounts.
                 If Not imprime_decimales Then
-                    BtoIPC = Math.Round(((1 + (DIPC / 100)) * CType(l_bto, Int64)), 2)
+                    BtoIPC = Math.Round(((1 + (DIPC / 100)) * l_bto), 2)
                     If DIPC <> 0 Then
                         ' With whole amounts and a nonzero factor, adding 0.5 with the amount's sign
                         ' and keeping the text before the decimal separator rounds half away from
@@ -218,13 +218,13 @@ Partial Public Class OBJSREPORTS
                 Else
                     ' With decimals on, the value is kept to four places and not rounded to a
                     ' whole number.
-                    BtoIPC = Math.Round(((1 + (DIPC / 100)) * CType(l_bto, Int64)), 4)
+                    BtoIPC = Math.Round(((1 + (DIPC / 100)) * l_bto), 4)
                 End If
                 ' The totals add each month's rounded value, not a rounding of the sum.
                 TotBtoIPC = TotBtoIPC + BtoIPC
                 r.SubItems.Add(BtoIPC)
                 If Not imprime_decimales Then
-                    RetIPC = Math.Round(((1 + (DIPC / 100)) * CType(l_ret, Int64)), 2)
+                    RetIPC = Math.Round(((1 + (DIPC / 100)) * l_ret), 2)
                     If DIPC <> 0 Then
                         RetIPC = RetIPC + Math.Sign(RetIPC) * 0.5D
                         Dim cad_store As String = RetIPC
@@ -236,7 +236,7 @@ Partial Public Class OBJSREPORTS
                         End If
                     End If
                 Else
-                    RetIPC = Math.Round(((1 + (DIPC / 100)) * CType(l_ret, Int64)), 4)
+                    RetIPC = Math.Round(((1 + (DIPC / 100)) * l_ret), 4)
                 End If
                 TotRetIPC = TotRetIPC + RetIPC
                 r.SubItems.Add(RetIPC)
