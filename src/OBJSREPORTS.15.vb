@@ -7,7 +7,7 @@ Partial Public Class OBJSREPORTS
     ''' </summary>
     Public Sub Imprimir_Consolidado(ByVal excel As String, ByVal ano As String, ByVal dttIPC As DataTable, ByVal dtt As DataTable, ByVal tipo As String, ByVal icono As Drawing.Icon, ByVal Borrador As Boolean, Empresa As String, nro_dec As Integer)
         Dim Importe As Object
-        Dim imp As Boolean = OBJSCOREREPORT.Imprime_decimales()
+        Dim imprime_decimales As Boolean = OBJSCOREREPORT.Imprime_decimales()
 
         Dim oLista As New PlistView
 
@@ -32,7 +32,7 @@ Partial Public Class OBJSREPORTS
 
 
         Dim oLista1 As ListViewItem
-        Dim re01, re02, re03, re04, re05, re06, re07, re08, re09, re10, re11, re12, rt4 As Decimal
+        Dim re01, re02, re03, re04, re05, re06, re07, re08, re09, re10, re11, re12, re_total As Decimal
 
         Dim Total_Monto As Decimal = 0
         Dim Total_Mont_Aux As Decimal = 0
@@ -43,7 +43,7 @@ Partial Public Class OBJSREPORTS
         Dim numdec As Integer = 0
         ' numdec follows the decimals setting. It controls both the per-month rounding and whether
         ' amounts show 0 or 2 decimals.
-        If imp = False Then
+        If imprime_decimales = False Then
             numdec = 0
         Else
             numdec = 2
@@ -160,7 +160,7 @@ Partial Public Class OBJSREPORTS
                 re12 = 0
             End If
 
-            rt4 = re01 + re02 + re03 + re04 + re05 + re06 + re07 + re08 + re09 + re10 + re11 + re12
+            re_total = re01 + re02 + re03 + re04 + re05 + re06 + re07 + re08 + re09 + re10 + re11 + re12
 
             ' Row numbers shown start at 1.
             oLista1 = oLista.Items.Add(r + 1)
@@ -177,23 +177,23 @@ Partial Public Class OBJSREPORTS
             ' U_Certif must convert to Integer, or this line throws.
             Numero_Cert = dtt.Rows(r).Item("U_Certif")
 
-            If imp = False Then
+            If imprime_decimales = False Then
 
                 oLista1.SubItems.Add(Format(Math.Round(Monto_Reten, 0), "#,##0").ToString)
-                oLista1.SubItems.Add(Format(Math.Round(rt4, 0), "#,##0"))
+                oLista1.SubItems.Add(Format(Math.Round(re_total, 0), "#,##0"))
                 oLista1.SubItems.Add(Numero_Cert)
 
                 ' Totals add the already-rounded row values, so each total matches the sum of the
                 ' figures shown in its column.
                 Total_Monto = Total_Monto + Math.Round(Monto_Reten, 0)
-                Total_Mont_Aux = Total_Mont_Aux + Math.Round(rt4, 0)
+                Total_Mont_Aux = Total_Mont_Aux + Math.Round(re_total, 0)
             Else
                 oLista1.SubItems.Add(Format(Math.Round(Monto_Reten, 2), "#,##0.00").ToString)
-                oLista1.SubItems.Add(Format(Math.Round(rt4, 2), "#,##0.00"))
+                oLista1.SubItems.Add(Format(Math.Round(re_total, 2), "#,##0.00"))
                 oLista1.SubItems.Add(Numero_Cert)
 
                 Total_Monto = Total_Monto + Math.Round(Monto_Reten, 2)
-                Total_Mont_Aux = Total_Mont_Aux + Math.Round(rt4, 2)
+                Total_Mont_Aux = Total_Mont_Aux + Math.Round(re_total, 2)
 
             End If
 
@@ -203,7 +203,7 @@ Partial Public Class OBJSREPORTS
         oLista1 = oLista.Items.Add("Z")
         oLista1.SubItems.Add("Totales")
 
-        If imp = False Then
+        If imprime_decimales = False Then
 
             oLista1.SubItems.Add(Format(Total_Monto, "#,##0"))
             oLista1.SubItems.Add(Format(Total_Mont_Aux, "#,##0"))
