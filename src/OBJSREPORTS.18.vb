@@ -33,9 +33,9 @@ Partial Public Class OBJSREPORTS
         Dim SaldoTotal As Decimal = 0
         ' The first row's account seeds the current block. Because of this, dtt must hold at least
         ' one row, since Rows(0) fails on an empty table.
-        Dim Transid As String = Trim(dtt.Rows(0)("U_Cuenta").ToString)
+        Dim cuenta As String = Trim(dtt.Rows(0)("U_Cuenta").ToString)
         Dim Saldoinicial As Decimal = 0
-        Dim Saldo As String
+        Dim nombre_cuenta As String
         Dim transupc As Boolean = False
         Dim Rows As String
         Dim strFecha As String
@@ -87,7 +87,7 @@ Partial Public Class OBJSREPORTS
                 End If
                 ' A row with the same account continues the current block. Any other account first
                 ' closes the previous block with its subtotal and then starts a new one.
-                If Transid = Trim(dtt.Rows(i)("U_Cuenta")).ToString Then
+                If cuenta = Trim(dtt.Rows(i)("U_Cuenta")).ToString Then
 
                     If dtt.Rows(i)("U_PkgID").ToString <> "GL" Then
                         'llamada de formularios
@@ -106,7 +106,7 @@ Partial Public Class OBJSREPORTS
                         End If
                         transupc = True
                         'END formularios
-                        Saldo = ""
+                        nombre_cuenta = ""
 
 
                     Else
@@ -124,7 +124,7 @@ Partial Public Class OBJSREPORTS
                         Item.SubItems.Add(" ")
                         ' Only GL rows look up the account name. It goes into the description
                         ' column, while other row types fill that column from their own fields.
-                        Saldo = OBJSCOREREPORT.GetNombreCuenta(dtt.Rows(i)("U_Cuenta").ToString, Excel)
+                        nombre_cuenta = OBJSCOREREPORT.GetNombreCuenta(dtt.Rows(i)("U_Cuenta").ToString, Excel)
                         'END formularios
                     End If
                     'agregando codigo
@@ -142,7 +142,7 @@ Partial Public Class OBJSREPORTS
                     'descripcion
                     Select Case dtt.Rows(i)("U_PkgID").ToString
                         Case "GL"
-                            Item.SubItems.Add(Saldo)
+                            Item.SubItems.Add(nombre_cuenta)
                         Case "IM"
                             Item.SubItems.Add(Trim(dtt.Rows(i)("U_IM_Whs") & "-" & Left(dtt.Rows(i)("U_itemcode"), 20)).ToString)
                         Case "LB"
@@ -230,11 +230,11 @@ Partial Public Class OBJSREPORTS
                         Item.SubItems.Add(SubTotalDB - SubTotalCR)
                         transupc = False
                     End If
-                    ' The block subtotals are reset here before Transid moves to the new account,
+                    ' The block subtotals are reset here before cuenta moves to the new account,
                     ' so they never carry over between accounts.
                     SubTotalDB = 0
                     SubTotalCR = 0
-                    Transid = Trim(dtt.Rows(i)("U_Cuenta").ToString)
+                    cuenta = Trim(dtt.Rows(i)("U_Cuenta").ToString)
                     'llamada de formularios
                     Item = Objl.Items.Add("L")
                     Item.SubItems.Add(" ")
@@ -247,7 +247,7 @@ Partial Public Class OBJSREPORTS
                     Item.SubItems.Add(" ")
                     Item.SubItems.Add(" ")
                     Item.SubItems.Add(" ")
-                    Saldo = OBJSCOREREPORT.GetNombreCuenta(dtt.Rows(i)("U_Cuenta").ToString, Excel)
+                    nombre_cuenta = OBJSCOREREPORT.GetNombreCuenta(dtt.Rows(i)("U_Cuenta").ToString, Excel)
                     'END formularios
 
 
@@ -262,7 +262,7 @@ Partial Public Class OBJSREPORTS
 
                     Select Case dtt.Rows(i)("U_PkgID").ToString
                         Case "GL"
-                            Item.SubItems.Add(Saldo)
+                            Item.SubItems.Add(nombre_cuenta)
                         Case "IM"
                             Item.SubItems.Add(Trim(dtt.Rows(i)("U_IM_Whs") & "-" & Left(dtt.Rows(i)("U_itemcode"), 20)).ToString)
                         Case "LB"
