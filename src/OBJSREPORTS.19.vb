@@ -43,16 +43,16 @@ Partial Public Class OBJSREPORTS
         'Agregado 30012013
         Dim nro_me As Integer
         Dim Tot_Gtot_saldo_B_P As Decimal = 0 'total general Presentacion
-        Dim tot_saldo, sald As Int64
-        Dim Saldo_cantidad As Double
-        Dim Saldo_anterior As Double
+        Dim total_corr, total_ori As Int64
+        Dim costo_unit_corr As Double
+        Dim costo_unit_ori As Double
         Dim itemcode As String
         'Fin agregado 30012013
         Dim item_name As String
-        ' item_code holds the warehouse of the first row and tracks the current warehouse. Reading
+        ' bodega holds the warehouse of the first row and tracks the current warehouse. Reading
         ' Rows(0) means an empty table throws before anything is built.
-        Dim item_code As String = dtt.Rows(0).Item("U_Wh")
-        Dim wh As String = dtt.Rows(0).Item("U_ItemCode".ToString)
+        Dim bodega As String = dtt.Rows(0).Item("U_Wh")
+        Dim articulo As String = dtt.Rows(0).Item("U_ItemCode".ToString)
         Dim Costo_total, Costo_unitario, costo As Decimal
         For y = 0 To dtt.Rows.Count - 1
             If y = dtt.Rows.Count Then
@@ -84,7 +84,7 @@ Partial Public Class OBJSREPORTS
                     ' Rows must arrive sorted by warehouse. Each change first closes the previous
                     ' warehouse's subtotal, then adds it to the grand total and resets it, and
                     ' only then opens the new header.
-                    If item_code <> dtt.Rows(y).Item("U_Wh") Then
+                    If bodega <> dtt.Rows(y).Item("U_Wh") Then
                         linea = ListView.Items.Add("Z")
                         linea.SubItems.Add(" ")
                         linea.SubItems.Add(" ")
@@ -92,11 +92,11 @@ Partial Public Class OBJSREPORTS
                         linea.SubItems.Add(" ")
                         linea.SubItems.Add(" ")
                         linea.SubItems.Add(" ")
-                        linea.SubItems.Add(" Totales Bodega " & (item_code))
+                        linea.SubItems.Add(" Totales Bodega " & (bodega))
                         linea.SubItems.Add(" ")
                         linea.SubItems.Add(Tot_credito_me)
                         linea.SubItems.Add(" ")
-                        item_code = dtt.Rows(y).Item("U_Wh")
+                        bodega = dtt.Rows(y).Item("U_Wh")
                         Tot_Gtot_saldo_B_P = Tot_Gtot_saldo_B_P + Tot_credito_me
                         Tot_credito_me = 0
 
@@ -136,7 +136,7 @@ Partial Public Class OBJSREPORTS
                     Costo_total = dtt.Rows(y).Item("U_Qty").ToString * Costo_unitario
                     Costo_total = Math.Round(Costo_total, 0)
                     linea.SubItems.Add(Costo_total)
-                    sald = Convert.ToInt64(Costo_total)
+                    total_ori = Convert.ToInt64(Costo_total)
                     ' A "P" origin with receipt number 0 is marked "P*". And evaluates both
                     ' comparisons.
                     If dtt.Rows(y).Item("U_Origin") = "P" And dtt.Rows(y).Item("U_N_Rcp_No") = 0 Then
@@ -156,20 +156,20 @@ Partial Public Class OBJSREPORTS
                     ' whole units, not from the unit costs. For example, qty 3 at 10.4 gives 31.2
                     ' → 31, and at 10.9 gives 32.7 → 33, so 2 is distributed. Math.Round on
                     ' Decimal rounds halves to even, so 12.5 becomes 12.
-                    tot_saldo = Convert.ToInt64(Costo_total)
-                    Costo_total = tot_saldo - sald
+                    total_corr = Convert.ToInt64(Costo_total)
+                    Costo_total = total_corr - total_ori
                     Costo_total = Math.Round(Costo_total, 0)
                     linea.SubItems.Add(Costo_total)
                     Tot_credito_me = Tot_credito_me + Costo_total
-                    Saldo_anterior = CDec(dtt.Rows(y).Item("U_UnitCost").ToString)
-                    Saldo_cantidad = CDec(dtt.Rows(y).Item("U_C_UntCst").ToString)
+                    costo_unit_ori = CDec(dtt.Rows(y).Item("U_UnitCost").ToString)
+                    costo_unit_corr = CDec(dtt.Rows(y).Item("U_C_UntCst").ToString)
                     ' A zero original cost is treated as 1 to avoid dividing by zero, and so is a
                     ' zero corrected cost when both are zero. For example, 10 → 12 prints 20.00,
                     ' 10 → 0 prints -100.00, 0 → 5 prints 400.00 and 0 → 0 prints 0.00.
-                    If Saldo_cantidad = 0 And Saldo_anterior = 0 Then Saldo_cantidad = 1
-                    If Saldo_anterior = 0 Then Saldo_anterior = 1
-                    Costo_total = Saldo_cantidad - Saldo_anterior
-                    Costo_total = (CType(Costo_total, Double) / Saldo_anterior) * 100
+                    If costo_unit_corr = 0 And costo_unit_ori = 0 Then costo_unit_corr = 1
+                    If costo_unit_ori = 0 Then costo_unit_ori = 1
+                    Costo_total = costo_unit_corr - costo_unit_ori
+                    Costo_total = (CType(Costo_total, Double) / costo_unit_ori) * 100
                     linea.SubItems.Add(Format(Costo_total, "#,##0.00"))
                 End If
 
@@ -185,7 +185,7 @@ Partial Public Class OBJSREPORTS
         linea.SubItems.Add(" ")
         linea.SubItems.Add(" ")
         linea.SubItems.Add(" ")
-        linea.SubItems.Add(" Totales Bodega " & (item_code))
+        linea.SubItems.Add(" Totales Bodega " & (bodega))
         linea.SubItems.Add(" ")
         linea.SubItems.Add(Tot_credito_me)
         linea.SubItems.Add(" ")
@@ -247,14 +247,14 @@ Partial Public Class OBJSREPORTS
         Dim Debito, credito, Debito_me, credito_me, Saldo_me, Fc, tot_debito, Tot_credito, Tot_debito_me, Tot_credito_me As Decimal
         'Agregado 30012013
         Dim nro_me As Integer
-        Dim tot_saldo, sald As Int64
-        Dim Saldo_cantidad As Double
-        Dim Saldo_anterior As Double
+        Dim total_corr, total_ori As Int64
+        Dim costo_unit_corr As Double
+        Dim costo_unit_ori As Double
         Dim itemcode As String
         'Fin agregado 30012013
         Dim item_name As String
-        Dim item_code As String = dtt.Rows(0).Item("U_Wh")
-        Dim wh As String = dtt.Rows(0).Item("U_ItemCode")
+        Dim bodega As String = dtt.Rows(0).Item("U_Wh")
+        Dim articulo As String = dtt.Rows(0).Item("U_ItemCode")
         Dim Costo_total, Costo_unitario, costo As Decimal
         For y = 0 To dtt.Rows.Count - 1
             If y = dtt.Rows.Count Then
@@ -288,7 +288,7 @@ Partial Public Class OBJSREPORTS
                         ' before the difference is taken.
                         Costo_total = Math.Round(Costo_total, 4)
                         linea.SubItems.Add(Costo_total)
-                        sald = Convert.ToInt64(Costo_total)
+                        total_ori = Convert.ToInt64(Costo_total)
                         If dtt.Rows(y).Item("U_Origin") = "P" And dtt.Rows(y).Item("U_N_Rcp_No") = 0 Then
                             linea.SubItems.Add("P*")
                         Else
@@ -305,19 +305,19 @@ Partial Public Class OBJSREPORTS
                         Costo_total = Math.Round(Costo_total, 4)
                         linea.SubItems.Add(Costo_total)
 
-                        tot_saldo = Convert.ToInt64(Costo_total)
-                        Costo_total = tot_saldo - sald
+                        total_corr = Convert.ToInt64(Costo_total)
+                        Costo_total = total_corr - total_ori
                         linea.SubItems.Add(Costo_total)
                         ' With no warehouse breaks in this report, this accumulates the difference
                         ' for every listed row into the single grand total.
                         Tot_credito_me = Tot_credito_me + Costo_total
-                        Saldo_anterior = CDec(dtt.Rows(y).Item("U_UnitCost").ToString)
-                        Saldo_cantidad = CDec(dtt.Rows(y).Item("U_C_UntCst").ToString)
+                        costo_unit_ori = CDec(dtt.Rows(y).Item("U_UnitCost").ToString)
+                        costo_unit_corr = CDec(dtt.Rows(y).Item("U_C_UntCst").ToString)
 
-                        If Saldo_cantidad = 0 And Saldo_anterior = 0 Then Saldo_cantidad = 1
-                        If Saldo_anterior = 0 Then Saldo_anterior = 1
-                        Costo_total = Saldo_cantidad - Saldo_anterior
-                        Costo_total = (CType(Costo_total, Double) / Saldo_anterior) * 100
+                        If costo_unit_corr = 0 And costo_unit_ori = 0 Then costo_unit_corr = 1
+                        If costo_unit_ori = 0 Then costo_unit_ori = 1
+                        Costo_total = costo_unit_corr - costo_unit_ori
+                        Costo_total = (CType(Costo_total, Double) / costo_unit_ori) * 100
                         linea.SubItems.Add(Format(Costo_total, "#,##0.00"))
                     End If
 
@@ -372,7 +372,7 @@ Partial Public Class OBJSREPORTS
         Dim Saldotemp1 As Long = 0
         Dim Tot_Gtot_saldo As Decimal = 0
         Dim Tot_saldo1, Tt_Tp, Tt_TP1, Ttp1, Ttp2, Ttp3, Ttp4, tot_pt, tot_pt1 As Long
-        Dim Varsaldo As String
+        Dim cuenta As String
         Dim arhivo As String
         Dim cta_stock As String
         Dim sin_fp As Boolean
@@ -382,9 +382,9 @@ Partial Public Class OBJSREPORTS
             Try
                 ' Lookup failures are replaced with text, so one bad account does not stop the
                 ' voucher from printing.
-                Varsaldo = "[" & OBJSCOREREPORT.GetCuenta_Codigo(dtt.Rows(i).Item("U_Cuenta").ToString) & "]"
+                cuenta = "[" & OBJSCOREREPORT.GetCuenta_Codigo(dtt.Rows(i).Item("U_Cuenta").ToString) & "]"
             Catch es As Exception
-                Varsaldo = "Error Cuenta"
+                cuenta = "Error Cuenta"
             End Try
             Try
                 Cadena = OBJSCOREREPORT.GetCuenta_Nombre(dtt.Rows(i).Item("U_Cuenta").ToString)
@@ -394,7 +394,7 @@ Partial Public Class OBJSREPORTS
             End Try
 
             linea = ListView.Items.Add("1")
-            linea.SubItems.Add(Varsaldo)
+            linea.SubItems.Add(cuenta)
             linea.SubItems.Add(Cadena)
 
             ' k is Long, so the saldo is rounded to a whole number here, with halves to even. The
