@@ -35,7 +35,7 @@ Partial Public Class OBJSREPORTS
 
         Dim costo_uni_p, costo_tot_corre As Decimal
         Dim acum_unid(10), acum_neto(10) As Decimal
-        Dim nomcuenta_correc, cuenta_correc As String
+        Dim cuenta_correc, nomcuenta_correc As String
         Dim lista As Windows.Forms.ListViewItem
         Dim existe As String = "1"
         Dim Visualizar As String = "1"
@@ -47,16 +47,16 @@ Partial Public Class OBJSREPORTS
         s_cta_act = dtt.Rows(0)("cuenta_correc").ToString
 
         Try
-            nomcuenta_correc = "[" & OBJSCOREREPORT.GetCuenta_Codigo(dtt.Rows(0)("cuenta_correc").ToString) & "]"
+            cuenta_correc = "[" & OBJSCOREREPORT.GetCuenta_Codigo(dtt.Rows(0)("cuenta_correc").ToString) & "]"
         Catch ex As Exception
-            nomcuenta_correc = "Error Cuenta"
+            cuenta_correc = "Error Cuenta"
         End Try
 
         ' i is still 0 here, so this reads the first row's account.
-        cuenta_correc = OBJSCOREREPORT.GetCuenta_Nombre(dtt.Rows(i)("cuenta_correc").ToString)
-        cuenta_correc = Mid(cuenta_correc, 1, 30)
-        If cuenta_correc = "" Then
-            cuenta_correc = "Cuenta No existe"
+        nomcuenta_correc = OBJSCOREREPORT.GetCuenta_Nombre(dtt.Rows(i)("cuenta_correc").ToString)
+        nomcuenta_correc = Mid(nomcuenta_correc, 1, 30)
+        If nomcuenta_correc = "" Then
+            nomcuenta_correc = "Cuenta No existe"
         End If
 
         For i = 0 To dtt.Rows.Count - 1
@@ -75,18 +75,18 @@ Partial Public Class OBJSREPORTS
                 If Costoporbodega = True Then
                     lista = PPlistview.Items.Add("Z")
                     Try
-                        nomcuenta_correc = "[" & OBJSCOREREPORT.GetCuenta_Codigo(dtt.Rows(i)("cuenta_correc").ToString) & "]"
+                        cuenta_correc = "[" & OBJSCOREREPORT.GetCuenta_Codigo(dtt.Rows(i)("cuenta_correc").ToString) & "]"
                     Catch ex As Exception
-                        nomcuenta_correc = "Error Cuenta"
+                        cuenta_correc = "Error Cuenta"
                     End Try
 
-                    cuenta_correc = OBJSCOREREPORT.GetCuenta_Nombre(dtt.Rows(i)("cuenta_correc").ToString)
-                    If cuenta_correc = "" Then
-                        cuenta_correc = "Cuenta No existe"
+                    nomcuenta_correc = OBJSCOREREPORT.GetCuenta_Nombre(dtt.Rows(i)("cuenta_correc").ToString)
+                    If nomcuenta_correc = "" Then
+                        nomcuenta_correc = "Cuenta No existe"
                     End If
-                    cuenta_correc = Mid(cuenta_correc, 1, 30)
-                    lista.SubItems.Add(nomcuenta_correc)
+                    nomcuenta_correc = Mid(nomcuenta_correc, 1, 30)
                     lista.SubItems.Add(cuenta_correc)
+                    lista.SubItems.Add(nomcuenta_correc)
                     lista.SubItems.Add(" ")
                     lista.SubItems.Add(" ")
                     lista.SubItems.Add(" ")
@@ -104,12 +104,12 @@ Partial Public Class OBJSREPORTS
                 GoTo Siguiente
             End If
 
-            ' The subtotal must be written before nomcuenta_correc is reassigned below, because it
+            ' The subtotal must be written before cuenta_correc is reassigned below, because it
             ' still holds the previous account's code here.
             If s_cta_act <> dtt.Rows(i)("cuenta_correc").ToString Then
                 lista = PPlistview.Items.Add("Z")
                 lista.SubItems.Add("Total Cuenta ")
-                lista.SubItems.Add(nomcuenta_correc)
+                lista.SubItems.Add(cuenta_correc)
                 lista.SubItems.Add(" ")
                 lista.SubItems.Add(" ")
                 lista.SubItems.Add(" ")
@@ -127,18 +127,18 @@ Partial Public Class OBJSREPORTS
 
                 lista = PPlistview.Items.Add("Z")
                 Try
-                    nomcuenta_correc = "[" & OBJSCOREREPORT.GetCuenta_Codigo(dtt.Rows(i)("cuenta_correc").ToString) & "]"
+                    cuenta_correc = "[" & OBJSCOREREPORT.GetCuenta_Codigo(dtt.Rows(i)("cuenta_correc").ToString) & "]"
                 Catch ex As Exception
-                    nomcuenta_correc = "Error Cuenta"
+                    cuenta_correc = "Error Cuenta"
                 End Try
 
-                cuenta_correc = OBJSCOREREPORT.GetCuenta_Nombre(dtt.Rows(i)("cuenta_correc").ToString)
-                If cuenta_correc = "" Then
-                    cuenta_correc = "Cuenta No existe"
+                nomcuenta_correc = OBJSCOREREPORT.GetCuenta_Nombre(dtt.Rows(i)("cuenta_correc").ToString)
+                If nomcuenta_correc = "" Then
+                    nomcuenta_correc = "Cuenta No existe"
                 End If
-                cuenta_correc = Mid(cuenta_correc, 1, 30)
-                lista.SubItems.Add(nomcuenta_correc)
+                nomcuenta_correc = Mid(nomcuenta_correc, 1, 30)
                 lista.SubItems.Add(cuenta_correc)
+                lista.SubItems.Add(nomcuenta_correc)
                 lista.SubItems.Add(" ")
                 lista.SubItems.Add(" ")
                 lista.SubItems.Add(" ")
@@ -212,7 +212,7 @@ Siguiente:
         ' is written here.
         lista = PPlistview.Items.Add("Z")
         lista.SubItems.Add("Tot. Cuenta ")
-        lista.SubItems.Add(nomcuenta_correc)
+        lista.SubItems.Add(cuenta_correc)
         lista.SubItems.Add(" ")
         lista.SubItems.Add(" ")
         lista.SubItems.Add(" ")
