@@ -47,7 +47,7 @@ Partial Public Class OBJSREPORTS
         Dim Warehouse As String
         Dim Item_Name_Ant, Item_Name As String
         Dim Fechadad As String
-        Dim nro_renglon As Integer
+        Dim nro_orden As Integer
         Dim ItemCode_Ant As String = ""
         Dim Costo, Costo_CORR, Factor, Dif_Costos As Double
         Dim FechaCierre As String
@@ -56,10 +56,10 @@ Partial Public Class OBJSREPORTS
 
         For i = 0 To dtt.Rows.Count - 1
 
-            ' The first row opens the first order's header. This also sets nro_renglon, so the
+            ' The first row opens the first order's header. This also sets nro_orden, so the
             ' change test below is false for that row.
             If i = 0 Then
-                nro_renglon = CInt(dtt.Rows(i).Item("Ow_Docnum"))
+                nro_orden = CInt(dtt.Rows(i).Item("Ow_Docnum"))
                 FechaCierre = getfechaddmmaaa(dtt.Rows(i).Item("Ow_CloseDate").ToString)
                 ItemCode_Ant = dtt.Rows(i).Item("Ow_ItemCode")
                 ' The product name is cut to 35 characters and the component name to 30. Mid
@@ -71,7 +71,7 @@ Partial Public Class OBJSREPORTS
 
                 oItem = .Items.Add("0")
                 oItem.SubItems.Add("Orden Produc.")
-                oItem.SubItems.Add(" : " & nro_renglon)
+                oItem.SubItems.Add(" : " & nro_orden)
                 oItem.SubItems.Add(" ")
                 oItem.SubItems.Add(" ")
                 oItem.SubItems.Add(" ")
@@ -134,7 +134,7 @@ Partial Public Class OBJSREPORTS
             ' A new Ow_Docnum closes the previous order: its totals and unit costs are written
             ' first, then its accumulators are reset, then the new header is written. Changing
             ' this order would mix amounts between orders.
-            If nro_renglon <> dtt.Rows(i).Item("Ow_Docnum") Then
+            If nro_orden <> dtt.Rows(i).Item("Ow_Docnum") Then
 
                 oItem = .Items.Add("Z")
                 oItem.SubItems.Add(" Total Articulo ")
@@ -179,7 +179,7 @@ Partial Public Class OBJSREPORTS
                 oItem.SubItems.Add(" ")
 
                 ItemCode_Ant = dtt.Rows(i).Item("Ow_ItemCode")
-                nro_renglon = CInt(dtt.Rows(i).Item("Ow_Docnum"))
+                nro_orden = CInt(dtt.Rows(i).Item("Ow_Docnum"))
                 FechaCierre = getfechaddmmaaa(dtt.Rows(i).Item("Ow_CloseDate").ToString)
 
                 ItemCode_Ant = dtt.Rows(i).Item("Ow_ItemCode")
@@ -189,7 +189,7 @@ Partial Public Class OBJSREPORTS
 
                 oItem = .Items.Add("0")
                 oItem.SubItems.Add("Orden Produc.")
-                oItem.SubItems.Add(" : " & nro_renglon)
+                oItem.SubItems.Add(" : " & nro_orden)
                 oItem.SubItems.Add(" ")
                 oItem.SubItems.Add(" ")
                 oItem.SubItems.Add(" ")
