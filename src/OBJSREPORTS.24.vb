@@ -107,7 +107,7 @@ Partial Public Class OBJSREPORTS
         Dim elrut As String = ""
         Dim ls_inicial As Decimal = 0
 
-        Dim pcta As Decimal
+        Dim tasa As Decimal
         Dim ltipo_ant As String
 
         Dim comb_ant As String
@@ -437,14 +437,14 @@ Partial Public Class OBJSREPORTS
 
                     ' A missing Docrate is shown as 0 rather than failing the conversion.
                     If IsDBNull(dtt.Rows(ln).Item("Docrate")) Then
-                        pcta = 0
+                        tasa = 0
                     Else
-                        pcta = Replace(dtt.Rows(ln).Item("Docrate").ToString, ".", SepDecimal)
+                        tasa = Replace(dtt.Rows(ln).Item("Docrate").ToString, ".", SepDecimal)
                     End If
                     ' This blank sits under the second system-currency balance column, keeping
                     ' Docrate in the last (Tasa) column.
                     itmm.SubItems.Add(" ")
-                    itmm.SubItems.Add(pcta)
+                    itmm.SubItems.Add(tasa)
                 End If
 
             Else
