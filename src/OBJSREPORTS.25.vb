@@ -19,7 +19,7 @@ Partial Public Class OBJSREPORTS
         Dim nombre_excel As String
         Dim lipos_excel As Single
         Dim mensaje As String
-        Dim idocent As String
+        Dim texto As String
         Dim ldemonto As Decimal
         Dim dfecha As Date
 
@@ -140,18 +140,18 @@ Partial Public Class OBJSREPORTS
                                     xlWorkSheet.Cells(li_fila_nueva + 1, j + 1).Value = dfecha
                                 Catch ex As Exception
                                     If gral_Diario = "Y" Then
-                                        idocent = listado.Items(i).SubItems(j).Text.ToString
-                                        idocent = Replace(idocent, "[", "")
-                                        idocent = Replace(idocent, "]", "")
-                                        idocent = Replace(idocent, ".", "")
-                                        idocent = Replace(idocent, ",", "")
-                                        xlWorkSheet.Cells(li_fila_nueva + 1, j + 1).Value = idocent
+                                        texto = listado.Items(i).SubItems(j).Text.ToString
+                                        texto = Replace(texto, "[", "")
+                                        texto = Replace(texto, "]", "")
+                                        texto = Replace(texto, ".", "")
+                                        texto = Replace(texto, ",", "")
+                                        xlWorkSheet.Cells(li_fila_nueva + 1, j + 1).Value = texto
                                     Else
-                                        idocent = listado.Items(i).SubItems(j).Text.ToString
+                                        texto = listado.Items(i).SubItems(j).Text.ToString
 
-                                        idocent = Replace(idocent, ".", "")
-                                        idocent = Replace(idocent, ",", "")
-                                        xlWorkSheet.Cells(li_fila_nueva + 1, j + 1).Value = idocent
+                                        texto = Replace(texto, ".", "")
+                                        texto = Replace(texto, ",", "")
+                                        xlWorkSheet.Cells(li_fila_nueva + 1, j + 1).Value = texto
                                     End If
                                 End Try
                             Case Else
@@ -183,17 +183,17 @@ Partial Public Class OBJSREPORTS
                                                     xlWorkSheet.Cells(li_fila_nueva + 1, j + 1).Value = "'" & listado.Items(i).SubItems(j).Text.ToString
                                                 Else
                                                     If gral_Diario = "Y" Then
-                                                        idocent = listado.Items(i).SubItems(j).Text.ToString
-                                                        idocent = Replace(idocent, "[", "")
-                                                        idocent = Replace(idocent, "]", "")
-                                                        xlWorkSheet.Cells(li_fila_nueva + 1, j + 1).Value = idocent
+                                                        texto = listado.Items(i).SubItems(j).Text.ToString
+                                                        texto = Replace(texto, "[", "")
+                                                        texto = Replace(texto, "]", "")
+                                                        xlWorkSheet.Cells(li_fila_nueva + 1, j + 1).Value = texto
                                                     Else
                                                         xlWorkSheet.Cells(li_fila_nueva + 1, j + 1).Value = listado.Items(i).SubItems(j).Text.ToString
                                                     End If
                                                 End If
                                             Case Else
                                                 If listado.Items(i).SubItems(j).Text.ToUpper.Trim.ToUpper = "TOTAL :" Then
-                                                    idocent = ""
+                                                    texto = ""
                                                 End If
                                                 Try
                                                     If IsNumeric(listado.Items(i).SubItems(j).Text) Then
@@ -201,10 +201,10 @@ Partial Public Class OBJSREPORTS
                                                         xlWorkSheet.Cells(li_fila_nueva + 1, j + 1).Value = ldemonto
                                                     Else
                                                         If gral_Diario = "Y" Then
-                                                            idocent = listado.Items(i).SubItems(j).Text.ToString
-                                                            idocent = Replace(idocent, "[", "")
-                                                            idocent = Replace(idocent, "]", "")
-                                                            xlWorkSheet.Cells(li_fila_nueva + 1, j + 1).Value = idocent
+                                                            texto = listado.Items(i).SubItems(j).Text.ToString
+                                                            texto = Replace(texto, "[", "")
+                                                            texto = Replace(texto, "]", "")
+                                                            xlWorkSheet.Cells(li_fila_nueva + 1, j + 1).Value = texto
                                                         Else
                                                             xlWorkSheet.Cells(li_fila_nueva + 1, j + 1).Value = listado.Items(i).SubItems(j).Text.ToString
                                                         End If
@@ -222,10 +222,10 @@ Partial Public Class OBJSREPORTS
                         ' cell and goes on to the next column.
                         MessageBox.Show("i = " & i & " j: " & j & vbNewLine & vbNewLine & ex.Message)
                         If gral_Diario = "Y" Then
-                            idocent = listado.Items(i).SubItems(j).Text.ToString
-                            idocent = Replace(idocent, "[", "")
-                            idocent = Replace(idocent, "]", "")
-                            xlWorkSheet.Cells(li_fila_nueva + 1, j + 1).Value = idocent
+                            texto = listado.Items(i).SubItems(j).Text.ToString
+                            texto = Replace(texto, "[", "")
+                            texto = Replace(texto, "]", "")
+                            xlWorkSheet.Cells(li_fila_nueva + 1, j + 1).Value = texto
                         Else
                             xlWorkSheet.Cells(li_fila_nueva + 1, j + 1).Value = listado.Items(i).SubItems(j).Text.ToString
                         End If
