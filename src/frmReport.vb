@@ -42,7 +42,7 @@ Public Class frmReport
             Dim ltipo As String = oReport.ltipo
             Dim lexcelflag, lempresa, lborrador, lboleta, ltitulo1, ltitulo2, ltitulo3, llbodega As String
             Dim lfechaini, lCostoPorBodega As String
-            Dim lVerNull, lVerMCC, lmesc, lborrada, lconcorrec As Boolean
+            Dim lPantalla, lGeneraCert, lDropTabla, lborrada, lconcorrec As Boolean
             Dim lsucursal, lconcorreccion As String
             Dim ldesde, lhasta, lrut, lname, ldir, lcom, lciu, lgiro, lrep, ltit, lpan, lrec As String
             Dim lfecha, lgen, lpor, ltiposoc As String
@@ -130,9 +130,9 @@ Public Class frmReport
                     lDecimales = oReport.nro_dec
 
                     If lpan = "Y" Then
-                        lVerNull = True
+                        lPantalla = True
                     Else
-                        lVerNull = False
+                        lPantalla = False
                     End If
                 Case "CER"
                     'cuerpo del informe
@@ -159,19 +159,19 @@ Public Class frmReport
                     lDecimales = oReport.nro_dec
 
                     If lpan = "Y" Then
-                        lVerNull = True
+                        lPantalla = True
                     Else
-                        lVerNull = False
+                        lPantalla = False
                     End If
                     If lrec = "Y" Then
-                        lmesc = True
+                        lDropTabla = True
                     Else
-                        lmesc = False
+                        lDropTabla = False
                     End If
                     If lgen = "Y" Then
-                        lVerMCC = True
+                        lGeneraCert = True
                     Else
-                        lVerMCC = False
+                        lGeneraCert = False
                     End If
 
                 Case "CON"
@@ -407,7 +407,7 @@ Public Class frmReport
                         OBJREPORT.Imprimir_Kardex_Bodega(lExcelCrystal, ltipo, lIcono, dt0, lhistorico, lempresa, ltitulo1, ltitulo2, ltitulo3, lCorxbodega, lfechaini, lDecimales)
                     End If
                 Case "FOL"
-                    OBJREPORT.Imprimir_Foleador(lIcono, ldesde, lhasta, lVerNull, lrut, lname, ldir, lcom, lciu, lgiro, lrep, ltit, lDecimales)
+                    OBJREPORT.Imprimir_Foleador(lIcono, ldesde, lhasta, lPantalla, lrut, lname, ldir, lcom, lciu, lgiro, lrep, ltit, lDecimales)
                 Case "CER"
 
                     Dim dtt1 As DataTable = New DataTable
@@ -416,8 +416,8 @@ Public Class frmReport
                     ' A certificate is printed only when the IPC table has rows. With an empty
                     ' table nothing is printed and the form closes without a message.
                     If dtt1.Rows.Count <> 0 Then
-                        OBJREPORT.Imprimir_Certificado(ltiposoc, lano, dtt1, dt0, lmesc, lVerMCC,
-                                                   ltipo, lIcono, lVerNull, lempresa, lrute, ldir, lcom, lciu, lgiro,
+                        OBJREPORT.Imprimir_Certificado(ltiposoc, lano, dtt1, dt0, lDropTabla, lGeneraCert,
+                                                   ltipo, lIcono, lPantalla, lempresa, lrute, ldir, lcom, lciu, lgiro,
                                                    lfecha, lrep, lrutr, lDecimales)
                     End If
 
