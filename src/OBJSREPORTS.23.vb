@@ -51,7 +51,7 @@ Partial Public Class OBJSREPORTS
         Dim CtaCtble_ant As String = ""
         Dim monto_doc As Decimal = 0
         Dim SCTotal_doc As Decimal = 0
-        Dim total_pesos As Boolean
+        Dim vimprimin As Boolean
         Dim lateCtacte As String = ""
         Dim filaSaldos As Integer = 0
 
@@ -143,7 +143,7 @@ Partial Public Class OBJSREPORTS
                         End If
                         lista.SubItems.Add(" ")
                         saldo_Cuenta = 0 : saldo_Cuenta_ME = 0
-                        total_pesos = True 'para no repetir encabezado cliente
+                        vimprimin = True 'para no repetir encabezado cliente
                         CodCliente_ant = ""
                     End If
 
@@ -189,10 +189,10 @@ Partial Public Class OBJSREPORTS
                 ' new account therefore shows its own header before the partner header.
                 If CodCliente_ant <> Trim(dtt.Rows(i).Item("Cardcode")).ToString Then
 
-                    ' total_pesos is True when the account break above has just written this
+                    ' vimprimin is True when the account break above has just written this
                     ' partner's totals and reset tot/ter. Skipping them here avoids a duplicate ZR
                     ' row with zeros.
-                    If CodCliente_ant <> "" And Not total_pesos Then
+                    If CodCliente_ant <> "" And Not vimprimin Then
                         lista = lv.Items.Add(" ") 'vacio
                         lista.SubItems.Add(" ")
                         lista.SubItems.Add(" ")
@@ -233,7 +233,7 @@ Partial Public Class OBJSREPORTS
 
                     ' Cleared so the next partner change inside the same account writes its totals
                     ' again.
-                    total_pesos = False
+                    vimprimin = False
                     lista = lv.Items.Add(" ") 'vacio
                     lista.SubItems.Add(" ")
                     lista.SubItems.Add(" ")
@@ -397,7 +397,7 @@ SALTO_NORMAL:
             lista.SubItems.Add(" ")
             lista.SubItems.Add(" ")
 
-            ' The partner total is written here without checking total_pesos. The last row never
+            ' The partner total is written here without checking vimprimin. The last row never
             ' triggers an account break that could already have written it.
             lista = lv.Items.Add("ZR")
             lista.SubItems.Add("Totales ")
