@@ -7,11 +7,11 @@ Partial Public Class PlistView
     ''' Index of the first item to draw on the next page. Only the final page resets it to 0, so a
     ''' run that stops early leaves it set.
     ''' </summary>
-    Private ac As Integer
+    Private filaPAUX As Integer
     ''' <summary>
-    ''' Number of the page being drawn, printed as "Pág : n". It is reset together with ac.
+    ''' Number of the page being drawn, printed as "Pág : n". It is reset together with filaPAUX.
     ''' </summary>
-    Private ad As Integer
+    Private paginaPAUX As Integer
 
     ''' <summary>
     ''' Each dialog must return OK before the next one opens. Cancelling at any step ends the call
@@ -67,7 +67,7 @@ Partial Public Class PlistView
             Result = Me.pSetup.ShowDialog()
             Me.ppview.Icon = icono
             If Result = DialogResult.OK Then
-                ' The page handler prints every row from ac on and reads no page range, so
+                ' The page handler prints every row from filaPAUX on and reads no page range, so
                 ' selection and range choices are not offered.
                 Me.lpt.AllowPrintToFile = False
                 Me.lpt.AllowSelection = False
@@ -182,7 +182,7 @@ Partial Public Class PlistView
 
         alfaStringForma = New StringFormat(StringFormatFlags.FitBlackBox)
 
-        Me.ad = Me.ad + 1
+        Me.paginaPAUX = Me.paginaPAUX + 1
 
         'aqui comienza el reporte
 
@@ -213,7 +213,7 @@ Partial Public Class PlistView
                 ' top is not advanced, so the page number shares this line.
                 e.Graphics.DrawString(stringToPrint, FontTitulo2, DrawBrush, CSng((lancho_total / 2) - (iLenOfStringToPrint / 2)), lmargin_top)
             End If
-            Dim paginas As String = "Pág : " & ad
+            Dim paginas As String = "Pág : " & paginaPAUX
             iLenOfStringToPrint = paginas.Length
             stringToPrint = CStr(paginas)
             stringToPrintSize = e.Graphics.MeasureString(stringToPrint, lfontbase)
@@ -279,7 +279,7 @@ Partial Public Class PlistView
 
         alto_maximo = 0
         ' Each page resumes at the row where the previous page stopped.
-        For a1 = Me.ac To Me.Items.Count - 1
+        For a1 = Me.filaPAUX To Me.Items.Count - 1
 
             ' Rows marked ZR, ZC, TR, TC or ZG get a gray rule that ends 10 short of the right
             ' edge, then a gap of a third of a line.
@@ -403,7 +403,7 @@ Partial Public Class PlistView
             If lmargin_top > 0.95 * (lpagina_alto - Me.PAUX.DefaultPageSettings.Margins.Bottom) Or boton_bajado = True Then
                 lmargin_left = Me.PAUX.DefaultPageSettings.Margins.Left
                 e.HasMorePages = True
-                Me.ac = a1 + 1
+                Me.filaPAUX = a1 + 1
                 LiberarRecursos(FontGrid, FontTitulo3, FontTitulo2, FontTitulo1, DrawBrush, lpen, alfaStringForma)
                 Exit Sub
             End If
@@ -411,9 +411,10 @@ Partial Public Class PlistView
 
         lmargin_left = Me.PAUX.DefaultPageSettings.Margins.Left
         e.HasMorePages = False
-        ' Resetting ac and ad lets a later print pass start again from row 0 and page 1.
-        Me.ac = 0
-        Me.ad = 0
+        ' Resetting filaPAUX and paginaPAUX lets a later print pass start again from row 0
+        ' and page 1.
+        Me.filaPAUX = 0
+        Me.paginaPAUX = 0
         lmargin_left = Me.PAUX.DefaultPageSettings.Margins.Left
         lmargin_top = Me.PAUX.DefaultPageSettings.Margins.Top
         LiberarRecursos(FontGrid, FontTitulo3, FontTitulo2, FontTitulo1, DrawBrush, lpen, alfaStringForma)
