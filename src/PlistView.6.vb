@@ -8,11 +8,11 @@ Partial Public Class PlistView
 #Region "Definiciones"
 
     ''' <summary>
-    ''' ay is the next item index to print and az the last page number printed. Both persist between
-    ''' PrintPage calls so each page resumes where the previous one stopped.
+    ''' filaPB is the next item index to print and paginaPB the last page number printed. Both
+    ''' persist between PrintPage calls so each page resumes where the previous one stopped.
     ''' </summary>
-    Private ay As Integer
-    Private az As Integer
+    Private filaPB As Integer
+    Private paginaPB As Integer
 
 #End Region
     Private Sub PB_PrintPage(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) Handles PB.PrintPage
@@ -106,7 +106,7 @@ Partial Public Class PlistView
         Dim txtcol As String
 
         '*Imprime encabezado de página 
-        az = az + 1
+        paginaPB = paginaPB + 1
 
         m_i = PB.DefaultPageSettings.Margins.Left    '  Margen izquierdo
         m_s = PB.DefaultPageSettings.Margins.Top    '  Margen Superior
@@ -144,7 +144,7 @@ Partial Public Class PlistView
             End If
 
 
-            Dim txt_pag As String = "Pág : " & az
+            Dim txt_pag As String = "Pág : " & paginaPB
             lsf = txt_pag.Length
             txt_head = txt_pag
             Dim msjY As SizeF = e.Graphics.MeasureString(txt_head, lFontStd)
@@ -250,7 +250,7 @@ Partial Public Class PlistView
 
         ipr = 0
 
-        For k = ay To Items.Count - 1
+        For k = filaPB To Items.Count - 1
 
 
             ' Z and SF rows get a gray rule above them plus half a row of space. SF rows also get
@@ -455,7 +455,7 @@ Partial Public Class PlistView
                 Try
                     ancho = Convert.ToInt32(Decimal.Truncate((w(icol) * w_utl) / ws))
                 Catch ex As Exception
-                    MessageBox.Show(ex.Message & " " & ay & " " & k)
+                    MessageBox.Show(ex.Message & " " & filaPB & " " & k)
                 End Try
 
                 ' Height is measured with the item's own font, but the cell is drawn below in the
@@ -517,7 +517,7 @@ Partial Public Class PlistView
                 m_i = PB.DefaultPageSettings.Margins.Left
                 e.HasMorePages = True
                 ' The next page resumes at the row after the last one printed.
-                ay = k + 1
+                filaPB = k + 1
                 LiberarRecursos(lFontStr, lFontStrB, lFontTit, lFontTitPie, lFontCelB, lFontCelR, sbrush, pen1, format1)
                 Exit Sub
             End If
@@ -525,11 +525,11 @@ Partial Public Class PlistView
 
         m_i = PB.DefaultPageSettings.Margins.Left
 
-        ' All rows are printed. ay and az go back to 0 so the next preview or print starts again
-        ' at row 0, page 1.
+        ' All rows are printed. filaPB and paginaPB go back to 0 so the next preview or print starts
+        ' again at row 0, page 1.
         e.HasMorePages = False
-        ay = 0
-        az = 0
+        filaPB = 0
+        paginaPB = 0
         m_i = PB.DefaultPageSettings.Margins.Left
         m_s = PB.DefaultPageSettings.Margins.Top    '  Margen Superior
         LiberarRecursos(lFontStr, lFontStrB, lFontTit, lFontTitPie, lFontCelB, lFontCelR, sbrush, pen1, format1)
