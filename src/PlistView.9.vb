@@ -11,13 +11,13 @@ Partial Public Class PlistView
     Inherits System.Windows.Forms.ListView
 
     ''' <summary>
-    ''' bu and bw hold the next row index, and bv and bx the page number, for PLIB and PCOR
-    ''' respectively.
+    ''' filaPLIB and filaPCOR hold the next row index, and paginaPLIB and paginaPCOR the page
+    ''' number, for PLIB and PCOR respectively.
     ''' </summary>
-    Private bu As Integer
-    Private bv As Integer
-    Private bw As Integer
-    Private bx As Integer
+    Private filaPLIB As Integer
+    Private paginaPLIB As Integer
+    Private filaPCOR As Integer
+    Private paginaPCOR As Integer
 
     Private Sub PLIB_PrintPage(ByVal sender As Object, _
         ByVal e As System.Drawing.Printing.PrintPageEventArgs) _
@@ -79,7 +79,7 @@ Partial Public Class PlistView
 
         ' PrintPage runs once per page, so the page number and the resume row live in fields
         ' rather than locals.
-        bv = bv + 1
+        paginaPLIB = paginaPLIB + 1
 
         ' Comenzamos Formato de Letra
         myFont = Me.Font
@@ -122,7 +122,7 @@ Partial Public Class PlistView
                 ' 1100 and text of 300 start at 400.
                 e.Graphics.DrawString(texto, myfont_grande, BlackBrush, PaperWidth / 2 - (text_width / 2), iy)
             End If
-            Dim page = "Pág : " & bv
+            Dim page = "Pág : " & paginaPLIB
             text_width = page.Length
             texto = page
 
@@ -227,8 +227,8 @@ Partial Public Class PlistView
         intpos = iy - PLIB.DefaultPageSettings.Margins.Top
 
         row_height_max = 0
-        ' Rows printed on earlier pages are skipped. bu is 0 on the first page.
-        For item = bu To Items.Count - 1
+        ' Rows printed on earlier pages are skipped. filaPLIB is 0 on the first page.
+        For item = filaPLIB To Items.Count - 1
             ' Subtotal rows get a gray rule across the printable width, followed by a gap.
             If Items(item).SubItems.Item(0).Text = "Z" Or Items(item).SubItems.Item(0).Text = "L" Then
                 e.Graphics.DrawLine(Pens.Gray, PLIB.DefaultPageSettings.Margins.Left, iy, PLIB.DefaultPageSettings.Margins.Left + PrintableWidth - 3, iy)
@@ -304,7 +304,7 @@ Partial Public Class PlistView
                 'Corte de Pagina
                 ix = PLIB.DefaultPageSettings.Margins.Left
                 e.HasMorePages = True
-                bu = item + 1
+                filaPLIB = item + 1
                 Exit Sub
             End If
 
@@ -315,8 +315,8 @@ Partial Public Class PlistView
         e.HasMorePages = False
         ' Both counters are reset only when the last row has been printed, so the next run starts
         ' at row 0 and page 1. A run that stops early leaves them set.
-        bu = 0
-        bv = 0
+        filaPLIB = 0
+        paginaPLIB = 0
         ix = PLIB.DefaultPageSettings.Margins.Left
         iy = PLIB.DefaultPageSettings.Margins.Top
 
@@ -443,7 +443,7 @@ Partial Public Class PlistView
 
         Dim drawFormat As New StringFormat(StringFormatFlags.FitBlackBox)
 
-        bx = bx + 1
+        paginaPCOR = paginaPCOR + 1
 
         ' Comenzamos Formato de Letra
         myFont = Me.Font
@@ -489,7 +489,7 @@ Partial Public Class PlistView
                 e.Graphics.DrawString(texto, myfont_10, BlackBrush, PrintableWidth / 2 - (text_width * 2), iy)
                 iy = iy + row_height + vspacing
             End If
-            Dim page = "Pág : " & bx
+            Dim page = "Pág : " & paginaPCOR
             text_width = page.Length
             texto = page
 
@@ -617,7 +617,7 @@ Partial Public Class PlistView
         intpos = iy - PCOR.DefaultPageSettings.Margins.Top
 
         row_height_max = 0
-        For item = bw To Items.Count - 1
+        For item = filaPCOR To Items.Count - 1
             If Items(item).SubItems.Item(0).Text = "Z" Or Items(item).SubItems.Item(0).Text = "L" Then
                 e.Graphics.DrawLine(Pens.Gray, PCOR.DefaultPageSettings.Margins.Left, iy, PCOR.DefaultPageSettings.Margins.Left + PrintableWidth - 3, iy)
                 iy = iy + row_height / 3
@@ -664,7 +664,7 @@ Partial Public Class PlistView
                 Try
                     col_width = CInt(Decimal.Truncate(CDec(icol(subitem) * PrintableWidth / tw_total)))
                 Catch ex As Exception
-                    MessageBox.Show(ex.Message & " " & bw & " " & item)
+                    MessageBox.Show(ex.Message & " " & filaPCOR & " " & item)
                 End Try
 
                 ' Normal rows are measured and drawn in the row's own font. Subtotal rows use the
@@ -703,7 +703,7 @@ Partial Public Class PlistView
                 'Corte de Pagina
                 ix = PCOR.DefaultPageSettings.Margins.Left
                 e.HasMorePages = True
-                bw = item + 1
+                filaPCOR = item + 1
                 Exit Sub
             End If
 
@@ -714,8 +714,8 @@ Partial Public Class PlistView
         e.HasMorePages = False
         ' Both counters reset here so that printing from the preview after it has rendered starts
         ' again from row 0 and page 1.
-        bw = 0
-        bx = 0
+        filaPCOR = 0
+        paginaPCOR = 0
         ix = PCOR.DefaultPageSettings.Margins.Left
         iy = PCOR.DefaultPageSettings.Margins.Top
 
