@@ -9,8 +9,8 @@ Partial Public Class PlistView
     ' parametrizacion de la impresora grafica
 
     ' parametros del informe
-    Private cl As Integer
-    Private cm As Integer
+    Private filaPBDIA As Integer
+    Private paginaPBDIA As Integer
 
     ' documentos de impresion
 
@@ -154,7 +154,7 @@ Partial Public Class PlistView
         Dim fuente_regular As New Font(Font, FontStyle.Regular)
 
         ' empiezan las hojas 
-        cm = cm + 1
+        paginaPBDIA = paginaPBDIA + 1
         ' condiciones para los margenes
         x = PBDIA.DefaultPageSettings.Margins.Left
         y = PBDIA.DefaultPageSettings.Margins.Top
@@ -183,7 +183,7 @@ Partial Public Class PlistView
                 e.Graphics.DrawString(t1, fuente_letras, brocha, (ancho_linea / 2) - (letras * 2), y)
             End If
             ' coloca numero de pagina
-            lin1 = "Pág : " & cm
+            lin1 = "Pág : " & paginaPBDIA
             letras = lin1.Length
             t1 = lin1
             dimensiones = e.Graphics.MeasureString(t1, fuente_detalle)
@@ -279,7 +279,7 @@ Partial Public Class PlistView
         y = y + 3
         ' ahora se itera por los items 
         Dim salta As Integer
-        For escanea = cl To Items.Count - 1
+        For escanea = filaPBDIA To Items.Count - 1
             ' "Z" and "SF" rows get a gray rule above them and half a row of extra space.
             If Items.Item(escanea).SubItems.Item(0).Text = "Z" Or Items.Item(escanea).SubItems.Item(0).Text = "SF" Then
                 'sangria del quiebre
@@ -385,25 +385,25 @@ Partial Public Class PlistView
                 y = y + (alto_letras / 2)
             End If
             ' A page ends once y passes 95% of the bottom-margin line. The check runs after the
-            ' row is drawn, so that row stays on this page. cl then points at the next row.
+            ' row is drawn, so that row stays on this page. filaPBDIA then points at the next row.
             ' Example: landscape letter size with a 50 bottom margin gives 0.95 * (850 - 50) =
             ' 760.
             If y > 0.95 * (PageHeight - PBDIA.DefaultPageSettings.Margins.Bottom) Or topeon Then
                 ' bloque que se sale a nueva hoja 
                 x = PBDIA.DefaultPageSettings.Margins.Left
                 e.HasMorePages = True
-                cl = escanea + 1
+                filaPBDIA = escanea + 1
                 LiberarRecursos(fuente_numeras, fuente_pie, fuente_letras, fuente_cabecera, brocha, pen_cabecera, sf, fuente_negrita, fuente_regular)
                 Exit Sub
             End If
         Next
         ' rutina de termino de print
         x = PBDIA.DefaultPageSettings.Margins.Left
-        ' cl and cm go back to zero here. The preview and the printer each run PrintPage from the
-        ' start, and each run must begin at row 0 and page 1.
+        ' filaPBDIA and paginaPBDIA go back to zero here. The preview and the printer each run
+        ' PrintPage from the start, and each run must begin at row 0 and page 1.
         e.HasMorePages = False
-        cl = 0
-        cm = 0
+        filaPBDIA = 0
+        paginaPBDIA = 0
         x = PBDIA.DefaultPageSettings.Margins.Left
         y = PBDIA.DefaultPageSettings.Margins.Top
         LiberarRecursos(fuente_numeras, fuente_pie, fuente_letras, fuente_cabecera, brocha, pen_cabecera, sf, fuente_negrita, fuente_regular)
