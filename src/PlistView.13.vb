@@ -3,11 +3,11 @@ Imports System.Drawing.Printing
 Partial Public Class PlistView
     Inherits ListView
 
-    Private cn As Integer
-    Private co As Integer
+    Private filaPBMAY As Integer
+    Private paginaPBMAY As Integer
 
     ''' <summary>
-    ''' Draws one page per call, starting at row cn, and sets HasMorePages until every item is
+    ''' Draws one page per call, starting at row filaPBMAY, and sets HasMorePages until every item is
     ''' printed.
     ''' </summary>
     Private Sub PBMAY_PrintPage(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) Handles PBMAY.PrintPage
@@ -88,7 +88,7 @@ Partial Public Class PlistView
         Dim szfont As SizeF
         Dim widthcelda As Integer
 
-        co += 1
+        paginaPBMAY += 1
         left_margin = PBMAY.DefaultPageSettings.Margins.Left
         top_margin = PBMAY.DefaultPageSettings.Margins.Top
 
@@ -121,7 +121,7 @@ Partial Public Class PlistView
                 ' ignores the measured width and the left margin, so centering is approximate.
                 e.Graphics.DrawString(text, bn14, bs, printable_width / 2 - (letras * 2), top_margin)
             End If
-            Dim pag As String = "Pág : " & co
+            Dim pag As String = "Pág : " & paginaPBMAY
             letras = pag.Length
             text = pag
             szfont = e.Graphics.MeasureString(text, cFont)
@@ -220,7 +220,7 @@ Partial Public Class PlistView
 
         Dim row As Integer
         Dim col As Integer
-        For row = cn To Me.Items.Count - 1
+        For row = filaPBMAY To Me.Items.Count - 1
             ' "Z" and "SF" rows get a gray rule above them plus half a line of space.
             If Me.Items(row).SubItems(0).Text = "Z" Or Me.Items(row).SubItems(0).Text = "SF" Then
                 e.Graphics.DrawLine(System.Drawing.Pens.Gray, PBMAY.DefaultPageSettings.Margins.Left, top_margin, PBMAY.DefaultPageSettings.Margins.Left + printable_width - 3, top_margin)
@@ -337,9 +337,9 @@ Partial Public Class PlistView
             If top_margin > 0.95 * (paper_height - PBMAY.DefaultPageSettings.Margins.Bottom) Or lprox Then
                 left_margin = PBMAY.DefaultPageSettings.Margins.Left
                 e.HasMorePages = True
-                ' cn and co carry state between PrintPage calls; the next page resumes at the row
-                ' after the one just drawn.
-                cn = row + 1
+                ' filaPBMAY and paginaPBMAY carry state between PrintPage calls; the next page resumes
+                ' at the row after the one just drawn.
+                filaPBMAY = row + 1
                 LiberarRecursos(fBold, fReg, mn8, bn8, bn14, bn12, bs, p, drawFormat)
                 Exit Sub
             End If
@@ -349,8 +349,8 @@ Partial Public Class PlistView
         e.HasMorePages = False
         ' Resetting the row and page counters lets the document render again from row 0 and page
         ' 1, as happens when a displayed preview is then printed.
-        Me.cn = 0
-        Me.co = 0
+        Me.filaPBMAY = 0
+        Me.paginaPBMAY = 0
         LiberarRecursos(fBold, fReg, mn8, bn8, bn14, bn12, bs, p, drawFormat)
         left_margin = PBMAY.DefaultPageSettings.Margins.Left
         top_margin = PBMAY.DefaultPageSettings.Margins.Top
