@@ -4,8 +4,8 @@ Imports System.Drawing.Printing
 Partial Public Class PlistView
     Inherits ListView
 
-    Private cp As Integer
-    Private cq As Integer
+    Private filaPBMON As Integer
+    Private paginaPBMON As Integer
 
 
     Private Sub PBMON_PrintPage(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) Handles PBMON.PrintPage
@@ -108,7 +108,7 @@ Partial Public Class PlistView
         'Escribimos los titulos
 
 
-        Me.cq = Me.cq + 1
+        Me.paginaPBMON = Me.paginaPBMON + 1
         X = PBMON.DefaultPageSettings.Margins.Left
         Y = PBMON.DefaultPageSettings.Margins.Top
 
@@ -142,7 +142,7 @@ Partial Public Class PlistView
 
 
             Dim hoja As String
-            hoja = "Pág : " & Me.cq
+            hoja = "Pág : " & Me.paginaPBMON
 
             Dim len1 As Integer = hoja.Length
             [cstr] = hoja
@@ -269,8 +269,8 @@ Partial Public Class PlistView
 
         Dim hmax As Integer = 0
 
-        ' Start at cp so continued pages skip rows already printed.
-        For w = cp To (Me.Items.Count - 1)
+        ' Start at filaPBMON so continued pages skip rows already printed.
+        For w = filaPBMON To (Me.Items.Count - 1)
 
             ' "Z" and "SF" rows get a gray rule above them. "SF" also gets one below. "Z", "S",
             ' "SF" and "SI" print bold.
@@ -395,9 +395,9 @@ Partial Public Class PlistView
             If Y > (0.95 * (h - PBMON.DefaultPageSettings.Margins.Bottom)) Or page Then
                 X = PBMON.DefaultPageSettings.Margins.Left
                 e.HasMorePages = True
-                ' cp holds the index of the first row for the next PrintPage call. Each page
+                ' filaPBMON holds the index of the first row for the next PrintPage call. Each page
                 ' resumes from it, so the row that crossed the limit stays on this page.
-                Me.cp = w + 1
+                Me.filaPBMON = w + 1
                 LiberarRecursos(f10, f10b, f14b, f12b, fbold, freg, Hbrush, Hpen, fobj)
                 Exit Sub
             End If
@@ -405,8 +405,8 @@ Partial Public Class PlistView
         X = PBMON.DefaultPageSettings.Margins.Left
         e.HasMorePages = False
         ' Reset both counters so the next print job starts at row 0 and page 1.
-        Me.cp = 0
-        Me.cq = 0
+        Me.filaPBMON = 0
+        Me.paginaPBMON = 0
         LiberarRecursos(f10, f10b, f14b, f12b, fbold, freg, Hbrush, Hpen, fobj)
         'Reiniciamos los valores
         X = PBMON.DefaultPageSettings.Margins.Left
