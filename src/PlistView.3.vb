@@ -119,7 +119,7 @@ Partial Public Class PlistView
         Dim lpagina_ancho As Integer
         Dim lpagina_alto As Integer
         Dim lancho_total As Integer
-        Dim numPages As Integer
+        Dim PrintableHeight As Integer
 
 
         lpagina_ancho = Me.PAUX.DefaultPageSettings.PaperSize.Width
@@ -138,7 +138,7 @@ Partial Public Class PlistView
         lancho_total = lpagina_ancho _
                    - (Me.PAUX.DefaultPageSettings.Margins.Left + Me.PAUX.DefaultPageSettings.Margins.Right)
 
-        numPages = lpagina_alto - (Me.PAUX.DefaultPageSettings.Margins.Top + _
+        PrintableHeight = lpagina_alto - (Me.PAUX.DefaultPageSettings.Margins.Top + _
                                    Me.PAUX.DefaultPageSettings.Margins.Bottom)
 
         Dim lfontbase As Font = Me.Font
