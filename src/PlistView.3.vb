@@ -194,7 +194,7 @@ Partial Public Class PlistView
             If lempresa <> "" Then
                 ' Company and titles print only when lborrador is True, on every page. Column
                 ' headers below print in both cases.
-                stringToPrint = CStr(lempresa.Trim)
+                stringToPrint = lempresa.Trim
                 stringToPrintSize = e.Graphics.MeasureString(stringToPrint, FontTitulo3)
                 alto_texto = stringToPrintSize.Height
                 e.Graphics.DrawString(stringToPrint, FontTitulo3, DrawBrush, lmargin_left, lmargin_top)
@@ -205,7 +205,7 @@ Partial Public Class PlistView
             If ltitulo1 <> "" Then
                 lmargin_left = Me.PAUX.DefaultPageSettings.Margins.Left
                 iLenOfStringToPrint = ltitulo1.Length
-                stringToPrint = CStr(ltitulo1)
+                stringToPrint = ltitulo1
                 stringToPrintSize = e.Graphics.MeasureString(stringToPrint, FontTitulo2)
                 iLenOfStringToPrint = stringToPrintSize.Width
                 alto_texto = stringToPrintSize.Height
@@ -215,7 +215,7 @@ Partial Public Class PlistView
             End If
             Dim paginas As String = "Pág : " & paginaPAUX
             iLenOfStringToPrint = paginas.Length
-            stringToPrint = CStr(paginas)
+            stringToPrint = paginas
             stringToPrintSize = e.Graphics.MeasureString(stringToPrint, lfontbase)
             alto_texto = stringToPrintSize.Height
             ' The x position comes from the character count, not the measured width. "Pág : 12"
@@ -229,7 +229,7 @@ Partial Public Class PlistView
             If ltitulo2 <> "" Then
                 lmargin_left = Me.PAUX.DefaultPageSettings.Margins.Left
                 iLenOfStringToPrint = ltitulo2.Length
-                stringToPrint = CStr(ltitulo2)
+                stringToPrint = ltitulo2
                 stringToPrintSize = e.Graphics.MeasureString(stringToPrint, lfontbase)
                 alto_texto = stringToPrintSize.Height
                 e.Graphics.DrawString(stringToPrint, lfontbase, DrawBrush, lmargin_left, lmargin_top)
@@ -238,7 +238,7 @@ Partial Public Class PlistView
             If ltitulo3 <> "" Then
                 iLenOfStringToPrint = ltitulo3.Length
                 lmargin_left = Me.PAUX.DefaultPageSettings.Margins.Left
-                stringToPrint = CStr(ltitulo3)
+                stringToPrint = ltitulo3
                 stringToPrintSize = e.Graphics.MeasureString(stringToPrint, lfontbase)
                 alto_texto = stringToPrintSize.Height
                 e.Graphics.DrawString(stringToPrint, lfontbase, DrawBrush, lmargin_left, lmargin_top)
@@ -253,7 +253,7 @@ Partial Public Class PlistView
         ' imprime las columnas
         li = 1
         For col = li To Me.Columns.Count - lcol_start
-            stringToPrint = CStr(Me.Columns(col).Text)
+            stringToPrint = Me.Columns(col).Text
             stringToPrintSize = e.Graphics.MeasureString(stringToPrint, FontGrid)
 
             alto_texto = stringToPrintSize.Height
@@ -353,7 +353,7 @@ Partial Public Class PlistView
 
                 ' Half of vspacing is added as padding. alto_maximo keeps the tallest cell so a
                 ' normal row advances past its longest wrapped cell.
-                stringToPrintSize.Height = CSng(CSng(stringToPrintSize.Height) + CSng((Me.vspacing / 2)))
+                stringToPrintSize.Height = stringToPrintSize.Height + CSng((Me.vspacing / 2))
                 alto_texto = CInt(stringToPrintSize.Height)
 
                 If stringToPrintSize.Height > alto_maximo Then
