@@ -248,9 +248,9 @@ Partial Public Class PlistView
                     ' 1,235 or 1,234.56, with separators from the current culture.
                     If IsNumeric(Items.Item(item).SubItems.Item(subitem).Text) And subitem > 6 Then
                         If ldecimales = False Or CDec(Items.Item(item).SubItems.Item(subitem).Text) = 0 Then
-                            texto = CStr(Format(CDec(Items.Item(item).SubItems.Item(subitem).Text), "#,##0"))
+                            texto = Format(CDec(Items.Item(item).SubItems.Item(subitem).Text), "#,##0")
                         Else
-                            texto = CStr(Format(CDec(Items.Item(item).SubItems.Item(subitem).Text), "#,##0.00"))
+                            texto = Format(CDec(Items.Item(item).SubItems.Item(subitem).Text), "#,##0.00")
                         End If
                     Else
                         texto = Items.Item(item).SubItems.Item(subitem).Text
@@ -637,9 +637,9 @@ Partial Public Class PlistView
                         Else
                             If IsNumeric(Items.Item(item).SubItems.Item(subitem).Text) Then
                                 If ldecimales = False Or CDec(Items.Item(item).SubItems.Item(subitem).Text) = 0 Then
-                                    texto = CStr(Format(CDec(Items.Item(item).SubItems.Item(subitem).Text), "#,##0"))
+                                    texto = Format(CDec(Items.Item(item).SubItems.Item(subitem).Text), "#,##0")
                                 Else
-                                    texto = CStr(Format(CDec(Items.Item(item).SubItems.Item(subitem).Text), "#,##0.00"))
+                                    texto = Format(CDec(Items.Item(item).SubItems.Item(subitem).Text), "#,##0.00")
                                 End If
                             Else
                                 texto = Items.Item(item).SubItems.Item(subitem).Text
@@ -650,9 +650,9 @@ Partial Public Class PlistView
                         ' at index 4.
                         If IsNumeric(Items.Item(item).SubItems.Item(subitem).Text) And subitem > 3 Then
                             If ldecimales = False Or CDec(Items.Item(item).SubItems.Item(subitem).Text) = 0 Then
-                                texto = CStr(Format(CDec(Items.Item(item).SubItems.Item(subitem).Text), "#,##0"))
+                                texto = Format(CDec(Items.Item(item).SubItems.Item(subitem).Text), "#,##0")
                             Else
-                                texto = CStr(Format(CDec(Items.Item(item).SubItems.Item(subitem).Text), "#,##0.00"))
+                                texto = Format(CDec(Items.Item(item).SubItems.Item(subitem).Text), "#,##0.00")
                             End If
                         Else
                             texto = Items.Item(item).SubItems.Item(subitem).Text
