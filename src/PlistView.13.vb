@@ -15,7 +15,7 @@ Partial Public Class PlistView
         Dim wdt(Columns.Count - 1) As Integer
         Dim i, j As Integer
         Dim totwidth As Integer = 0
-        Dim fecha As String
+        Dim formato As String
         Dim lprox As Boolean = False
 
         If ltipo = "CER" Then
@@ -35,19 +35,19 @@ Partial Public Class PlistView
         ' set.
         Select Case lnro_dec
             Case 0
-                fecha = "#,##0"
+                formato = "#,##0"
             Case 1
-                fecha = "#,##0.0"
+                formato = "#,##0.0"
             Case 2
-                fecha = "#,##0.00"
+                formato = "#,##0.00"
             Case 3
-                fecha = "#,##0.000"
+                formato = "#,##0.000"
             Case 4
-                fecha = "#,##0.0000"
+                formato = "#,##0.0000"
             Case 5
-                fecha = "#,##0.00000"
+                formato = "#,##0.00000"
             Case 6
-                fecha = "#,##0.000000"
+                formato = "#,##0.000000"
         End Select
 
         Dim left_margin As Integer = PBMAY.DefaultPageSettings.Margins.Left
@@ -247,7 +247,7 @@ Partial Public Class PlistView
                                 If ldecimales = False Then
                                     subitem = Format(CLng(Me.Items(row).SubItems(col).Text), "#,##0")
                                 Else
-                                    subitem = Format(CDec(Me.Items(row).SubItems(col).Text), fecha)
+                                    subitem = Format(CDec(Me.Items(row).SubItems(col).Text), formato)
                                 End If
                             End If
                         End If
@@ -257,7 +257,7 @@ Partial Public Class PlistView
                                 If ldecimales = False Then
                                     subitem = Format(CLng(Me.Items(row).SubItems(col).Text), "#,##0")
                                 Else
-                                    subitem = Format(CDec(Me.Items(row).SubItems(col).Text), fecha)
+                                    subitem = Format(CDec(Me.Items(row).SubItems(col).Text), formato)
                                 End If
                             Else
                                 If ldecimales = False Then
@@ -267,9 +267,9 @@ Partial Public Class PlistView
                                     subitem = Format(CLng(Me.Items(row).SubItems(col).Text), "#,###")
                                 Else
                                     If CDec(Me.Items(row).SubItems(col).Text) = Decimal.Zero Or (ltipo = "DIA" And col = 4) Then
-                                        subitem = Format(CDec(Me.Items(row).SubItems(col).Text), fecha)
+                                        subitem = Format(CDec(Me.Items(row).SubItems(col).Text), formato)
                                     Else
-                                        subitem = Format(CDec(Me.Items(row).SubItems(col).Text), fecha)
+                                        subitem = Format(CDec(Me.Items(row).SubItems(col).Text), formato)
                                     End If
 
                                 End If
