@@ -28,12 +28,12 @@ Partial Public Class PlistView
         Static clase As String = Items(0).SubItems(0).Text
 
         Dim li_pos As Integer 'pocicion de la linea
-        Dim ixa As Integer
+        Dim col_width As Integer
         Dim line As Integer
         Dim txt As String
         Dim F, F2, F3, F4, F5, F6, F7 As Font
         Dim ab As SolidBrush
-        Dim pente As Brush
+        Dim myBrush As Brush
         Dim N As Pen
         Dim stringFormat As StringFormat
         Dim sizeF As SizeF
@@ -45,7 +45,7 @@ Partial Public Class PlistView
         Dim leftmargin As Integer
         Dim topmargin As Integer
         Dim lalto_max As Integer
-        Dim tames As String
+        Dim page As String
 
         'resumen 1era pag
 
@@ -89,7 +89,7 @@ Partial Public Class PlistView
         F7 = New Font(Me.Font, FontStyle.Bold)
 
         ab = New SolidBrush(Color.Black)
-        pente = Brushes.Black
+        myBrush = Brushes.Black
         N = New Pen(Color.Black, 2)
         stringFormat = New StringFormat(StringFormatFlags.FitBlackBox)
         Dim wformato As String 'formato de los numeros a imprimir
@@ -149,9 +149,9 @@ Partial Public Class PlistView
                 e.Graphics.DrawString(txt, F3, ab, ((wid / 2) - (largo * 2)), topmargin)
             End If
 
-            tames = "Pág : " & pagina
-            largo = tames.Length
-            txt = tames
+            page = "Pág : " & pagina
+            largo = page.Length
+            txt = page
             sizeF = e.Graphics.MeasureString(txt, F)
             sizeF.Height = sizeF.Height
             alto = sizeF.Height
@@ -235,33 +235,33 @@ Partial Public Class PlistView
                 ' Each column gets a share of the printable width in proportion to its on-screen
                 ' width, truncated. Example: widths 100 and 300 on a 1000-wide page give 250 and
                 ' 750. The widths must not total zero.
-                ixa = Convert.ToInt32(Decimal.Truncate(New Decimal(CDbl(i(s) * wid) / tot)))
+                col_width = Convert.ToInt32(Decimal.Truncate(New Decimal(CDbl(i(s) * wid) / tot)))
                 sizeF = e.Graphics.MeasureString(txt, F7)
                 sizeF.Height = sizeF.Height
                 alto = sizeF.Height
-                Dim rec As New Rectangle(leftmargin, topmargin, ixa, alto)
-                Dim rec2 As New RectangleF(leftmargin, topmargin, ixa, alto)
+                Dim rec As New Rectangle(leftmargin, topmargin, col_width, alto)
+                Dim rec2 As New RectangleF(leftmargin, topmargin, col_width, alto)
                 e.Graphics.DrawRectangle(N, rec)
-                rec2 = New RectangleF(leftmargin + ((ixa - sizeF.Width) / 2), topmargin, ixa, alto)
+                rec2 = New RectangleF(leftmargin + ((col_width - sizeF.Width) / 2), topmargin, col_width, alto)
                 e.Graphics.DrawString(txt, F7, ab, rec2, stringFormat)
                 If Me.Font.Style <> FontStyle.Regular Then Me.Font = New Font(Me.Font, FontStyle.Regular)
-                leftmargin = leftmargin + ixa
+                leftmargin = leftmargin + col_width
             Next
 
         Else
 
             For s = 0 To Me.Columns.Count - 1
                 txt = Me.Columns(s).Text
-                ixa = Convert.ToInt32(Decimal.Truncate(New Decimal(CDbl(i(s) * wid) / tot)))
+                col_width = Convert.ToInt32(Decimal.Truncate(New Decimal(CDbl(i(s) * wid) / tot)))
                 sizeF = e.Graphics.MeasureString(txt, F7)
                 sizeF.Height = sizeF.Height
                 alto = sizeF.Height
-                Dim rec As New Rectangle(leftmargin, topmargin, ixa, alto)
-                Dim rec2 As New RectangleF(leftmargin, topmargin, ixa, alto)
+                Dim rec As New Rectangle(leftmargin, topmargin, col_width, alto)
+                Dim rec2 As New RectangleF(leftmargin, topmargin, col_width, alto)
                 e.Graphics.DrawRectangle(N, rec)
-                rec2 = New RectangleF(leftmargin + ((ixa - sizeF.Width) / 2), topmargin, ixa, alto)
+                rec2 = New RectangleF(leftmargin + ((col_width - sizeF.Width) / 2), topmargin, col_width, alto)
                 e.Graphics.DrawString(txt, F7, ab, rec2, stringFormat)
-                leftmargin = leftmargin + ixa
+                leftmargin = leftmargin + col_width
             Next
         End If
 
@@ -348,12 +348,12 @@ Partial Public Class PlistView
                     End If
                     'impresion
                     'ojo por ahora se usarra solo la fuente del primer elemento
-                    ixa = Convert.ToInt32(Decimal.Truncate(New Decimal(CDbl(i(col) * wid) / tot)))
+                    col_width = Convert.ToInt32(Decimal.Truncate(New Decimal(CDbl(i(col) * wid) / tot)))
 
                     ' Each cell uses its row's font; fonts set on single subitems are not used.
                     F6 = Items(line).Font
 
-                    sizeF2 = New SizeF(ixa, 100)
+                    sizeF2 = New SizeF(col_width, 100)
                     ' Measuring within the column width lets wrapped text grow the row. Half of
                     ' vspacing is added as padding, and the tallest cell sets the row height.
                     sizeF = e.Graphics.MeasureString(txt, F6, sizeF2, stringFormat)
@@ -370,15 +370,15 @@ Partial Public Class PlistView
                         Case HorizontalAlignment.Right
                             stringFormat.Alignment = StringAlignment.Far
                     End Select
-                    Dim rec As New RectangleF(leftmargin, topmargin, ixa, sizeF.Height)
+                    Dim rec As New RectangleF(leftmargin, topmargin, col_width, sizeF.Height)
 
                     ' Rows on the summary page are bold in the control's font.
                     If primero = False Then
-                        e.Graphics.DrawString(txt, F6, pente, rec, stringFormat)
+                        e.Graphics.DrawString(txt, F6, myBrush, rec, stringFormat)
                     Else
-                        e.Graphics.DrawString(txt, F7, pente, rec, stringFormat)
+                        e.Graphics.DrawString(txt, F7, myBrush, rec, stringFormat)
                     End If
-                    leftmargin = leftmargin + ixa
+                    leftmargin = leftmargin + col_width
                 Else
                     ' The next page resumes after the changed row. When that row is the last in
                     ' the list, no further page follows.
@@ -431,9 +431,9 @@ Partial Public Class PlistView
                         Else
                             txt = Items(line).SubItems(col).Text
                         End If
-                        ixa = Convert.ToInt32(Decimal.Truncate(New Decimal(CDbl(i(col) * wid) / tot)))
+                        col_width = Convert.ToInt32(Decimal.Truncate(New Decimal(CDbl(i(col) * wid) / tot)))
 
-                        sizeF2 = New SizeF(ixa, 100)
+                        sizeF2 = New SizeF(col_width, 100)
                         sizeF = e.Graphics.MeasureString(txt, F7, sizeF2, stringFormat)
                         sizeF.Height = CSng(sizeF.Height + (vspacing / 2))
                         If sizeF.Height > lalto_max Then
@@ -448,10 +448,10 @@ Partial Public Class PlistView
                             Case HorizontalAlignment.Right
                                 stringFormat.Alignment = StringAlignment.Far
                         End Select
-                        Dim rec As New RectangleF(leftmargin, topmargin + 6, ixa, alto)
-                        e.Graphics.DrawString(txt, F7, pente, rec, stringFormat)
+                        Dim rec As New RectangleF(leftmargin, topmargin + 6, col_width, alto)
+                        e.Graphics.DrawString(txt, F7, myBrush, rec, stringFormat)
 
-                        leftmargin = leftmargin + ixa
+                        leftmargin = leftmargin + col_width
 
                         If Me.Font.Style <> FontStyle.Regular Then Me.Font = New Font(Me.Font, FontStyle.Regular)
                     Next
@@ -464,9 +464,9 @@ Partial Public Class PlistView
                 For s = 0 To Me.Columns.Count - 1
 
                     e.Graphics.DrawLine(System.Drawing.Pens.Gray, leftmargin, Me.P29.DefaultPageSettings.Margins.Top + li_pos, leftmargin, topmargin)
-                    ixa = Convert.ToInt32(Decimal.Truncate(New Decimal(CDbl(i(s) * wid) / tot)))
+                    col_width = Convert.ToInt32(Decimal.Truncate(New Decimal(CDbl(i(s) * wid) / tot)))
 
-                    leftmargin = leftmargin + ixa
+                    leftmargin = leftmargin + col_width
                 Next
                 e.Graphics.DrawLine(System.Drawing.Pens.Gray, leftmargin, Me.P29.DefaultPageSettings.Margins.Top + li_pos, leftmargin, topmargin)
 
@@ -495,8 +495,8 @@ Partial Public Class PlistView
         For s = 0 To Me.Columns.Count - 1
 
             e.Graphics.DrawLine(System.Drawing.Pens.Gray, leftmargin, Me.P29.DefaultPageSettings.Margins.Top + li_pos, leftmargin, topmargin)
-            ixa = Convert.ToInt32(Decimal.Truncate(New Decimal(CDbl(i(s) * wid) / tot)))
-            leftmargin = leftmargin + ixa
+            col_width = Convert.ToInt32(Decimal.Truncate(New Decimal(CDbl(i(s) * wid) / tot)))
+            leftmargin = leftmargin + col_width
         Next
         e.Graphics.DrawLine(System.Drawing.Pens.Gray, leftmargin, Me.P29.DefaultPageSettings.Margins.Top + li_pos, leftmargin, topmargin)
 
