@@ -106,22 +106,22 @@ Partial Public Class PlistView
             pSetup.PageSettings.Margins.Right = LeftRightPulgada
         End If
         ' Cancelling any of the three dialogs ends the call without a preview.
-        Dim e As DialogResult = pFontSetup.ShowDialog()
-        If e = DialogResult.OK Then
+        Dim result As DialogResult = pFontSetup.ShowDialog()
+        If result = DialogResult.OK Then
             ' The list control's own font changes here and stays changed even if a later dialog is
             ' cancelled.
             Me.Font = pFontSetup.Font
-            e = pSetup.ShowDialog()
+            result = pSetup.ShowDialog()
             ppview.Icon = icono
-            If e = DialogResult.OK Then
+            If result = DialogResult.OK Then
                 ' Only whole-document printing is offered, with no page range, selection or print
                 ' to file.
                 lpt.AllowSelection = False
                 lpt.AllowSomePages = False
                 lpt.AllowPrintToFile = False
                 lpt.Document = P29
-                e = lpt.ShowDialog()
-                If e = DialogResult.OK Then
+                result = lpt.ShowDialog()
+                If result = DialogResult.OK Then
                     ppview.Document = P29
                     ppview.WindowState = FormWindowState.Maximized
                     ppview.ShowDialog()
