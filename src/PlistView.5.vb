@@ -9,9 +9,9 @@ Partial Public Class PlistView
 
     Private Sub PF_PrintPage(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) Handles PF.PrintPage
         vspacing = 4
-        Dim yy As Integer
-        Dim y, x As Integer
-        Dim sb As Integer
+        Dim PaperHeight As Integer
+        Dim x, y As Integer
+        Dim PaperWidth As Integer
         Dim aw As Integer
         ' Static, so the initializer runs only on the first page ever printed. Later runs start
         ' from the reset further down, which uses the current ldesde.
@@ -19,22 +19,21 @@ Partial Public Class PlistView
         Static ut As Boolean = False 'Utilitad
         Static pinta_pie As Boolean = False
 
-        ' Here y is the horizontal position and x the vertical one.
-        y = PF.DefaultPageSettings.Margins.Left
-        x = PF.DefaultPageSettings.Margins.Top
-        sb = PF.DefaultPageSettings.PaperSize.Width
-        yy = PF.DefaultPageSettings.PaperSize.Height
-        ' Width and height are swapped in landscape so that sb stays the across-page size.
+        x = PF.DefaultPageSettings.Margins.Left
+        y = PF.DefaultPageSettings.Margins.Top
+        PaperWidth = PF.DefaultPageSettings.PaperSize.Width
+        PaperHeight = PF.DefaultPageSettings.PaperSize.Height
+        ' Width and height are swapped in landscape so that PaperWidth stays the across-page size.
         If PF.DefaultPageSettings.Landscape Then
-            sb = PF.DefaultPageSettings.PaperSize.Height
-            yy = PF.DefaultPageSettings.PaperSize.Width
+            PaperWidth = PF.DefaultPageSettings.PaperSize.Height
+            PaperHeight = PF.DefaultPageSettings.PaperSize.Width
         End If
 
         'buscamos el ancho total en pxeles
-        aw = sb - (PF.DefaultPageSettings.Margins.Left + PF.DefaultPageSettings.Margins.Right)
+        aw = PaperWidth - (PF.DefaultPageSettings.Margins.Left + PF.DefaultPageSettings.Margins.Right)
 
         'buscamos el alto total en pxeles
-        Dim ah As Integer = yy - (PF.DefaultPageSettings.Margins.Top + PF.DefaultPageSettings.Margins.Bottom)
+        Dim ah As Integer = PaperHeight - (PF.DefaultPageSettings.Margins.Top + PF.DefaultPageSettings.Margins.Bottom)
         ' All these fonts are the control font chosen in the font dialog of Print_Balance.
         Dim f1 As Font = Me.Font
 
@@ -53,15 +52,15 @@ Partial Public Class PlistView
 
         ' Incremented before drawing, so the first page carries folio ldesde.
         folio = folio + 1
-        y = PF.DefaultPageSettings.Margins.Left
-        x = PF.DefaultPageSettings.Margins.Top
+        x = PF.DefaultPageSettings.Margins.Left
+        y = PF.DefaultPageSettings.Margins.Top
         '--------------------------------------encabezado-----------------------------------
         vals = lrazonsocial
 
         si = e.Graphics.MeasureString(vals, f1)
         si.Height = si.Height
         h = si.Height
-        e.Graphics.DrawString(vals, f1, br, CSng(y), CSng(x))
+        e.Graphics.DrawString(vals, f1, br, CSng(x), CSng(y))
 
         vals = ltitulo
         si = e.Graphics.MeasureString(vals, f1bold)
@@ -69,7 +68,7 @@ Partial Public Class PlistView
         h = si.Height
         i = si.Width
         ' The title is centred on aw. For example, aw 650 and a title 200 wide start at 225.
-        e.Graphics.DrawString(vals, f1bold, br, CSng((aw / 2) - (i) / 2), CSng(x))
+        e.Graphics.DrawString(vals, f1bold, br, CSng((aw / 2) - (i) / 2), CSng(y))
         ' The format gives at least three digits. For example, 7 prints as "007" and 1234 as
         ' "1234".
         Dim Foliotx As String = "Folio  " & Format(folio, "#####000")
@@ -80,39 +79,39 @@ Partial Public Class PlistView
         h = si.Height
         ' The left edge is estimated from the character count, not measured. "Folio  007" has 10
         ' characters, so it starts at aw - 20.
-        e.Graphics.DrawString(vals, f1, br, CSng(aw - ((vals.Length * 2))), CSng(x))
+        e.Graphics.DrawString(vals, f1, br, CSng(aw - ((vals.Length * 2))), CSng(y))
 
-        y = PF.DefaultPageSettings.Margins.Left
+        x = PF.DefaultPageSettings.Margins.Left
         ' This line steps down by the height of the last measured text plus 1. Here that text is
         ' the folio.
-        x = x + h + 1
+        y = y + h + 1
         vals = ldireccion + ","
         si = e.Graphics.MeasureString(vals, f0)
         si.Height = si.Height
         h = si.Height
         i = si.Width
-        e.Graphics.DrawString(vals, f0, br, CSng(y), CSng(x))
+        e.Graphics.DrawString(vals, f0, br, CSng(x), CSng(y))
         ' Advancing by the measured width places comuna and ciudad right after the address on the
         ' same line.
-        y = y + i
+        x = x + i
 
         vals = lcomuna + ","
         si = e.Graphics.MeasureString(vals, f0)
         h = si.Height
         i = si.Width
         si.Height = si.Height
-        e.Graphics.DrawString(vals, f0, br, CSng(y), CSng(x))
-        y = y + i
+        e.Graphics.DrawString(vals, f0, br, CSng(x), CSng(y))
+        x = x + i
 
         vals = lciudad + ","
         si = e.Graphics.MeasureString(vals, f0)
         si.Height = si.Height
         h = si.Height
         i = si.Width
-        e.Graphics.DrawString(vals, f0, br, CSng(y), CSng(x))
+        e.Graphics.DrawString(vals, f0, br, CSng(x), CSng(y))
 
-        y = PF.DefaultPageSettings.Margins.Left
-        x = x + h + 1
+        x = PF.DefaultPageSettings.Margins.Left
+        y = y + h + 1
         vals = "R.U.T.: " + lrut
 
 
@@ -120,26 +119,26 @@ Partial Public Class PlistView
         si.Height = si.Height
         i = si.Width
         h = si.Height
-        e.Graphics.DrawString(vals, f0, br, CSng(y), CSng(x))
+        e.Graphics.DrawString(vals, f0, br, CSng(x), CSng(y))
 
-        y = PF.DefaultPageSettings.Margins.Left
-        x = x + h + 1
+        x = PF.DefaultPageSettings.Margins.Left
+        y = y + h + 1
         vals = "Giro : " + lgiro
         si = e.Graphics.MeasureString(vals, f0)
         si.Height = si.Height
         i = si.Width
         h = si.Height
-        e.Graphics.DrawString(vals, f0, br, CSng(y), CSng(x))
-        y = PF.DefaultPageSettings.Margins.Left
-        x = x + h + 1
+        e.Graphics.DrawString(vals, f0, br, CSng(x), CSng(y))
+        x = PF.DefaultPageSettings.Margins.Left
+        y = y + h + 1
         vals = "Representante Legal : " + lrepresentante
         si = e.Graphics.MeasureString(vals, f0)
         si.Height = si.Height
         i = si.Width
         h = si.Height
-        e.Graphics.DrawString(vals, f0, br, CSng(y), CSng(x))
-        y = PF.DefaultPageSettings.Margins.Left
-        x = x + h + 1
+        e.Graphics.DrawString(vals, f0, br, CSng(x), CSng(y))
+        x = PF.DefaultPageSettings.Margins.Left
+        y = y + h + 1
 
         '--------------------------------------------------------------------------
         If folio < lhasta Then
@@ -152,8 +151,8 @@ Partial Public Class PlistView
             folio = CInt(ldesde - 1)
             ut = False
             pinta_pie = False
-            y = PF.DefaultPageSettings.Margins.Left
-            x = PF.DefaultPageSettings.Margins.Top
+            x = PF.DefaultPageSettings.Margins.Left
+            y = PF.DefaultPageSettings.Margins.Top
         End If
         LiberarRecursos(br, pe, sf)
     End Sub
