@@ -71,9 +71,7 @@ Partial Public Class PlistView
         e.Graphics.DrawString(vals, f1bold, br, CSng((aw / 2) - (i) / 2), CSng(y))
         ' The format gives at least three digits. For example, 7 prints as "007" and 1234 as
         ' "1234".
-        Dim Foliotx As String = "Folio  " & Format(folio, "#####000")
-
-        vals = Foliotx
+        vals = "Folio  " & Format(folio, "#####000")
         si = e.Graphics.MeasureString(vals, f1)
         si.Height = si.Height
         h = si.Height
