@@ -76,13 +76,13 @@ Partial Public Class PlistView
 
     ''' <summary>
     ''' Prints one partner's certificate per call. The Static locals persist between pages and
-    ''' between print runs. MX is the first row not yet printed, and cliente is the partner being
-    ''' printed. Rows must be grouped by the subitem at Columns.Count - 3, because a change in that
-    ''' value ends the page.
+    ''' between print runs. CurrentRow is the first row not yet printed, and cliente is the partner
+    ''' being printed. Rows must be grouped by the subitem at Columns.Count - 3, because a change in
+    ''' that value ends the page.
     ''' </summary>
     Private Sub PC_PrintPage(sender As Object, e As PrintPageEventArgs) Handles PC.PrintPage
-        Static MX As Integer
-        Static MN As Integer
+        Static CurrentRow As Integer
+        Static CurrentPage As Integer
         ' This is evaluated once, on the first page ever printed by this instance, so the list
         ' must have at least one item by then.
         Static cliente As String = Me.Items(0).SubItems(Me.Columns.Count - 3).Text
@@ -170,14 +170,14 @@ Partial Public Class PlistView
         ' not carry into the next page's column headers.
         drawFormat = New StringFormat(StringFormatFlags.FitBlackBox)
 
-        MN = MN + 1
+        CurrentPage = CurrentPage + 1
 
         vmarg += MaxDescHeight ' Margen SUPERIOR
 
         tope = 0
 
         ' Resumes at the first row of the partner that has not been printed yet.
-        For mj = MX To Items.Count - 1
+        For mj = CurrentRow To Items.Count - 1
             clientet = Me.Items.Item(mj).SubItems(Me.Columns.Count - 3).Text
             ' Rows of the current partner are drawn. The first row of a different partner closes
             ' this page with the footer.
@@ -524,11 +524,11 @@ Partial Public Class PlistView
                 vmarg = vmarg + MaxDescHeight + 1 ' Margen SUPERIOR
 
                 encabezado = False
-                ' Asks for another page. MX points at the next partner's first row, so that row is
-                ' printed again under a fresh header.
+                ' Asks for another page. CurrentRow points at the next partner's first row, so that row
+                ' is printed again under a fresh header.
                 e.HasMorePages = True
                 cliente = clientet
-                MX = mj
+                CurrentRow = mj
                 LiberarRecursos(PrintFont1, PrintFont2, PrintFont3, PrintFont4, PrintFont5, PrintFont6, PrintFont9, Brush_Obj, Pen_Obj, drawFormat)
                 Exit Sub
             End If
@@ -633,8 +633,8 @@ Partial Public Class PlistView
 
             ' Resets the Static state so that a later preview or print starts again from the first
             ' row and the first partner.
-            MX = 0
-            MN = 0
+            CurrentRow = 0
+            CurrentPage = 0
             encabezado = False
             cliente = Me.Items.Item(0).SubItems(Me.Columns.Count - 3).Text
             clientet = Me.Items.Item(0).SubItems(Me.Columns.Count - 3).Text
