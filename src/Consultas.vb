@@ -121,10 +121,10 @@ Public Class Consultas
 
     Public Shared Function getnombre_codetax(ByVal Taxcode As String) As String
 
-        Dim sSQL, s_C As Object
+        Dim sSQL, oRss As Object
         Dim tax_c As String
 
-        s_C = Eventos.diCnn.GetBusinessObject(BoObjectTypes.BoRecordset)
+        oRss = Eventos.diCnn.GetBusinessObject(BoObjectTypes.BoRecordset)
 
         Select Case Generales.Motor
             Case "SQL"
@@ -135,15 +135,15 @@ Public Class Consultas
         End Select
 
         Try
-            s_C.DoQuery(sSQL)
-            tax_c = s_C.Fields.Item("U_Lname").Value.ToString
+            oRss.DoQuery(sSQL)
+            tax_c = oRss.Fields.Item("U_Lname").Value.ToString
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("error en [@ZTAX1] ....favor Verificar impuestos de honorarios")
             tax_c = ""
         End Try
 
 
-        LiberarObjetos(s_C)
+        LiberarObjetos(oRss)
         Return tax_c
 
     End Function
