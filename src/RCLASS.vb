@@ -3,11 +3,9 @@ Public Class RCLASS
     Public Function RetornaClase()
 
         If Generales.Motor = "SQL" Then
-            Dim clase As New OBJSCORE_SQL
-            Return clase
+            Return New OBJSCORE_SQL
         Else
-            Dim clase As New OBJSCORE_HANA
-            Return clase
+            Return New OBJSCORE_HANA
         End If
 
     End Function
@@ -15,11 +13,9 @@ Public Class RCLASS
     Public Function RetornaClase_Verifica()
 
         If Generales.Motor = "SQL" Then
-            Dim clase As New VERIFICACATALOGO_SQL
-            Return clase
+            Return New VERIFICACATALOGO_SQL
         Else
-            Dim clase As New VERIFICACATALOGO_HANA
-            Return clase
+            Return New VERIFICACATALOGO_HANA
         End If
 
     End Function
@@ -27,11 +23,9 @@ Public Class RCLASS
     Public Function RetornaClase_Reports()
 
         If Generales.Motor = "SQL" Then
-            Dim clase As New OBJSCOREREPORTS_SQL
-            Return clase
+            Return New OBJSCOREREPORTS_SQL
         Else
-            Dim clase As New OBJSCOREREPORTS_HANA
-            Return clase
+            Return New OBJSCOREREPORTS_HANA
         End If
 
     End Function
