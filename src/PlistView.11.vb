@@ -24,7 +24,7 @@ Partial Public Class PlistView
         Dim headerheight As Integer
 
         Dim column_widths() As Integer = New Integer(0 To Me.Columns.Count - 1) {}
-        Dim primera_pagina As Boolean = False
+        Dim CambioFolio As Boolean = False
 
         Dim total_width As Integer
         Dim col As Integer
@@ -294,12 +294,12 @@ Partial Public Class PlistView
         ' A 3-unit gap separates the boxed headers from the first row.
         print_area_top += 3
 
-        Dim cont_fila As Integer = 0
+        Dim row_height_max As Integer = 0
 
         For row = lastindex To Items.Count - 1
 
             print_area_left = LIBMON.DefaultPageSettings.Margins.Left
-            cont_fila = 0
+            row_height_max = 0
 
             For item = 0 To Items(row).SubItems.Count - 1
                 clave2 = Items(row).SubItems(0).Text
@@ -405,13 +405,13 @@ Partial Public Class PlistView
                     col_font = Items(row).Font
 
                     ' The height is capped at 100 so that wrapped text gives its real height. The
-                    ' tallest cell sets the row's advance in cont_fila.
+                    ' tallest cell sets the row's advance in row_height_max.
                     Dim sizeBounds As New SizeF(col_width, 100)
                     Dim stringSize As SizeF = e.Graphics.MeasureString(descripcion, col_font, sizeBounds, strFormat)
                     stringSize.Height += vspacing / 2
 
-                    If stringSize.Height > cont_fila Then
-                        cont_fila = stringSize.Height
+                    If stringSize.Height > row_height_max Then
+                        row_height_max = stringSize.Height
                     End If
 
                     ' The print alignment follows each column's TextAlign. Because strFormat is
@@ -451,19 +451,19 @@ Partial Public Class PlistView
 
             ' A row of the same group moves down by its tallest cell plus a tenth of vspacing.
             If clave1 = clave2 Then
-                print_area_top = print_area_top + cont_fila + (vspacing / 10)
+                print_area_top = print_area_top + row_height_max + (vspacing / 10)
             Else
                 ' On a key change, the differing row is drawn in bold across all columns below the
-                ' group (the primera_pagina pass). The page then breaks, and the next page starts
+                ' group (the CambioFolio pass). The page then breaks, and the next page starts
                 ' with the following row's key as the group.
                 clave1 = clave2
-                primera_pagina = True
+                CambioFolio = True
             End If
 
             ' A page breaks at 95% of the paper height less the bottom margin, or when the group
             ' key changes. Example: height 1100 and bottom margin 100 give a limit of 950.
-            If print_area_top > 0.95 * (printpageheight - LIBMON.DefaultPageSettings.Margins.Bottom) Or primera_pagina = True Then
-                If primera_pagina = True Then
+            If print_area_top > 0.95 * (printpageheight - LIBMON.DefaultPageSettings.Margins.Bottom) Or CambioFolio = True Then
+                If CambioFolio = True Then
 
                     For item = 0 To Items(row).SubItems.Count - 1
                         clave2 = Items(row).SubItems(0).Text
@@ -499,8 +499,8 @@ Partial Public Class PlistView
                         Dim stringSize As SizeF = e.Graphics.MeasureString(descripcion, fuente_negrita, sizeBounds, strFormat)
                         stringSize.Height += vspacing / 2
 
-                        If stringSize.Height > cont_fila Then
-                            cont_fila = stringSize.Height
+                        If stringSize.Height > row_height_max Then
+                            row_height_max = stringSize.Height
                         End If
 
                         Select Case Columns(item).TextAlign
