@@ -47,12 +47,12 @@ Partial Public Class PlistView
         Dim printpagewidth As Integer, printpageheight As Integer
 
         Dim fuente_normal As Font
-        Dim DejavuSans6 As Font
-        Dim DejavuSans8 As Font
-        Dim DejavuSans6Bold As Font
-        Dim DejavuSans6Regular As Font
-        Dim DejavuSans10Bold As Font
-        Dim DejavuSans12Bold As Font
+        Dim fontitle As Font
+        Dim font3 As Font
+        Dim font1 As Font
+        Dim font2 As Font
+        Dim font4 As Font
+        Dim font5 As Font
         Dim dbrush As SolidBrush
         Dim brush As Brush
         Dim pen As Pen
@@ -105,13 +105,12 @@ Partial Public Class PlistView
         print_area_hgt = printpageheight - (LIBMON.DefaultPageSettings.Margins.Top + LIBMON.DefaultPageSettings.Margins.Bottom)
 
         fuente_normal = Me.Font
-        ' The point sizes are the numbers passed here, not the ones in the variable names.
-        DejavuSans6 = New Font(Me.Font.FontFamily, 8, System.Drawing.FontStyle.Regular, Drawing.GraphicsUnit.Point)
-        DejavuSans6Bold = New Font(Me.Font.FontFamily, 6, System.Drawing.FontStyle.Bold, Drawing.GraphicsUnit.Point)
-        DejavuSans6Regular = New Font(Me.Font.FontFamily, 6, System.Drawing.FontStyle.Regular, Drawing.GraphicsUnit.Point)
-        DejavuSans8 = New Font(Me.Font.FontFamily, 10, System.Drawing.FontStyle.Bold, Drawing.GraphicsUnit.Point)
-        DejavuSans10Bold = New Font(Me.Font.FontFamily, 14, System.Drawing.FontStyle.Bold, Drawing.GraphicsUnit.Point)
-        DejavuSans12Bold = New Font(Me.Font.FontFamily, 12, System.Drawing.FontStyle.Bold, Drawing.GraphicsUnit.Point)
+        fontitle = New Font(Me.Font.FontFamily, 8, System.Drawing.FontStyle.Regular, Drawing.GraphicsUnit.Point)
+        font1 = New Font(Me.Font.FontFamily, 6, System.Drawing.FontStyle.Bold, Drawing.GraphicsUnit.Point)
+        font2 = New Font(Me.Font.FontFamily, 6, System.Drawing.FontStyle.Regular, Drawing.GraphicsUnit.Point)
+        font3 = New Font(Me.Font.FontFamily, 10, System.Drawing.FontStyle.Bold, Drawing.GraphicsUnit.Point)
+        font4 = New Font(Me.Font.FontFamily, 14, System.Drawing.FontStyle.Bold, Drawing.GraphicsUnit.Point)
+        font5 = New Font(Me.Font.FontFamily, 12, System.Drawing.FontStyle.Bold, Drawing.GraphicsUnit.Point)
         dbrush = New SolidBrush(Color.Black)
 
         brush = Brushes.Black
@@ -128,14 +127,14 @@ Partial Public Class PlistView
             If lempresa <> "" Then
 
                 col_text = lempresa.Trim
-                Dim FONTSIZE As SizeF = e.Graphics.MeasureString(col_text, DejavuSans10Bold)
+                Dim FONTSIZE As SizeF = e.Graphics.MeasureString(col_text, font4)
                 FONTSIZE.Height *= 1.0F
 
                 ' The name is measured in one font and drawn in another. Only a name longer than
                 ' 35 characters moves the next line down. A shorter name shares the top line with
                 ' the first title.
                 headerheight = FONTSIZE.Height
-                e.Graphics.DrawString(col_text, DejavuSans12Bold, dbrush, print_area_left, print_area_top)
+                e.Graphics.DrawString(col_text, font5, dbrush, print_area_left, print_area_top)
 
                 print_area_left = LIBMON.DefaultPageSettings.Margins.Left
                 If lempresa.Trim.Length > 35 Then
@@ -146,16 +145,16 @@ Partial Public Class PlistView
                 Dim v As Integer = ltitulo1.Length
 
                 col_text = ltitulo1
-                Dim FONTSIZE As SizeF = e.Graphics.MeasureString(col_text, DejavuSans10Bold)
+                Dim FONTSIZE As SizeF = e.Graphics.MeasureString(col_text, font4)
                 FONTSIZE.Height *= 1.0F
                 headerheight = FONTSIZE.Height
                 If ltipo = "3323" Then
                     ' The title is centred roughly from its character count, at half the width
                     ' minus two units per character. Example: width 750 and 40 characters give x =
                     ' 295.
-                    e.Graphics.DrawString(col_text, DejavuSans6, dbrush, (print_area_wid / 2) - (v * 2), print_area_top)
+                    e.Graphics.DrawString(col_text, fontitle, dbrush, (print_area_wid / 2) - (v * 2), print_area_top)
                 Else
-                    e.Graphics.DrawString(col_text, DejavuSans10Bold, dbrush, (print_area_wid / 2) - (v * 2), print_area_top)
+                    e.Graphics.DrawString(col_text, font4, dbrush, (print_area_wid / 2) - (v * 2), print_area_top)
                 End If
             End If
 
@@ -177,10 +176,10 @@ Partial Public Class PlistView
                 Dim v As Integer = ltitulo2.Length
 
                 col_text = ltitulo2
-                Dim FONTSIZ11 As SizeF = e.Graphics.MeasureString(col_text, DejavuSans6)
+                Dim FONTSIZ11 As SizeF = e.Graphics.MeasureString(col_text, fontitle)
                 FONTSIZ11.Height *= 1.0F
                 headerheight = FONTSIZ11.Height
-                e.Graphics.DrawString(col_text, DejavuSans6, dbrush, (print_area_wid / 2) - v, print_area_top)
+                e.Graphics.DrawString(col_text, fontitle, dbrush, (print_area_wid / 2) - v, print_area_top)
                 print_area_left = LIBMON.DefaultPageSettings.Margins.Left
                 print_area_top = print_area_top + headerheight + (vspacing)
             End If
@@ -188,10 +187,10 @@ Partial Public Class PlistView
             If ltitulo3 <> "" Then
                 Dim v As Integer = ltitulo3.Length
                 col_text = ltitulo3
-                Dim FONTSIZ11 As SizeF = e.Graphics.MeasureString(col_text, DejavuSans6)
+                Dim FONTSIZ11 As SizeF = e.Graphics.MeasureString(col_text, fontitle)
                 FONTSIZ11.Height *= 1.0F
                 headerheight = FONTSIZ11.Height
-                e.Graphics.DrawString(col_text, DejavuSans6, dbrush, (print_area_wid / 2) - v, print_area_top)
+                e.Graphics.DrawString(col_text, fontitle, dbrush, (print_area_wid / 2) - v, print_area_top)
                 print_area_left = LIBMON.DefaultPageSettings.Margins.Left
                 print_area_top = print_area_top + headerheight + (vspacing)
             End If
@@ -202,13 +201,13 @@ Partial Public Class PlistView
                 Dim v As Integer = ltitulo1.Length
 
                 col_text = ltitulo1
-                Dim FONTSIZE As SizeF = e.Graphics.MeasureString(col_text, DejavuSans10Bold)
+                Dim FONTSIZE As SizeF = e.Graphics.MeasureString(col_text, font4)
                 FONTSIZE.Height *= 1.0F
                 headerheight = FONTSIZE.Height
                 If ltipo = "3323" Then
-                    e.Graphics.DrawString(col_text, DejavuSans6, dbrush, (print_area_wid / 2) - (v * 2), print_area_top)
+                    e.Graphics.DrawString(col_text, fontitle, dbrush, (print_area_wid / 2) - (v * 2), print_area_top)
                 Else
-                    e.Graphics.DrawString(col_text, DejavuSans10Bold, dbrush, (print_area_wid / 2) - (v * 2), print_area_top)
+                    e.Graphics.DrawString(col_text, font4, dbrush, (print_area_wid / 2) - (v * 2), print_area_top)
                 End If
 
                 print_area_left = LIBMON.DefaultPageSettings.Margins.Left
@@ -220,11 +219,11 @@ Partial Public Class PlistView
                 Dim v As Integer = ltitulo2.Length
 
                 col_text = ltitulo2
-                Dim FONTSIZ11 As SizeF = e.Graphics.MeasureString(col_text, DejavuSans6)
+                Dim FONTSIZ11 As SizeF = e.Graphics.MeasureString(col_text, fontitle)
                 FONTSIZ11.Height *= 1.0F
                 headerheight = FONTSIZ11.Height
 
-                e.Graphics.DrawString(col_text, DejavuSans6, dbrush, (print_area_wid / 2) - v, print_area_top)
+                e.Graphics.DrawString(col_text, fontitle, dbrush, (print_area_wid / 2) - v, print_area_top)
                 print_area_left = LIBMON.DefaultPageSettings.Margins.Left
                 print_area_top = print_area_top + headerheight + (vspacing)
             End If
@@ -542,7 +541,7 @@ Partial Public Class PlistView
                     If clave1 = "Z" Then
                         resumen = True
                     End If
-                    LiberarRecursos(DejavuSans6, DejavuSans6Bold, DejavuSans6Regular, DejavuSans8, DejavuSans10Bold, DejavuSans12Bold, fuente_negrita, dbrush, pen, strFormat)
+                    LiberarRecursos(fontitle, font1, font2, font3, font4, font5, fuente_negrita, dbrush, pen, strFormat)
                     Return
                 End If
                 ' On the last page, leaving the loop lets the closing rules and the reset below
@@ -572,7 +571,7 @@ Partial Public Class PlistView
         print_area_left = LIBMON.DefaultPageSettings.Margins.Left
         print_area_top = LIBMON.DefaultPageSettings.Margins.Top
         fin_impresion = True
-        LiberarRecursos(DejavuSans6, DejavuSans6Bold, DejavuSans6Regular, DejavuSans8, DejavuSans10Bold, DejavuSans12Bold, fuente_negrita, dbrush, pen, strFormat)
+        LiberarRecursos(fontitle, font1, font2, font3, font4, font5, fuente_negrita, dbrush, pen, strFormat)
     End Sub
 
     Private Shared Sub LiberarRecursos(ByVal ParamArray recursos() As IDisposable)
