@@ -20,7 +20,7 @@ Partial Public Class PlistView
         Dim mask_dec As String
         Dim dv As Integer
         Dim [cstr] As String
-        Dim fbase, f10b, f10, f14b, f12b, fbold, freg As System.Drawing.Font
+        Dim fbase, f8b, f8, f14b, f12b, fbold, freg As System.Drawing.Font
         Dim Hbrush As SolidBrush
         Dim vBrush As Brush
         Dim Hpen As Pen
@@ -93,8 +93,8 @@ Partial Public Class PlistView
 
         'Iniciamos los tipo de letra que deseamos usar
         fbase = Me.Font
-        f10 = New Font(Me.Font.FontFamily, 8, FontStyle.Regular, GraphicsUnit.Point)
-        f10b = New Font(Me.Font.FontFamily, 8, FontStyle.Bold, GraphicsUnit.Point)
+        f8 = New Font(Me.Font.FontFamily, 8, FontStyle.Regular, GraphicsUnit.Point)
+        f8b = New Font(Me.Font.FontFamily, 8, FontStyle.Bold, GraphicsUnit.Point)
         f14b = New Font(Me.Font.FontFamily, 14, FontStyle.Bold, GraphicsUnit.Point)
         f12b = New Font(Me.Font.FontFamily, 12, FontStyle.Bold, GraphicsUnit.Point)
         fbold = New Font(Me.Font, FontStyle.Bold)
@@ -160,10 +160,10 @@ Partial Public Class PlistView
             If Me.ltitulo2 <> "" Then
                 Dim len As Integer = ltitulo2.Length
                 [cstr] = ltitulo2
-                Dim sfs As SizeF = e.Graphics.MeasureString([cstr], f10)
+                Dim sfs As SizeF = e.Graphics.MeasureString([cstr], f8)
                 sfs.Height = sfs.Height
                 alto = sfs.Height
-                e.Graphics.DrawString([cstr], f10, Hbrush, ((widths / 2) - len), Y)
+                e.Graphics.DrawString([cstr], f8, Hbrush, ((widths / 2) - len), Y)
                 X = PBMON.DefaultPageSettings.Margins.Left
                 Y = Y + alto + Me.vspacing
 
@@ -173,10 +173,10 @@ Partial Public Class PlistView
             If Me.ltitulo3 <> "" Then
                 Dim len As Integer = ltitulo3.Length
                 [cstr] = ltitulo3
-                Dim sfs As SizeF = e.Graphics.MeasureString([cstr], f10)
+                Dim sfs As SizeF = e.Graphics.MeasureString([cstr], f8)
                 sfs.Height = sfs.Height
                 alto = sfs.Height
-                e.Graphics.DrawString([cstr], f10, Hbrush, ((widths / 2) - len), Y)
+                e.Graphics.DrawString([cstr], f8, Hbrush, ((widths / 2) - len), Y)
                 X = PBMON.DefaultPageSettings.Margins.Left
                 Y = Y + alto + Me.vspacing
 
@@ -199,10 +199,10 @@ Partial Public Class PlistView
             If Me.ltitulo2 <> "" Then
                 Dim len As Integer = ltitulo2.Length
                 [cstr] = ltitulo2
-                Dim sfs As SizeF = e.Graphics.MeasureString([cstr], f10)
+                Dim sfs As SizeF = e.Graphics.MeasureString([cstr], f8)
                 sfs.Height = sfs.Height
                 alto = sfs.Height
-                e.Graphics.DrawString([cstr], f10, Hbrush, ((widths / 2) - len), Y)
+                e.Graphics.DrawString([cstr], f8, Hbrush, ((widths / 2) - len), Y)
                 X = PBMON.DefaultPageSettings.Margins.Left
                 Y = Y + alto + Me.vspacing
 
@@ -398,7 +398,7 @@ Partial Public Class PlistView
                 ' filaPBMON holds the index of the first row for the next PrintPage call. Each page
                 ' resumes from it, so the row that crossed the limit stays on this page.
                 Me.filaPBMON = w + 1
-                LiberarRecursos(f10, f10b, f14b, f12b, fbold, freg, Hbrush, Hpen, fobj)
+                LiberarRecursos(f8, f8b, f14b, f12b, fbold, freg, Hbrush, Hpen, fobj)
                 Exit Sub
             End If
         Next
@@ -407,7 +407,7 @@ Partial Public Class PlistView
         ' Reset both counters so the next print job starts at row 0 and page 1.
         Me.filaPBMON = 0
         Me.paginaPBMON = 0
-        LiberarRecursos(f10, f10b, f14b, f12b, fbold, freg, Hbrush, Hpen, fobj)
+        LiberarRecursos(f8, f8b, f14b, f12b, fbold, freg, Hbrush, Hpen, fobj)
         'Reiniciamos los valores
         X = PBMON.DefaultPageSettings.Margins.Left
         Y = PBMON.DefaultPageSettings.Margins.Top
