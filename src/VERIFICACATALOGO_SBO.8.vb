@@ -9,7 +9,7 @@ Partial Public Class VERIFICACATALOGO_SBO
 
         ' Stays 0 when the field already exists or is added; failures return 1.
         Crear_Campos_OITW = 0
-        Dim market As Integer = 0
+        Dim cont As Integer = 0
         Dim lRetCode As Integer
         Dim oCompany As SAPbobsCOM.Company = dicnn
         Dim oUsrFields As SAPbobsCOM.UserFieldsMD
@@ -46,19 +46,19 @@ Partial Public Class VERIFICACATALOGO_SBO
                         Dim errstr As String
                         oCompany.GetLastError(lRetCode, errstr)
                         MessageBox.Show(errstr)
-                        market = market + 1
+                        cont = cont + 1
                         Consultas.LiberarObjetos(oUsrFields)
                         oUsrFields = Nothing
                         GC.Collect()
-                        Return market
+                        Return cont
                     End If
                 Catch ex As Exception
                     MessageBox.Show(ex.ToString())
-                    market = market + 1
+                    cont = cont + 1
                     Consultas.LiberarObjetos(oUsrFields)
                     oUsrFields = Nothing
                     GC.Collect()
-                    Return market
+                    Return cont
                 End Try
             End If
         End If
