@@ -17,7 +17,7 @@ Partial Public Class VERIFICACATALOGO_SBO
         Dim oUserFieldsMD As SAPbobsCOM.UserFieldsMD
         Dim strSql As String
         Dim longitud As Integer
-        Dim Length As Integer
+        Dim total As Integer
         Dim ErrMsg As String
 
         strSql = " "
@@ -39,11 +39,11 @@ Partial Public Class VERIFICACATALOGO_SBO
         oRecordSet.MoveLast()
         oRecordSet.MoveFirst()
 
-        Length = oRecordSet.RecordCount
+        total = oRecordSet.RecordCount
 
         ' With no row, longitud stays 0, which the check at index 2 treats as a size other than
         ' 50.
-        If Not Length = 0 Then
+        If Not total = 0 Then
             ' TableID and AliasID together name one field, so at most one row is expected. If more
             ' came back, the loop would keep the last value read.
             While Not oRecordSet.EoF
