@@ -9,7 +9,7 @@ Partial Public Class VERIFICACATALOGO_SBO
         Dim nErr As String
         Dim loCmpSrv = dicnn
         Dim loUserFieldsMD As SAPbobsCOM.UserFieldsMD
-        Dim Provincia As String
+        Dim country As String
 
         Dim Provedores_OCRD As DataTable
 
@@ -62,11 +62,11 @@ Partial Public Class VERIFICACATALOGO_SBO
 
                 ' The foreign-partner marking only runs in the same call that creates the field.
                 ' If Tipo already exists, partners are not re-marked.
-                Provincia = OBJSCORE.GetOadmCountry(Provincia)
+                country = OBJSCORE.GetOadmCountry(country)
                 ' With no company country, marking is skipped and every partner keeps the default
                 ' N.
-                If Provincia <> "" Then
-                    Provedores_OCRD = OBJSCORE.getprovOcrd(Provincia)
+                If country <> "" Then
+                    Provedores_OCRD = OBJSCORE.getprovOcrd(country)
                     If Provedores_OCRD.Rows.Count <> 0 Then
                         Dim BuisnessPartner As SAPbobsCOM.BusinessPartners
                         Dim oCompany As SAPbobsCOM.Company
