@@ -302,15 +302,15 @@ Public Class VERIFICACATALOGO_SQL
                 If Tabla.Rows.Count <> 0 Then
                     Dim ii As Integer
                     For ii = 0 To Tabla.Rows.Count - 1
-                        Dim nId As String = Tabla.Rows(ii)("OIDC_Name")
+                        Dim Name As String = Tabla.Rows(ii)("OIDC_Name")
                         ' Names from GetZCLA_Cambia_Name are cut to 30 characters before insert.
                         ' Each value is quote-doubled once for its own literal, and the whole
                         ' statement again for the wrapper.
-                        nId = Mid(nId, 1, 30)
+                        Name = Mid(Name, 1, 30)
                         Try
                             Str = "insert into [@ZCLA1] " _
                                 & " ([Code],[Name],[U_Libro],[U_Clasif])" _
-                                & " Values ( '" & Replace(Tabla.Rows(ii)("Code").ToString(), "'", "''") & "', '" & Replace(nId, "'", "''") & "','" & Replace(Tabla.Rows(ii)("U_Libro").ToString(), "'", "''") & "' , " & Tabla.Rows(ii)("U_Clasif") & " ) "
+                                & " Values ( '" & Replace(Tabla.Rows(ii)("Code").ToString(), "'", "''") & "', '" & Replace(Name, "'", "''") & "','" & Replace(Tabla.Rows(ii)("U_Libro").ToString(), "'", "''") & "' , " & Tabla.Rows(ii)("U_Clasif") & " ) "
                             oRss4 = Eventos.diCnn.GetBusinessObject(BoObjectTypes.BoRecordset)
                             Str = Replace(Str, "'", "''")
                             Str = "EXEC SP_PROCEDIMIENTO_SQL '" & Str & "'"
@@ -319,7 +319,7 @@ Public Class VERIFICACATALOGO_SQL
                         Catch ex As Exception
                             ' A failed row shows its code, name and book, and the loop goes on
                             ' with the next row. errores is not changed here.
-                            App.MessageBox("Error en : " & Tabla.Rows(ii)("Code") & " Nombre : " & nId & " En libro : " & Tabla.Rows(ii)("U_Libro"))
+                            App.MessageBox("Error en : " & Tabla.Rows(ii)("Code") & " Nombre : " & Name & " En libro : " & Tabla.Rows(ii)("U_Libro"))
                         End Try
                         LiberarObjetos(oRss4)
                     Next
