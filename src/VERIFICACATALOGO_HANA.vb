@@ -617,11 +617,11 @@ Public Class VERIFICACATALOGO_HANA
 
     Public Sub Poblar_CodigosImpuestos()
         Str = ""
-        Dim where As String
+        Dim Query As String
 
-        where = " SELECT count(*) as ""A""  FROM ""SYS"".""TABLES"" where ""SCHEMA_NAME""='" & Generales.BaseHANA & "' and ""TABLE_NAME""='@ZTAX1'"
+        Query = " SELECT count(*) as ""A""  FROM ""SYS"".""TABLES"" where ""SCHEMA_NAME""='" & Generales.BaseHANA & "' and ""TABLE_NAME""='@ZTAX1'"
         Orss1 = SAP1.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-        Orss1.DoQuery(where)
+        Orss1.DoQuery(Query)
         ' This counts matching tables, not rows in @ZTAX1, so the copy runs whenever the table
         ' exists.
         Dim cantidadFilas As Integer = Orss1.Fields.Item("A").Value()
@@ -666,7 +666,7 @@ Public Class VERIFICACATALOGO_HANA
                 App.MessageBox(ex.Message, 1, "Ok")
             End Try
         End If
-        where = Nothing
+        Query = Nothing
     End Sub
 
     Public Sub ActualizarBranch()
