@@ -321,20 +321,20 @@ Partial Public Class Eventos
 
         I = 0
         With Eventos.diCnn
-            Dim UsrTablesMD As SAPbobsCOM.UserFieldsMD
-            UsrTablesMD = .GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
+            Dim oUserFieldsMD As SAPbobsCOM.UserFieldsMD
+            oUserFieldsMD = .GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
             Try
-                UsrTablesMD = .GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
+                oUserFieldsMD = .GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
             Catch ex As Exception
                 MessageBox.Show(ex.Message)
                 ' Exit Function returns the Boolean default False, so the caller also stops here.
                 Exit Function
             End Try
 
-            UsrTablesMD = .GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
+            oUserFieldsMD = .GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
             ' GetByKey takes the table name and the numeric field ID. The result is False when no
             ' field has that ID.
-            If Not UsrTablesMD.GetByKey("@ZTAX1", 8) Then
+            If Not oUserFieldsMD.GetByKey("@ZTAX1", 8) Then
 
                 App.MessageBox("No existe campo 'U_F3323' (ZTAX1)," + vbNewLine & " Ejecute opcion 'Crear y Verif. tablas'" + vbNewLine, 1, "Ok", "", "")
                 Return False
@@ -352,18 +352,18 @@ Partial Public Class Eventos
 
         I = 0
         With Eventos.diCnn
-            Dim UsrTablesMD As SAPbobsCOM.UserFieldsMD
-            UsrTablesMD = .GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
+            Dim oUserFieldsMD As SAPbobsCOM.UserFieldsMD
+            oUserFieldsMD = .GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
             Try
-                UsrTablesMD = .GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
+                oUserFieldsMD = .GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
             Catch ex As Exception
                 MessageBox.Show(ex.Message)
                 Exit Function
             End Try
 
-            UsrTablesMD = .GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
+            oUserFieldsMD = .GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
             ' Field ID 9 must match the position where U_Credito was created in @ZTAX1.
-            If Not UsrTablesMD.GetByKey("@ZTAX1", 9) Then
+            If Not oUserFieldsMD.GetByKey("@ZTAX1", 9) Then
 
                 App.MessageBox("No existe campo 'U_Credito' (ZTAX1)," + vbNewLine & " Ejecute opcion 'Crear y Verif. tablas'" + vbNewLine, 1, "Ok", "", "")
                 Return False
