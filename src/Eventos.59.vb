@@ -228,7 +228,7 @@ Partial Public Class Eventos
 
 
         Dim arregloS As Array 'define matriz
-        Dim tabla, nombreBusqueda, inselect, campos, Inwhere, InOrder, query, sBoondicion, value, DataBase As String
+        Dim tabla, nombreBusqueda, inselect, campos, Inwhere, InOrder, query, sBoondicion, value, filas As String
         Dim dtData As New DataTable
         Dim bBucando As Boolean
 
@@ -336,14 +336,14 @@ Partial Public Class Eventos
 
             ' Only the SQL engine gets the row-limit clause. Other engines get an empty string.
             If Generales.Motor = "SQL" Then
-                DataBase = "top 100"
+                filas = "top 100"
             Else
-                DataBase = ""
+                filas = ""
             End If
 
             Dim dtLB As New DataTable
 
-            dtLB = OBJSCORE.EnsambleSearchQuery(inselect, tabla, Inwhere, InOrder, sBoondicion, DataBase, True, texto, por)
+            dtLB = OBJSCORE.EnsambleSearchQuery(inselect, tabla, Inwhere, InOrder, sBoondicion, filas, True, texto, por)
 
             ' --------- PROCESA LOS REGISTROS AGREGANDOLOS EN LAS COLUMANS DE LA MATRIX
             oMtx.Clear()
