@@ -198,12 +198,12 @@ Partial Public Class Eventos
         Dim fp_truncar As Boolean
         Dim fp_compra As Boolean
 
-        ' The year in this template sits at characters 4 to 7 and is overwritten below; for DiaMod
+        ' The year in this template sits at characters 4 to 7 and is overwritten below; for ano
         ' 2023 it becomes "{d'2023-06-30'}".
         Dim strDate As String = "{d'9999-06-30'}"
         Dim strDateEntry As String
         Dim dtCierre As DataTable
-        Dim DiaMod As Integer
+        Dim ano As Integer
         Dim Rst_cierre As Boolean
 
         Dim StreamW2 As StreamWriter
@@ -273,10 +273,10 @@ Partial Public Class Eventos
             ' Characters 4 to 7 of the Getfecha result are taken as the year. If they are not
             ' numeric, the conversion throws, the catch below shows "error 3", closes the log file
             ' and ends the run.
-            DiaMod = Mid(strDateEntry, 4, 4)
-            Mid(strDate, 4, 4) = DiaMod
+            ano = Mid(strDateEntry, 4, 4)
+            Mid(strDate, 4, 4) = ano
 
-            dtCierre = OBJSCORE.GetZCIN1_valida_cierre(DiaMod)
+            dtCierre = OBJSCORE.GetZCIN1_valida_cierre(ano)
 
             If dtCierre.Rows.Count <> 0 Then
                 Rst_cierre = True
@@ -301,7 +301,7 @@ Partial Public Class Eventos
             Try
                 ElTextBox.Text = ""
                 ElTextBox.Text = "Estadísticas del Proceso : " & vbNewLine & vbNewLine
-                ElTextBox.Text += "Año de Proceso : " & DiaMod & vbNewLine
+                ElTextBox.Text += "Año de Proceso : " & ano & vbNewLine
                 If sBranchActivo = "Y" Then
                     ElTextBox.Text += "Sucursal : " & IIf(Branch = "-1", "Todas", Branch & " - " & BranchNombre) & vbNewLine
                 End If
