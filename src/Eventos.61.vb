@@ -30,7 +30,7 @@ Partial Public Class Eventos
         Dim frame As Integer = 1
         Dim lotes As String
         Dim result As DialogResult
-        Dim ItemCode, TransType_R, tmp_transtype, Wh As String
+        Dim ItemCode, TransType_R, cargando_msj, Wh As String
         Dim TotalMultiBoxCount As Long = 0
         k = k + 1
 
@@ -104,7 +104,7 @@ Partial Public Class Eventos
             ProcessADOThread = New System.Threading.Thread(AddressOf ProcesaStatusParalelo)
             ProcessADOThread.SetApartmentState(Threading.ApartmentState.STA)
             ProcessADOThread.Start()
-            orecordset = OBJSCORE.GetCompras(CInt(annio))
+            orecordset = OBJSCORE.GetCompras(annio)
             bProcessADOActive = False
             Try
                 ProcessADOThread.Abort()
@@ -125,9 +125,9 @@ Partial Public Class Eventos
         If tipo = "N" Then
             ' Only the national pass writes the item count to the log.
             txtbitacora.Text &= "(" & orecordset.Rows.Count & ") Productos Cargadas para análisis." & vbCrLf
-            tmp_transtype = "Cargando compras Nacionales, Espere..."
+            cargando_msj = "Cargando compras Nacionales, Espere..."
         Else
-            tmp_transtype = "Cargando compras Importadas, Espere..."
+            cargando_msj = "Cargando compras Importadas, Espere..."
         End If
         ' Lets pending window messages run so the log and status text are drawn before the long
         ' loop.
@@ -142,7 +142,7 @@ Partial Public Class Eventos
                     item_name = frmlibros.Items.Item("txtmsj")
                     txtmsj = item_name.Specific
                     ' The status text is followed by the zero-based row index.
-                    txtmsj.String = tmp_transtype & i
+                    txtmsj.String = cargando_msj & i
 
                     ItemCode = orecordset.Rows(i)("U_ItemCode")
                     Wh = orecordset.Rows(i)("U_Wh")
@@ -166,7 +166,7 @@ Partial Public Class Eventos
                         ProcessADOThread = New System.Threading.Thread(AddressOf ProcesaStatusParalelo)
                         ProcessADOThread.SetApartmentState(Threading.ApartmentState.STA)
                         ProcessADOThread.Start()
-                        oadshelper = OBJSCORE.Getoinm(CostoPorBodega, CInt(annio), CStr(ItemCode), CStr(TransType_R), moneda_local)
+                        oadshelper = OBJSCORE.Getoinm(CostoPorBodega, annio, ItemCode, TransType_R, moneda_local)
                         bProcessADOActive = False
                         Try
                             ProcessADOThread.Abort()
@@ -229,7 +229,7 @@ Partial Public Class Eventos
                                 ' For national purchases the first row's DocDate is replaced by
                                 ' the one from Getoinm_Fecha_max_nac. This must run before
                                 ' account_date is read below, or the original date is used.
-                                orecordset1 = OBJSCORE.Getoinm_Fecha_max_nac(CostoPorBodega, CInt(annio), CStr(ItemCode), CStr(TransType_R), moneda_local)
+                                orecordset1 = OBJSCORE.Getoinm_Fecha_max_nac(CostoPorBodega, annio, ItemCode, TransType_R, moneda_local)
                                 bProcessADOActive = False
                                 Try
                                     ProcessADOThread.Abort()
@@ -314,7 +314,7 @@ Partial Public Class Eventos
                                     ProcessADOThread = New System.Threading.Thread(AddressOf ProcesaStatusParalelo)
                                     ProcessADOThread.SetApartmentState(Threading.ApartmentState.STA)
                                     ProcessADOThread.Start()
-                                    oadshelper = OBJSCORE.Getoinm_69(CostoPorBodega, CInt(annio), CStr(ItemCode), CStr(TransType_R), moneda_local)
+                                    oadshelper = OBJSCORE.Getoinm_69(CostoPorBodega, annio, ItemCode, TransType_R, moneda_local)
                                     bProcessADOActive = False
                                     Try
                                         ProcessADOThread.Abort()
