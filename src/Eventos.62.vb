@@ -19,7 +19,7 @@ Partial Public Class Eventos
         Dim Docdate_zcin1 As Date
         Dim U_User_69, U_User_13, U_User_20 As Integer
         Dim Sem_zcin1 As Integer
-        Dim U_F_Fecha_20 As Boolean
+        Dim es_nacional As Boolean
         Dim tregistros As System.Data.DataTable
 
         Fecha_doc = OBJSCORE.Getfecha(dtt.Rows(0).Item("DocDate"))
@@ -116,10 +116,10 @@ Partial Public Class Eventos
 
                 origin_zcin1 = tregistros.Rows(0).Item("U_Origin").ToString
 
-                U_F_Fecha_20 = dtt20.Rows(k).Item("Tipo").ToString = "N"
+                es_nacional = dtt20.Rows(k).Item("Tipo").ToString = "N"
                 ' An empty Tipo counts as domestic and is written back as "N" into the caller's
                 ' dtt20 row.
-                If U_F_Fecha_20 = True Or dtt20.Rows(k).Item("Tipo").ToString = "" Then
+                If es_nacional = True Or dtt20.Rows(k).Item("Tipo").ToString = "" Then
 
                     If dtt20.Rows(k).Item("Tipo").ToString = "" Then
                         dtt20.Rows(k).Item("Tipo") = "N"
