@@ -18,7 +18,7 @@ Partial Public Class Eventos
         Dim W_tipo_costo As String
 
         Dim U_factor As Double
-        Dim Qty_rec As Decimal
+        Dim costo_total_corregido As Decimal
         Dim W_UnitCost_rec As Double
         Dim Costo_rec As Double
         Dim Qty_movim As Double
@@ -81,14 +81,13 @@ Partial Public Class Eventos
         ' Kept in a field because Corrige_MP_Mixtas scales this value, so that call must follow
         ' this one for the same row.
         Costo_corr_nac = Costo_Unit                 'MP Nacional
-        ' Holds the corrected total, not a quantity.
-        Qty_rec = Costo_rec                         'MP Nacional
+        costo_total_corregido = Costo_rec           'MP Nacional
         Diferencia = W_diferencia                   'MP Nacional
 
         Direccion_Bodega = dtt.Rows(i).Item("U_Wh")
         W_tipo_costo = "C"
         If tipo_proceso = 0 Then
-            err_code = OBJSCORE.UpdateZCIN1_MP(CInt(ano), t_mov, Codigo_Material, Direccion_Bodega, Costo_corr_nac, Qty_rec, CDec(Diferencia), W_tipo_costo)
+            err_code = OBJSCORE.UpdateZCIN1_MP(CInt(ano), t_mov, Codigo_Material, Direccion_Bodega, Costo_corr_nac, costo_total_corregido, CDec(Diferencia), W_tipo_costo)
         End If
         Return err_code
     End Function
@@ -103,7 +102,7 @@ Partial Public Class Eventos
         Dim W_dt_LC As DataTable
         Dim W_neto_Nacional As Decimal
         Dim W_neto_Imported As Decimal
-        Dim Qty_compra As Decimal
+        Dim W_neto_Total As Decimal
 
         Dim W_Linetotal As Decimal
         Dim UnitCost As Decimal
@@ -133,17 +132,17 @@ Partial Public Class Eventos
                 End If
             Next
         End If
-        Qty_compra = W_neto_Nacional + W_neto_Imported
+        W_neto_Total = W_neto_Nacional + W_neto_Imported
 
         W_Linetotal = dtt.Rows(i).Item("U_UnitCost") * dtt.Rows(i).Item("U_Qty")
         ' With no purchases both shares become 0, so the unit cost and line total come out as 0.
-        If Qty_compra = 0 Then
-            Qty_compra = 1
+        If W_neto_Total = 0 Then
+            W_neto_Total = 1
         End If
 
         ' Domestic 300 and imported 700 give shares of 0.3 and 0.7.
-        Fac_NAC = W_neto_Nacional / Qty_compra
-        Fac_Imp = W_neto_Imported / Qty_compra
+        Fac_NAC = W_neto_Nacional / W_neto_Total
+        Fac_Imp = W_neto_Imported / W_neto_Total
 
         ' Each call multiplies the fields in place, so a repeated call compounds the shares.
         Costo_corr_nac = Costo_corr_nac * Fac_NAC
