@@ -15,11 +15,11 @@ Partial Public Class Eventos
         Dim data_set, data_set_zcin1, data_set_compras, temp_dt As New DataTable()
         Dim objeto As String
         Dim ic As Long
-        Dim mes, creador_temp, docentry As Integer
-        Dim desde, numdoc, fecha_actt As String
+        Dim ano, line_num, transtype As Integer
+        Dim desde, ItemCode, fecha_actt As String
         Dim creator, base_ref, base_ref_temp As Long
         Dim counter As Long
-        Dim NoTruncar As Boolean
+        Dim truncar As Boolean
         Dim compras As Boolean
         Dim z_docs As Long
         Dim bit_dia As Integer = 1
@@ -36,21 +36,21 @@ Partial Public Class Eventos
         ' any query starts, and this method does not catch it.
         dDate = TxtFecha.String
         Dim chktruncar As SAPbouiCOM.CheckBox = boForm.Items.Item("chktruncar").Specific
-        NoTruncar = chktruncar.Checked
+        truncar = chktruncar.Checked
         Dim chkcompras As SAPbouiCOM.CheckBox = boForm.Items.Item("chkcompras").Specific
         compras = chkcompras.Checked
         Dim box As SAPbouiCOM.Item = boForm.Items.Item("txtmsj")
         Dim txtmsj As SAPbouiCOM.EditText = box.Specific
         Dim s As String = OBJSCORE.Getfecha(dDate.ToShortDateString)
 
-        ' mes is the four characters of s starting at position 4, read as a number. A non-numeric
+        ' ano is the four characters of s starting at position 4, read as a number. A non-numeric
         ' slice throws here, outside any handler.
-        mes = CInt(Mid(s, 4, 4))
+        ano = CInt(Mid(s, 4, 4))
         Dim dia_sql As String = "{d'9999-06-30'}"
-        ' The Mid statement overwrites the four characters after "{d'" with the digits of mes. For
-        ' mes = 2024 the literal becomes "{d'2024-06-30'}", an ODBC date escape. A value with
+        ' The Mid statement overwrites the four characters after "{d'" with the digits of ano. For
+        ' ano = 2024 the literal becomes "{d'2024-06-30'}", an ODBC date escape. A value with
         ' fewer than four digits replaces only that many characters.
-        Mid(dia_sql, 4, 4) = mes
+        Mid(dia_sql, 4, 4) = ano
         Dim costopa_erp As String
         If CostoPorBodega = False Then
             costopa_erp = ""
@@ -72,7 +72,7 @@ Partial Public Class Eventos
             ProcessADOThread.SetApartmentState(ApartmentState.STA)
             ProcessADOThread.Start()
             ' On failure nothing is loaded, and the error is shown and logged.
-            data_set_compras = OBJSCORE.GetCompras(mes)
+            data_set_compras = OBJSCORE.GetCompras(ano)
             Eventos.bProcessADOActive = False
             Try
                 ' Any exception from Abort is ignored, so the main work goes on whatever state the
@@ -110,11 +110,11 @@ Partial Public Class Eventos
 
                     ' A DBNull in U_ItemCode or U_Wh cannot convert to String. It throws, and the
                     ' loop stops.
-                    numdoc = data_set_compras.Rows(ic)("U_ItemCode")
+                    ItemCode = data_set_compras.Rows(ic)("U_ItemCode")
                     ' Single quotes are doubled, following SQL literal quoting, before the code
                     ' goes to the query calls. The ItemCode read back from the movement table is
                     ' quoted again.
-                    numdoc = Replace(numdoc, "'", "''")
+                    ItemCode = Replace(ItemCode, "'", "''")
                     whsCode = data_set_compras.Rows(ic)("U_Wh")
                     objeto = tipo
 
@@ -133,7 +133,7 @@ Partial Public Class Eventos
                         ProcessADOThread = New System.Threading.Thread(AddressOf ProcesaStatusParalelo)
                         ProcessADOThread.SetApartmentState(ApartmentState.STA)
                         ProcessADOThread.Start()
-                        data_set = OBJSCORE.Getoinm(CostoPorBodega, mes, numdoc, objeto, moneda_local)
+                        data_set = OBJSCORE.Getoinm(CostoPorBodega, ano, ItemCode, objeto, moneda_local)
                         Eventos.bProcessADOActive = False
                         Try
                             ProcessADOThread.Abort()
@@ -146,13 +146,13 @@ Partial Public Class Eventos
                         Throw New Exception(ex.Message.ToString())
                     End Try
 
-                    ' When no movement is found, the else branch still tests docentry. docentry,
-                    ' creator, creador_temp and base_ref are not reset per item, so they hold the
+                    ' When no movement is found, the else branch still tests transtype. transtype,
+                    ' creator, line_num and base_ref are not reset per item, so they hold the
                     ' values from the last item that had movements, or 0 before any such item.
                     If data_set.Rows.Count <> 0 Then
-                        ' docentry holds the TransType of the first movement row. The branches
+                        ' transtype holds the TransType of the first movement row. The branches
                         ' below compare it with 18, 20 and 69.
-                        docentry = data_set.Rows(0)("TransType")
+                        transtype = data_set.Rows(0)("TransType")
                         creator = data_set.Rows(0)("CreatedBy")
                         base_ref_temp = data_set.Rows(0)("Base_Ref")
                         ' base_ref takes CreatedBy, not Base_Ref. Base_Ref is kept apart in
@@ -162,16 +162,16 @@ Partial Public Class Eventos
                         ' The date of the first movement row is used for every line written for
                         ' this item, including the return and invoice change lookups.
                         fecha_actt = OBJSCORE.Getfecha(data_set.Rows(0)("DocDate").ToString)
-                        creador_temp = data_set.Rows(0)("DocLineNum")
-                        numdoc = data_set.Rows(0)("ItemCode")
-                        numdoc = Replace(numdoc, "'", "''")
+                        line_num = data_set.Rows(0)("DocLineNum")
+                        ItemCode = data_set.Rows(0)("ItemCode")
+                        ItemCode = Replace(ItemCode, "'", "''")
                         Try
                             Eventos.threadADO_FormUID = "frmcarpro"
                             Eventos.bProcessADOActive = True
                             ProcessADOThread = New System.Threading.Thread(AddressOf ProcesaStatusParalelo)
                             ProcessADOThread.SetApartmentState(ApartmentState.STA)
                             ProcessADOThread.Start()
-                            data_set_zcin1 = OBJSCORE.GetremPdn1(creator, creador_temp, numdoc, CStr(docentry))
+                            data_set_zcin1 = OBJSCORE.GetremPdn1(creator, line_num, ItemCode, CStr(transtype))
                             Eventos.bProcessADOActive = False
                             Try
                                 ProcessADOThread.Abort()
@@ -195,7 +195,7 @@ Partial Public Class Eventos
                                     ProcessADOThread = New System.Threading.Thread(AddressOf ProcesaStatusParalelo)
                                     ProcessADOThread.SetApartmentState(ApartmentState.STA)
                                     ProcessADOThread.Start()
-                                    actualiza_zcin1(data_set_zcin1, data_set, ic, counter, dia_sql, txtbitacora, moneda_local, whsCode, fecha_actt, docentry)
+                                    actualiza_zcin1(data_set_zcin1, data_set, ic, counter, dia_sql, txtbitacora, moneda_local, whsCode, fecha_actt, transtype)
                                     Eventos.bProcessADOActive = False
                                     Try
                                         ProcessADOThread.Abort()
@@ -212,7 +212,7 @@ Partial Public Class Eventos
 
                             'si se encontro info
                             'verificamos que no se trate de una NC sobre Compras, reemplazamos los valores origen base de la compra
-                            If docentry = 20 And objeto = "I" Then ' Si hay una copia de retorno, obtenemos el origen
+                            If transtype = 20 And objeto = "I" Then ' Si hay una copia de retorno, obtenemos el origen
                                 base_ref = creator
                                 'sacamos el origen de la devolucion
                                 Try
@@ -225,7 +225,7 @@ Partial Public Class Eventos
                                     ' the entry cost lookup after the branches then read this
                                     ' table instead of the first one. If it comes back empty, the
                                     ' entry cost step is skipped for this item.
-                                    data_set = OBJSCORE.Getoinm_69(CostoPorBodega, mes, numdoc, objeto, moneda_local)
+                                    data_set = OBJSCORE.Getoinm_69(CostoPorBodega, ano, ItemCode, objeto, moneda_local)
                                     Eventos.bProcessADOActive = False
                                     Try
                                         ProcessADOThread.Abort()
@@ -237,7 +237,7 @@ Partial Public Class Eventos
                                 End Try
                                 If data_set.Rows.Count <> 0 Then
                                     creator = data_set.Rows(0)("CreatedBy")
-                                    docentry = data_set.Rows(0)("TransType")
+                                    transtype = data_set.Rows(0)("TransType")
                                     Try
                                         Eventos.threadADO_FormUID = "frmcarpro"
                                         Eventos.bProcessADOActive = True
@@ -246,9 +246,9 @@ Partial Public Class Eventos
                                         ProcessADOThread.Start()
                                         ' At this point creator is the CreatedBy from the return
                                         ' lookup, and base_ref still holds the CreatedBy from the
-                                        ' first lookup. creador_temp is still the line number of
+                                        ' first lookup. line_num is still the line number of
                                         ' the first movement row.
-                                        data_set_zcin1 = OBJSCORE.GetremPdn1_69(creator, creador_temp, numdoc, CStr(docentry), base_ref)
+                                        data_set_zcin1 = OBJSCORE.GetremPdn1_69(creator, line_num, ItemCode, CStr(transtype), base_ref)
                                         Eventos.bProcessADOActive = False
                                         Try
                                             ProcessADOThread.Abort()
@@ -267,7 +267,7 @@ Partial Public Class Eventos
                                                 ProcessADOThread = New System.Threading.Thread(AddressOf ProcesaStatusParalelo)
                                                 ProcessADOThread.SetApartmentState(ApartmentState.STA)
                                                 ProcessADOThread.Start()
-                                                actualiza_zcin1(data_set_zcin1, data_set, ic, counter, dia_sql, txtbitacora, moneda_local, whsCode, fecha_actt, docentry)
+                                                actualiza_zcin1(data_set_zcin1, data_set, ic, counter, dia_sql, txtbitacora, moneda_local, whsCode, fecha_actt, transtype)
                                                 Eventos.bProcessADOActive = False
                                                 Try
                                                     ProcessADOThread.Abort()
@@ -286,14 +286,14 @@ Partial Public Class Eventos
                                 ' In this found branch, type 69 only looks for invoice changes.
                                 ' Unlike the not-found branch, it has no fallback to
                                 ' GetremPdn1_69.
-                                If docentry = 69 Then
+                                If transtype = 69 Then
                                     Try
                                         Eventos.threadADO_FormUID = "frmcarpro"
                                         Eventos.bProcessADOActive = True
                                         ProcessADOThread = New System.Threading.Thread(AddressOf ProcesaStatusParalelo)
                                         ProcessADOThread.SetApartmentState(ApartmentState.STA)
                                         ProcessADOThread.Start()
-                                        data_set_zcin1 = OBJSCORE.verifica_cambios_en_fact_compra(creator, creador_temp, numdoc, CStr(docentry), base_ref)
+                                        data_set_zcin1 = OBJSCORE.verifica_cambios_en_fact_compra(creator, line_num, ItemCode, CStr(transtype), base_ref)
                                         Eventos.bProcessADOActive = False
                                         Try
                                             ProcessADOThread.Abort()
@@ -314,7 +314,7 @@ Partial Public Class Eventos
                                                     ProcessADOThread = New System.Threading.Thread(AddressOf ProcesaStatusParalelo)
                                                     ProcessADOThread.SetApartmentState(ApartmentState.STA)
                                                     ProcessADOThread.Start()
-                                                    actualiza_zcin1(data_set_zcin1, data_set, ic, counter, dia_sql, txtbitacora, moneda_local, whsCode, fecha_actt, docentry)
+                                                    actualiza_zcin1(data_set_zcin1, data_set, ic, counter, dia_sql, txtbitacora, moneda_local, whsCode, fecha_actt, transtype)
                                                     Eventos.bProcessADOActive = False
                                                     Try
                                                         ProcessADOThread.Abort()
@@ -335,7 +335,7 @@ Partial Public Class Eventos
                             End If
                         Else ' no se encontro informacion
                             'si factura
-                            If docentry = 69 Then
+                            If transtype = 69 Then
                                 'no se encontro informacion en la factura.
                                 'verificamos si han habido cambios en la factura.
                                 Try
@@ -344,7 +344,7 @@ Partial Public Class Eventos
                                     ProcessADOThread = New System.Threading.Thread(AddressOf ProcesaStatusParalelo)
                                     ProcessADOThread.SetApartmentState(ApartmentState.STA)
                                     ProcessADOThread.Start()
-                                    data_set_zcin1 = OBJSCORE.verifica_cambios_en_fact_compra(creator, creador_temp, numdoc, CStr(docentry), base_ref)
+                                    data_set_zcin1 = OBJSCORE.verifica_cambios_en_fact_compra(creator, line_num, ItemCode, CStr(transtype), base_ref)
                                     Eventos.bProcessADOActive = False
                                     Try
                                         ProcessADOThread.Abort()
@@ -365,7 +365,7 @@ Partial Public Class Eventos
                                                 ProcessADOThread = New System.Threading.Thread(AddressOf ProcesaStatusParalelo)
                                                 ProcessADOThread.SetApartmentState(ApartmentState.STA)
                                                 ProcessADOThread.Start()
-                                                actualiza_zcin1(data_set_zcin1, data_set, ic, counter, dia_sql, txtbitacora, moneda_local, whsCode, fecha_actt, docentry)
+                                                actualiza_zcin1(data_set_zcin1, data_set, ic, counter, dia_sql, txtbitacora, moneda_local, whsCode, fecha_actt, transtype)
                                                 Eventos.bProcessADOActive = False
                                                 Try
                                                     ProcessADOThread.Abort()
@@ -386,7 +386,7 @@ Partial Public Class Eventos
                                         ProcessADOThread = New System.Threading.Thread(AddressOf ProcesaStatusParalelo)
                                         ProcessADOThread.SetApartmentState(ApartmentState.STA)
                                         ProcessADOThread.Start()
-                                        data_set_zcin1 = OBJSCORE.GetremPdn1_69(creator, creador_temp, numdoc, CStr(docentry), base_ref)
+                                        data_set_zcin1 = OBJSCORE.GetremPdn1_69(creator, line_num, ItemCode, CStr(transtype), base_ref)
                                         Eventos.bProcessADOActive = False
                                         Try
                                             ProcessADOThread.Abort()
@@ -407,7 +407,7 @@ Partial Public Class Eventos
                                                 ProcessADOThread = New System.Threading.Thread(AddressOf ProcesaStatusParalelo)
                                                 ProcessADOThread.SetApartmentState(ApartmentState.STA)
                                                 ProcessADOThread.Start()
-                                                actualiza_zcin1(data_set_zcin1, data_set, ic, counter, dia_sql, txtbitacora, moneda_local, whsCode, fecha_actt, docentry)
+                                                actualiza_zcin1(data_set_zcin1, data_set, ic, counter, dia_sql, txtbitacora, moneda_local, whsCode, fecha_actt, transtype)
                                                 Eventos.bProcessADOActive = False
                                                 Try
                                                     ProcessADOThread.Abort()
@@ -427,7 +427,7 @@ Partial Public Class Eventos
 
                     If data_set.Rows.Count <> 0 Then
                         'buscamos el costo de entrada de mercancia por importacion
-                        If docentry = 18 Or docentry = 20 Or docentry = 69 Then
+                        If transtype = 18 Or transtype = 20 Or transtype = 69 Then
                             ' These are read again from whichever table data_set holds now, which
                             ' may be the return lookup result.
                             creator = data_set.Rows(0)("CreatedBy")
@@ -438,7 +438,7 @@ Partial Public Class Eventos
                                 ProcessADOThread = New System.Threading.Thread(AddressOf ProcesaStatusParalelo)
                                 ProcessADOThread.SetApartmentState(ApartmentState.STA)
                                 ProcessADOThread.Start()
-                                data_set_zcin1 = OBJSCORE.getcostoingreso(creator, numdoc, CStr(docentry))
+                                data_set_zcin1 = OBJSCORE.getcostoingreso(creator, ItemCode, CStr(transtype))
                                 Eventos.bProcessADOActive = False
                                 Try
                                     ProcessADOThread.Abort()
@@ -457,7 +457,7 @@ Partial Public Class Eventos
                                     ProcessADOThread.Start()
                                     ' CInt narrows the Long values. A value above Int32.MaxValue
                                     ' throws OverflowException, which ends the loop.
-                                    actualiza_zcin1_costo_importado(mes, numdoc, whsCode, data_set_zcin1, CInt(creator), CInt(base_ref_temp), docentry, dia_sql)
+                                    actualiza_zcin1_costo_importado(ano, ItemCode, whsCode, data_set_zcin1, CInt(creator), CInt(base_ref_temp), transtype, dia_sql)
                                     Eventos.bProcessADOActive = False
                                     Try
                                         ProcessADOThread.Abort()
