@@ -12,7 +12,7 @@ Partial Public Class Eventos
         Dim udsForm As SAPbouiCOM.UserDataSources
         Dim cmbb As SAPbouiCOM.ComboBox
         Dim h As SAPbouiCOM.IStaticText
-        Dim txtjere As SAPbouiCOM.EditText
+        Dim txtano As SAPbouiCOM.EditText
         Dim txtmoneda As SAPbouiCOM.EditText
         Dim txtfactor As SAPbouiCOM.EditText
         Dim txtdesc As SAPbouiCOM.EditText
@@ -42,10 +42,10 @@ Partial Public Class Eventos
             udsForm.Add("cmbsituac", BoDataType.dt_SHORT_TEXT, 20)
             udsForm.Add("txtfactor", BoDataType.dt_SUM, 254)
 
-            txtjere = f.Items.Item("txtano").Specific
-            txtjere.DataBind.SetBound(True, "", "txtano")
+            txtano = f.Items.Item("txtano").Specific
+            txtano.DataBind.SetBound(True, "", "txtano")
             ' The year defaults to the current year.
-            txtjere.String = Today.Year
+            txtano.String = Today.Year
 
             txtmoneda = f.Items.Item("txtmoneda").Specific
             txtmoneda.DataBind.SetBound(True, "", "txtmoneda")
@@ -219,7 +219,7 @@ Partial Public Class Eventos
         Dim situac As String
         Dim d As SAPbouiCOM.Form
         Dim sitfr As String
-        Dim txtjere, txtmoneda, txtfactor As SAPbouiCOM.EditText
+        Dim txtano, txtmoneda, txtfactor As SAPbouiCOM.EditText
         Dim cmbb As SAPbouiCOM.ComboBox
         Dim text1 As SAPbouiCOM.EditText
 
