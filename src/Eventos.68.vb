@@ -134,7 +134,7 @@ Partial Public Class Eventos
             Dim cstato As String
             ' The field is locked only when its text is exactly "P", compared case-sensitively.
             ' Any other value, including empty, leaves it editable.
-            cstato = CType(txtestado.String, String)
+            cstato = txtestado.String
             If cstato = "P" Then
                 Forma.Items.Item("txtestado").Enabled = False
             Else
