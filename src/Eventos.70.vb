@@ -27,8 +27,7 @@ Partial Public Class Eventos
 
 
     Private Function Getcta_formateada(ByVal val)
-        Dim tmp As String = OBJSCORE.Getcta_formateada(CStr(val))
-        Return tmp
+        Return OBJSCORE.Getcta_formateada(CStr(val))
 
     End Function
 
