@@ -170,7 +170,7 @@ Partial Public Class Eventos
         Dim vadisctb As String
         Dim vacstunco As String
         Dim vatotcstc As String
-        Dim varemisi As String
+        Dim string_formateado As String
         Dim vaqtyrem As String
         Dim vacosrem As String
         Dim vatotrem As String
@@ -201,39 +201,39 @@ Partial Public Class Eventos
         ' Double back to a string uses the current culture, so SepDecimal is then replaced with
         ' SepDecimalB1. For example, "12.5" becomes 12.5, may be written "12,5", and becomes
         ' "12.5" if the separators are "," and ".".
-        varemisi = Val(odbds.Item("txtsdounid").ValueEx)
-        vasdounid = Replace(varemisi, SepDecimal, SepDecimalB1)
-        varemisi = Val(odbds.Item("txtcstouni").ValueEx)
-        vacstouni = Replace(varemisi, SepDecimal, SepDecimalB1)
-        varemisi = Val(odbds.Item("txttotcsto").ValueEx)
-        vatotcsto = Replace(varemisi, SepDecimal, SepDecimalB1)
-        varemisi = Val(odbds.Item("txtdisctb").ValueEx)
-        vadisctb = Replace(varemisi, SepDecimal, SepDecimalB1)
-        varemisi = Val(odbds.Item("txtcstunco").ValueEx)
-        vacstunco = Replace(varemisi, SepDecimal, SepDecimalB1)
-        varemisi = Val(odbds.Item("txtTotcstc").ValueEx)
-        vatotcstc = Replace(varemisi, SepDecimal, SepDecimalB1)
-        varemisi = Val(odbds.Item("txtqtyrem").ValueEx)
-        vaqtyrem = Replace(varemisi, SepDecimal, SepDecimalB1)
-        varemisi = Val(odbds.Item("txtcosrem").ValueEx)
-        vacosrem = Replace(varemisi, SepDecimal, SepDecimalB1)
-        varemisi = Val(odbds.Item("txttotrem").ValueEx)
-        vatotrem = Replace(varemisi, SepDecimal, SepDecimalB1)
-        varemisi = Val(odbds.Item("txtprcimp").ValueEx)
-        vaprcimp = Replace(varemisi, SepDecimal, SepDecimalB1)
+        string_formateado = Val(odbds.Item("txtsdounid").ValueEx)
+        vasdounid = Replace(string_formateado, SepDecimal, SepDecimalB1)
+        string_formateado = Val(odbds.Item("txtcstouni").ValueEx)
+        vacstouni = Replace(string_formateado, SepDecimal, SepDecimalB1)
+        string_formateado = Val(odbds.Item("txttotcsto").ValueEx)
+        vatotcsto = Replace(string_formateado, SepDecimal, SepDecimalB1)
+        string_formateado = Val(odbds.Item("txtdisctb").ValueEx)
+        vadisctb = Replace(string_formateado, SepDecimal, SepDecimalB1)
+        string_formateado = Val(odbds.Item("txtcstunco").ValueEx)
+        vacstunco = Replace(string_formateado, SepDecimal, SepDecimalB1)
+        string_formateado = Val(odbds.Item("txtTotcstc").ValueEx)
+        vatotcstc = Replace(string_formateado, SepDecimal, SepDecimalB1)
+        string_formateado = Val(odbds.Item("txtqtyrem").ValueEx)
+        vaqtyrem = Replace(string_formateado, SepDecimal, SepDecimalB1)
+        string_formateado = Val(odbds.Item("txtcosrem").ValueEx)
+        vacosrem = Replace(string_formateado, SepDecimal, SepDecimalB1)
+        string_formateado = Val(odbds.Item("txttotrem").ValueEx)
+        vatotrem = Replace(string_formateado, SepDecimal, SepDecimalB1)
+        string_formateado = Val(odbds.Item("txtprcimp").ValueEx)
+        vaprcimp = Replace(string_formateado, SepDecimal, SepDecimalB1)
         vafeccom = odbds.Item("txtfeccom").Value
 
         vasituac = odbds.Item("txtsituac").Value
 
         varemnac = odbds.Item("txtremnac").ValueEx
-        varemisi = Val(odbds.Item("txtqtynac").ValueEx)
-        vaqtynac = Replace(varemisi, SepDecimal, SepDecimalB1)
-        varemisi = Val(odbds.Item("txtcosnac").ValueEx)
-        vacosnac = Replace(varemisi, SepDecimal, SepDecimalB1)
-        varemisi = Val(odbds.Item("txttotnac").ValueEx)
-        vatotnac = Replace(varemisi, SepDecimal, SepDecimalB1)
-        varemisi = Val(odbds.Item("txtprcnac").ValueEx)
-        vaprcnac = Replace(varemisi, SepDecimal, SepDecimalB1)
+        string_formateado = Val(odbds.Item("txtqtynac").ValueEx)
+        vaqtynac = Replace(string_formateado, SepDecimal, SepDecimalB1)
+        string_formateado = Val(odbds.Item("txtcosnac").ValueEx)
+        vacosnac = Replace(string_formateado, SepDecimal, SepDecimalB1)
+        string_formateado = Val(odbds.Item("txttotnac").ValueEx)
+        vatotnac = Replace(string_formateado, SepDecimal, SepDecimalB1)
+        string_formateado = Val(odbds.Item("txtprcnac").ValueEx)
+        vaprcnac = Replace(string_formateado, SepDecimal, SepDecimalB1)
         vamonnac = odbds.Item("txtmonnac").Value
         vafecnac = odbds.Item("txtfecnac").Value
         ' If txtsitnac cannot be read, the situation falls back to "1", the same value the clear
