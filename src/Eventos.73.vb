@@ -34,7 +34,7 @@ Partial Public Class Eventos
         Dim cont_items_entrada As Long
         Dim lMsjeTxt As SAPbouiCOM.Item
         Dim lMsje As SAPbouiCOM.EditText
-        Dim aux_Monloc As String
+        Dim W_tipo_costo As String
         Dim rowitm As DataRow
         Dim Dt_PT As DataTable
         Dim Dt_Aux As DataTable
@@ -64,7 +64,7 @@ Partial Public Class Eventos
         Dim cost_dif As Decimal
         Dim costo_f As Decimal
         Dim CostTotal As Decimal
-        Dim nglosa As String
+        Dim filtro As String
         Dim bNoPres As Boolean
 
         ' Date and time are joined zero-padded; for example 5 March 2026 at 9:05:07.042 gives
@@ -83,8 +83,8 @@ Partial Public Class Eventos
 
         ' This TextBox is never shown. It only collects the run statistics, and its text is what
         ' gets written to the log file.
-        Dim x As New System.Windows.Forms.TextBox
-        x.Multiline = True
+        Dim xmsg As New System.Windows.Forms.TextBox
+        xmsg.Multiline = True
 
         oFrm = App.Forms.Item("frmcorpt")
         anoproceso = oFrm.Items.Item("txtano").Specific
@@ -103,12 +103,12 @@ Partial Public Class Eventos
         If lerror = True Then
             System.Windows.Forms.MessageBox.Show("Proceso correccion actualizado para año seleccionado", "Proceso Correc. Materias Primas", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
         Else
-            x.Text = ""
-            x.Text = "Estadísticas del Proceso : " & vbCrLf & vbCrLf
-            x.Text = x.Text & "Año de Proceso : " & nano & vbCrLf
-            x.Text = x.Text & "Validando factores de Correción por Moneda : " & vbCrLf & vbCrLf
+            xmsg.Text = ""
+            xmsg.Text = "Estadísticas del Proceso : " & vbCrLf & vbCrLf
+            xmsg.Text = xmsg.Text & "Año de Proceso : " & nano & vbCrLf
+            xmsg.Text = xmsg.Text & "Validando factores de Correción por Moneda : " & vbCrLf & vbCrLf
             System.Windows.Forms.Application.DoEvents()
-            lerror = Valida_factores_zcin1(CInt(anodefin), main_curncy, x)
+            lerror = Valida_factores_zcin1(anodefin, main_curncy, xmsg)
 
             cont_items_entrada = 0
             Dt_PT = New DataTable
@@ -141,8 +141,8 @@ Partial Public Class Eventos
             Dt_PT_corr.AcceptChanges()
 
 
-            x.Text = x.Text & "Creando Tabla análisis Recursiva" & vbCrLf
-            x.ScrollToCaret()
+            xmsg.Text = xmsg.Text & "Creando Tabla análisis Recursiva" & vbCrLf
+            xmsg.ScrollToCaret()
 
             System.Windows.Forms.Application.DoEvents()
 
@@ -194,7 +194,7 @@ Partial Public Class Eventos
                         'Se inserta item
                         Dt_PT_corr.Rows.Add(Itm_padre, costo_comp, costo_comp, 1, costo_comp, costo_comp, 0, 0, "P")
                     Catch ex As Exception
-                        x.Text = x.Text & " GetZCIN1_P_EN_CERO , Error en items : " & Itm_padre & vbCrLf
+                        xmsg.Text = xmsg.Text & " GetZCIN1_P_EN_CERO , Error en items : " & Itm_padre & vbCrLf
                     End Try
                 Next cont1
             End If
@@ -220,7 +220,7 @@ Partial Public Class Eventos
             ' With no products in stock, the run ends here. All remaining phases are skipped;
             ' the log gets what was gathered so far.
             If Dt_Aux.Rows.Count = 0 Then
-                stPd.WriteLine(x.Text)
+                stPd.WriteLine(xmsg.Text)
                 stPd.Close()
                 Return 0
             Else
@@ -385,8 +385,8 @@ Partial Public Class Eventos
 
                 Thread.Sleep(1000)
                 App.RemoveWindowsMessage(SAPbouiCOM.BoWindowsMessageType.bo_WM_TIMER, True)
-                x.Text = x.Text & "Procesando (" & Dt_PT_corr.Rows.Count & ") Items de tabla recursiva." & vbCrLf
-                x.ScrollToCaret()
+                xmsg.Text = xmsg.Text & "Procesando (" & Dt_PT_corr.Rows.Count & ") Items de tabla recursiva." & vbCrLf
+                xmsg.ScrollToCaret()
                 System.Windows.Forms.Application.DoEvents()
                 cont1 = Dt_PT_corr.Rows.Count
                 ' str_qty holds "0", so UpdateZCIN1_PT always receives 0 for that argument.
@@ -468,7 +468,7 @@ Partial Public Class Eventos
                                 costo_tot = Dt_PT.Rows(cont4).Item("U_Qty") * Dt_PT.Rows(cont4).Item("U_UnitCost")
                                 costo_tot_c = costo_unit_c * Dt_PT.Rows(cont4).Item("U_Qty")
                                 cost_dif = costo_tot_c - costo_tot
-                                aux_Monloc = "C"
+                                W_tipo_costo = "C"
                                 Try
                                     threadADO_FormUID = "frmcorpt"
                                     bProcessADOActive = True
@@ -477,7 +477,7 @@ Partial Public Class Eventos
                                     ProcessADOThread.Start()
                                     ' The sum of the update results is reported in the log as the
                                     ' count of updated records.
-                                    ctrl_error_insert += OBJSCORE.UpdateZCIN1_PT(nano, CInt(str_qty), ItemCode, WhsCodeEnt, costo_unit_c, costo_tot_c, cost_dif, DocEntryMov, aux_Monloc)
+                                    ctrl_error_insert += OBJSCORE.UpdateZCIN1_PT(nano, CInt(str_qty), ItemCode, WhsCodeEnt, costo_unit_c, costo_tot_c, cost_dif, DocEntryMov, W_tipo_costo)
                                     bProcessADOActive = False
                                     Try
                                         ProcessADOThread.Abort()
@@ -494,7 +494,7 @@ Partial Public Class Eventos
                 App.RemoveWindowsMessage(SAPbouiCOM.BoWindowsMessageType.bo_WM_TIMER, True)
                 ' This is an assignment, not an append. It replaces the earlier statistics, so the
                 ' log file starts from this line.
-                x.Text = "(" & ctrl_error_insert & ") tabla recursiva" & vbCrLf
+                xmsg.Text = "(" & ctrl_error_insert & ") tabla recursiva" & vbCrLf
                 If Dt_PT_corr.Rows.Count <> 0 Then
                     For cont1 = 0 To Dt_PT_corr.Rows.Count - 1
                         ItemCode = Dt_PT_corr.Rows(cont1).Item("U_ItemCode")
@@ -516,16 +516,16 @@ Partial Public Class Eventos
 
                 End If
 
-                nglosa = ""
+                filtro = ""
                 ' HANA needs quoted identifiers; SQL Server takes them unquoted. The filter
                 ' selects rows for the year with origin "P", no order number (0) and a positive
                 ' quantity.
                 Select Case Generales.Motor
                     Case "SQL"
-                        nglosa = "U_Year = " & nano & " AND U_origin = '" & "P" & "'" & " AND U_N_Rcp_No = " & 0 & _
+                        filtro = "U_Year = " & nano & " AND U_origin = '" & "P" & "'" & " AND U_N_Rcp_No = " & 0 & _
                             " And U_Qty > 0 "
                     Case "HANA"
-                        nglosa = """U_Year"" = " & nano & " AND ""U_Origin"" = '" & "P" & "'" & " AND ""U_N_Rcp_No"" = " & 0 & _
+                        filtro = """U_Year"" = " & nano & " AND ""U_Origin"" = '" & "P" & "'" & " AND ""U_N_Rcp_No"" = " & 0 & _
                             " And ""U_Qty"" > 0 "
                 End Select
                 Dt_PT.Clear()
@@ -536,7 +536,7 @@ Partial Public Class Eventos
                     ProcessADOThread = New Thread(AddressOf ProcesaStatusParalelo)
                     ProcessADOThread.SetApartmentState(ApartmentState.STA)
                     ProcessADOThread.Start()
-                    Dt_PT = OBJSCORE.GetZCIN1(nglosa)
+                    Dt_PT = OBJSCORE.GetZCIN1(filtro)
                     bProcessADOActive = False
                     Try
                         ProcessADOThread.Abort()
@@ -546,7 +546,7 @@ Partial Public Class Eventos
                     bProcessADOActive = False
                 End Try
                 If Dt_PT.Rows.Count <> 0 Then
-                    x.Text = x.Text & "(" & Dt_PT.Rows.Count & ") items sin Ordenes en Periodo" & vbCrLf
+                    xmsg.Text = xmsg.Text & "(" & Dt_PT.Rows.Count & ") items sin Ordenes en Periodo" & vbCrLf
                     For cont1 = 0 To Dt_PT.Rows.Count - 1
                         lMsje.String = "Actual. Prod. Terminados sin ordenes, Espere..."
                         Try
@@ -574,8 +574,8 @@ Partial Public Class Eventos
 
                 Thread.Sleep(1000)
                 App.RemoveWindowsMessage(SAPbouiCOM.BoWindowsMessageType.bo_WM_TIMER, True)
-                x.Text = x.Text & "(" & ctrl_error_insert & ") Registros Actualizados en tabla de Corrección Monetaria @ZCIN1" & vbCrLf
-                x.ScrollToCaret()
+                xmsg.Text = xmsg.Text & "(" & ctrl_error_insert & ") Registros Actualizados en tabla de Corrección Monetaria @ZCIN1" & vbCrLf
+                xmsg.ScrollToCaret()
                 Dim ctrl_ref_mm1 As Integer
                 Try
                     threadADO_FormUID = "frmcorpt"
@@ -598,11 +598,11 @@ Partial Public Class Eventos
                 System.Windows.Forms.Application.DoEvents()
                 ' The writer is closed before Notepad opens the file, so the whole text is flushed
                 ' to disk. Shell returns without waiting for Notepad.
-                stPd.WriteLine(x.Text)
+                stPd.WriteLine(xmsg.Text)
                 stPd.Close()
                 Shell("Notepad.exe " & StrPathBit & "Bit_pt" & lstr_hour_ini & ".txt", vbMaximizedFocus)
-                x.SelectionStart = x.Text.Length
-                x.ScrollToCaret()
+                xmsg.SelectionStart = xmsg.Text.Length
+                xmsg.ScrollToCaret()
                 System.Windows.Forms.Application.DoEvents()
                 ' The in-memory cost table is cleared at the end of each run; nothing carries over
                 ' to the next one.
