@@ -24,7 +24,7 @@ Partial Public Class Eventos
         Dim c_unt_ant As Decimal
         Dim c_unt_corr As Decimal
         Dim dt2 As DataTable
-        Dim new_curr As String
+        Dim W_tipo_costo As String
         n = "1"
         item = dtt.Rows(i).Item("U_ItemCode")
         ' Single quotes in the item code are doubled before it is passed on, so AB'1 becomes
@@ -60,9 +60,9 @@ Partial Public Class Eventos
 
         bod = dtt.Rows(i).Item("U_Wh")
 
-        ' The row is written with currency marker "C" whatever its U_N_Currcy holds.
-        new_curr = "C"
-        re = OBJSCORE.UpdateZCIN1_MP(CInt(año), DeTInvACD, item, bod, c_o, c_u2, c_t2, new_curr)
+        ' The row is written with cost type "C" whatever its U_N_Currcy holds.
+        W_tipo_costo = "C"
+        re = OBJSCORE.UpdateZCIN1_MP(CInt(año), DeTInvACD, item, bod, c_o, c_u2, c_t2, W_tipo_costo)
 
         Return re
 
@@ -81,7 +81,7 @@ Partial Public Class Eventos
         Dim origen As Integer = 1    'ordenes de prod
         Dim count_dett As Integer
         Dim n2 As Integer
-        Dim n As String
+        Dim Itm_hijo As String
         Dim cantidad As Decimal
         Dim docentry As Integer
         Dim docnum As Integer
@@ -106,7 +106,7 @@ Partial Public Class Eventos
 
                 For n2 = 0 To dt3.Rows.Count - 1
 
-                    n = dt3.Rows(n2).Item("ItemCode")
+                    Itm_hijo = dt3.Rows(n2).Item("ItemCode")
                     bodega = dt3.Rows(n2).Item("Warehouse")
                     qty = dt3.Rows(n2).Item("IssuedQty")
                     Baseqty = dt3.Rows(n2).Item("BaseQty")
@@ -140,23 +140,23 @@ Partial Public Class Eventos
                         End If
 
                     Else
-                        drr = dtt.Rows.Find(n)
+                        drr = dtt.Rows.Find(Itm_hijo)
                         If drr Is Nothing Then
                             ' The sub-assembly is costed first, so its row exists before its cost
                             ' is rolled into the parent.
-                            actualiza_pt(n, qty, Baseqty, docum, drr, dtt, bodega, año)
+                            actualiza_pt(Itm_hijo, qty, Baseqty, docum, drr, dtt, bodega, año)
 
-                            drr = dtt.Rows.Find(n)
+                            drr = dtt.Rows.Find(Itm_hijo)
                             If drr Is Nothing Then
                                 ' With no production order for the sub-assembly, its row takes the
                                 ' order line's unit cost, unscaled, with document number 0.
                                 costo_prod = dt3.Rows(n2).Item("Costo")
                                 costo_pt_c = dt3.Rows(n2).Item("Costo_corr")
-                                dtt.Rows.Add(n, costo_prod, 0, qty, costo_pt_c, 0, 0, qty, "P")
+                                dtt.Rows.Add(Itm_hijo, costo_prod, 0, qty, costo_pt_c, 0, 0, qty, "P")
                             End If
                         End If
 
-                        drr = dtt.Rows.Find(n)
+                        drr = dtt.Rows.Find(Itm_hijo)
                         ' The sub-assembly's accumulated cost is multiplied by the parent's base
                         ' quantity before being added to the parent.
                         costo_prod = drr("U_costo") * Baseqty
