@@ -154,8 +154,8 @@ Partial Public Class Eventos
             OCMBTE.PrimaryKey = pk
             OCMBTE.AcceptChanges()
 
-            Dim cLibro As String = ""
-            Dim Cta2 As String = ""
+            Dim ItemCode As String = ""
+            Dim bodega As String = ""
             Dim ctaORT As String = ""
             Dim ctaOFF As String = ""
             Dim ProcesaCorrecto As Boolean = True
@@ -237,24 +237,24 @@ Partial Public Class Eventos
                         ctaORT = odtDocsEnc.Rows(i).Item("ow_stk_rval").ToString
                         ctaOFF = odtDocsEnc.Rows(i).Item("ow_stk_off").ToString
                     End If
-                    cLibro = odtDocsEnc.Rows(i).Item("U_ItemCode").ToString
+                    ItemCode = odtDocsEnc.Rows(i).Item("U_ItemCode").ToString
                     ' Quotes are doubled only in this pass. The posting loops pass the raw item
                     ' code.
-                    cLibro = Replace(cLibro, "'", "''")
+                    ItemCode = Replace(ItemCode, "'", "''")
 
                     Dim costoCM As Decimal = odtDocsEnc.Rows(i).Item("U_C_UntCst")
                     Dim costoANT As Decimal = odtDocsEnc.Rows(i).Item("U_UnitCost")
 
                     If CostoPorBodega Then
-                        Cta2 = odtDocsEnc.Rows(i).Item("U_Wh")
+                        bodega = odtDocsEnc.Rows(i).Item("U_Wh")
                     Else
-                        Cta2 = OBJSCORE.GetBodegactcorr(cLibro)
+                        bodega = OBJSCORE.GetBodegactcorr(ItemCode)
                     End If
 
                     ' A row is rejected if either account, the warehouse or the item code is
                     ' blank, or if both costs are zero. A zero in only one cost passes.
-                    If ctaORT = "" Or ctaOFF = "" Or Cta2 = "" Or cLibro = "" Or (costoCM = 0 And costoANT = 0) Then
-                        txt_msj.Text += "Error en Item : " & cLibro & "  Bodega: " & Cta2 & "  Costo Correg.: " & costoCM & "  Costo Actual : " & costoANT & vbNewLine
+                    If ctaORT = "" Or ctaOFF = "" Or bodega = "" Or ItemCode = "" Or (costoCM = 0 And costoANT = 0) Then
+                        txt_msj.Text += "Error en Item : " & ItemCode & "  Bodega: " & bodega & "  Costo Correg.: " & costoCM & "  Costo Actual : " & costoANT & vbNewLine
                         Windows.Forms.Application.DoEvents()
                         If ctaORT = "" Then
                             ctaORT = "En blanco"
@@ -387,14 +387,14 @@ Partial Public Class Eventos
                                     ctaOFF = odtDocsEnc.Rows(fila_CMBTE).Item("tb_stk_off").ToString
                                 End If
 
-                                cLibro = odtDocsEnc.Rows(fila_CMBTE).Item("U_ItemCode")
+                                ItemCode = odtDocsEnc.Rows(fila_CMBTE).Item("U_ItemCode")
                                 Dim costoCM As Decimal = odtDocsEnc.Rows(fila_CMBTE).Item("U_C_UntCst")
                                 Dim costoANT As Decimal = odtDocsEnc.Rows(fila_CMBTE).Item("U_UnitCost")
                                 Dim DiffCosto As Decimal = costoCM - costoANT
                                 If CostoPorBodega Then
-                                    Cta2 = odtDocsEnc.Rows(fila_CMBTE).Item("U_Wh")
+                                    bodega = odtDocsEnc.Rows(fila_CMBTE).Item("U_Wh")
                                 Else
-                                    Cta2 = OBJSCORE.GetBodegactcorr(cLibro)
+                                    bodega = OBJSCORE.GetBodegactcorr(ItemCode)
                                 End If
                                 If fila > 1 Then
                                     oMtData_lines.Add()
@@ -403,15 +403,15 @@ Partial Public Class Eventos
                                 ' Items whose unit cost changes by less than 1 in either direction
                                 ' raise a modal warning, but they are still posted.
                                 If DiffCosto > -1 And DiffCosto < 1 Then
-                                    App.MessageBox("Codigo con Diff < a 1 " & cLibro & ":" & DiffCosto, 1, "Ok", "", "")
+                                    App.MessageBox("Codigo con Diff < a 1 " & ItemCode & ":" & DiffCosto, 1, "Ok", "", "")
 
                                 End If
 
                                 oMtData_lines.SetCurrentLine(fila - 1)
-                                oMtData_lines.ItemCode = cLibro
+                                oMtData_lines.ItemCode = ItemCode
                                 oMtData_lines.Price = costoCM
                                 If CostoPorBodega Then
-                                    oMtData_lines.WarehouseCode = Cta2
+                                    oMtData_lines.WarehouseCode = bodega
                                 End If
                                 oMtData_lines.RevaluationDecrementAccount = ctaOFF
                                 oMtData_lines.RevaluationIncrementAccount = ctaORT
@@ -434,7 +434,7 @@ Partial Public Class Eventos
                                 Dim sError As String
                                 obds.GetLastError(lRetCode, sError)
 
-                                Windows.Forms.MessageBox.Show(cLibro & "Error DI-API : " & lRetCode & System.Environment.NewLine & " Desc: " & sError, cLibro, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                                Windows.Forms.MessageBox.Show(ItemCode & "Error DI-API : " & lRetCode & System.Environment.NewLine & " Desc: " & sError, ItemCode, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                                 ' Inside a transaction, a failed document rolls back every
                                 ' document added so far and stops. Without one, the failed batch
                                 ' is skipped and the loop goes on with the next rows.
@@ -523,7 +523,7 @@ Partial Public Class Eventos
                             End If
 
 
-                            cLibro = odtDocsEnc.Rows(fila_CMBTE).Item("U_ItemCode")
+                            ItemCode = odtDocsEnc.Rows(fila_CMBTE).Item("U_ItemCode")
                             Dim costoCM As Decimal = odtDocsEnc.Rows(fila_CMBTE).Item("U_C_UntCst")
                             Dim costoANT As Decimal = odtDocsEnc.Rows(fila_CMBTE).Item("U_UnitCost")
                             ' The journal amount is the unit cost change times quantity, rounded
@@ -532,9 +532,9 @@ Partial Public Class Eventos
 
 
                             If CostoPorBodega Then
-                                Cta2 = odtDocsEnc.Rows(fila_CMBTE).Item("U_Wh")
+                                bodega = odtDocsEnc.Rows(fila_CMBTE).Item("U_Wh")
                             Else
-                                Cta2 = OBJSCORE.GetBodegactcorr(cLibro)
+                                bodega = OBJSCORE.GetBodegactcorr(ItemCode)
                             End If
 
 
@@ -637,7 +637,7 @@ Partial Public Class Eventos
                                 If Not GrabaJE = 0 Then
                                     Dim sError As String
                                     obds.GetLastError(GrabaJE, sError)
-                                    Windows.Forms.MessageBox.Show(cLibro & "Error DI-API : " & GrabaJE & System.Environment.NewLine & " Desc: " & sError, cLibro, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                                    Windows.Forms.MessageBox.Show(ItemCode & "Error DI-API : " & GrabaJE & System.Environment.NewLine & " Desc: " & sError, ItemCode, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                                 Else
 
                                     er += 1
