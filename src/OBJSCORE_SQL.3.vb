@@ -161,7 +161,7 @@ Partial Public Class OBJSCORE_SQL
         Dim strdocCom As String
         Dim strDocVentRet As String
         Dim strDocComRet As String
-        Dim Enteros As Boolean = Imprime_decimales()
+        Dim decimales As Boolean = Imprime_decimales()
 
         If IDF <> "" Then
 
@@ -226,7 +226,7 @@ Partial Public Class OBJSCORE_SQL
         str = ""
 
         str = str & "Select  RIGHT('000000000' + replace(rut,'.',space(0)),12) as rut, ROUND(sum(" & strdocVent
-        If Enteros = False Then
+        If decimales = False Then
             str = str & "),0) AS IVA_Ventas, 0 as IVA_Compras"
         Else
             str = str & "),2) AS IVA_Ventas, 0 as IVA_Compras"
@@ -253,7 +253,7 @@ Partial Public Class OBJSCORE_SQL
         End If
 
         str = str & " group by rut UNION ALL SELECT  RIGHT('000000000' + replace(rut,'.',space(0)),12), 0 as IVA_Ventas,"
-        If Enteros = False Then
+        If decimales = False Then
             str = str & "ROUND(sum(" & strdocCom & "),0) AS IVA_Compras"
         Else
             str = str & "ROUND(sum(" & strdocCom & "),2) AS IVA_Compras"
@@ -307,7 +307,7 @@ Partial Public Class OBJSCORE_SQL
         Dim strDocComRet As String
         Dim sqlComm As New System.Data.SqlClient.SqlCommand
         Dim Imprime_Indicador_nulos As Boolean = Imprime_Indicador()
-        Dim Enteros As Boolean = Imprime_decimales()
+        Dim decimales As Boolean = Imprime_decimales()
         Dim Indicador_vacio As String = GetINdicadorNulo()
 
         If IDF <> "" Then
@@ -373,8 +373,8 @@ Partial Public Class OBJSCORE_SQL
         str = ""
 
 
-        Dim str1 As String = "Select  RIGHT('000000000' + replace(rut,'.',space(0)),12) as rut, COUNT(*) as DocVentas,0 as DocCompras, CONVERT(DECIMAL(18," & If(Enteros, "2", "0") & "),ROUND(sum(" & strdocVent & ""
-        If Enteros = False Then
+        Dim str1 As String = "Select  RIGHT('000000000' + replace(rut,'.',space(0)),12) as rut, COUNT(*) as DocVentas,0 as DocCompras, CONVERT(DECIMAL(18," & If(decimales, "2", "0") & "),ROUND(sum(" & strdocVent & ""
+        If decimales = False Then
             str1 = str1 & "),0)) AS IVA_Ventas, CONVERT(DECIMAL(18,0),0) as IVA_Compras"
         Else
             str1 = str1 & "),2)) AS IVA_Ventas, CONVERT(DECIMAL(18,2),0) as IVA_Compras"
@@ -392,7 +392,7 @@ Partial Public Class OBJSCORE_SQL
             str1 = str1 & ",CONVERT(DECIMAL(18,0),0) AS retencion_Compras"
         End If
 
-        str1 = str1 & ",CONVERT(DECIMAL(18," & If(Enteros, "2", "0") & "),0) AS CreditoVentas,CONVERT(DECIMAL(18,0),0) As DocCreditoVtas,CONVERT(DECIMAL(18," & If(Enteros, "2", "0") & "),0) as CreditoCompras,CONVERT(DECIMAL(18,0),0) As DocCreditoCompras  INTO #T1 FROM LIBRO_VENTAS  WHERE "
+        str1 = str1 & ",CONVERT(DECIMAL(18," & If(decimales, "2", "0") & "),0) AS CreditoVentas,CONVERT(DECIMAL(18,0),0) As DocCreditoVtas,CONVERT(DECIMAL(18," & If(decimales, "2", "0") & "),0) as CreditoCompras,CONVERT(DECIMAL(18,0),0) As DocCreditoCompras  INTO #T1 FROM LIBRO_VENTAS  WHERE "
         If tipofecha = "E" Then
             str1 = str1 & " IVA <> 0 AND FECHA between " & desde & " and " & hasta & " and FOLIO IS NOT NULL  " & _
                        " AND (CLASIF IS NULL OR CLASIF <> '" & Indicador_vacio & "' ) AND (Tipo <> '2' AND TIPO <> '6' AND TIPO <> '7') "
@@ -403,7 +403,7 @@ Partial Public Class OBJSCORE_SQL
 
 
         Dim str2 As String = " INSERT #T1 SELECT RIGHT('000000000' + replace(rut,'.',space(0)),12),0 as DocVentas,COUNT(*) as DocCompras, 0 as IVA_Ventas,"
-        If Enteros = False Then
+        If decimales = False Then
             str2 = str2 & "ROUND(sum(" & strdocCom & "),0) AS IVA_Compras"
         Else
             str2 = str2 & "ROUND(sum(" & strdocCom & "),2) AS IVA_Compras"
@@ -432,7 +432,7 @@ Partial Public Class OBJSCORE_SQL
 
 
         Dim str3 As String = " INSERT #T1 SELECT RIGHT('000000000' + replace(rut,'.',space(0)),12), 0 as DocVentas, 0 as DocCompras, 0 as IVA_Ventas, 0 AS IVA_Compras, 0 as Retencion_Ventas, 0 as Retencion_Compras ,"
-        If Enteros = False Then
+        If decimales = False Then
             str3 = str3 & "ROUND(sum(" & strdocVent & "),0) * -1 AS CreditoVentas"
         Else
             str3 = str3 & "ROUND(sum(" & strdocVent & "),2) * -1 AS CreditoVentas"
@@ -449,7 +449,7 @@ Partial Public Class OBJSCORE_SQL
 
 
         Dim str4 As String = " INSERT #T1 SELECT RIGHT('000000000' + replace(rut,'.',space(0)),12), 0 as DocVentas, 0 as DocCompras, 0 as IVA_Ventas, 0 AS IVA_Compras, 0 as Retencion_Ventas, 0 as Retencion_Compras , 0 AS CreditoVentas, 0 As DocCreditoVtas,"
-        If Enteros = False Then
+        If decimales = False Then
             str4 = str4 & "ROUND(sum(" & strdocCom & "),0) * -1 AS CreditoCompras"
         Else
             str4 = str4 & "ROUND(sum(" & strdocCom & "),2) * -1 AS CreditoCompras"
