@@ -10,7 +10,7 @@ Partial Public Class OBJSCORE_SQL
         Dim str_valor_user, str_valor_user1, retc_user As String
         Dim condicion1, str_concat, str_drop As String
         Dim oRss1 As New SqlCommand
-        Dim NoImprimeDecimales As Boolean = Imprime_Indicador()
+        Dim Imprimir_Indicador As Boolean = Imprime_Indicador()
         Dim DosDecimales As Boolean = Imprime_decimales()
         Dim ind_nulo As String = GetINdicadorNulo()
         Dim i As Integer
