@@ -93,21 +93,21 @@ Partial Public Class OBJSCORE_SQL
             sql_and = sql_and & " AND (TIPO <> '6' AND TIPO <> '7') "
         End If
 
-        Dim sql_and43 As String
-        sql_and43 = "SELECT " & columnas
+        Dim sql_nc As String
+        sql_nc = "SELECT " & columnas
         If tipo_informe = 1 Then
-            sql_and43 = Replace(sql_and43, "SELECT TIPO ,", "SELECT CASE WHEN TIPO = '8' THEN  '1' ELSE TIPO END AS TIPO ,")
+            sql_nc = Replace(sql_nc, "SELECT TIPO ,", "SELECT CASE WHEN TIPO = '8' THEN  '1' ELSE TIPO END AS TIPO ,")
         End If
-        sql_and43 = sql_and43 & ",(SELECT TOP 1 isnull(F.U_WHSCODE,'XX') from [@ZFOL1] F where LV.FOLIO = F.U_folpref and LV.TIPO = 'A' ) as BODEGA  FROM Libro_Ventas LV  where (CLASIF IS NULL OR CLASIF <> '" & INDICADOR_NULO & "') AND fecha  BETWEEN " & desde & " and " & hasta & " and (SELECT TOP 1 isnull(F.U_WHSCODE,'XX') from [@ZFOL1] F where LV.FOLIO = F.U_folpref and LV.TIPO = 'A' ) in " & where & " "
+        sql_nc = sql_nc & ",(SELECT TOP 1 isnull(F.U_WHSCODE,'XX') from [@ZFOL1] F where LV.FOLIO = F.U_folpref and LV.TIPO = 'A' ) as BODEGA  FROM Libro_Ventas LV  where (CLASIF IS NULL OR CLASIF <> '" & INDICADOR_NULO & "') AND fecha  BETWEEN " & desde & " and " & hasta & " and (SELECT TOP 1 isnull(F.U_WHSCODE,'XX') from [@ZFOL1] F where LV.FOLIO = F.U_folpref and LV.TIPO = 'A' ) in " & where & " "
         If incl_boletas = "N" Then
-            sql_and43 = sql_and43 & " AND (TIPO <> '6' AND TIPO <> '7') "
+            sql_nc = sql_nc & " AND (TIPO <> '6' AND TIPO <> '7') "
         End If
-        sql_and43 = sql_and43 & " ) AS A "
+        sql_nc = sql_nc & " ) AS A "
 
         If incl_boletas = "Y" Then
-            sql = sql & " UNION " & sql_bol & " UNION " & sql_and & " UNION " & sql_and43
+            sql = sql & " UNION " & sql_bol & " UNION " & sql_and & " UNION " & sql_nc
         Else
-            sql = sql & " UNION " & sql_and & " UNION " & sql_and43
+            sql = sql & " UNION " & sql_and & " UNION " & sql_nc
 
         End If
         sql = Replace(sql, "'", "''")
