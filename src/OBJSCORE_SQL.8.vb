@@ -5,7 +5,7 @@ Partial Public Class OBJSCORE_SQL
         Dim dt As New DataTable
         Dim i As Integer
         Dim sql As String
-        Dim dt1 As New DataTable, TAX As String
+        Dim dt1 As New DataTable, sSql As String
 
         Dim strlibro As String
         Dim INdicador As String
@@ -19,15 +19,15 @@ Partial Public Class OBJSCORE_SQL
 
         strlibro = "LIBRO_HONO_RESUMEN"
         If strmone = "Y" Then
-            TAX = "select Column_Name from information_schema.columns where TABLE_NAME = 'LIBRO_HONO_RESUMEN' AND Column_Name NOT IN ('DocEntry') order by ORDINAL_POSITION"
+            sSql = "select Column_Name from information_schema.columns where TABLE_NAME = 'LIBRO_HONO_RESUMEN' AND Column_Name NOT IN ('DocEntry') order by ORDINAL_POSITION"
         Else
-            TAX = "select Column_Name from information_schema.columns where TABLE_NAME = 'LIBRO_HONO_RESUMEN' AND Column_Name NOT IN ('DocEntry') order by ORDINAL_POSITION"
+            sSql = "select Column_Name from information_schema.columns where TABLE_NAME = 'LIBRO_HONO_RESUMEN' AND Column_Name NOT IN ('DocEntry') order by ORDINAL_POSITION"
         End If
 
         Dim res As Boolean = False
         Dim strcodi As String
         Try
-            dt = DoQueryResultDT(TAX)
+            dt = DoQueryResultDT(sSql)
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
@@ -36,7 +36,7 @@ Partial Public Class OBJSCORE_SQL
                 res = True
             End If
         Next
-        TAX = ""
+        sSql = ""
         dt = Nothing
 
         If res = False Then
@@ -63,20 +63,20 @@ Partial Public Class OBJSCORE_SQL
             Case "D"
 
                 If rut = "" Then
-                    TAX = "select year(fecha) as ano,case when month(fecha) < 10 then '0' + convert(varchar,month(fecha)) else convert(varchar,month(fecha))end as mes,rut,descripcion,sum(BRUTO) as BRUTO,sum(" & strcodi & ") AS RETENCION,sum(total) AS TOTAL from " & _
+                    sSql = "select year(fecha) as ano,case when month(fecha) < 10 then '0' + convert(varchar,month(fecha)) else convert(varchar,month(fecha))end as mes,rut,descripcion,sum(BRUTO) as BRUTO,sum(" & strcodi & ") AS RETENCION,sum(total) AS TOTAL from " & _
                      strlibro & " where (CLASIF <> '" & INdicador & "' or CLASIF IS NULL) AND year(fecha) =" & ano & _
                     " group by year(fecha),case when month(fecha) < 10 then '0' + convert(varchar,month(fecha))else convert(varchar,month(fecha))end,rut,descripcion order by rut,ano,mes"
 
-                    TAX = "select year(fecha) as ano,case when month(fecha) < 10 then '0' + convert(varchar,month(fecha)) else convert(varchar,month(fecha))end as mes,rut,descripcion,sum(BRUTO) as BRUTO, " & _
+                    sSql = "select year(fecha) as ano,case when month(fecha) < 10 then '0' + convert(varchar,month(fecha)) else convert(varchar,month(fecha))end as mes,rut,descripcion,sum(BRUTO) as BRUTO, " & _
                          " (" & str_tax & ") AS RETENCION, ( sum(bruto) -  " & str_tax & ") As TOTAL " & _
                          " from " & strlibro & " where  year(fecha) = " & ano & " group by year(fecha),case when month(fecha) < 10 then '0' + convert(varchar,month(fecha))else convert(varchar,month(fecha))end,rut,descripcion order by rut,ano,mes"
 
 
                 Else
-                    TAX = "select year(fecha) as ano,case when month(fecha) < 10 then '0' + convert(varchar,month(fecha)) else convert(varchar,month(fecha))end as mes,rut,descripcion,sum(BRUTO) as BRUTO,sum(" & strcodi & ") AS RETENCION,sum(total) AS TOTAL from " & _
+                    sSql = "select year(fecha) as ano,case when month(fecha) < 10 then '0' + convert(varchar,month(fecha)) else convert(varchar,month(fecha))end as mes,rut,descripcion,sum(BRUTO) as BRUTO,sum(" & strcodi & ") AS RETENCION,sum(total) AS TOTAL from " & _
                     strlibro & " where (CLASIF <> '" & INdicador & "' or CLASIF IS NULL) AND year(fecha) = " & ano & " and rut = '" & rut & "' group by year(fecha),case when month(fecha) < 10 then '0' + convert(varchar,month(fecha))else convert(varchar,month(fecha))end,rut,descripcion order by rut,ano,mes"
 
-                    TAX = "select year(fecha) as ano,case when month(fecha) < 10 then '0' + convert(varchar,month(fecha)) else convert(varchar,month(fecha))end as mes,rut,descripcion,sum(BRUTO) as BRUTO, " & _
+                    sSql = "select year(fecha) as ano,case when month(fecha) < 10 then '0' + convert(varchar,month(fecha)) else convert(varchar,month(fecha))end as mes,rut,descripcion,sum(BRUTO) as BRUTO, " & _
                         " (" & str_tax & ") AS RETENCION, ( sum(bruto) -  " & str_tax & ") As TOTAL " & _
                          " from " & strlibro & " where  year(fecha) = " & ano & "  and rut = '" & rut & "' group by year(fecha),case when month(fecha) < 10 then '0' + convert(varchar,month(fecha))else convert(varchar,month(fecha))end,rut,descripcion order by rut,ano,mes"
 
@@ -84,19 +84,19 @@ Partial Public Class OBJSCORE_SQL
 
             Case "C"
                 If rut = "" Then
-                    TAX = "select year(FECHACON) as ano,case when month(FECHACON) < 10 then '0' + convert(varchar,month(FECHACON)) else convert(varchar,month(FECHACON)) end as mes,rut,descripcion,sum(BRUTO) as BRUTO,sum(" & strcodi & ") AS RETENCION,sum(total) AS TOTAL from " & _
+                    sSql = "select year(FECHACON) as ano,case when month(FECHACON) < 10 then '0' + convert(varchar,month(FECHACON)) else convert(varchar,month(FECHACON)) end as mes,rut,descripcion,sum(BRUTO) as BRUTO,sum(" & strcodi & ") AS RETENCION,sum(total) AS TOTAL from " & _
                      strlibro & " where (CLASIF <> '" & INdicador & "' or CLASIF IS NULL) AND year(FECHACON) =" & ano & _
                     " group by year(FECHACON),case when month(FECHACON) < 10 then '0' + convert(varchar,month(FECHACON))else convert(varchar,month(FECHACON))end,rut,descripcion order by rut,ano,mes"
 
-                    TAX = "select year(FECHACON) as ano,case when  month(FECHACON) < 10 then '0' + convert(varchar, month(FECHACON)) else convert(varchar, month(FECHACON)) end as mes,rut,descripcion,sum(BRUTO) as BRUTO, " & _
+                    sSql = "select year(FECHACON) as ano,case when  month(FECHACON) < 10 then '0' + convert(varchar, month(FECHACON)) else convert(varchar, month(FECHACON)) end as mes,rut,descripcion,sum(BRUTO) as BRUTO, " & _
                         " (" & str_tax & ") AS RETENCION, ( sum(bruto) -  " & str_tax & ") As TOTAL " & _
                         " from " & strlibro & " where year(FECHACON) = " & ano & " group by year(FECHACON),case when month(FECHACON) < 10 then '0' + convert(varchar,month(FECHACON))else convert(varchar,month(FECHACON))end,rut,descripcion order by rut,ano,mes"
 
                 Else
-                    TAX = "select year(FECHACON) as ano,case when month(FECHACON) < 10 then '0' + convert(varchar,month(FECHACON)) else convert(varchar,month(FECHACON)) end as mes,rut,descripcion,sum(BRUTO) as BRUTO,sum(" & strcodi & ") AS RETENCION,sum(total) AS TOTAL from " & _
+                    sSql = "select year(FECHACON) as ano,case when month(FECHACON) < 10 then '0' + convert(varchar,month(FECHACON)) else convert(varchar,month(FECHACON)) end as mes,rut,descripcion,sum(BRUTO) as BRUTO,sum(" & strcodi & ") AS RETENCION,sum(total) AS TOTAL from " & _
                     strlibro & " where (CLASIF <> '" & INdicador & "' or CLASIF IS NULL) AND year(FECHACON) =" & ano & " and rut = '" & rut & "' group by year(FECHACON),case when month(FECHACON) < 10 then '0' + convert(varchar,month(FECHACON))else convert(varchar,month(FECHACON))end,rut,descripcion order by rut,ano,mes"
 
-                    TAX = "select year(FECHACON) as ano,case when  month(FECHACON) < 10 then '0' + convert(varchar, month(FECHACON)) else convert(varchar, month(FECHACON)) end as mes,rut,descripcion,sum(BRUTO) as BRUTO, " & _
+                    sSql = "select year(FECHACON) as ano,case when  month(FECHACON) < 10 then '0' + convert(varchar, month(FECHACON)) else convert(varchar, month(FECHACON)) end as mes,rut,descripcion,sum(BRUTO) as BRUTO, " & _
                         " (" & str_tax & ") AS RETENCION, ( sum(bruto) -  " & str_tax & ") As TOTAL " & _
                         " from " & strlibro & " where  year(FECHACON) = " & ano & " and rut = '" & rut & "' group by year(FECHACON),case when month(FECHACON) < 10 then '0' + convert(varchar,month(FECHACON))else convert(varchar,month(FECHACON))end,rut,descripcion order by rut,ano,mes"
 
@@ -107,7 +107,7 @@ Partial Public Class OBJSCORE_SQL
         Try
             ACTUALIZAR_TABLA_BRANCH()
 
-            dt1 = DoQueryResultDT1(TAX)
+            dt1 = DoQueryResultDT1(sSql)
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
