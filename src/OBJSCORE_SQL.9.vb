@@ -126,7 +126,7 @@ Partial Public Class OBJSCORE_SQL
     Public Function GetBalance8_Tipo(ByVal TipoLibro As String, ByVal ano As Integer, ByVal desde As String, ByVal hasta As String, ByVal Moneda_Balance_local As Boolean, ByVal Nro_dec As Integer) As DataTable
         Dim fecha_alt, fecha_alt1, fecha_alt2, fecha_alt3, fecha_alt4, fecha_alt5, fecha_alt6, fecha_alt7, Diario_Pasivo, Diario_Activo As String
 
-        Dim apertura As Boolean = Imprime_decimales()
+        Dim decimales As Boolean = Imprime_decimales()
 
         Dim consultas_sap As New SqlClient.SqlCommand
 
