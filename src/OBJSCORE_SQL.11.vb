@@ -32,14 +32,14 @@ Partial Public Class OBJSCORE_SQL
         v_where = " ((refdate >= " & desde & " and refdate <= " & fecha_print & ")"
         v_where = v_where + " OR ( refdate = " & hasta & "  and TransType <> -3))"
 
-        Dim v_menor, v_mayor As String, use_ctamayor As Boolean
+        Dim v_menor, v_mayor As String, tiene_apertura As Boolean
         v_menor = GetCuenta_libromayor("ctamenor")
         v_mayor = GetCuenta_libromayor("ctamayor")
-        use_ctamayor = Getapertura(desde)
+        tiene_apertura = Getapertura(desde)
 
         Dim desde_año As String
         Dim d_ap As String
-        If use_ctamayor = True Then
+        If tiene_apertura = True Then
             desde_año = "{d'" & Val(Mid(desde, 4, 4)) & "-01-01'}"
         Else
             d_ap = Getapertura_ult_año_con_apertura()
@@ -47,7 +47,7 @@ Partial Public Class OBJSCORE_SQL
         End If
 
         If Version = "8.00" Then
-            use_ctamayor = False
+            tiene_apertura = False
         End If
 
         If CuentaDesde = "Inicio" And CuentaHasta = "Final" Then
@@ -156,7 +156,7 @@ Partial Public Class OBJSCORE_SQL
             End Try
             LiberarObjetos(oRss)
 
-            If use_ctamayor = False Then
+            If tiene_apertura = False Then
                 sql_t1 = "select * into ##t1 from ##TMAYOR  "
                 sql_elim = " delete from ##TMAYOR where Comprob = 0 AND Débito = 0 and  Crédito = 0 "
             Else
@@ -206,7 +206,7 @@ Partial Public Class OBJSCORE_SQL
             LiberarObjetos(oRss)
             If impr_ctas_sinmvto = "N" Then
             End If
-            If use_ctamayor = False Then
+            If tiene_apertura = False Then
                 sql_borrar = "drop table ##TMAYOR"
             Else
                 sql_borrar = "drop table ##TMAYOR1"
@@ -240,7 +240,7 @@ Partial Public Class OBJSCORE_SQL
             End Try
 
             LiberarObjetos(oRss)
-            If use_ctamayor = False Then
+            If tiene_apertura = False Then
                 sql_borrar = "drop table ##TMAYOR"
             Else
                 sql_borrar = "drop table ##TMAYOR1"
