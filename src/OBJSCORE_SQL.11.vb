@@ -89,12 +89,12 @@ Partial Public Class OBJSCORE_SQL
         Dim TMAYOR1 As New DataTable
         Dim sql_t1, sql_t2, sql_t3, sql_print, sql_print_elim, sql_elim, sql_borrar, sql_borrar_t1, sql_borrar_t2 As String
         sql_borrar = "drop table ##TMAYOR"
-        Dim Caja As String
+        Dim Query As String
 
         oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
         Try
-            Caja = "EXEC SP_PROCEDIMIENTO_SQL '" & "drop table ##TMAYOR" & "'"
-            oRss.DoQuery(Caja)
+            Query = "EXEC SP_PROCEDIMIENTO_SQL '" & "drop table ##TMAYOR" & "'"
+            oRss.DoQuery(Query)
         Catch ex As Exception
         End Try
         LiberarObjetos(oRss)
@@ -104,8 +104,8 @@ Partial Public Class OBJSCORE_SQL
             sql_borrar = "drop table ##TMAYOR1"
             oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             Try
-                Caja = "EXEC SP_PROCEDIMIENTO_SQL '" & "drop table ##TMAYOR1" & "'"
-                oRss.DoQuery(Caja)
+                Query = "EXEC SP_PROCEDIMIENTO_SQL '" & "drop table ##TMAYOR1" & "'"
+                oRss.DoQuery(Query)
             Catch ex As Exception
             End Try
             LiberarObjetos(oRss)
@@ -113,8 +113,8 @@ Partial Public Class OBJSCORE_SQL
             sql_borrar = "drop table #TMAYOR1"
             oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             Try
-                Caja = "EXEC SP_PROCEDIMIENTO_SQL '" & "drop table #TMAYOR1" & "'"
-                oRss.DoQuery(Caja)
+                Query = "EXEC SP_PROCEDIMIENTO_SQL '" & "drop table #TMAYOR1" & "'"
+                oRss.DoQuery(Query)
             Catch ex As Exception
             End Try
             LiberarObjetos(oRss)
@@ -122,8 +122,8 @@ Partial Public Class OBJSCORE_SQL
             sql_borrar = "drop table #TMAYOR"
             oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             Try
-                Caja = "EXEC SP_PROCEDIMIENTO_SQL '" & "drop table #TMAYOR" & "'"
-                oRss.DoQuery(Caja)
+                Query = "EXEC SP_PROCEDIMIENTO_SQL '" & "drop table #TMAYOR" & "'"
+                oRss.DoQuery(Query)
             Catch ex As Exception
             End Try
             LiberarObjetos(oRss)
@@ -131,8 +131,8 @@ Partial Public Class OBJSCORE_SQL
             oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             Try
                 sql_borrar = "drop table ##t1 "
-                Caja = "EXEC SP_PROCEDIMIENTO_SQL '" & sql_borrar & "'"
-                oRss.DoQuery(Caja)
+                Query = "EXEC SP_PROCEDIMIENTO_SQL '" & sql_borrar & "'"
+                oRss.DoQuery(Query)
             Catch ex As Exception
             End Try
             LiberarObjetos(oRss)
@@ -140,8 +140,8 @@ Partial Public Class OBJSCORE_SQL
             oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             Try
                 sql_borrar = "drop table ##t2 "
-                Caja = "EXEC SP_PROCEDIMIENTO_SQL '" & sql_borrar & "'"
-                oRss.DoQuery(Caja)
+                Query = "EXEC SP_PROCEDIMIENTO_SQL '" & sql_borrar & "'"
+                oRss.DoQuery(Query)
             Catch ex As Exception
             End Try
             LiberarObjetos(oRss)
@@ -150,8 +150,8 @@ Partial Public Class OBJSCORE_SQL
             oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             Try
                 sql_borrar = "drop table ##t3 "
-                Caja = "EXEC SP_PROCEDIMIENTO_SQL '" & sql_borrar & "'"
-                oRss.DoQuery(Caja)
+                Query = "EXEC SP_PROCEDIMIENTO_SQL '" & sql_borrar & "'"
+                oRss.DoQuery(Query)
             Catch ex As Exception
             End Try
             LiberarObjetos(oRss)
@@ -189,20 +189,20 @@ Partial Public Class OBJSCORE_SQL
             oRss.DoQuery(str_dato)
             LiberarObjetos(oRss)
             oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-            Caja = "EXEC SP_PROCEDIMIENTO_SQL '" & sql_elim & "'"
-            oRss.DoQuery(Caja)
+            Query = "EXEC SP_PROCEDIMIENTO_SQL '" & sql_elim & "'"
+            oRss.DoQuery(Query)
             LiberarObjetos(oRss)
             oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-            Caja = "EXEC SP_PROCEDIMIENTO_SQL '" & sql_t1 & "'"
-            oRss.DoQuery(Caja)
+            Query = "EXEC SP_PROCEDIMIENTO_SQL '" & sql_t1 & "'"
+            oRss.DoQuery(Query)
             LiberarObjetos(oRss)
             oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-            Caja = "EXEC SP_PROCEDIMIENTO_SQL '" & sql_t2 & "'"
-            oRss.DoQuery(Caja)
+            Query = "EXEC SP_PROCEDIMIENTO_SQL '" & sql_t2 & "'"
+            oRss.DoQuery(Query)
             LiberarObjetos(oRss)
             oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-            Caja = "EXEC SP_PROCEDIMIENTO_SQL '" & sql_t3 & "'"
-            oRss.DoQuery(Caja)
+            Query = "EXEC SP_PROCEDIMIENTO_SQL '" & sql_t3 & "'"
+            oRss.DoQuery(Query)
             LiberarObjetos(oRss)
             If impr_ctas_sinmvto = "N" Then
             End If
@@ -212,31 +212,31 @@ Partial Public Class OBJSCORE_SQL
                 sql_borrar = "drop table ##TMAYOR1"
             End If
             oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-            Caja = "EXEC SP_PROCEDIMIENTO_SQL '" & sql_borrar & "'"
+            Query = "EXEC SP_PROCEDIMIENTO_SQL '" & sql_borrar & "'"
             Try
-                oRss.DoQuery(Caja)
+                oRss.DoQuery(Query)
             Catch ex As Exception
-                MessageBox.Show("error query : " & Caja)
+                MessageBox.Show("error query : " & Query)
             End Try
 
             LiberarObjetos(oRss)
 
             TMAYOR1 = DoQueryResultDT1(sql_print)
             oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-            Caja = "EXEC SP_PROCEDIMIENTO_SQL '" & sql_borrar_t1 & "'"
+            Query = "EXEC SP_PROCEDIMIENTO_SQL '" & sql_borrar_t1 & "'"
             Try
-                oRss.DoQuery(Caja)
+                oRss.DoQuery(Query)
             Catch ex As Exception
-                MessageBox.Show("error query : " & Caja)
+                MessageBox.Show("error query : " & Query)
             End Try
 
             LiberarObjetos(oRss)
             oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-            Caja = "EXEC SP_PROCEDIMIENTO_SQL '" & sql_borrar_t2 & "'"
+            Query = "EXEC SP_PROCEDIMIENTO_SQL '" & sql_borrar_t2 & "'"
             Try
-                oRss.DoQuery(Caja)
+                oRss.DoQuery(Query)
             Catch ex As Exception
-                MessageBox.Show("error query : " & Caja)
+                MessageBox.Show("error query : " & Query)
             End Try
 
             LiberarObjetos(oRss)
@@ -246,9 +246,9 @@ Partial Public Class OBJSCORE_SQL
                 sql_borrar = "drop table ##TMAYOR1"
             End If
             oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-            Caja = "EXEC SP_PROCEDIMIENTO_SQL '" & sql_borrar & "'"
+            Query = "EXEC SP_PROCEDIMIENTO_SQL '" & sql_borrar & "'"
             Try
-                oRss.DoQuery(Caja)
+                oRss.DoQuery(Query)
             Catch ex As Exception
             End Try
 
