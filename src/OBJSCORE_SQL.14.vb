@@ -100,25 +100,25 @@ Partial Public Class OBJSCORE_SQL
 
 #Region "Reporte 127"
     Public Function GetZIPC(ano As Integer, Sep As String) As DataTable
-        Dim srank As String = "."
+        Dim DecSep As String = "."
         Dim sSQL As String
         sSQL = "Select " & _
-               " replace((convert(decimal(15,6),U_FacAnual,6)),',','" & srank & "') as U_FacAnual, " & _
-               "  replace((convert(decimal(15,6),U_PrimSem,6)) ,',','" & srank & "') as U_PrimSem, " & _
-               "  replace((convert(decimal(15,6),U_SegSem,6)) ,',','" & srank & "')  as U_SegSem, " & _
-               "  replace((convert(decimal(15,6),U_LstYr,6)) ,',','" & srank & "')  as U_LstYr, " & _
-               "  replace((convert(decimal(15,6),U_FacMen1,6)) ,',','" & srank & "')  as U_FacMen1, " & _
-               "  replace((convert(decimal(15,6),U_FacMen2,6)) ,',','" & srank & "')  as U_FacMen2, " & _
-               "  replace((convert(decimal(15,6),U_FacMen3,6)) ,',','" & srank & "')  as U_FacMen3, " & _
-               "  replace((convert(decimal(15,6),U_FacMen4,6)) ,',','" & srank & "')  as U_FacMen4, " & _
-               "  replace((convert(decimal(15,6),U_FacMen5,6)) ,',','" & srank & "')  as U_FacMen5, " & _
-               "  replace((convert(decimal(15,6),U_FacMen6,6)) ,',','" & srank & "')  as U_FacMen6, " & _
-               "  replace((convert(decimal(15,6),U_FacMen7,6)) ,',','" & srank & "')  as U_FacMen7, " & _
-               "  replace((convert(decimal(15,6),U_FacMen8,6)) ,',','" & srank & "')  as U_FacMen8, " & _
-               "  replace((convert(decimal(15,6),U_FacMen9,6)) ,',','" & srank & "')  as U_FacMen9, " & _
-               "  replace((convert(decimal(15,6),U_FacMen10,6)) ,',','" & srank & "')  as U_FacMen10, " & _
-               "  replace((convert(decimal(15,6),U_FacMen11,6)) ,',','" & srank & "')  as U_FacMen11, " & _
-               "  replace((convert(decimal(15,6),U_FacMen12,6)) ,',','" & srank & "')  as U_FacMen12 " & _
+               " replace((convert(decimal(15,6),U_FacAnual,6)),',','" & DecSep & "') as U_FacAnual, " & _
+               "  replace((convert(decimal(15,6),U_PrimSem,6)) ,',','" & DecSep & "') as U_PrimSem, " & _
+               "  replace((convert(decimal(15,6),U_SegSem,6)) ,',','" & DecSep & "')  as U_SegSem, " & _
+               "  replace((convert(decimal(15,6),U_LstYr,6)) ,',','" & DecSep & "')  as U_LstYr, " & _
+               "  replace((convert(decimal(15,6),U_FacMen1,6)) ,',','" & DecSep & "')  as U_FacMen1, " & _
+               "  replace((convert(decimal(15,6),U_FacMen2,6)) ,',','" & DecSep & "')  as U_FacMen2, " & _
+               "  replace((convert(decimal(15,6),U_FacMen3,6)) ,',','" & DecSep & "')  as U_FacMen3, " & _
+               "  replace((convert(decimal(15,6),U_FacMen4,6)) ,',','" & DecSep & "')  as U_FacMen4, " & _
+               "  replace((convert(decimal(15,6),U_FacMen5,6)) ,',','" & DecSep & "')  as U_FacMen5, " & _
+               "  replace((convert(decimal(15,6),U_FacMen6,6)) ,',','" & DecSep & "')  as U_FacMen6, " & _
+               "  replace((convert(decimal(15,6),U_FacMen7,6)) ,',','" & DecSep & "')  as U_FacMen7, " & _
+               "  replace((convert(decimal(15,6),U_FacMen8,6)) ,',','" & DecSep & "')  as U_FacMen8, " & _
+               "  replace((convert(decimal(15,6),U_FacMen9,6)) ,',','" & DecSep & "')  as U_FacMen9, " & _
+               "  replace((convert(decimal(15,6),U_FacMen10,6)) ,',','" & DecSep & "')  as U_FacMen10, " & _
+               "  replace((convert(decimal(15,6),U_FacMen11,6)) ,',','" & DecSep & "')  as U_FacMen11, " & _
+               "  replace((convert(decimal(15,6),U_FacMen12,6)) ,',','" & DecSep & "')  as U_FacMen12 " & _
                "  from dbo.[@ZIPC1] " & _
           " WHERE U_ano = " & ano
 
