@@ -18,8 +18,7 @@ Partial Public Class OBJSCORE_SQL
             estado = "'S'"
         End If
         Dim Codautomaticos As String
-        Dim opc = tipoLibro
-        Select Case opc
+        Select Case tipoLibro
             Case "TR" 'TRASLADO 
                 Codautomaticos = "'01TR','02CM',''"
             Case "IF" 'INICIO DE FOLIO
