@@ -160,7 +160,7 @@ Partial Public Class OBJSCORE_SQL
         Return dt
     End Function
     Public Function GetOrdProd(ByVal ano As Integer, ByVal def_select As Integer, ByVal item_p As String) As DataTable
-        Dim sLSTRR As String
+        Dim sql As String
 
         item_p = Replace(item_p, "'", "''")
 
@@ -169,7 +169,7 @@ Partial Public Class OBJSCORE_SQL
             ' with a nonzero @ZCIN1 quantity that year. TOP 1 with CloseDate and DocEntry
             ' descending keeps the latest closed order. MAX(CloseDate) equals CloseDate because
             ' CloseDate is grouped.
-            sLSTRR = "SELECT top 1 " & _
+            sql = "SELECT top 1 " & _
             " a.DocEntry, a.DocNum, a.ItemCode, a.CloseDate, MAX(a.CloseDate) AS RlsDate, " & _
                   " a.PlannedQty, " & _
                   " a.CmpltQty, c.U_Origin " & _
@@ -187,7 +187,7 @@ Partial Public Class OBJSCORE_SQL
         Else
             ' This returns a single row: the order with the highest DocEntry closed in the year,
             ' paired with its first component by item code.
-            sLSTRR = " SELECT top 1 MAX(w0.CloseDate) AS RlsDate, w0.DocEntry, w0.DocNum, a.U_origin, " & _
+            sql = " SELECT top 1 MAX(w0.CloseDate) AS RlsDate, w0.DocEntry, w0.DocNum, a.U_origin, " & _
           " w0.Warehouse, W0.ItemCode, w0.CmpltQty, w1.itemcode as ItemDet," & _
           " w1.BaseQty, w1.IssuedQty as cantidad" & _
           " FROM OWOR W0 " & _
@@ -200,7 +200,7 @@ Partial Public Class OBJSCORE_SQL
         End If
         Dim dt As New DataTable
         Try
-            dt = DoQueryResultDT(sLSTRR)
+            dt = DoQueryResultDT(sql)
         Catch ex As Exception
             MessageBox.Show(ex.Message & " GetOrdProd")
         End Try
