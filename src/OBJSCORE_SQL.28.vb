@@ -548,7 +548,7 @@ Partial Public Class OBJSCORE_SQL
                 oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
                 oRss.DoQuery(consulta)
                 Call LiberarObjetos(oRss)
-            Catch ex8 As Exception
+            Catch ex As Exception
                 MessageBox.Show("error en query Libro Ventas", " ", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
                 Call LiberarObjetos(oRss)
                 i = False
@@ -782,7 +782,7 @@ Partial Public Class OBJSCORE_SQL
                 oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
                 oRss.DoQuery(consulta)
                 Call LiberarObjetos(oRss)
-            Catch ex44 As Exception
+            Catch ex As Exception
                 i = False
                 MessageBox.Show("error en query Libro Ventas", " ", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
                 Call LiberarObjetos(oRss)
@@ -1197,7 +1197,7 @@ Partial Public Class OBJSCORE_SQL
                 oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
                 oRss.DoQuery(consulta)
                 Call LiberarObjetos(oRss)
-            Catch ax009 As Exception
+            Catch ex As Exception
                 i = False
                 MessageBox.Show("error en query Libro compras", " ", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
                 Call LiberarObjetos(oRss)
@@ -1558,7 +1558,7 @@ Partial Public Class OBJSCORE_SQL
                 oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
                 oRss.DoQuery(consulta)
                 Call LiberarObjetos(oRss)
-            Catch ex87 As Exception
+            Catch ex As Exception
                 i = False
                 MessageBox.Show("error en query Libro compras1", " ", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
                 Call LiberarObjetos(oRss)
@@ -1655,7 +1655,7 @@ Partial Public Class OBJSCORE_SQL
                     consulta = "EXEC SP_PROCEDIMIENTO_SQL '" & wsql & "'"
                     oRss.DoQuery(consulta)
                     Call LiberarObjetos(oRss)
-                Catch ax2347 As Exception
+                Catch ex As Exception
                     i = False
                     MessageBox.Show("error en query Libro Hnorarios", " ", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
                     Call LiberarObjetos(oRss)
@@ -1748,7 +1748,7 @@ Partial Public Class OBJSCORE_SQL
                     oRss = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
                     oRss.DoQuery(consulta)
                     Call LiberarObjetos(oRss)
-                Catch ax342 As Exception
+                Catch ex As Exception
                     i = False
                     MessageBox.Show("error en query Libro Hnorarios SY ", " ", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
                     Call LiberarObjetos(oRss)
