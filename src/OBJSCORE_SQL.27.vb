@@ -11,13 +11,13 @@ Partial Public Class OBJSCORE_SQL
             ' Single quotes in the text arguments are doubled so they stay inside the SQL
             ' literals. qty is sent unquoted, and a comma decimal separator from CStr becomes a
             ' dot, so 12,5 is sent as 12.5.
-            Dim Tabla As String = " EXEC  SBO_SP_CARGA_SDO_ZCIN1 '" & Replace(costo_tipo, "'", "''") & "', '" & ano & "','" & mes & "','" & Prox_num_val & "','" & Replace(moneda_local, "'", "''") & "','" _
+            Dim sql As String = " EXEC  SBO_SP_CARGA_SDO_ZCIN1 '" & Replace(costo_tipo, "'", "''") & "', '" & ano & "','" & mes & "','" & Prox_num_val & "','" & Replace(moneda_local, "'", "''") & "','" _
                     & Replace(Version, "'", "''") & "'," & Replace(CStr(qty), ",", ".")
             ACTUALIZAR_TABLA_BRANCH()
 
             Try
                 oRss = CType(Eventos.diCnn, SAPbobsCOM.ICompany).GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-                oRss.DoQuery(Tabla)
+                oRss.DoQuery(sql)
                 ' The COM recordset is released on both the success and error paths, so it is not
                 ' held after the query.
                 Consultas.LiberarObjetos(oRss)
