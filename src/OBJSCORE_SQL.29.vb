@@ -160,9 +160,9 @@ Partial Public Class OBJSCORE_SQL
     ''' SQL literal.
     ''' </summary>
     Public Function ExisteOtrosImpuestos3327(ByVal dtt As DataTable, ByVal CodIva As String, ByVal CodIvaExe As String) As DataTable
-        Dim Resultado As String = ""
+        Dim sQuery As String = ""
 
-        Resultado = " select Column_NAme from information_schema.columns " _
+        sQuery = " select Column_NAme from information_schema.columns " _
                      & " where TABLE_NAME = 'libro_compras'  " _
                      & " and column_name not in  ('" & Replace(CodIva, "'", "''") & "', '" & Replace(CodIvaExe, "'", "''") & "', 'TIPO', 'DOCUM', 'NUMERO'  , 'FECHA', 'RUT', 'DESCRIPCION', 'NETO' " _
                      & " , 'NO_AFECTO', 'TOTAL', 'FECHACON','CLASIF', 'DUMMY') " _
@@ -172,7 +172,7 @@ Partial Public Class OBJSCORE_SQL
         Try
             ' DoQueryResultDT handles its own errors and returns Nothing on failure, so callers
             ' must allow for Nothing.
-            Tbl = DoQueryResultDT(Resultado)
+            Tbl = DoQueryResultDT(sQuery)
         Catch ex As Exception
             Windows.Forms.MessageBox.Show(ex.Message & " GetConfig")
         End Try
@@ -185,9 +185,9 @@ Partial Public Class OBJSCORE_SQL
     ''' Same as the purchase version for LIBRO_VENTAS, except that FOLIO is also excluded.
     ''' </summary>
     Public Function ExisteOtrosImpuestos3328(ByVal dtt As DataTable, ByVal CodIva As String, ByVal CodIvaExe As String) As DataTable
-        Dim Resultado As String = ""
+        Dim sQuery As String = ""
 
-        Resultado = " select Column_NAme from information_schema.columns " _
+        sQuery = " select Column_NAme from information_schema.columns " _
                      & " where TABLE_NAME = 'LIBRO_VENTAS'  " _
                      & " and column_name not in  ('" & Replace(CodIva, "'", "''") & "', '" & Replace(CodIvaExe, "'", "''") & "', 'TIPO', 'DOCUM', 'NUMERO'  , 'FECHA', 'RUT', 'DESCRIPCION', 'NETO' " _
                      & " , 'NO_AFECTO', 'TOTAL', 'FECHACON','CLASIF', 'DUMMY', 'FOLIO') " _
@@ -195,7 +195,7 @@ Partial Public Class OBJSCORE_SQL
 
         Dim Tbl As New DataTable
         Try
-            Tbl = DoQueryResultDT(Resultado)
+            Tbl = DoQueryResultDT(sQuery)
         Catch ex As Exception
             Windows.Forms.MessageBox.Show(ex.Message & " GetConfig")
         End Try
@@ -209,9 +209,9 @@ Partial Public Class OBJSCORE_SQL
     ''' Same column listing, run against libro_compras_SY.
     ''' </summary>
     Public Function ExisteOtrosImpuestos3327_SY(ByVal dtt As DataTable, ByVal CodIva As String, ByVal CodIvaExe As String) As DataTable
-        Dim Resultado As String = ""
+        Dim sQuery As String = ""
 
-        Resultado = " select Column_NAme from information_schema.columns " _
+        sQuery = " select Column_NAme from information_schema.columns " _
                      & " where TABLE_NAME = 'libro_compras_SY'  " _
                      & " and column_name not in  ('" & Replace(CodIva, "'", "''") & "', '" & Replace(CodIvaExe, "'", "''") & "', 'TIPO', 'DOCUM', 'NUMERO'  , 'FECHA', 'RUT', 'DESCRIPCION', 'NETO' " _
                      & " , 'NO_AFECTO', 'TOTAL', 'FECHACON','CLASIF', 'DUMMY') " _
@@ -219,7 +219,7 @@ Partial Public Class OBJSCORE_SQL
 
         Dim Tbl As New DataTable
         Try
-            Tbl = DoQueryResultDT(Resultado)
+            Tbl = DoQueryResultDT(sQuery)
         Catch ex As Exception
             Windows.Forms.MessageBox.Show(ex.Message & " GetConfig")
         End Try
@@ -232,9 +232,9 @@ Partial Public Class OBJSCORE_SQL
     ''' Same column listing, run against LIBRO_VENTAS_SY, with FOLIO excluded.
     ''' </summary>
     Public Function ExisteOtrosImpuestos3328_SY(ByVal dtt As DataTable, ByVal CodIva As String, ByVal CodIvaExe As String) As DataTable
-        Dim Resultado As String = ""
+        Dim sQuery As String = ""
 
-        Resultado = " select Column_NAme from information_schema.columns " _
+        sQuery = " select Column_NAme from information_schema.columns " _
                      & " where TABLE_NAME = 'LIBRO_VENTAS_SY'  " _
                      & " and column_name not in  ('" & Replace(CodIva, "'", "''") & "', '" & Replace(CodIvaExe, "'", "''") & "', 'TIPO', 'DOCUM', 'NUMERO'  , 'FECHA', 'RUT', 'DESCRIPCION', 'NETO' " _
                      & " , 'NO_AFECTO', 'TOTAL', 'FECHACON','CLASIF', 'DUMMY', 'FOLIO') " _
@@ -242,7 +242,7 @@ Partial Public Class OBJSCORE_SQL
 
         Dim Tbl As New DataTable
         Try
-            Tbl = DoQueryResultDT(Resultado)
+            Tbl = DoQueryResultDT(sQuery)
         Catch ex As Exception
             Windows.Forms.MessageBox.Show(ex.Message & " GetConfig")
         End Try
@@ -258,15 +258,15 @@ Partial Public Class OBJSCORE_SQL
     ''' </summary>
     Public Sub CodigoTasaOtrosImpuestos3327(ByVal Codigo As String, ByRef Tasa As Integer, ByRef CodigoSII As String)
 
-        Dim Resultado As String = ""
+        Dim Sql As String = ""
         ' ISNULL turns a null rate into 0 and a null code into an empty string, since CInt and
         ' CStr would reject DBNull.
-        Resultado = " select ISNULL(u_rate, 0) u_rate, isnull(U_f3323, '') U_f3323 from dbo.[@ZTAX1]  " _
+        Sql = " select ISNULL(u_rate, 0) u_rate, isnull(U_f3323, '') U_f3323 from dbo.[@ZTAX1]  " _
                    & " where U_Lc_fg = 'Y' and U_Lname = '" & Replace(Codigo, "'", "''") & "' "
 
         Try
             oRss = Eventos.diCnn.GetBusinessObject(BoObjectTypes.BoRecordset)
-            oRss.DoQuery(Resultado)
+            oRss.DoQuery(Sql)
             If oRss.RecordCount > 0 Then
                 ' CInt rounds to the nearest integer with halves to even, so 10.5 gives 10 and
                 ' 11.5 gives 12.
@@ -288,13 +288,13 @@ Partial Public Class OBJSCORE_SQL
     ''' </summary>
     Public Sub CodigoTasaOtrosImpuestos3328(ByVal Codigo As String, ByRef Tasa As Integer, ByRef CodigoSII As String)
 
-        Dim Resultado As String = ""
-        Resultado = " select ISNULL(u_rate, 0) U_Rate, isnull(U_f3323, '') U_F3323 from dbo.[@ZTAX1]  " _
+        Dim Sql As String = ""
+        Sql = " select ISNULL(u_rate, 0) U_Rate, isnull(U_f3323, '') U_F3323 from dbo.[@ZTAX1]  " _
                    & " where U_Lv_fg = 'Y' and U_Lname = '" & Replace(Codigo, "'", "''") & "' "
 
         Try
             oRss = Eventos.diCnn.GetBusinessObject(BoObjectTypes.BoRecordset)
-            oRss.DoQuery(Resultado)
+            oRss.DoQuery(Sql)
             If oRss.RecordCount > 0 Then
                 Tasa = CInt(oRss.Fields.Item("U_Rate").Value)
                 CodigoSII = CStr(oRss.Fields.Item("U_F3323").Value)
@@ -314,15 +314,15 @@ Partial Public Class OBJSCORE_SQL
     ''' </summary>
     Public Sub OtrosImpuestosConCredito3327(ByVal Codigo As String, ByRef Credito As String)
 
-        Dim Resultado As String = ""
+        Dim Sql As String = ""
         Dim Cadena As String = ""
 
-        Resultado = " select isnull(U_Credito, 'N') U_Credito from dbo.[@ZTAX1]  " _
+        Sql = " select isnull(U_Credito, 'N') U_Credito from dbo.[@ZTAX1]  " _
                    & " where U_Lc_fg = 'Y' and U_Lname = '" & Replace(Codigo, "'", "''") & "' "
 
         Try
             oRss = Eventos.diCnn.GetBusinessObject(BoObjectTypes.BoRecordset)
-            oRss.DoQuery(Resultado)
+            oRss.DoQuery(Sql)
             If oRss.RecordCount > 0 Then
                 Credito = CStr(oRss.Fields.Item("U_Credito").Value)
 
