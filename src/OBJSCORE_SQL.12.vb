@@ -16,9 +16,9 @@ Partial Public Class OBJSCORE_SQL
 
         Dim query As String
 
-        Dim Fecha_Real As String
-        Dim Fecha_Contable As String
-        Dim OtroItm As String
+        Dim SaldoInicialBodega As String
+        Dim SaldoInicial As String
+        Dim InvTransaction As String
         Dim Aitm As String
         Dim aBodega As String
         Dim aGrupo As String
@@ -36,11 +36,11 @@ Partial Public Class OBJSCORE_SQL
         End If
 
 
-        Fecha_Contable = "Select  'SI' as Bodega,Articulo,Descripcion,0 as Numero,0 TipoTrans,'SI' as Tipo,'Saldo Inicial' as Desc_Trans, 0 as Docum," & desde & " as FechaDoc, " & primerdiames & " as FechaCOnt,  AVG(Balance) as Saldo, 'Saldo inicial al " & Mid(fechadesde, 1, 10) & "' as Glosa,  sum(Cantidad) as Cantidad, sum(precio) as Precio, AVG(CalcPrice) as Costo, sum(TransValue)  AS TransValue, 0 AS Balance, 0 AS CalcPrice, " & primerdiames & " as FecCreac, 0 as TransNum  from Kardex WHERE" & sCondicionWhereSI
+        SaldoInicial = "Select  'SI' as Bodega,Articulo,Descripcion,0 as Numero,0 TipoTrans,'SI' as Tipo,'Saldo Inicial' as Desc_Trans, 0 as Docum," & desde & " as FechaDoc, " & primerdiames & " as FechaCOnt,  AVG(Balance) as Saldo, 'Saldo inicial al " & Mid(fechadesde, 1, 10) & "' as Glosa,  sum(Cantidad) as Cantidad, sum(precio) as Precio, AVG(CalcPrice) as Costo, sum(TransValue)  AS TransValue, 0 AS Balance, 0 AS CalcPrice, " & primerdiames & " as FecCreac, 0 as TransNum  from Kardex WHERE" & sCondicionWhereSI
 
-        Fecha_Real = "Select  Bodega,Articulo,Descripcion,0 as Numero,0 TipoTrans,'SI' as Tipo,'Saldo Inicial' as Desc_Trans, 0 as Docum," & desde & " as FechaDoc, " & primerdiames & " as FechaCOnt,  AVG(Balance) as Saldo, 'Saldo inicial al " & Mid(fechadesde, 1, 10) & "' as Glosa,  sum(Cantidad) as Cantidad, sum(precio) as Precio, AVG(CalcPrice) as Costo, sum(TransValue)  AS TransValue, 0 AS Balance, 0 AS CalcPrice,  " & primerdiames & " as FecCreac, 0 as TransNum   from Kardex WHERE" & sCondicionWhereSI
+        SaldoInicialBodega = "Select  Bodega,Articulo,Descripcion,0 as Numero,0 TipoTrans,'SI' as Tipo,'Saldo Inicial' as Desc_Trans, 0 as Docum," & desde & " as FechaDoc, " & primerdiames & " as FechaCOnt,  AVG(Balance) as Saldo, 'Saldo inicial al " & Mid(fechadesde, 1, 10) & "' as Glosa,  sum(Cantidad) as Cantidad, sum(precio) as Precio, AVG(CalcPrice) as Costo, sum(TransValue)  AS TransValue, 0 AS Balance, 0 AS CalcPrice,  " & primerdiames & " as FecCreac, 0 as TransNum   from Kardex WHERE" & sCondicionWhereSI
 
-        OtroItm = " UNION ALL Select Bodega,Articulo,Descripcion, Numero,TIpoTrans,Tipo,Desc_Trans,Docum,FechaDoc,FechaCOnt,saldo,Glosa,Cantidad,Precio,Cost as Costo, TransValue, Balance, CalcPrice, CreateDate as FecCreac, TransNum from Kardex WHERE " & sCondicionWhereFecha
+        InvTransaction = " UNION ALL Select Bodega,Articulo,Descripcion, Numero,TIpoTrans,Tipo,Desc_Trans,Docum,FechaDoc,FechaCOnt,saldo,Glosa,Cantidad,Precio,Cost as Costo, TransValue, Balance, CalcPrice, CreateDate as FecCreac, TransNum from Kardex WHERE " & sCondicionWhereFecha
 
         Articulo = Replace(Articulo, "'", "''")
         Aitm = "  and Articulo = '" & Articulo & "'"
@@ -56,7 +56,7 @@ Partial Public Class OBJSCORE_SQL
 
 
         If CostoPorBodega = True Then
-            query = Fecha_Real
+            query = SaldoInicialBodega
             If fecctble = "Y" Then
                 Ordenamiento = " ORDER BY Bodega,Articulo, FechaCOnt, TransNum"
 
@@ -65,7 +65,7 @@ Partial Public Class OBJSCORE_SQL
             End If
             CampoAgrupar = " group by bodega, Articulo,Descripcion"
         Else
-            query = Fecha_Contable
+            query = SaldoInicial
             If fecctble = "Y" Then
                 Ordenamiento = " ORDER BY Articulo, FechaCOnt, TransNum"
             Else
@@ -79,45 +79,45 @@ Partial Public Class OBJSCORE_SQL
 
 
         If Bodega = "" And Articulo = "" And Grupo = "" Then
-            query = query & CampoAgrupar & OtroItm & Ordenamiento
+            query = query & CampoAgrupar & InvTransaction & Ordenamiento
         End If
 
         'By item
         If Bodega = "" And Articulo <> "" And Grupo = "" Then
-            query = query & Aitm & CampoAgrupar & OtroItm & Aitm & Ordenamiento
+            query = query & Aitm & CampoAgrupar & InvTransaction & Aitm & Ordenamiento
 
         End If
         'By item grupo
         If Bodega = "" And Articulo <> "" And Grupo <> "" Then
-            query = query & Aitm & aGrupo & CampoAgrupar & OtroItm & Aitm & aGrupo & Ordenamiento
+            query = query & Aitm & aGrupo & CampoAgrupar & InvTransaction & Aitm & aGrupo & Ordenamiento
 
         End If
 
         'By  grupo
         If Bodega = "" And Articulo = "" And Grupo <> "" Then
-            query = query & aGrupo & CampoAgrupar & OtroItm & aGrupo & Ordenamiento
+            query = query & aGrupo & CampoAgrupar & InvTransaction & aGrupo & Ordenamiento
 
         End If
 
         'By  bodega
         If Bodega <> "" And Articulo = "" And Grupo = "" Then
-            query = query & aBodega & CampoAgrupar & OtroItm & aBodega & Ordenamiento
+            query = query & aBodega & CampoAgrupar & InvTransaction & aBodega & Ordenamiento
 
         End If
         'By item & bodega
         If Bodega <> "" And Articulo <> "" And Grupo = "" Then
-            query = query & Aitm & aBodega & CampoAgrupar & OtroItm & Aitm & aBodega & Ordenamiento
+            query = query & Aitm & aBodega & CampoAgrupar & InvTransaction & Aitm & aBodega & Ordenamiento
 
         End If
 
         'By item, bodega y grupo
         If Bodega <> "" And Articulo <> "" And Grupo <> "" Then
-            query = query & Aitm & aBodega & aGrupo & CampoAgrupar & OtroItm & Aitm & aBodega & aGrupo & Ordenamiento
+            query = query & Aitm & aBodega & aGrupo & CampoAgrupar & InvTransaction & Aitm & aBodega & aGrupo & Ordenamiento
 
         End If
         'By  bodega y grupo
         If Bodega <> "" And Articulo = "" And Grupo <> "" Then
-            query = query & aBodega & aGrupo & CampoAgrupar & OtroItm & aBodega & aGrupo & Ordenamiento
+            query = query & aBodega & aGrupo & CampoAgrupar & InvTransaction & aBodega & aGrupo & Ordenamiento
 
         End If
 
