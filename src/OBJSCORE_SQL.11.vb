@@ -15,14 +15,12 @@ Partial Public Class OBJSCORE_SQL
         Dim Version As String = GetVersion_SQL_2000("")
 
         desde1 = Mid(desde, 4, 10)
-        desde1 = CDate(desde1)
         hasta1 = Mid(desde, 4, 10)
-        hasta1 = CDate(desde1)
+        hasta1 = desde1
         ano_ant = Mid(desde, 4, 10)
-        ano_ant = CDate(desde1)
+        ano_ant = desde1
         desde1 = desde1.AddDays(-1)
         hasta1 = Mid(hasta, 4, 10)
-        hasta1 = CDate(hasta1)
         hasta1 = hasta1.AddDays(-1)
         fecha_print = Getfecha(hasta1)
         ano_ant = DateSerial(ano_ant.Year, 1, 1).AddDays(-1)
@@ -280,14 +278,12 @@ Partial Public Class OBJSCORE_SQL
 
 
         desde1 = Mid(desde, 4, 10)
-        desde1 = CDate(desde1)
         hasta1 = Mid(desde, 4, 10)
-        hasta1 = CDate(desde1)
+        hasta1 = desde1
         ano_ant = Mid(desde, 4, 10)
-        ano_ant = CDate(desde1)
+        ano_ant = desde1
         desde1 = desde1.AddDays(-1)
         hasta1 = Mid(hasta, 4, 10)
-        hasta1 = CDate(hasta1)
         hasta1 = hasta1.AddDays(-1)
         fecha_print = Getfecha(hasta1)
         ano_ant = DateSerial(ano_ant.Year, 1, 1).AddDays(-1)
