@@ -325,7 +325,7 @@ Partial Public Class OBJSCORE_SQL
             oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             oRss.DoQuery(Cuentas)
             Combo = CDec(oRss.Fields.Item("IVA").Value)
-            Mysumcomboint = CDbl(Val(Combo))
+            Mysumcomboint = Val(Combo)
         Catch exc As Exception
             MessageBox.Show(exc.Message & " GetIVAComprasAñoAnterior_AGRUPADO")
         End Try
@@ -400,7 +400,7 @@ Partial Public Class OBJSCORE_SQL
             oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             oRss.DoQuery(Cuentas)
             Combo = CDec(oRss.Fields.Item("IVA").Value)
-            Mysumcomboint = CDbl(Val(Combo))
+            Mysumcomboint = Val(Combo)
         Catch exc As Exception
             MessageBox.Show(exc.Message & " GetIVAComprasAñoAnterior_AGRUPADO")
         End Try
