@@ -218,8 +218,7 @@ Partial Public Class OBJSCORE_SQL
     CardCode As String, DocNum As Integer, FolioPref As String, FolioNum As Integer, DocDate As String, _
     Doctype As String, Status As String, Reference As String, BPLId As Integer) As Integer
 
-        Dim str As String = Carga_ZLIB1()
-        numero = DoQueryValor(str)
+        numero = DoQueryValor(Carga_ZLIB1())
         Dim newNumero As Integer = numero + 1
         Dim idnumero As String = Format(newNumero, "00000000")
         Dim iname As String = idnumero
