@@ -267,7 +267,7 @@ Partial Public Class OBJSCORE_SQL
         Dim Cuentas As String
         Dim Combo As Decimal
         Dim Mysumcomboint As Long
-        Dim NoAg As String = GetINdicadorNulo()
+        Dim valorNulo As String = GetINdicadorNulo()
 
         Dim Cta1, Cta2, Cta3, Cta4, Cta5, Cta6 As String
         Dim X1 As String
@@ -319,7 +319,7 @@ Partial Public Class OBJSCORE_SQL
         End If
 
         If Cuentas = "" Then Cuentas = " SUM(0) AS IVA"
-        Cuentas = "SELECT " & Cuentas & " FROM LIBRO_COMPRAS WHERE FECHACON BETWEEN " & desde & "  AND " & hasta & " AND FECHA < " & FECHA & " and (CLASIF <> '" & NoAg & "' or CLASIF IS NULL) "
+        Cuentas = "SELECT " & Cuentas & " FROM LIBRO_COMPRAS WHERE FECHACON BETWEEN " & desde & "  AND " & hasta & " AND FECHA < " & FECHA & " and (CLASIF <> '" & valorNulo & "' or CLASIF IS NULL) "
 
         Try
             oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
@@ -342,7 +342,7 @@ Partial Public Class OBJSCORE_SQL
         Dim Cuentas As String
         Dim Combo As Decimal
         Dim Mysumcomboint As Long
-        Dim NoAg As String = GetINdicadorNulo()
+        Dim valorNulo As String = GetINdicadorNulo()
 
         Dim Cta1, Cta2, Cta3, Cta4, Cta5, Cta6 As String
         Dim X1 As String
@@ -394,7 +394,7 @@ Partial Public Class OBJSCORE_SQL
         End If
 
         If Cuentas = "" Then Cuentas = " SUM(0) AS IVA"
-        Cuentas = "SELECT " & Cuentas & " FROM LIBRO_COMPRAS WHERE FECHA BETWEEN " & desde & "  AND " & hasta & " AND FECHACON > " & FECHA & " and (CLASIF <> '" & NoAg & "' or CLASIF IS NULL)"
+        Cuentas = "SELECT " & Cuentas & " FROM LIBRO_COMPRAS WHERE FECHA BETWEEN " & desde & "  AND " & hasta & " AND FECHACON > " & FECHA & " and (CLASIF <> '" & valorNulo & "' or CLASIF IS NULL)"
 
         Try
             oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
