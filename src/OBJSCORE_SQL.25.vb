@@ -265,8 +265,8 @@ Partial Public Class OBJSCORE_SQL
         Dim result As String
         Dim ods As New DataTable
         Dim Cuentas As String
-        Dim Combo As Decimal
-        Dim Mysumcomboint As Long
+        Dim total As Decimal
+        Dim aux As Long
         Dim valorNulo As String = GetINdicadorNulo()
 
         Dim Cta1, Cta2, Cta3, Cta4, Cta5, Cta6 As String
@@ -324,15 +324,15 @@ Partial Public Class OBJSCORE_SQL
         Try
             oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             oRss.DoQuery(Cuentas)
-            Combo = CDec(oRss.Fields.Item("IVA").Value)
-            Mysumcomboint = Val(Combo)
+            total = CDec(oRss.Fields.Item("IVA").Value)
+            aux = Val(total)
         Catch exc As Exception
             MessageBox.Show(exc.Message & " GetIVAComprasAñoAnterior_AGRUPADO")
         End Try
 
         LiberarObjetos(oRss)
 
-        Return Mysumcomboint
+        Return aux
 
     End Function
 
@@ -340,8 +340,8 @@ Partial Public Class OBJSCORE_SQL
         Dim result As String
         Dim ods As New DataTable
         Dim Cuentas As String
-        Dim Combo As Decimal
-        Dim Mysumcomboint As Long
+        Dim total As Decimal
+        Dim aux As Long
         Dim valorNulo As String = GetINdicadorNulo()
 
         Dim Cta1, Cta2, Cta3, Cta4, Cta5, Cta6 As String
@@ -399,15 +399,15 @@ Partial Public Class OBJSCORE_SQL
         Try
             oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             oRss.DoQuery(Cuentas)
-            Combo = CDec(oRss.Fields.Item("IVA").Value)
-            Mysumcomboint = Val(Combo)
+            total = CDec(oRss.Fields.Item("IVA").Value)
+            aux = Val(total)
         Catch exc As Exception
             MessageBox.Show(exc.Message & " GetIVAComprasAñoAnterior_AGRUPADO")
         End Try
 
         LiberarObjetos(oRss)
 
-        Return Mysumcomboint
+        Return aux
 
     End Function
 #End Region
