@@ -74,7 +74,7 @@ Partial Public Class VERIFICACATALOGO_SBO
                 oUserField.SubType = SAPbobsCOM.BoFldSubTypes.st_None
                 oUserField.Size = 30
                 oUserField.EditSize = 30
-                oUserField.DefaultValue = "SapLlUser"
+                oUserField.DefaultValue = ""
                 oUserField.Mandatory = SAPbobsCOM.BoYesNoEnum.tNO
                 Try
                     RetVal = oUserField.Add()
