@@ -427,10 +427,12 @@ Partial Public Class Eventos
                             Dim strMsg As Integer
                             strMsg = App.MessageBox("¿Desea grabar las modificaciones?", 3, "&Yes!", "&No", "&Cancelar")
 
-                            ' Only answer 1 cancels the close. Nothing is saved at this point; the
-                            ' form stays open so the user can press btnAct. Any other answer lets
-                            ' the close go ahead.
+                            ' Yes saves through btnAct and lets the close go ahead, No closes
+                            ' without saving, and Cancel keeps the form open.
                             If strMsg = 1 Then
+                                oForm.Items.Item("btnAct").Click()
+                                FlagSalida = True
+                            ElseIf strMsg = 3 Then
                                 FlagSalida = False
                                 BubbleEvent = False
                             Else

@@ -68,12 +68,13 @@ Public Class ConfigurationTests
     Public Sub SIILineRemovedByRightClickIsKeptUntilSaved()
         AddOn.Current.Type("menu SBOFrmAsigSII", "cell SBOFrmAsigSII mtx col2 1 33")
         Assert.Contains("mtx [matrix] 0 rows", AddOn.Current.Type("rightclick SBOFrmAsigSII mtx col0 1", "menu DelLine", "show SBOFrmAsigSII"))
-        Dim output = AddOn.Current.Type("close SBOFrmAsigSII", "1")
+        ' Closing with edits pending asks first: Cancel keeps the form, Yes saves and closes.
+        Dim output = AddOn.Current.Type("close SBOFrmAsigSII", "3")
         Assert.Contains("[message] ¿Desea grabar las modificaciones?", output)
         Assert.DoesNotContain("[form] closed", output)
-        output = AddOn.Current.Type("click SBOFrmAsigSII btnCancel")
+        output = AddOn.Current.Type("close SBOFrmAsigSII", "1")
+        Assert.Equal("delete from dbo.[@ZOIDCSII]", AddOn.Statements(output).Single())
         Assert.Contains("[form] closed SBOFrmAsigSII", output)
-        Assert.Empty(AddOn.Statements(output))
     End Sub
 
     <Theory>
