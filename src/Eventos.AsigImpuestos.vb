@@ -281,38 +281,38 @@ Partial Public Class Eventos
     End Function
 
     ''' <summary>
-    ''' Returns False at the first listed character found in the name. An empty name contains none
-    ''' of them and returns True.
+    ''' Returns False at the first listed character found anywhere in the name, the first one
+    ''' included. An empty name contains none of them and returns True.
     ''' </summary>
     Private Function valida_nombre_columna(ByVal nombre As String) As Boolean
 
-        If nombre.IndexOfAny(".") > 0 Then Return False
-        If nombre.IndexOfAny(",") > 0 Then Return False
-        If nombre.IndexOfAny(" ") > 0 Then Return False
-        If nombre.IndexOfAny("@") > 0 Then Return False
-        If nombre.IndexOfAny("%") > 0 Then Return False
-        If nombre.IndexOfAny("-") > 0 Then Return False
-        If nombre.IndexOfAny("'") > 0 Then Return False
-        If nombre.IndexOfAny("/") > 0 Then Return False
-        If nombre.IndexOfAny("!") > 0 Then Return False
-        If nombre.IndexOfAny("¡") > 0 Then Return False
-        If nombre.IndexOfAny("""") > 0 Then Return False
-        If nombre.IndexOfAny("?") > 0 Then Return False
-        If nombre.IndexOfAny("¿") > 0 Then Return False
-        If nombre.IndexOfAny("*") > 0 Then Return False
-        If nombre.IndexOfAny("+") > 0 Then Return False
-        If nombre.IndexOfAny("]") > 0 Then Return False
-        If nombre.IndexOfAny("[") > 0 Then Return False
-        If nombre.IndexOfAny("(") > 0 Then Return False
-        If nombre.IndexOfAny(")") > 0 Then Return False
-        If nombre.IndexOfAny("{") > 0 Then Return False
-        If nombre.IndexOfAny("}") > 0 Then Return False
-        If nombre.IndexOfAny("#") > 0 Then Return False
-        If nombre.IndexOfAny("=") > 0 Then Return False
-        If nombre.IndexOfAny(":") > 0 Then Return False
-        If nombre.IndexOfAny(";") > 0 Then Return False
-        If nombre.IndexOfAny("<") > 0 Then Return False
-        If nombre.IndexOfAny(">") > 0 Then Return False
+        If nombre.IndexOfAny(".") >= 0 Then Return False
+        If nombre.IndexOfAny(",") >= 0 Then Return False
+        If nombre.IndexOfAny(" ") >= 0 Then Return False
+        If nombre.IndexOfAny("@") >= 0 Then Return False
+        If nombre.IndexOfAny("%") >= 0 Then Return False
+        If nombre.IndexOfAny("-") >= 0 Then Return False
+        If nombre.IndexOfAny("'") >= 0 Then Return False
+        If nombre.IndexOfAny("/") >= 0 Then Return False
+        If nombre.IndexOfAny("!") >= 0 Then Return False
+        If nombre.IndexOfAny("¡") >= 0 Then Return False
+        If nombre.IndexOfAny("""") >= 0 Then Return False
+        If nombre.IndexOfAny("?") >= 0 Then Return False
+        If nombre.IndexOfAny("¿") >= 0 Then Return False
+        If nombre.IndexOfAny("*") >= 0 Then Return False
+        If nombre.IndexOfAny("+") >= 0 Then Return False
+        If nombre.IndexOfAny("]") >= 0 Then Return False
+        If nombre.IndexOfAny("[") >= 0 Then Return False
+        If nombre.IndexOfAny("(") >= 0 Then Return False
+        If nombre.IndexOfAny(")") >= 0 Then Return False
+        If nombre.IndexOfAny("{") >= 0 Then Return False
+        If nombre.IndexOfAny("}") >= 0 Then Return False
+        If nombre.IndexOfAny("#") >= 0 Then Return False
+        If nombre.IndexOfAny("=") >= 0 Then Return False
+        If nombre.IndexOfAny(":") >= 0 Then Return False
+        If nombre.IndexOfAny(";") >= 0 Then Return False
+        If nombre.IndexOfAny("<") >= 0 Then Return False
+        If nombre.IndexOfAny(">") >= 0 Then Return False
 
         Return True
     End Function

@@ -53,6 +53,11 @@ Public Class ConfigurationTests
     End Sub
 
     <Fact>
+    Public Sub TaxColumnNamesRefuseTheListedCharactersAnywhere()
+        Assert.Equal({True, False, False}, {"IVA_1", "IVA.1", ".IVA"}.Select(Function(n) CBool(BookDesk.Routine("valida_nombre_columna", n))))
+    End Sub
+
+    <Fact>
     Public Sub SIICodesReplaceTheStoredOnes()
         AddOn.Current.Type("menu SBOFrmAsigSII")
         Dim output = AddOn.Current.Type("cell SBOFrmAsigSII mtx col1 1 V", "cell SBOFrmAsigSII mtx col2 1 33", "cell SBOFrmAsigSII mtx col3 1 ""Factura electrónica""",
