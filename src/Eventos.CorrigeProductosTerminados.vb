@@ -18,7 +18,7 @@ Partial Public Class Eventos
         Dim item As String
         Dim bod As String
         Dim fecha_inicio As Date
-        Dim factor As Decimal
+        Dim factor As Decimal = 1
         Dim costo_u As Decimal
         Dim costo_t As Decimal
         Dim c_unt_ant As Decimal
@@ -39,8 +39,9 @@ Partial Public Class Eventos
             dt2 = OBJSCORE.Getfactores(CInt(año), moneda, CInt(Mid(n, 1, 1)), SepDecimalB1)
         End If
         fecha_inicio = fecha_periodo_anterior
-        ' Only the first factor row returned for the year, currency and period is used.
-        factor = dt2.Rows(0).Item("U_factor")
+        ' Only the first factor row returned for the year, currency and period is used. A row
+        ' dated after the first semester looks up no factor and keeps its cost (factor 1).
+        If dt2 IsNot Nothing Then factor = dt2.Rows(0).Item("U_factor")
         costo_u = dtt.Rows(i).Item("U_UnitCost") * dtt.Rows(i).Item("U_Qty")
         ' costo_t is per unit and not scaled by quantity. A unit cost of 10 with factor 1.05 gives
         ' 10.5.

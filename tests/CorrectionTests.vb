@@ -272,6 +272,9 @@ Public Class CorrectionTests
         Assert.Equal(94.5, CDbl(core.Escritos(1)(1)), 6)
         Assert.Equal(90.0, CDbl(core.Escritos(2)(1)))
         Assert.Equal(110D, CDec(core.Escritos(3)(1)))
+        ' A finished good of the second semester looks up no factor and keeps its cost.
+        addon.Corrige_Productos_Terminados(zcin1, 2, #6/30/2025#, #12/31/2024#, "P", core, 2025)
+        Assert.Equal(100D, CDec(core.Escritos(4)(1)))
         Assert.All(core.Escritos, Sub(v) Assert.Equal("C", v(4)))
     End Sub
 
