@@ -197,7 +197,7 @@ Public Class OBJSCOREREPORTS_HANA
         Dim value As Double
         Dim sqlstr As String
         oRecordSet = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-        sqlstr = "select top 1 ""Balance"" from """ & Generales.BaseHANA & """.""Kardex"" WHERE ""fechacont"" < " & fecha_ini & " and ""Articulo"" = '" & EscapeSql(Articulo) & "' order by ""FechaDoc"" DESC  , ""numero"" DESC"
+        sqlstr = "select top 1 ""Balance"" from """ & Generales.BaseHANA & """.""KARDEX"" WHERE ""FechaCont"" < " & fecha_ini & " and ""Articulo"" = '" & EscapeSql(Articulo) & "' order by ""FechaDoc"" DESC  , ""Numero"" DESC"
         Try
             oRecordSet.DoQuery(sqlstr)
             value = oRecordSet.Fields.Item("Balance").Value
@@ -212,11 +212,11 @@ Public Class OBJSCOREREPORTS_HANA
         Dim value As Double
         Dim sqlstr As String
         oRecordSet = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-        sqlstr = "select top 1 ""Balance"" from """ & Generales.BaseHANA & """.""Kardex"" WHERE ""fechacont"" < " & fecha_ini & " and ""Articulo"" = '" & EscapeSql(Articulo) & "' order by ""FechaDoc"" DESC  , ""numero"" DESC"
+        sqlstr = "select top 1 ""CalcPrice"" from """ & Generales.BaseHANA & """.""KARDEX"" WHERE ""FechaCont"" < " & fecha_ini & " and ""Articulo"" = '" & EscapeSql(Articulo) & "' order by ""FechaDoc"" DESC  , ""Numero"" DESC"
 
         Try
             oRecordSet.DoQuery(sqlstr)
-            value = oRecordSet.Fields.Item("Balance").Value
+            value = oRecordSet.Fields.Item("CalcPrice").Value
             OBJSCORE_HANA.LiberarObjetos(oRecordSet)
         Catch
             value = 0
@@ -228,7 +228,7 @@ Public Class OBJSCOREREPORTS_HANA
         Dim value As Double
         Dim sqlstr As String
         oRecordSet = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-        sqlstr = "select top 1 ""Balance"" from """ & Generales.BaseHANA & """.""Kardex"" WHERE ""fechacont"" < " & fecha_ini & " and ""Articulo"" = '" & EscapeSql(Articulo) & "'  and ""Bodega"" =  '" & EscapeSql(bodega) & "' order by ""FechaDoc"" DESC , ""numero"" DESC"
+        sqlstr = "select top 1 ""Balance"" from """ & Generales.BaseHANA & """.""KARDEX"" WHERE ""FechaCont"" < " & fecha_ini & " and ""Articulo"" = '" & EscapeSql(Articulo) & "'  and ""Bodega"" =  '" & EscapeSql(bodega) & "' order by ""FechaDoc"" DESC , ""Numero"" DESC"
 
         Try
             oRecordSet.DoQuery(sqlstr)
@@ -243,11 +243,11 @@ Public Class OBJSCOREREPORTS_HANA
         Dim value As Double
         Dim sqlstr As String
         oRecordSet = Eventos.diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-        sqlstr = "select top 1 ""Balance"" from """ & Generales.BaseHANA & """.""Kardex"" WHERE ""fechacont"" < " & fecha_ini & " and ""Articulo"" = '" & EscapeSql(Articulo) & "' and ""Bodega"" =  '" & EscapeSql(bodega) & "'  order by ""FechaDoc"" DESC , ""numero"" DESC"
+        sqlstr = "select top 1 ""CalcPrice"" from """ & Generales.BaseHANA & """.""KARDEX"" WHERE ""FechaCont"" < " & fecha_ini & " and ""Articulo"" = '" & EscapeSql(Articulo) & "' and ""Bodega"" =  '" & EscapeSql(bodega) & "'  order by ""FechaDoc"" DESC , ""Numero"" DESC"
 
         Try
             oRecordSet.DoQuery(sqlstr)
-            value = oRecordSet.Fields.Item("Balance").Value
+            value = oRecordSet.Fields.Item("CalcPrice").Value
             OBJSCORE_HANA.LiberarObjetos(oRecordSet)
         Catch
             value = 0

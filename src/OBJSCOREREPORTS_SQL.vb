@@ -214,13 +214,13 @@ salir:
 
     Public Function Get_calcprice_inicial(ByVal Articulo As String, ByVal fecha_ini As String) As Double
         Dim query As String
-        query = "select top 1 Balance from Kardex WHERE fechacont < " & fecha_ini & " and Articulo = '" & Texto(Articulo) & "' order by FechaDoc DESC  , numero DESC"
+        query = "select top 1 CalcPrice from Kardex WHERE fechacont < " & fecha_ini & " and Articulo = '" & Texto(Articulo) & "' order by FechaDoc DESC  , numero DESC"
         Dim balance As Double
 
         Try
             oRss1 = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             oRss1.DoQuery(query)
-            balance = oRss1.Fields.Item("Balance").Value
+            balance = oRss1.Fields.Item("CalcPrice").Value
             LiberarObjetos(oRss1)
         Catch
             balance = 0
@@ -250,14 +250,14 @@ salir:
 
     Public Function Get_calcprice_bod_inicial(ByVal Articulo As String, ByVal fecha_ini As String, ByVal bodega As String) As Double
         Dim query As String
-        query = "select top 1 Balance from Kardex WHERE fechacont < " & fecha_ini & " and Articulo = '" & Texto(Articulo) & "' and Bodega =  '" & Texto(bodega) & "'  order by FechaDoc DESC , numero DESC"
+        query = "select top 1 CalcPrice from Kardex WHERE fechacont < " & fecha_ini & " and Articulo = '" & Texto(Articulo) & "' and Bodega =  '" & Texto(bodega) & "'  order by FechaDoc DESC , numero DESC"
         Dim cmd As New SqlClient.SqlCommand(query, cnn)
         Dim balance As Double
 
         Try
             oRss1 = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             oRss1.DoQuery(query)
-            balance = oRss1.Fields.Item("Balance").Value
+            balance = oRss1.Fields.Item("CalcPrice").Value
             LiberarObjetos(oRss1)
         Catch
             balance = 0
