@@ -70,6 +70,9 @@ Partial Public Class OBJSCORE_HANA
             hasOrig = False
         End If
 
+        ' The branch column that InsertNulos fills is copied too where the table has it.
+        Dim campoBPLId As String = IIf(GetCamposTabla("@ZNUL1", " ""AliasID"" = 'BPLId' ").Rows.Count > 0, ", ""U_BPLId"" ", "")
+
         Dim oTrans As Odbc.OdbcTransaction
         Dim vExisteConExiste As Integer
         Dim strSql As String
@@ -86,7 +89,7 @@ Partial Public Class OBJSCORE_HANA
         ' Cambiando Codigos
         If vExisteConExiste > 0 Then
             'Obtenemos data en una tabla temporal
-            strSql = "CREATE LOCAL TEMPORARY TABLE """ & BaseHANA & """.""#t1"" AS (SELECT ROW_NUMBER() OVER (ORDER BY ""Code"") AS ""Code"", ""U_TIPO"", ""U_DOCUM"", ""U_NUMERO"", ""U_FECHA"", ""U_RUT"", ""U_DESCRIP"", ""U_FOLIO"", ""U_INDIC"" " & IIf(hasOrig = False, "", ", ""U_ORIG_DOC"" ") & " FROM """ & BaseHANA & """.""@ZNUL1"")"
+            strSql = "CREATE LOCAL TEMPORARY TABLE """ & BaseHANA & """.""#t1"" AS (SELECT ROW_NUMBER() OVER (ORDER BY ""Code"") AS ""Code"", ""U_TIPO"", ""U_DOCUM"", ""U_NUMERO"", ""U_FECHA"", ""U_RUT"", ""U_DESCRIP"", ""U_FOLIO"", ""U_INDIC"" " & IIf(hasOrig = False, "", ", ""U_ORIG_DOC"" ") & campoBPLId & " FROM """ & BaseHANA & """.""@ZNUL1"")"
             oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             oRss.DoQuery(strSql)
             vExisteConExiste = 1
@@ -105,7 +108,7 @@ Partial Public Class OBJSCORE_HANA
                 LiberarObjetos(oRss)
 
                 'Ingresamos los datos
-                strSql = "INSERT INTO """ & BaseHANA & """.""@ZNUL1"" SELECT RIGHT('00000000' || TO_VARCHAR(""Code""),8) AS ""Code"", RIGHT('00000000' || TO_VARCHAR(""Code""),8) AS ""Name"", ""U_TIPO"", ""U_DOCUM"", ""U_NUMERO"", ""U_FECHA"", ""U_RUT"", ""U_DESCRIP"", ""U_FOLIO"", ""U_INDIC"" " & IIf(hasOrig = False, "", ", ""U_ORIG_DOC"" ") & " FROM """ & BaseHANA & """.""#t1"""
+                strSql = "INSERT INTO """ & BaseHANA & """.""@ZNUL1"" (""Code"", ""Name"", ""U_TIPO"", ""U_DOCUM"", ""U_NUMERO"", ""U_FECHA"", ""U_RUT"", ""U_DESCRIP"", ""U_FOLIO"", ""U_INDIC"" " & IIf(hasOrig = False, "", ", ""U_ORIG_DOC"" ") & campoBPLId & ") SELECT RIGHT('00000000' || TO_VARCHAR(""Code""),8) AS ""Code"", RIGHT('00000000' || TO_VARCHAR(""Code""),8) AS ""Name"", ""U_TIPO"", ""U_DOCUM"", ""U_NUMERO"", ""U_FECHA"", ""U_RUT"", ""U_DESCRIP"", ""U_FOLIO"", ""U_INDIC"" " & IIf(hasOrig = False, "", ", ""U_ORIG_DOC"" ") & campoBPLId & " FROM """ & BaseHANA & """.""#t1"""
                 oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
                 oRss.DoQuery(strSql)
                 LiberarObjetos(oRss)

@@ -10,6 +10,9 @@ Partial Public Class OBJSCORE_SQL
         Dim dt As DataTable
         dt = GetCamposTabla("@ZNUL1", "Column_NAme LIKE '%ORIG%'")
         If dt.Rows.Count > 0 Then existecampo_U_origen = True Else existecampo_U_origen = False
+        ' The branch column that InsertNulos fills is copied too where the table has it.
+        Dim campo_U_BPLId As String = ""
+        If GetCamposTabla("@ZNUL1", "Column_NAme = 'U_BPLId'").Rows.Count > 0 Then campo_U_BPLId = ", U_BPLId"
 
         Dim str As String
         Dim ntotal_registros As Integer
@@ -20,9 +23,9 @@ Partial Public Class OBJSCORE_SQL
         LiberarObjetos(oRss)
         If ntotal_registros > 0 Then
             If existecampo_U_origen = False Then
-                str = "select identity(int, 1,1) as code, U_TIPO, U_DOCUM, U_NUMERO, U_FECHA, U_RUT, U_DESCRIP, U_FOLIO, U_INDIC into #t1 from [@znul1]"
+                str = "select identity(int, 1,1) as code, U_TIPO, U_DOCUM, U_NUMERO, U_FECHA, U_RUT, U_DESCRIP, U_FOLIO, U_INDIC" & campo_U_BPLId & " into #t1 from [@znul1]"
             Else
-                str = "select identity(int, 1,1) as code, U_TIPO, U_DOCUM, U_NUMERO, U_FECHA, U_RUT, U_DESCRIP, U_FOLIO, U_INDIC, U_ORIG_DOC into #t1 from [@znul1]"
+                str = "select identity(int, 1,1) as code, U_TIPO, U_DOCUM, U_NUMERO, U_FECHA, U_RUT, U_DESCRIP, U_FOLIO, U_INDIC, U_ORIG_DOC" & campo_U_BPLId & " into #t1 from [@znul1]"
             End If
 
 
@@ -44,9 +47,9 @@ Partial Public Class OBJSCORE_SQL
                 oRss.DoQuery(str)
                 LiberarObjetos(oRss)
                 If existecampo_U_origen = False Then
-                    str = "insert into [@znul1] select right('00000000' + convert(varchar(8),code),8) as code, right('00000000' + convert(varchar(8),code),8) as name, U_TIPO, U_DOCUM, U_NUMERO, U_FECHA, U_RUT, U_DESCRIP, U_FOLIO, U_INDIC from #t1"
+                    str = "insert into [@znul1] (Code, Name, U_TIPO, U_DOCUM, U_NUMERO, U_FECHA, U_RUT, U_DESCRIP, U_FOLIO, U_INDIC" & campo_U_BPLId & ") select right('00000000' + convert(varchar(8),code),8) as code, right('00000000' + convert(varchar(8),code),8) as name, U_TIPO, U_DOCUM, U_NUMERO, U_FECHA, U_RUT, U_DESCRIP, U_FOLIO, U_INDIC" & campo_U_BPLId & " from #t1"
                 Else
-                    str = "insert into [@znul1] select right('00000000' + convert(varchar(8),code),8) as code, right('00000000' + convert(varchar(8),code),8) as name, U_TIPO, U_DOCUM, U_NUMERO, U_FECHA, U_RUT, U_DESCRIP, U_FOLIO, U_INDIC, U_ORIG_DOC from #t1"
+                    str = "insert into [@znul1] (Code, Name, U_TIPO, U_DOCUM, U_NUMERO, U_FECHA, U_RUT, U_DESCRIP, U_FOLIO, U_INDIC, U_ORIG_DOC" & campo_U_BPLId & ") select right('00000000' + convert(varchar(8),code),8) as code, right('00000000' + convert(varchar(8),code),8) as name, U_TIPO, U_DOCUM, U_NUMERO, U_FECHA, U_RUT, U_DESCRIP, U_FOLIO, U_INDIC, U_ORIG_DOC" & campo_U_BPLId & " from #t1"
                 End If
 
                 oRss = diCnn.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
