@@ -404,7 +404,7 @@ Partial Public Class OBJSCORE_HANA
 
         str_tax_vacio = ""
         If Not str_tax_i1 = "" Then
-            s_credito_ventas = s_credito_ventas & "  (SUM(" & str_tax_i1
+            s_credito_ventas = s_credito_ventas & "  ((SUM(" & str_tax_i1
             str_tax_vacio = "( " & str_tax_i1 & " <> 0 "
         End If
 
@@ -434,9 +434,9 @@ Partial Public Class OBJSCORE_HANA
         End If
 
         If str_tax_i1 = "" Then
-            s_credito_ventas = s_credito_ventas & "  ((0"
+            s_credito_ventas = s_credito_ventas & "  (((0"
         End If
-        s_credito_ventas = s_credito_ventas & ") "
+        s_credito_ventas = s_credito_ventas & ")) "
         If Not str_tax_vacio = "" Then
             str_tax_vacio = str_tax_vacio & ") AND "
         End If

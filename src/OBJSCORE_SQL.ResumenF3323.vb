@@ -277,7 +277,7 @@ Partial Public Class OBJSCORE_SQL
         str_concat3 = " INSERT #T1 SELECT RIGHT('000000000' + replace(rut,'.',space(0)),12), 0 as DocVentas, 0 as DocCompras, 0 as IVA_Ventas, 0 AS IVA_Compras, 0 as Retencion_Ventas, 0 as Retencion_Compras ,"
         condicion1 = ""
         If str_valor1 <> "" Then
-            str_concat3 = str_concat3 & "  (sum(" & str_valor1
+            str_concat3 = str_concat3 & "  ((sum(" & str_valor1
             condicion1 = "( " & str_valor1 & " <> 0 "
         End If
         If str_valor2 <> "" Then
@@ -301,9 +301,9 @@ Partial Public Class OBJSCORE_SQL
             condicion1 = condicion1 & " OR " & str_valor6 & " <> 0 "
         End If
         If str_valor1 = "" Then
-            str_concat3 = str_concat3 & "  ((0"
+            str_concat3 = str_concat3 & "  (((0"
         End If
-        str_concat3 = str_concat3 & ") "
+        str_concat3 = str_concat3 & ")) "
         If condicion1 <> "" Then
             condicion1 = condicion1 & ") AND "
         End If
