@@ -77,8 +77,8 @@ Partial Public Class Eventos
             oDs.Item("txtdocentN").ValueEx = 0
             Return "A"
         Else
-            ' An error not caught by a field's own handler ends loading. Fields filled before it
-            ' stay, and the function still returns "M".
+            ' An error not caught by a field's own handler ends loading with a message. Fields
+            ' filled before it stay, and the function still returns "M".
             Try
                 Dim strCosto As String
 
@@ -296,7 +296,7 @@ Partial Public Class Eventos
                 End If
 
             Catch ex As Exception
-
+                App.MessageBox("Error al cargar registro.....verifique valor" & vbNewLine & ex.Message)
             End Try
 
         End If
