@@ -149,7 +149,8 @@ Partial Public Class Eventos
         cmborigen = aForm.Items.Item("cmborigen").Specific
         cmbBran = aForm.Items.Item("cmbBran").Specific
 
-        ' A combo with nothing selected fails here and is reported as missing data.
+        ' A combo with nothing selected, or a number that is empty or not numeric, fails here
+        ' and is reported as missing data.
         Try
             If Fg_indicador = True Or cmborigen.Selected.Value = "C" Then
 
@@ -161,7 +162,7 @@ Partial Public Class Eventos
                 indicador = "" ''Solo Indicador Compra
             End If
             codtipo = cmbtipo.Selected.Value.ToString
-            numero = txtnumero.String
+            numero = CInt(txtnumero.String)
             fecha = txtfecha.String
             observ = txtobserv.String
             prefijo = cmbprefijo.Selected.Value.ToString
