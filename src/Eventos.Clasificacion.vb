@@ -178,6 +178,8 @@ Partial Public Class Eventos
             oEdt2 = oColm2.Cells.Item(i + 1).Specific
             oCombo = oColm3.Cells.Item(i + 1).Specific
             oCombo2 = oColm4.Cells.Item(i + 1).Specific
+            ' A row with no book or classification chosen has nothing to save.
+            If oCombo.Selected Is Nothing Or oCombo2.Selected Is Nothing Then Continue For
 
             sCode = oEdt1.String
             sName = oEdt2.String
