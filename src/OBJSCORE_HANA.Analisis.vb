@@ -247,7 +247,7 @@ Partial Public Class OBJSCORE_HANA
         End Select
 
         Dim consulta As String = " CALL """ + Generales.BaseHANA + """.""SBO_SP_AROPNFIL_ANALITICO"" (" & dtA &
-                        "," & Cta & "," & Cta1 & "," & hasta & "," & hasta & "," &
+                        "," & Cta & "," & Cta1 & "," & hasta1 & "," & hasta & "," &
                         Cta2 & "," & Cta4 & "," & Cta8 & "," & CuentaG & "," +
                                                                CondTipo + ")"
         Try

@@ -27,7 +27,7 @@ Partial Public Class OBJSCORE_SQL
 
 
         ACTUALIZAR_TABLA_BRANCH()
-        query = " EXEC SBO_SP_AROPNFIL_ANALITICO " & estado & "," & codigoCta & "," & nombrecta & "," & hasta & "," & hasta & "," & rutmenorigual & "," & rutmayorigual & "," & licmenorigual & "," & licmayorigual & "," & Codautomaticos
+        query = " EXEC SBO_SP_AROPNFIL_ANALITICO " & estado & "," & codigoCta & "," & nombrecta & "," & hasta1 & "," & hasta & "," & rutmenorigual & "," & rutmayorigual & "," & licmenorigual & "," & licmayorigual & "," & Codautomaticos
         Dim Tabla As New DataTable
         Try
             Tabla = DoQueryResultDT(query)
