@@ -310,11 +310,11 @@ Partial Public Class PlistView
                         ' "X" print blank, and any other value prints as it stands.
                         Select Case Items(row).SubItems(0).Text
 
-                            ' For other ltipo values, descripcion keeps whatever the previous cell
-                            ' set.
                             Case "0"
                                 If ltipo = "COM" Then
                                     descripcion = "F"
+                                Else
+                                    descripcion = Items(row).SubItems(0).Text
                                 End If
 
 

@@ -347,6 +347,8 @@ Partial Public Class PlistView
                             Case "0"
                                 If ltipo = "COM" Then
                                     str = "F"
+                                Else
+                                    str = Items(fila).SubItems(0).Text
                                 End If
                             Case "1"
                                 If ltipo = "HON" Then
