@@ -146,9 +146,8 @@ Partial Public Class Eventos
                         Throw New Exception(ex.Message.ToString())
                     End Try
 
-                    ' When no movement is found, the else branch still tests transtype. transtype,
-                    ' creator, line_num and base_ref are not reset per item, so they hold the
-                    ' values from the last item that had movements, or 0 before any such item.
+                    ' An item with no movement rows skips every lookup and write below, so the
+                    ' transtype, creator, line_num and base_ref left by an earlier item are not read.
                     If data_set.Rows.Count <> 0 Then
                         ' transtype holds the TransType of the first movement row. The branches
                         ' below compare it with 18, 20 and 69.
