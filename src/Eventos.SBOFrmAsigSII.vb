@@ -374,11 +374,12 @@ Partial Public Class Eventos
                     oDataTable = oCFLEvento.SelectedObjects
                     Try
                         ' MultiSelection is off, so only row 0 of the selection is read. Column 0
-                        ' goes to col4 and column 1 to col5. If the read fails, the error is
-                        ' swallowed.
+                        ' goes to col4 and column 1 to col5. With nothing chosen there is no
+                        ' selection to read, and the row is left as it was.
                         strID = oDataTable.GetValue(0, 0)
                         strAsiento = oDataTable.GetValue(1, 0)
                     Catch ex As Exception
+                        Exit Sub
                     End Try
 
                     Dim oMtx As SAPbouiCOM.Matrix
@@ -389,6 +390,10 @@ Partial Public Class Eventos
                     oUDS.Item("col4").Value = strID
                     oUDS.Item("col5").Value = strAsiento
                     oMtx.SetLineData(pVal.Row)
+                    ' A chosen entry is an edit, as a typed one is.
+                    Dim oButton As SAPbouiCOM.Button
+                    oButton = oForm.Items.Item("btnAct").Specific
+                    oButton.Caption = "Actualizar"
 
                     ' When the edited row has all five columns filled, a new line is added. The
                     ' data sources are cleared first so the added line starts blank.
@@ -404,9 +409,9 @@ Partial Public Class Eventos
 
                 End If
             Else
-                ' Every key press on the form, caught before it is handled, marks the form as
-                ' having unsaved edits. The close prompt below depends on this.
-                If pVal.EventType = SAPbouiCOM.BoEventTypes.et_KEY_DOWN Then
+                ' Every key press or list choice on the form, caught before it is handled, marks
+                ' the form as having unsaved edits. The close prompt below depends on this.
+                If pVal.EventType = SAPbouiCOM.BoEventTypes.et_KEY_DOWN Or pVal.EventType = SAPbouiCOM.BoEventTypes.et_COMBO_SELECT Then
                     Dim oForm As SAPbouiCOM.Form
                     oForm = App.Forms.Item("SBOFrmAsigSII")
                     Dim oButton As SAPbouiCOM.Button

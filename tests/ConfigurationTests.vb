@@ -67,6 +67,10 @@ Public Class ConfigurationTests
         Assert.Contains("''V'', ''33'', ''Factura electrónica'', ''IE'' from dbo.[@ZOIDCSII]", sql(1))
         Assert.Contains("[status Success] Operacion exitosa...", output)
         Assert.Contains("[form] closed SBOFrmAsigSII", AddOn.Current.Type("click SBOFrmAsigSII btnAct"))
+        ' A type chosen from its list, with nothing typed, is an edit too: the button saves.
+        output = AddOn.Current.Type("menu SBOFrmAsigSII", "cell SBOFrmAsigSII mtx col1 1 C", "click SBOFrmAsigSII btnAct")
+        Assert.Contains("delete from dbo.[@ZOIDCSII]", AddOn.Statements(output))
+        Assert.Contains("[form] closed SBOFrmAsigSII", AddOn.Current.Type("click SBOFrmAsigSII btnAct"))
     End Sub
 
     <Fact>
