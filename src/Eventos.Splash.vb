@@ -100,6 +100,7 @@ Partial Public Class Eventos
             Dim SQL As String = ""
 
             Dim Ot As SAPbouiCOM.EditText
+            Dim bErrorVistas As Boolean = False
 
             With frm.Items
                 Ot = .Item("txtstatus").Specific
@@ -137,6 +138,8 @@ Partial Public Class Eventos
                         ' The flag is cleared on failure too, otherwise the spinner loop would
                         ' never end.
                         bProcessADOActive = False
+                        App.MessageBox("No se pudo crear Vistas" & vbNewLine & vbNewLine & ex.Message, 1, "Ok", "", "")
+                        bErrorVistas = True
                     End Try
 
                 End If
@@ -144,9 +147,9 @@ Partial Public Class Eventos
             End If
             Ot = frm.Items.Item("txtstatus").Specific
             Ot.String = "Fin del Proceso. Presione 'OK'"
-            ' This message appears on every path, including when view creation was skipped or
-            ' failed.
-            App.MessageBox("Tablas y Vistas Han sido refrescadas ", 1, "Ok", "", "")
+            ' This message appears on every path, including when view creation was skipped, but
+            ' not after a failed view creation, which has shown its error instead.
+            If Not bErrorVistas Then App.MessageBox("Tablas y Vistas Han sido refrescadas ", 1, "Ok", "", "")
 
             ' Arms the close-on-next-click branch at the top of this handler.
             Actualizo = True
