@@ -69,6 +69,7 @@ Partial Public Class OBJSCORE_SQL
                 If diCnn.InTransaction Then
                     diCnn.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_RollBack)
                 End If
+                MessageBox.Show(ex.Message + "  VerificaZNul")
                 LiberarObjetos(oRss)
             End Try
         End If
