@@ -296,8 +296,8 @@ Partial Public Class Eventos
                     s.borrador = FlagBorrador
 
                     s.titulo1 = sTitulo
-                    s.titulo1 = sTitulo2
-                    s.titulo1 = aLinea
+                    s.titulo2 = sTitulo2
+                    s.titulo3 = aLinea
 
                     s.TipoInf = tipo
                     s.OpenReport()
