@@ -73,9 +73,8 @@ Partial Public Class Eventos
             Mes_pro = Mid(fecha1, 9, 2)
             dia_pro = Mid(fecha1, 12, 2)
 
-            ' The parts are joined without zero padding, so month 3 and day 5 append "35", not
-            ' "0305".
-            Dim fech_proc As String = ANO_PRO & Mes_pro & dia_pro
+            ' The parts are joined as yyyyMMdd, so month 3 and day 5 append "0305".
+            Dim fech_proc As String = ANO_PRO & Format(Mes_pro, "00") & Format(dia_pro, "00")
             Dim mensaje As Integer
             ' Any year other than the previous calendar year asks for confirmation. Button 2
             ' ("No") aborts.
