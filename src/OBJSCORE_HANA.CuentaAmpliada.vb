@@ -1,9 +1,8 @@
 Imports System.Data.SqlClient
 Partial Public Class OBJSCORE_HANA
     ''' <summary>
-    ''' Returns only the item group codes found for level 1. For levels 2 and 3 the result is the
-    ''' empty table created here. A query error is shown in a message box and then swallowed, so
-    ''' callers also get an empty table on failure.
+    ''' Returns the item group codes for level 1, the item codes for level 2 and the warehouse
+    ''' codes for level 3. A query error is shown in a message box and then swallowed.
     ''' </summary>
     Public Function GetNivelGrupos_ampliada(ByVal ano As Integer, ByVal orden As Integer) As DataTable
         Dim dt As DataTable = New DataTable
@@ -53,7 +52,7 @@ Partial Public Class OBJSCORE_HANA
                 ' The WHERE test a.ItemCode = b.ItemCode drops rows where the LEFT JOIN found no
                 ' OITW row. As a result, only items with a stock row in their default warehouse
                 ' are listed.
-                str = " SELECT   c.""U_ItemCode"" FROM """ & BaseHANA & """.""@ZCIN1"" c " & _
+                str = " SELECT   c.""U_ItemCode"" AS ""ItemCode"" FROM """ & BaseHANA & """.""@ZCIN1"" c " & _
                 " INNER JOIN  """ & BaseHANA & """.""OITM"" a  on c.""U_ItemCode"" = a.""ItemCode"" " & _
                 " LEFT  JOIN  """ & BaseHANA & """.""OITB"" TB ON TB.""ItmsGrpCod"" = a.""ItmsGrpCod"" " & _
                 " LEFT  JOIN  """ & BaseHANA & """.""OITW"" b  ON b.""ItemCode"" =  a.""ItemCode"" AND b.""WhsCode"" = a.""DfltWH"" " & _
@@ -65,7 +64,7 @@ Partial Public Class OBJSCORE_HANA
                 " AND  (IFNULL(OG.""T_RefDate""," & fecha_dic & ") = " & fecha_dic & ") " & _
                 " GROUP BY c.""U_ItemCode""  "
                 Try
-                    dtItems = DoQueryResultDT(str)
+                    dt = DoQueryResultDT(str)
                 Catch ex As Exception
                     MessageBox.Show(ex.Message & " GetNivelGrupos_ampliada Item")
                 End Try
@@ -97,7 +96,7 @@ Partial Public Class OBJSCORE_HANA
                       " GROUP BY OG.""WhsCode"" "
                 End If
                 Try
-                    dtBodega = DoQueryResultDT(str)
+                    dt = DoQueryResultDT(str)
                 Catch ex As Exception
                     MessageBox.Show(ex.Message & " GetNivelGrupos_ampliada Bodega")
                 End Try
