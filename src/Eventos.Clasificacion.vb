@@ -371,12 +371,12 @@ Partial Public Class Eventos
             ' with only col5 changed, so the other bound cells keep their values.
             oMatrix.GetLineData((i + 1))
 
-            ' A blank or whitespace U_WhsCode maps to "-1". Any other value is used as a WhsCode
-            ' from the OWHS list.
+            ' A blank or whitespace U_WhsCode maps to "-1". Any other value is used, trimmed of
+            ' its padding, as a WhsCode from the OWHS list.
             If sTp = "" Then
                 dsXML.Item("col5").Value = "-1"
             Else
-                dsXML.Item("col5").Value = MutiDatSource.GetValue("U_WhsCode", i)
+                dsXML.Item("col5").Value = sTp
             End If
             oMatrix.SetLineData(i + 1)
 
