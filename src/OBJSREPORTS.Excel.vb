@@ -29,6 +29,7 @@ Partial Public Class OBJSREPORTS
         Dim sArchivo As String
         Dim xlColumna As Image
         Dim sNombreArchivo As String
+        Dim cultura As CultureInfo = Thread.CurrentThread.CurrentCulture
 
         Try
             ' Launch Excel and open file
@@ -78,8 +79,8 @@ Partial Public Class OBJSREPORTS
                     xlApp.DisplayFullScreen = False
                 Catch ex As Exception
                     ' Switches the thread culture to en-US and retries. The change stays on the
-                    ' thread, so the date and decimal conversions below then parse text by en-US
-                    ' rules.
+                    ' thread until Excel is closed below, so the date and decimal conversions below
+                    ' then parse text by en-US rules.
                     System.Threading.Thread.CurrentThread.CurrentCulture = System.Globalization.CultureInfo.CreateSpecificCulture("en-US")
                     xlApp.DisplayFullScreen = False
 
@@ -285,10 +286,11 @@ Partial Public Class OBJSREPORTS
             Finally
                 'release all the object
                 bartit = Nothing
-                ' Runs whether or not SaveAs succeeded. Excel is closed and quit before the result
-                ' dialog is shown.
-                xlWorkBook.close()
+                ' Runs whether or not SaveAs succeeded. Excel is closed without saving again and
+                ' quit before the result dialog is shown, and the thread gets its culture back.
+                xlWorkBook.close(False)
                 xlApp.Quit()
+                Thread.CurrentThread.CurrentCulture = cultura
                 xlWorkSheet = Nothing
                 xlWorkBook = Nothing
                 xlApp = Nothing
