@@ -324,6 +324,9 @@ Partial Public Class Eventos
             Dim oUserFieldsMD As SAPbobsCOM.UserFieldsMD
             oUserFieldsMD = .GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
             Try
+                ' Each metadata object is released before the next one, as the DI API takes no
+                ' other metadata change while one is held.
+                Consultas.LiberarObjetos(oUserFieldsMD)
                 oUserFieldsMD = .GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
             Catch ex As Exception
                 MessageBox.Show(ex.Message)
@@ -331,14 +334,17 @@ Partial Public Class Eventos
                 Exit Function
             End Try
 
+            Consultas.LiberarObjetos(oUserFieldsMD)
             oUserFieldsMD = .GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
             ' GetByKey takes the table name and the numeric field ID. The result is False when no
             ' field has that ID.
             If Not oUserFieldsMD.GetByKey("@ZTAX1", 8) Then
 
+                Consultas.LiberarObjetos(oUserFieldsMD)
                 App.MessageBox("No existe campo 'U_F3323' (ZTAX1)," + vbNewLine & " Ejecute opcion 'Crear y Verif. tablas'" + vbNewLine, 1, "Ok", "", "")
                 Return False
             Else
+                Consultas.LiberarObjetos(oUserFieldsMD)
                 Return True
             End If
         End With
@@ -355,19 +361,23 @@ Partial Public Class Eventos
             Dim oUserFieldsMD As SAPbobsCOM.UserFieldsMD
             oUserFieldsMD = .GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
             Try
+                Consultas.LiberarObjetos(oUserFieldsMD)
                 oUserFieldsMD = .GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
             Catch ex As Exception
                 MessageBox.Show(ex.Message)
                 Exit Function
             End Try
 
+            Consultas.LiberarObjetos(oUserFieldsMD)
             oUserFieldsMD = .GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
             ' Field ID 9 must match the position where U_Credito was created in @ZTAX1.
             If Not oUserFieldsMD.GetByKey("@ZTAX1", 9) Then
 
+                Consultas.LiberarObjetos(oUserFieldsMD)
                 App.MessageBox("No existe campo 'U_Credito' (ZTAX1)," + vbNewLine & " Ejecute opcion 'Crear y Verif. tablas'" + vbNewLine, 1, "Ok", "", "")
                 Return False
             Else
+                Consultas.LiberarObjetos(oUserFieldsMD)
                 Return True
             End If
         End With
