@@ -122,7 +122,7 @@ Partial Public Class OBJSCORE_SQL
             retc_user = ""
         End If
 
-        str_concat = "Select  RIGHT('000000000' + replace(rut,'.',space(0)),12) as rut, COUNT(*) as DocVentas,0 as DocCompras, CONVERT(DECIMAL(18,0),"
+        str_concat = "Select  RIGHT('000000000' + replace(rut,'.',space(0)),12) as rut, COUNT(*) as DocVentas,0 as DocCompras, CONVERT(DECIMAL(18," & IIf(DosDecimales, "2", "0") & "),"
         condicion1 = "" 'condicion1 y condicion 2 son para los campos null reemplazados por 0. Esto porque la linea con rut 00000000 muestra valores con null.
         'Iva ventas
         If str_valor1 <> "" Then
