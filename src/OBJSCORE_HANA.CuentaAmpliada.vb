@@ -6,8 +6,6 @@ Partial Public Class OBJSCORE_HANA
     ''' </summary>
     Public Function GetNivelGrupos_ampliada(ByVal ano As Integer, ByVal orden As Integer) As DataTable
         Dim dt As DataTable = New DataTable
-        Dim dtItems As DataTable = New DataTable
-        Dim dtBodega As DataTable = New DataTable
         Dim str As String
         Dim x As Object
 
