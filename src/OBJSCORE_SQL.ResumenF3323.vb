@@ -218,6 +218,9 @@ Partial Public Class OBJSCORE_SQL
             str_concat2 = str_concat2 & ") + ROUND(sum(" & str_valor61 & "),0"
             condicion1 = condicion1 & " OR " & str_valor61 & " <> 0 "
         End If
+        If str_valor11 = "" Then
+            str_concat2 = str_concat2 & "  ((0"
+        End If
         str_concat2 = str_concat2 & "))AS IVA_Compras"
 
         If condicion1 <> "" Then
@@ -350,6 +353,9 @@ Partial Public Class OBJSCORE_SQL
         If str_valor61 <> "" Then
             str_concat4 = str_concat4 & ") + sum(" & str_valor61
             condicion1 = condicion1 & " OR " & str_valor61 & " <> 0 "
+        End If
+        If str_valor11 = "" Then
+            str_concat4 = str_concat4 & "  (((0"
         End If
         If DosDecimales = False Then
             str_concat4 = str_concat4 & ")) * -1) AS CreditoCompras"
